@@ -1,0 +1,59 @@
+Imports DevExpress.XtraEditors
+Imports Lanletia.GalveTor.Shared.Libraries
+Imports System.Drawing
+Imports System.Net
+
+Public Class AdicionarImagemDeUrlForm
+    Inherits APopUpForm
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+    ''' <summary>
+    ''' Set only when Save succeeds; otherwise stays Nothing.
+    ''' </summary>
+    Public Property UrlImagem As String
+    Private Sub OkCancelOperation1_SaveEvent(sender As Object, e As OkCancelOperation.OperationEventArgs) Handles OkCancelOperation1.SaveEvent
+        ' Save does nothing unless a link is typed and its preview loaded, so the dialog stays
+        ' open with no message.
+        If Not String.IsNullOrWhiteSpace(editHiperligacao.Text) AndAlso PictureEdit1.Image IsNot Nothing Then
+            UrlImagem = editHiperligacao.Text
+            DialogResult = DialogResult.OK
+            Close()
+        End If
+    End Sub
+
+    Private Sub editHiperligacao_EditValueChanged(sender As Object, e As EventArgs) Handles editHiperligacao.EditValueChanged
+        ' Every edit starts a new download.
+        If Not String.IsNullOrWhiteSpace(editHiperligacao.EditValue) Then
+            Try
+                Dim request As WebRequest = WebRequest.Create(editHiperligacao.EditValue)
+                Using response As WebResponse = request.GetResponse()
+                    ' The header must equal a listed type exactly after lowercasing, so one with
+                    ' parameters such as "image/png; x=1" is rejected.
+                    Dim contentType As String = response.ContentType.ToLowerInvariant()
+                    Dim validContentTypes As String() = New String() {"image/jpeg", "image/png", "image/bmp", "image/gif", "image/tiff"}
+                    If Not validContentTypes.Contains(contentType) Then
+                        ' Clearing the preview on every failure keeps Save from accepting a link
+                        ' whose image never loaded.
+                        PictureEdit1.Image = Nothing
+                        Dim errorService As BError = New BError()
+                        Dim errorIndex As Integer = errorService.SetError("O tipo de imagem não é suportado. Utilize JPEG, PNG, BMP, GIF ou TIFF. Tipo recebido: {0}", BError.enumErrorType.Error)
+                        errorService.SetArgs(errorIndex, contentType, BError.enumArgType.Text)
+                        MessageController.Instance.ShowMessage(errorService)
+                        Return
+                    End If
+                    Using responseStream As IO.Stream = response.GetResponseStream()
+                        PictureEdit1.Image = Image.FromStream(responseStream)
+                    End Using
+                End Using
+            Catch ex As Exception
+                PictureEdit1.Image = Nothing
+                Dim errorService As BError = New BError("Não foi possível carregar a imagem na hiperligação especificada. Tente outra imagem por favor.")
+                errorService.SetError(ex.Message, BError.enumErrorType.Error)
+                MessageController.Instance.ShowMessage(errorService)
+            End Try
+        Else
+            PictureEdit1.Image = Nothing
+        End If
+    End Sub
+End Class

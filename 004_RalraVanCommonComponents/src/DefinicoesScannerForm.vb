@@ -1,0 +1,61 @@
+Imports System.Windows.Forms
+Imports Lanletia.GalveTor.Shared.Libraries
+Imports Lanletia.Shared.Libraries.Interfaces
+Imports Lanletia.Shared.Libraries.Helpers
+Imports Lanletia.Shared
+
+Public Class DefinicoesScannerForm
+
+    Private Property Conexao As String
+    Private Property UtilizadorId As Integer
+    Private Property MaquinaId As String
+    Private Property ModuloId As Integer
+
+    Private Property ScannerNome As String
+    Private Property Servico As IScannerDefinicoesServico
+    Private Property DefinicoesScanner As IScannerDefinicoes
+
+    Private Sub txtOkCancel_SaveEvent(ByVal sender As System.Object, ByVal e As OkCancelOperation.OperationEventArgs) Handles txtOkCancel.SaveEvent
+        ' Only the first empty field is reported per save attempt, checked in the order Cor, DPI,
+        ' Zoom.
+        If cmbCor.EditValue Is Nothing Then
+            MessageController.Instance.ShowMessage("O campo Cor é obrigatório", MessageController.enumIcon.Information)
+            Exit Sub
+        End If
+
+        If cmbDPI.EditValue Is Nothing Then
+            MessageController.Instance.ShowMessage("O campo DPI é obrigatório", MessageController.enumIcon.Information)
+            Exit Sub
+        End If
+
+        If editZoom.EditValue Is Nothing Then
+            MessageController.Instance.ShowMessage("O campo Zoom é obrigatório", MessageController.enumIcon.Information)
+            Exit Sub
+        End If
+
+        ' Nothing means no record exists yet, so the service creates one. Its factory takes DPI
+        ' and colour but not zoom, which is set afterwards.
+        If DefinicoesScanner Is Nothing Then
+            DefinicoesScanner = Servico.NovasDefinicoesScanner(UtilizadorId, MaquinaId, ModuloId, BUtils.ACInt(cmbDPI.EditValue), BUtils.ACInt(cmbCor.EditValue))
+            DefinicoesScanner.Zoom = BUtils.ACInt(editZoom.EditValue)
+        Else
+            DefinicoesScanner.DPI = BUtils.ACInt(cmbDPI.EditValue)
+            DefinicoesScanner.Cor = BUtils.ACInt(cmbCor.EditValue)
+            DefinicoesScanner.Zoom = BUtils.ACInt(editZoom.EditValue)
+        End If
+
+        ' Set on both paths so the saved record always carries the current scanner name.
+        DefinicoesScanner.ScannerNome = ScannerNome
+
+        Dim oError As BError = Servico.SetDefinicoesScanner(Conexao, DefinicoesScanner)
+        ' On failure DialogResult stays unset, so the dialog remains open for correction.
+        If oError.HasErrors() Then
+            MessageController.Instance.ShowMessage(oError.GetErrorsAsString(BError.enumErrorType.[Error]), MessageController.enumIcon.Information)
+            Exit Sub
+        End If
+        MessageController.Instance.ShowMessage("Definições guardadas com sucesso", MessageController.enumIcon.Success)
+
+        ' Closes a modally shown dialog and reports success to the caller.
+        Me.DialogResult = DialogResult.OK
+    End Sub
+End Class
