@@ -144,7 +144,7 @@ namespace DorlaTra
                 double d_mem = mem / Math.Pow(1024, 3);
 
                 //Framework
-                string test = AppDomain.CurrentDomain.SetupInformation.TargetFrameworkName;
+                string test = AppDomain.CurrentDomain.SetupInformation.TargetFrameworkName ?? ((System.Runtime.Versioning.TargetFrameworkAttribute)Attribute.GetCustomAttribute(System.Reflection.Assembly.GetEntryAssembly(), typeof(System.Runtime.Versioning.TargetFrameworkAttribute))).FrameworkName;
                 int index = test.IndexOf("Version=");
                 if (index >= 0)
                 {

@@ -206,12 +206,20 @@ Public Class DBOdbcHelper
 #Region "[ dataset a partir do SqlDataReader ]"
     Public Shared Sub FillDataSet(ByVal dataSet As DataSet, ByVal nomeTabela As String, ByVal dataReader As OdbcDataReader, ByVal firstRecord As Integer, ByVal maxRecords As Integer)
 
-        Dim dataAdapter As New OdbcDataAdapter
+        Dim dataAdapter As New ReaderDataAdapter
         ' Rows are read from the caller's already-open reader; the adapter uses no command or
         ' connection of its own.
-        dataAdapter.Fill(dataSet, firstRecord, maxRecords, nomeTabela, dataReader)
+        dataAdapter.Fill(dataSet, nomeTabela, dataReader, firstRecord, maxRecords)
 
     End Sub
+
+    ' Makes the adapter's protected Fill from a reader callable.
+    Private Class ReaderDataAdapter
+        Inherits Common.DbDataAdapter
+        Public Overloads Function Fill(dataSet As DataSet, srcTable As String, dataReader As IDataReader, startRecord As Integer, maxRecords As Integer) As Integer
+            Return MyBase.Fill(dataSet, srcTable, dataReader, startRecord, maxRecords)
+        End Function
+    End Class
 #End Region
 
 #Region "[ executa um scalar ]"

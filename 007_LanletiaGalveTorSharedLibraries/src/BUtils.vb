@@ -1,0 +1,163 @@
+Imports System.IO
+Imports System.Runtime.CompilerServices
+Imports Microsoft.Data.SqlClient
+
+''' <summary>
+''' Conversions of database and UI values, and helpers shared by every part. Each member also works as an
+''' extension method (BUtils.ACInt(x) and x.ACInt).
+''' </summary>
+Public Module BUtils
+
+#Region "Conversions"
+
+    Private Function IsEmpty(valor As Object) As Boolean
+        Return valor Is Nothing OrElse IsDBNull(valor)
+    End Function
+
+    ''' <summary>Nothing and DBNull give "".</summary>
+    <Extension>
+    Public Function ACStr(valor As Object) As String
+        If IsEmpty(valor) Then Return String.Empty
+        Return valor.ToString()
+    End Function
+
+    ''' <summary>Nothing, DBNull and text that is not a number give 0.</summary>
+    <Extension>
+    Public Function ACInt(valor As Object) As Integer
+        If IsEmpty(valor) Then Return 0
+        Try
+            Return CInt(valor)
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    ''' <summary>Nothing, DBNull and text that is not a boolean give False.</summary>
+    <Extension>
+    Public Function ACBool(valor As Object) As Boolean
+        If IsEmpty(valor) Then Return False
+        Try
+            Return CBool(valor)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>Nothing, DBNull and text that is not a date give Date.MinValue.</summary>
+    <Extension>
+    Public Function ACDate(valor As Object) As Date
+        If IsEmpty(valor) Then Return Date.MinValue
+        Try
+            Return CDate(valor)
+        Catch ex As Exception
+            Return Date.MinValue
+        End Try
+    End Function
+
+    ''' <summary>Nothing and DBNull give Nothing.</summary>
+    <Extension>
+    Public Function ACStrNullable(valor As Object) As String
+        If IsEmpty(valor) Then Return Nothing
+        Return valor.ToString()
+    End Function
+
+    ''' <summary>Nothing, DBNull and "" give Nothing.</summary>
+    <Extension>
+    Public Function ACIntNullable(valor As Object) As Integer?
+        If IsEmpty(valor) OrElse valor.ToString() = String.Empty Then Return Nothing
+        Return ACInt(valor)
+    End Function
+
+    <Extension>
+    Public Function ACBoolNullable(valor As Object) As Boolean?
+        If IsEmpty(valor) OrElse valor.ToString() = String.Empty Then Return Nothing
+        Return ACBool(valor)
+    End Function
+
+    <Extension>
+    Public Function ACDateNullable(valor As Object) As Date?
+        If IsEmpty(valor) OrElse valor.ToString() = String.Empty Then Return Nothing
+        Return ACDate(valor)
+    End Function
+
+    <Extension>
+    Public Function ACByteNullable(valor As Object) As Byte()
+        If IsEmpty(valor) Then Return Nothing
+        Return CType(valor, Byte())
+    End Function
+
+    ''' <summary>Value for a SQL parameter or a DataRow cell: Nothing gives DBNull.Value.</summary>
+    <Extension>
+    Public Function ACNullableStr(valor As String) As Object
+        If valor Is Nothing Then Return DBNull.Value
+        Return valor
+    End Function
+
+    <Extension>
+    Public Function ACNullableInt(valor As Integer?) As Object
+        If Not valor.HasValue Then Return DBNull.Value
+        Return valor.Value
+    End Function
+
+    <Extension>
+    Public Function ACNullableBool(valor As Boolean?) As Object
+        If Not valor.HasValue Then Return DBNull.Value
+        Return valor.Value
+    End Function
+
+    <Extension>
+    Public Function ACNullableDate(valor As Date?) As Object
+        If Not valor.HasValue Then Return DBNull.Value
+        Return valor.Value
+    End Function
+
+#End Region
+
+#Region "Text"
+
+    ''' <summary>
+    ''' LIKE pattern for a text: the wildcard characters it holds are matched literally, and % is put at the
+    ''' start and/or end. Nothing gives the pattern of the wildcards alone.
+    ''' </summary>
+    Public Function GetTextForSQLLike(texto As String, inicio As Boolean, fim As Boolean) As String
+        Dim padrao = ACStr(texto).Replace("[", "[[]").Replace("%", "[%]").Replace("_", "[_]")
+        Return If(inicio, "%", "") & padrao & If(fim, "%", "")
+    End Function
+
+    ''' <summary>Line breaks become HTML &lt;br&gt;.</summary>
+    Public Function GetCRLFtoBR(texto As String) As String
+        Return ACStr(texto).Replace(vbCrLf, "<br>").Replace(vbLf, "<br>").Replace(vbCr, "<br>")
+    End Function
+
+#End Region
+
+#Region "Database"
+
+    ''' <summary>The database server's date and time.</summary>
+    Public Function GetDataHoraAtual(transaction As SqlTransaction) As Date
+        Return CDate(DBHelper.ExecuteScalar(transaction, "select getdate()"))
+    End Function
+
+    Public Function GetDataHoraAtual(connectionString As String) As Date
+        Return CDate(DBHelper.ExecuteScalar(connectionString, "select getdate()"))
+    End Function
+
+    ''' <summary>
+    ''' Connection string named key in the db.config of the current folder, decrypted when it was secured with
+    ''' UtilidadesEncriptacaoDbConfig; a value not secured yet is used as written.
+    ''' </summary>
+    Public Function GetConnString(key As String) As String
+        Dim config = XDocument.Load(Path.Combine(Environment.CurrentDirectory, "db.config"))
+        Dim entry = config.Root.Element("connectionStrings")?.Elements("add").FirstOrDefault(Function(a) String.Equals(CStr(a.Attribute("name")), key, StringComparison.OrdinalIgnoreCase))
+        If entry Is Nothing Then Throw New ArgumentException($"db.config has no connection string named '{key}'.", NameOf(key))
+        Dim valor = CStr(entry.Attribute("connectionString"))
+        Try
+            Return UtilidadesEncriptacaoDbConfig.Desencriptar(valor, UtilidadesEncriptacaoDbConfig.ChaveSecreta)
+        Catch ex As FormatException
+            Return valor
+        End Try
+    End Function
+
+#End Region
+
+End Module
