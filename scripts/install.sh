@@ -1,0 +1,7 @@
+#!/usr/bin/env bash
+# Installs what a fresh machine lacks to build and run the code base: Mono (runs the net48 assemblies), Xvfb (a display for WinForms), libgdiplus.
+set -euo pipefail
+if ! dpkg -s mono-complete xvfb libgdiplus xauth >/dev/null 2>&1; then
+  apt-get update
+  DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete xvfb libgdiplus xauth
+fi
