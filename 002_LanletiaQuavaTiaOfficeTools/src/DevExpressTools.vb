@@ -28,7 +28,7 @@ Public Class DevExpressTools
         Return documentServer
     End Function
 
-    Private Sub WordWithWaterMark(server As RichEditDocumentServer, FileName As String, WaterMark As String, Optional FontName As String = Nothing)
+    Private Overloads Sub WordWithWaterMark(server As RichEditDocumentServer, FileName As String, WaterMark As String, Optional FontName As String = Nothing)
 
         For Each section As Section In server.Document.Sections
             Dim subDoc As SubDocument

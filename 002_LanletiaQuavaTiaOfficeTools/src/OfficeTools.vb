@@ -20,10 +20,10 @@ Imports Run = DocumentFormat.OpenXml.Wordprocessing.Run
 ''' Static helpers that work on in-memory file bytes. The editing methods copy the input into
 ''' their own stream, and most of them hand back the input array unchanged when they fail.
 ''' </summary>
-Public Class OfficeTools
-    Private Shared ReadOnly WordExtensions As String() = {".doc", ".dot", ".docx", ".docm", ".dotx", ".dotm"}
-    Private Shared ReadOnly Word2003Extensions As String() = {".doc", ".dot"}
-    Private Shared ReadOnly Word2007Extensions As String() = {".docx", ".docm", ".dotx", ".dotm"}
+Public MustInherit Class OfficeTools
+    Protected Shared ReadOnly WordExtensions As String() = {".doc", ".dot", ".docx", ".docm", ".dotx", ".dotm"}
+    Protected Shared ReadOnly Word2003Extensions As String() = {".doc", ".dot"}
+    Protected Shared ReadOnly Word2007Extensions As String() = {".docx", ".docm", ".dotx", ".dotm"}
     Private Shared ReadOnly ExcelExtensions As String() = {".xls", ".xlt", ".xlsx", ".xlsm", ".xltx", ".xltm"}
     Private Shared ReadOnly Excel2003Extensions As String() = {".xls", ".xlt"}
     Private Shared ReadOnly Excel2007Extensions As String() = {".xlsx", ".xlsm", ".xltx", ".xltm"}
@@ -577,7 +577,7 @@ Public Class OfficeTools
             If existePadrao Then
                 For Each c As DataColumn In table.Columns
                     'Verifica a existência da coluna com a configuração de folhas para ser usada
-                    If EPadraoDeFolhas(nomePadrao, c.ColumnName) AndAlso CBool(colunasFicheiro.Item(colunaFicheiro)) Then
+                    If EPadraoDeFolhas(nomePadrao, c.ColumnName) AndAlso String.IsNullOrEmpty(colunasFicheiro.Item(colunaFicheiro)) Then
                         colunasFicheiro.Item(colunaFicheiro) = c.ColumnName
                     End If
                 Next

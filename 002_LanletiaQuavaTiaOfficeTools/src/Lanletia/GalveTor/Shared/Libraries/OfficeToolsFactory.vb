@@ -1,7 +1,20 @@
-Namespace Lanletia.GalveTor.Shared.Libraries
+Namespace Global.Lanletia.GalveTor.Shared.Libraries
 ''' <summary>
-''' Declares no members and is visible only inside this assembly.
+''' Gives the tool class that does the work: DevExpress document processing, or Office automation (Interop).
 ''' </summary>
-Friend Class OfficeToolsFactory
+Public Class OfficeToolsFactory
+
+    Public Enum enumOfficeToolsType
+        DevExpress
+        Interop
+    End Enum
+
+    Public Shared Function GetOfficeTools(fileContents As Byte(), fileName As String, type As enumOfficeToolsType) As Tools
+        If type = enumOfficeToolsType.Interop Then
+            Return New InteropTools(fileContents, fileName)
+        End If
+        Return New DevExpressTools(fileContents, fileName)
+    End Function
+
 End Class
 End Namespace
