@@ -11,9 +11,9 @@ Public Class OfficeToolsFactory
 
     Public Shared Function GetOfficeTools(fileContents As Byte(), fileName As String, type As enumOfficeToolsType) As Tools
         If type = enumOfficeToolsType.Interop Then
-            Return New InteropTools(fileContents, fileName)
+            Return New Global.Lanletia.QuavaTia.OfficeTools.InteropTools(fileContents, fileName)
         End If
-        Return New DevExpressTools(fileContents, fileName)
+        Return New Global.Lanletia.QuavaTia.OfficeTools.DevExpressTools(fileContents, fileName)
     End Function
 
 End Class
