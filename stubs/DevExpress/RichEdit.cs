@@ -382,7 +382,15 @@ namespace DevExpress.XtraRichEdit.API.Native
             .Concat(package.MainDocumentPart.HeaderParts.SelectMany(h => h.Header.Descendants().Where(e => e.LocalName == "textpath").Select(e => e.GetAttributes().FirstOrDefault(a => a.LocalName == "string").Value ?? "")));
 
         // ---- structure ----------------------------------------------------------------------------------------------
-        public IList<Section> Sections => Body.Descendants<SectionProperties>().Select(s => new Section(this, s)).ToList();
+        public IList<Section> Sections
+        {
+            get
+            {
+                // A body without sectPr is one section with the default page, as Word reads it.
+                if (!Body.Descendants<SectionProperties>().Any()) Body.AppendChild(new SectionProperties());
+                return Body.Descendants<SectionProperties>().Select(s => new Section(this, s)).ToList();
+            }
+        }
 
         public IList<Revision> Revisions => Body.Descendants().Where(e => e is InsertedRun || e is DeletedRun || e is Inserted || e is Deleted || e is MoveFromRun || e is MoveToRun)
             .Select(e => new Revision(e.GetAttributes().FirstOrDefault(a => a.LocalName == "author").Value)).ToList();
