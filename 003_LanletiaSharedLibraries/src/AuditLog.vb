@@ -217,7 +217,7 @@ Public Class AuditLog
         ' snapshot. The error stops the save.
         If oprs.Contains(audit.Operation) Then
             If audit.Keys Is Nothing OrElse Not audit.Keys.Any Then
-                bError.SetError("Falta configurar as chaves do módulo. O registo de log de alterações não funcionará.", BError.enumErrorType.Ok)
+                bError.SetError("Falta configurar as chaves do módulo. O registo de log de alterações não funcionará.", BError.enumErrorType.Validate)
             End If
         End If
 
@@ -337,7 +337,7 @@ Public Class AuditLog
 
         If oprs.Contains(audit.Operation) Then
             If Not audit.Keys.Any Then
-                berror.SetError("Falta configurar as chaves do módulo. O registo de log de alterações não funcionará.", BError.enumErrorType.Ok)
+                berror.SetError("Falta configurar as chaves do módulo. O registo de log de alterações não funcionará.", BError.enumErrorType.Validate)
             End If
         End If
 
@@ -409,14 +409,14 @@ Public Class AuditLog
         Dim audit As Audit = GetAudit(transaction, userId, auditId)
 
         If audit Is Nothing Then
-            bError.SetError("A auditoria não existe.", BError.enumErrorType.Ok)
+            bError.SetError("A auditoria não existe.", BError.enumErrorType.Validate)
         Else
             ' The reason is required only under AskMandatory and only for stored New, Change and
             ' Delete audits.
             If configuration.ReasonInput = Configuration.enumReasonInput.AskMandatory Then
                 If String.IsNullOrEmpty(audit.Reason) Then
                     If audit.Operation = Audit.enumOperation.Change OrElse audit.Operation = Audit.enumOperation.New OrElse audit.Operation = Audit.enumOperation.Delete Then
-                        bError.SetError("Não definiu o motivo da alteração.", BError.enumErrorType.Ok)
+                        bError.SetError("Não definiu o motivo da alteração.", BError.enumErrorType.Validate)
                     End If
                 End If
             End If
@@ -480,7 +480,7 @@ Public Class AuditLog
 
         If IsAuditReasonMandatory(audit.Operation, configuration) Then
             If String.IsNullOrEmpty(audit.Reason) Then
-                bError.SetError("É obrigatório definir o motivo da alteração.", BError.enumErrorType.Null)
+                bError.SetError("É obrigatório definir o motivo da alteração.", BError.enumErrorType.Validate)
             End If
         End If
 
@@ -623,7 +623,7 @@ Public Class AuditLog
                 Next
 
                 bError.SetID(AuditId)
-                bError.SetSuccess(BError.enumOperSuccess.Delete, AuditId)
+                bError.SetSuccess(BError.enumOperSuccess.DeletedRecord, AuditId)
 
                 Return bError
             Catch exc As Exception
@@ -975,9 +975,9 @@ Public Class AuditLog
                 Next
 
                 If isInsert Then
-                    bError.SetSuccess(BError.enumOperSuccess.Create)
+                    bError.SetSuccess(BError.enumOperSuccess.CreatedRecord)
                 Else
-                    bError.SetSuccess(BError.enumOperSuccess.Edit)
+                    bError.SetSuccess(BError.enumOperSuccess.EditedRecord)
                 End If
 
                 Return bError
@@ -1182,9 +1182,9 @@ Public Class AuditLog
                 End If
                 bError.SetID(Audits.Item(0).Id)
                 If isInsert Then
-                    bError.SetSuccess(BError.enumOperSuccess.Create, Audits.Item(0).Id)
+                    bError.SetSuccess(BError.enumOperSuccess.CreatedRecord, Audits.Item(0).Id)
                 Else
-                    bError.SetSuccess(BError.enumOperSuccess.Edit, Audits.Item(0).Id)
+                    bError.SetSuccess(BError.enumOperSuccess.EditedRecord, Audits.Item(0).Id)
                 End If
             End If
 

@@ -127,7 +127,7 @@ Public Class Configurations
                     DirectCast(adaptersDict(k), Data.Common.DbDataAdapter).Update(changedDataSet)
                 Next
             End If
-            retorno.SetSuccess()
+            retorno.SetSuccess(BError.enumOperSuccess.EditedRecord)
         End If
         Return retorno
     End Function

@@ -172,7 +172,7 @@ Public Class DigitalSigning
 
         Dim signature As DevExpress.Pdf.PdfSignature
         Dim ret As System.IO.MemoryStream = Nothing
-        Dim certificate As Cryptography.X509Certificates.X509Certificate2
+        Dim certificate As System.Security.Cryptography.X509Certificates.X509Certificate2
 
         ' Throws when no certificate is found or the PFX cannot be opened.
         certificate = GetCerticate()
@@ -228,13 +228,13 @@ Public Class DigitalSigning
 
     End Function
 
-    Public Function GetCerticate() As Cryptography.X509Certificates.X509Certificate2
-        Dim certificate As Cryptography.X509Certificates.X509Certificate2 = Nothing
+    Public Function GetCerticate() As System.Security.Cryptography.X509Certificates.X509Certificate2
+        Dim certificate As System.Security.Cryptography.X509Certificates.X509Certificate2 = Nothing
 
         ' The PFX is opened directly. The X509Certificate2 constructor throws on a missing
         ' file or a wrong password, so the Nothing check below never applies to this path.
         If Me.CertificateFindLocation = CertificateLocation.PfxFile Then
-            Return New Cryptography.X509Certificates.X509Certificate2(CertificateFileName, CertificatePassword)
+            Return New System.Security.Cryptography.X509Certificates.X509Certificate2(CertificateFileName, CertificatePassword)
         Else
             Select Case CertificateFindLocation
                 ' If the same certificate is in both stores, CurrentUser wins. LocalMachine is
@@ -264,7 +264,7 @@ Public Class DigitalSigning
     ''' <summary>
     ''' Any location other than CurrentUser opens LocalMachine, including All and PfxFile.
     ''' </summary>
-    Public Function GetCerticate(Location As CertificateLocation) As Cryptography.X509Certificates.X509Certificate2
+    Public Function GetCerticate(Location As CertificateLocation) As System.Security.Cryptography.X509Certificates.X509Certificate2
         Dim cert As System.Security.Cryptography.X509Certificates.X509Certificate2
 
         Dim store As System.Security.Cryptography.X509Certificates.X509Store
@@ -325,7 +325,7 @@ Public Class DigitalSigning
         store.Open(System.Security.Cryptography.X509Certificates.OpenFlags.ReadOnly)
 
         Return store.Certificates.
-            Cast(Of Cryptography.X509Certificates.X509Certificate2)().
+            Cast(Of System.Security.Cryptography.X509Certificates.X509Certificate2)().
             Select(Of CertificateInfo)(
                 Function(cert)
                     Return New CertificateInfo With {
@@ -339,7 +339,7 @@ Public Class DigitalSigning
     Public Function ValidateCertificate() As Boolean
         Return ValidateCertificate(GetCerticate)
     End Function
-    Public Function ValidateCertificate(Certificate As Cryptography.X509Certificates.X509Certificate2) As Boolean
+    Public Function ValidateCertificate(Certificate As System.Security.Cryptography.X509Certificates.X509Certificate2) As Boolean
         ' GetExpirationDateString gives the expiry as a local-time string in the current
         ' culture, and DateTime.Parse reads it back in that same culture. Only the end of
         ' validity is compared.
@@ -401,12 +401,12 @@ Public Class DigitalSigning
             safehandle.Close()
 
             ' This is reached only when signing did not throw.
-            err.SetError("Certificado válido", BError.enumErrorType.Information)
+            err.SetError("Certificado válido", BError.enumErrorType.Success)
 
         Catch ex As Exception
             ' Any failure, including an expired or missing certificate, becomes an Error
             ' result. The details go only to the log.
-            err.SetError("Erro ao certificar, verifique 'Log' para mais detalhes.", BError.enumErrorType.Error)
+            err.SetError("Erro ao certificar, verifique 'Log' para mais detalhes.", BError.enumErrorType.Validate)
             BError.LogSystemError(ex)
 
             If Not IsNothing(fs) Then
@@ -450,7 +450,7 @@ Public Class DigitalSigning
     ''' </summary>
     Public Function SafeHexString(SerialID As String) As String
         Dim ret As New StringBuilder
-        Dim bytes = Text.Encoding.ASCII.GetBytes(SerialID.ToUpper)
+        Dim bytes = System.Text.Encoding.ASCII.GetBytes(SerialID.ToUpper)
 
         For Each b As Byte In bytes
             If (b >= 48 AndAlso b <= 57) OrElse (b >= 65 AndAlso b <= 90) Then

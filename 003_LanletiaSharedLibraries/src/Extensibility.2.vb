@@ -81,7 +81,7 @@ Partial Public Class Extensibility
                            Dim attribute = attributes.FirstOrDefault(Function(a) a.Id = CInt(r.Item(fieldKey)))
 
                            Select Case attribute.Type
-                               Case Attribute.enumType.SingleValue, Attribute.enumType.CheckBox, Attribute.enumType.CheckBoxList
+                               Case Attribute.enumType.[Boolean], Attribute.enumType.[Boolean], Attribute.enumType.List
 
                                    ' For the boolean-like types, a true value gives a value
                                    ' built from attribute.ToString and a false one gives an
@@ -92,7 +92,7 @@ Partial Public Class Extensibility
                                        Return Extensibility.AttributeValue.CreateValue(attribute)
                                    End If
 
-                               Case Attribute.enumType.Date_
+                               Case Attribute.enumType.[Date]
                                    ' CDate throws on DBNull or unparsable text. The value then
                                    ' becomes an empty Date? and the whole read does not fail.
                                    Try
@@ -101,7 +101,7 @@ Partial Public Class Extensibility
                                        Return Extensibility.AttributeValue.CreateValue(attribute, New Date?)
                                    End Try
 
-                               Case Attribute.enumType.Integer_
+                               Case Attribute.enumType.Number
                                    ' A missing or non-integer value likewise gives an empty
                                    ' Integer?.
                                    Try
@@ -109,7 +109,7 @@ Partial Public Class Extensibility
                                    Catch ex As Exception
                                        Return Extensibility.AttributeValue.CreateValue(attribute, New Integer?)
                                    End Try
-                               Case Attribute.enumType.Numeric
+                               Case Attribute.enumType.Number
                                    Try
                                        Dim dec As Decimal = Nothing
                                        ' TryParse uses the current culture. If it fails but
@@ -456,13 +456,13 @@ Partial Public Class Extensibility
 
 
                            Select Case attribute_.Type
-                               Case Extensibility.Attribute.enumType.SingleValue, Extensibility.Attribute.enumType.CheckBox
+                               Case Extensibility.Attribute.enumType.[Boolean], Extensibility.Attribute.enumType.[Boolean]
                                    attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CBool(register.Item("DefaultValueData")))
-                               Case Extensibility.Attribute.enumType.Date_
+                               Case Extensibility.Attribute.enumType.[Date]
                                    attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CDate(register.Item("DefaultValueData")))
-                               Case Extensibility.Attribute.enumType.Integer_
+                               Case Extensibility.Attribute.enumType.Number
                                    attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CInt(register.Item("DefaultValueData")))
-                               Case Extensibility.Attribute.enumType.Numeric, Extensibility.Attribute.enumType.ValorProduto
+                               Case Extensibility.Attribute.enumType.Number, Extensibility.Attribute.enumType.Number
                                    Dim numericTmp As Decimal = Nothing
                                    ' An unconvertible default leaves numericTmp at 0.
                                    Try
@@ -596,20 +596,18 @@ Partial Public Class Extensibility
 
             Else
                 With BError_
-                    With .SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", BError.enumErrorType.Technical)
-                        .SetArgs(atributo.Descricao)
-                        .SetArgs(sqlEx.Message)
-                    End With
+                    Dim iErro = .SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", BError.enumErrorType.System)
+                    .SetArgs(iErro, atributo.Descricao, BError.enumArgType.Value)
+                    .SetArgs(iErro, sqlEx.Message, BError.enumArgType.Value)
                 End With
 
             End If
 
         Catch ex As Exception
             With BError_
-                With .SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", BError.enumErrorType.Technical)
-                    .SetArgs(atributo.Descricao)
-                    .SetArgs(ex.Message)
-                End With
+                Dim iErro = .SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", BError.enumErrorType.System)
+                .SetArgs(iErro, atributo.Descricao, BError.enumArgType.Value)
+                .SetArgs(iErro, ex.Message, BError.enumArgType.Value)
             End With
 
         End Try

@@ -28,8 +28,8 @@ Partial Public Class Extensibility
 
                                           DBHelper.LimpaParametros(DataKey)
                                           DBHelper.AdicionaParametros(DataKey, "Key", "", Key)
-                                          DBHelper.AdicionaParametros(DataKey, "CodAttribute", "", Attribute.CodattributeAMS)
-                                          DBHelper.AdicionaParametros(DataKey, "NumLine", "", Attribute.NumLine)
+                                          DBHelper.AdicionaParametros(DataKey, "CodAttribute", "", Attribute.CodAtributo)
+                                          DBHelper.AdicionaParametros(DataKey, "NumLine", "", Attribute.Sequencia)
                                           DBHelper.FillDataSet(Transaction, $"select * from {TableNameHistory} where [Key]=@Key and [CodAttribute]=@CodAttribute and [NumLine]=@NumLine", DataKey, dataSet, TableNameHistory)
 
                                           Dim rDataRow As DataRow = Nothing
@@ -48,9 +48,9 @@ Partial Public Class Extensibility
                                           ' The time of day is dropped, so a history entry is
                                           ' dated to the day.
                                           rDataRow(TableNameHistory & ".ValidOn") = Attribute.ValidOn.Date
-                                          rDataRow(TableNameHistory & ".CodAttribute") = Attribute.CodattributeAMS
-                                          rDataRow(TableNameHistory & ".Value") = Attribute.Value
-                                          rDataRow(TableNameHistory & ".NumLine") = Attribute.NumLine
+                                          rDataRow(TableNameHistory & ".CodAttribute") = Attribute.CodAtributo
+                                          rDataRow(TableNameHistory & ".Value") = Attribute.Valor
+                                          rDataRow(TableNameHistory & ".NumLine") = Attribute.Sequencia
 
                                           ' The row is added only when NewRow created it; an
                                           ' existing row is edited in place.
@@ -158,7 +158,7 @@ Partial Public Class Extensibility
 
             ' The outcome of ExecuteUpdate is not examined, so deletion success is reported
             ' whether or not any row matched.
-            result.SetSuccess(BError.enumOperSuccess.Deletion)
+            result.SetSuccess(BError.enumOperSuccess.DeletedRecord)
 
         Catch ex As Exception
             ' Errors reach the caller; the connection-string overloads turn them into a result
@@ -280,7 +280,7 @@ Partial Public Class Extensibility
         End If
 
 
-        Dim modulesList As List(Of Integer) = GetModuleTypes(Transaction.Connection.ConnectionString)
+        Dim modulesList As List(Of String) = GetModuleTypes(Transaction.Connection.ConnectionString).Select(Function(m) m.Identifier).ToList
 
         ' Every selected module must be one of the codes returned by GetModuleTypes.
         If Attribute.Modules.Any(Function(m) Not modulesList.Contains(m.CodModulo)) Then
@@ -372,10 +372,10 @@ Partial Public Class Extensibility
             editRow("CodAtributo") = Attribute.CodAtributo
             ' Descriptions are cut to 100 characters and FormatoResultado below to 250 before
             ' saving.
-            editRow("Descricao") = ACStr(Left(Attribute.Descricao, 100))
-            editRow("DescricaoExterna") = ACStr(Left(Attribute.DescricaoExterna, 100))
+            editRow("Descricao") = BUtils.ACStr(Left(Attribute.Descricao, 100))
+            editRow("DescricaoExterna") = BUtils.ACStr(Left(Attribute.DescricaoExterna, 100))
             editRow("TipoAtributo") = Attribute.TipoAtributo
-            editRow("SQL") = ACStr(Attribute.SQL)
+            editRow("SQL") = BUtils.ACStr(Attribute.SQL)
             editRow("IDConnstr") = ACNullableInt(Attribute.IDConnstr)
             editRow("FormatoResultado") = Left(Attribute.FormatoResultado, 250)
             editRow("Obrigatorio") = Attribute.Obrigatorio
@@ -383,13 +383,13 @@ Partial Public Class Extensibility
             editRow("SurveyID") = ACNullableInt(Attribute.SurveyID)
             editRow("ListagemId") = ACNullableInt(Attribute.ListagemId)
             editRow("DocID") = ACNullableInt(Attribute.DocID)
-            editRow("ValorDefeito") = ACStr(Attribute.ValorDefeito)
-            editRow("SQLValida") = ACStr(Attribute.SQLValida)
-            editRow(NameOf(Attribute.TemplateFicheiro)) = ACStr(Attribute.TemplateFicheiro)
-            editRow(NameOf(Attribute.IsReadOnly)) = ACBool(Attribute.IsReadOnly)
-            editRow(NameOf(Attribute.SQLLimitaLista)) = ACStrNullable(Attribute.SQLLimitaLista)
-            editRow(NameOf(Attribute.SQLValueMember)) = ACStrNullable(Attribute.SQLValueMember)
-            editRow(NameOf(Attribute.SQLDisplayMember)) = ACStrNullable(Attribute.SQLDisplayMember)
+            editRow("ValorDefeito") = BUtils.ACStr(Attribute.ValorDefeito)
+            editRow("SQLValida") = BUtils.ACStr(Attribute.SQLValida)
+            editRow(NameOf(Attribute.TemplateFicheiro)) = BUtils.ACStr(Attribute.TemplateFicheiro)
+            editRow(NameOf(Attribute.IsReadOnly)) = BUtils.ACBool(Attribute.IsReadOnly)
+            editRow(NameOf(Attribute.SQLLimitaLista)) = BUtils.ACStrNullable(Attribute.SQLLimitaLista)
+            editRow(NameOf(Attribute.SQLValueMember)) = BUtils.ACStrNullable(Attribute.SQLValueMember)
+            editRow(NameOf(Attribute.SQLDisplayMember)) = BUtils.ACStrNullable(Attribute.SQLDisplayMember)
             editRow(NameOf(Attribute.GrupoAtributosId)) = ACNullableInt(Attribute.GrupoAtributosId)
             editRow(NameOf(Attribute.NumeroMaximoLinhasTabela)) = ACNullableInt(Attribute.NumeroMaximoLinhasTabela)
 
@@ -448,9 +448,9 @@ Partial Public Class Extensibility
 
             result.SetID(Attribute.Id)
             If novoRegisto Then
-                result.SetSuccess(BError.enumOperSuccess.Insertion, Attribute.Id)
+                result.SetSuccess(BError.enumOperSuccess.CreatedRecord, Attribute.Id)
             Else
-                result.SetSuccess(BError.enumOperSuccess.Update, Attribute.Id)
+                result.SetSuccess(BError.enumOperSuccess.EditedRecord, Attribute.Id)
             End If
 
             If auditServico IsNot Nothing Then
@@ -482,7 +482,7 @@ Partial Public Class Extensibility
         DBHelper.AdicionaParametros(DADataKey, "@SQL", SqlDbType.NVarChar, sql)
         ' Each undeclared @name in the query is passed as a parameter name, so the describe call
         ' can accept queries that use parameters. The value is null when there are none.
-        DBHelper.AdicionaParametros(DADataKey, "@Params", SqlDbType.NVarChar, BUtils.ACNullableStr(GetParametrosSql(sql)))
+        DBHelper.AdicionaParametros(DADataKey, "@Params", SqlDbType.NVarChar, ACNullableStr(GetParametrosSql(sql)))
         ' The value column goes into @SQLDisplayMember and the display column into
         ' @SQLValueMember; because the two are OR'd, the order does not change the count.
         DBHelper.AdicionaParametros(DADataKey, "@SQLDisplayMember", SqlDbType.NVarChar, sqlValor)

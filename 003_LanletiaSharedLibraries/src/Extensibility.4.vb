@@ -339,7 +339,7 @@ Partial Public Class Extensibility
 
                 ' The id and the success state are set even when no rows matched the id.
                 result.SetID(CStr(Id))
-                result.SetSuccess(BError.enumOperSuccess.Removed, Id)
+                result.SetSuccess(BError.enumOperSuccess.DeletedRecord, Id)
 
             End If
 
@@ -513,9 +513,9 @@ Partial Public Class Extensibility
             ' Added versus Saved follows the same test that chose between a new row and the stored
             ' one.
             If addGroup Then
-                result.SetSuccess(BError.enumOperSuccess.Added, Group.Id)
+                result.SetSuccess(BError.enumOperSuccess.CreatedRecord, Group.Id)
             Else
-                result.SetSuccess(BError.enumOperSuccess.Saved, Group.Id)
+                result.SetSuccess(BError.enumOperSuccess.EditedRecord, Group.Id)
             End If
 
         End If

@@ -49,7 +49,7 @@ Partial Public Class Extensibility
                                             End Sub)
 
         mBError.SetID(Id)
-        mBError.SetSuccess(BError.enumOperSuccess.Delete, Id)
+        mBError.SetSuccess(BError.enumOperSuccess.DeletedRecord, Id)
         Return mBError
     End Function
 
@@ -135,7 +135,7 @@ Partial Public Class Extensibility
                 Sub(k)
                     mDaDictionary.Item(k).Update(mDs.GetChanges)
                 End Sub)
-            mBError.SetSuccess()
+            mBError.SetSuccess(BError.enumOperSuccess.EditedRecord)
         End If
         Return mBError
     End Function
@@ -262,7 +262,7 @@ Partial Public Class Extensibility
     ''' An attribute together with the value entered for it in one module. Only Valor, Valores,
     ''' ValorRtf and ValorObj raise PropertyChanged.
     ''' </summary>
-    Public Class AttributeValue
+    Partial Public Class AttributeValue
         Inherits Extensibility.Attribute
         Implements INotifyPropertyChanged, Interfaces.ISequencia
 
@@ -435,7 +435,7 @@ Partial Public Class Extensibility
             ' one item is available. Clearing PodeSugerir makes the suggestion happen at most
             ' once.
             If PodeSugerir AndAlso String.IsNullOrEmpty(Valor) AndAlso Not String.IsNullOrEmpty(SQLValueMember) AndAlso Items IsNot Nothing AndAlso Items.Rows.Count = 1 AndAlso String.IsNullOrEmpty(ValorDefeito) Then
-                Valor = BUtils.ACStr(Items(0)(SQLValueMember))
+                Valor = BUtils.ACStr(Items().Rows(0)(SQLValueMember))
                 PodeSugerir = False
             End If
         End Sub

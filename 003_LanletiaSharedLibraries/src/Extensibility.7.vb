@@ -118,6 +118,7 @@ Partial Public Class Extensibility
             Public Property CodModulo As String
             Public Property Fixo As Boolean
             Public Property Order As Int32?
+            Public Property Ln As Int32?
             Public Sub New()
 
             End Sub
@@ -275,6 +276,7 @@ Partial Public Class Extensibility
 
             Property CodAtributo As Int32 Implements ICampoAdicional.CodAtributo
             Property Ln As Int32
+            Property Descricao As String
             Property Sequencia As Int32
 
             Property ValorDefault As String Implements ICampoAdicional.ValorDefault

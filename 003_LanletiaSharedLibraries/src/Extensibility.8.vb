@@ -20,7 +20,7 @@ Partial Public Class Extensibility
         Public oc As SqlTransaction
 
         Friend Sub oi(a As AttributeValue)
-            If a.HasError Then nz.SetArgs(nz.SetError(My.Resources.Messages.AtributoObrigatorio, Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Error), a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Text)
+            If a.HasError Then nz.SetArgs(nz.SetError(My.Resources.Messages.AtributoObrigatorio, Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate), a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
 
             If Not String.IsNullOrEmpty(a.SQLValida) Then
                 Try
@@ -35,14 +35,14 @@ Partial Public Class Extensibility
                     If Lanletia.GalveTor.[Shared].Libraries.BError.IsSQLValidationException(ex) Then
                         nz.SetError(ex) 'SQL Exception with user defined error
                     Else
-                        Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Error)
-                        nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Text)
-                        nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Text)
+                        Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
+                        nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                        nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
                     End If
                 Catch ex As Exception
-                    Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Error)
-                    nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Text)
-                    nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Text)
+                    Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
+                    nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                    nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
                 End Try
             End If
         End Sub

@@ -61,7 +61,7 @@ Partial Public Class Extensibility
             Dim params() As Object = Nothing
             LimpaParametros(params)
             AdicionaParametros(params, "CodAtributo", SqlDbType.Int, ACNullableInt(Filter.Id))
-            AdicionaParametros(params, "ModuleName", SqlDbType.VarChar, ACStr(Filter.ModuleName))
+            AdicionaParametros(params, "ModuleName", SqlDbType.VarChar, BUtils.ACStr(Filter.ModuleName))
             AdicionaParametros(params, "Fixed", SqlDbType.Bit, ACNullableBool(Filter.Fixed))
             AdicionaParametros(params, "FromId", SqlDbType.Int, ACNullableInt(Filter.FromId))
             AdicionaParametros(params, "ToId", SqlDbType.Int, ACNullableInt(Filter.ToId))
@@ -196,7 +196,7 @@ Partial Public Class Extensibility
             End If
 
             Return (From DetailRow As DataRow In ds.Tables(TableName)
-                    Select New Extensibility.Attribute With {._AttributeId = CType(DetailRow("CodAtributo"), Integer)}
+                    Select New Extensibility.Attribute With {._CodAtributo = CType(DetailRow("CodAtributo"), Integer)}
                     ).ToList
         Catch ex As Exception
             ' Any error, including one from the SQL, is wrapped in BErrorException. The caller
@@ -231,7 +231,7 @@ Partial Public Class Extensibility
                     ._AttributeId = CType(DetailRow("CodAtributo"), Integer),
                     .CodModulo = CType(DetailRow("CodModulo"), String).ToUpper,
                     .Fixo = CType(DetailRow("Fixo"), Boolean),
-                    .Order = ACIntNullable(DetailRow("Ordem"))
+                    .Order = BUtils.ACIntNullable(DetailRow("Ordem"))
                     }).ToList()
         Catch ex As Exception
             Throw New BErrorException(ex)
@@ -261,7 +261,7 @@ Partial Public Class Extensibility
             Dim params() As Object = Nothing
             LimpaParametros(params)
             AdicionaParametros(params, "IDGrupo", SqlDbType.Int, ACNullableInt(Filter.Id))
-            AdicionaParametros(params, "ModuleName", SqlDbType.VarChar, ACStr(Filter.ModuleName))
+            AdicionaParametros(params, "ModuleName", SqlDbType.VarChar, BUtils.ACStr(Filter.ModuleName))
             AdicionaParametros(params, "CodAtributo", SqlDbType.Int, ACNullableInt(Filter.CodAtributo))
             AdicionaParametros(params, "FromId", SqlDbType.Int, ACNullableInt(Filter.FromId))
             AdicionaParametros(params, "ToId", SqlDbType.Int, ACNullableInt(Filter.ToId))
@@ -310,7 +310,7 @@ Partial Public Class Extensibility
 
             Return (From DetailRow As DataRow In ds.Tables(TableName_Groups)
                     Select New Extensibility.Group With {
-                    ._GroupId = CType(DetailRow("IdGrupo"), Integer)
+                    ._IDGrupo = CType(DetailRow("IdGrupo"), Integer)
                     }
                     ).ToList()
         Catch ex As Exception

@@ -446,7 +446,7 @@ Public Class LayoutManager
                                   If (UtilizadorTemLayoutSupervisorAtribuido(Transaction, u.UserId, New Layout.Filter() With {.ModuleName = Layout.ModuleName,
                                                                                                                 .Property = Layout.Property}, Layout.Id)) Then
                                       Dim index As Integer = e.SetError("O utilizador {0} já tem um layout atribuído por supervisor.", BError.enumErrorType.Warning)
-                                      e.SetArgs(index, BUtils.ACStr(u.UserId), BError.enumArgType.String)
+                                      e.SetArgs(index, BUtils.ACStr(u.UserId), BError.enumArgType.Value)
                                   End If
                               End Sub)
 
@@ -636,9 +636,9 @@ Public Class LayoutManager
                 e.SetID(CStr(Layout.Id))
 
                 If (newLayout) Then
-                    e.SetSuccess(BError.enumOperSuccess.Add, Layout.Id)
+                    e.SetSuccess(BError.enumOperSuccess.CreatedRecord, Layout.Id)
                 Else
-                    e.SetSuccess(BError.enumOperSuccess.Edit, Layout.Id)
+                    e.SetSuccess(BError.enumOperSuccess.EditedRecord, Layout.Id)
                 End If
 
             End If
@@ -730,7 +730,7 @@ Public Class LayoutManager
             Next
 
             e.SetID(CStr(Layout.Id))
-            e.SetSuccess(BError.enumOperSuccess.Remove, Layout.Id)
+            e.SetSuccess(BError.enumOperSuccess.DeletedRecord, Layout.Id)
 
         End If
 

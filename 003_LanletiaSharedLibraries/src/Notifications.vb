@@ -5,6 +5,7 @@ Imports Lanletia.GalveTor.[Shared].Libraries.Notifications
 Imports System.Text
 
 Public Class Notifications
+    Inherits Global.Lanletia.GalveTor.Shared.Libraries.Notifications
 
     Public Sub ProcessNotifications(ByVal Key As String)
         Try

@@ -817,9 +817,9 @@ Public Class Scheduler
         BError.SetID(Appointment.Id)
 
         If insert Then
-            BError.SetSuccess(BError.enumOperSuccess.Insert, CInt(Appointment.Id))
+            BError.SetSuccess(BError.enumOperSuccess.CreatedRecord, CInt(Appointment.Id))
         Else
-            BError.SetSuccess(BError.enumOperSuccess.Update, CInt(Appointment.Id))
+            BError.SetSuccess(BError.enumOperSuccess.EditedRecord, CInt(Appointment.Id))
 
         End If
 
@@ -1016,7 +1016,7 @@ Public Class Scheduler
         End If
 
         BError.SetID(Appointment.Id)
-        BError.SetSuccess(BError.enumOperSuccess.Delete, CInt(Appointment.Id))
+        BError.SetSuccess(BError.enumOperSuccess.DeletedRecord, CInt(Appointment.Id))
 
         Return BError
 

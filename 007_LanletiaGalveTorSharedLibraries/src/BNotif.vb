@@ -466,7 +466,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
                     ' recipient is only logged. It does not reach the Catch, so the message stays
                     ' Enviado = 1 with no error counted.
                     For Each itm As DataRow In dSet.Tables("NotifDest").Rows
-                        If Not SendSMS.EnviaSMS(itm("Email"), itm("Mensagem")) Then
+                        If Not SendSMS.EnviaSMS(itm("Email"), R("Mensagem")) Then
                             BError.LogSystemError("Erro no envio da mensagem SMS: " & SendSMS.Erro)
                         End If
                     Next

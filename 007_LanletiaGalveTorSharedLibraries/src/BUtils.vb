@@ -158,6 +158,41 @@ Public Module BUtils
         End Try
     End Function
 
+    ''' <summary>
+    ''' A connection string stored encrypted (CryptGalveTorConnection) comes back decrypted; one stored as plain text
+    ''' (it holds "=") is used as written.
+    ''' </summary>
+    Public Function TrataConexaoDesencriptada(conexao As Object) As String
+        Dim texto = ACStr(conexao)
+        If texto = String.Empty OrElse texto.Contains("=") Then Return texto
+        Dim desencriptada = New Cryptography.CryptGalveTorConnection().DesEncripta(texto)
+        Return If(desencriptada = "§", texto, desencriptada)
+    End Function
+
+#End Region
+
+#Region "Compression"
+
+    ''' <summary>Text (UTF-8) compressed with GZip; Nothing gives an empty array.</summary>
+    Public Function Zip(texto As String) As Byte()
+        If texto Is Nothing Then Return New Byte() {}
+        Using destino As New MemoryStream()
+            Using gz As New Compression.GZipStream(destino, Compression.CompressionMode.Compress)
+                Dim bytes = Text.Encoding.UTF8.GetBytes(texto)
+                gz.Write(bytes, 0, bytes.Length)
+            End Using
+            Return destino.ToArray()
+        End Using
+    End Function
+
+    ''' <summary>The text that Zip compressed; Nothing or an empty array gives "".</summary>
+    Public Function Unzip(dados As Byte()) As String
+        If dados Is Nothing OrElse dados.Length = 0 Then Return String.Empty
+        Using gz As New Compression.GZipStream(New MemoryStream(dados), Compression.CompressionMode.Decompress), leitor As New StreamReader(gz, Text.Encoding.UTF8)
+            Return leitor.ReadToEnd()
+        End Using
+    End Function
+
 #End Region
 
 End Module

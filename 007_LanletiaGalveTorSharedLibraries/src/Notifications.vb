@@ -1657,6 +1657,7 @@ Public Class Notifications
 
             Public Enum enumType
                 [TO] = 1
+                Email = [TO]
                 [CC] = 2
                 BCC = 3
             End Enum

@@ -83,11 +83,11 @@ Public Interface IProfile
     ''' </summary>
     ReadOnly Property ClientTypeAlWeb As Integer
 
-    Function SetLogin(username As String, password As String) As GalveTor.Shared.Libraries.BError
-    Function SetLoginWeb(username As String, password As String, dispositivo As String) As GalveTor.Shared.Libraries.BError
-    Function SetLoginGodMode(username As String, naoValidaLicenca As Boolean) As GalveTor.Shared.Libraries.BError
-    Function CheckLogin(username As String, password As String) As GalveTor.Shared.Libraries.BError
-    Function VerificaLoginLanletia(passwordIntroduzida As String) As GalveTor.Shared.Libraries.BError
+    Function SetLogin(username As String, password As String) As Global.Lanletia.GalveTor.Shared.Libraries.BError
+    Function SetLoginWeb(username As String, password As String, dispositivo As String) As Global.Lanletia.GalveTor.Shared.Libraries.BError
+    Function SetLoginGodMode(username As String, naoValidaLicenca As Boolean) As Global.Lanletia.GalveTor.Shared.Libraries.BError
+    Function CheckLogin(username As String, password As String) As Global.Lanletia.GalveTor.Shared.Libraries.BError
+    Function VerificaLoginLanletia(passwordIntroduzida As String) As Global.Lanletia.GalveTor.Shared.Libraries.BError
     Sub SetLoginAzureAD(ByVal login As String)
     Function ValidateUsernameEmail(username As String, email As String) As Boolean
     Sub AutenticaPorAzureAD(login As String, nome As String, email As String)

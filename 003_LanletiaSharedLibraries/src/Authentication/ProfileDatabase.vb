@@ -105,7 +105,7 @@ Public Class ProfileDatabase
                 Case Configurations.Application.enumAppType.GalveTor : ApplicationType = IProfile.enumApplicationType.GalveTor
                 Case Configurations.Application.enumAppType.LabWay_LIMS_ART : ApplicationType = IProfile.enumApplicationType.QuavaTia
                 Case Configurations.Application.enumAppType.LabWay_LIMS_Donor : ApplicationType = IProfile.enumApplicationType.QuavaTia
-                Case Configurations.Application.enumAppType.LabWay_LIMS_APAT_CitoPro : ApplicationType = IProfile.enumApplicationType.QuavaTia
+                Case Configurations.Application.enumAppType.LabWay_LIMS_APAT_ZenviFen : ApplicationType = IProfile.enumApplicationType.QuavaTia
                 Case Configurations.Application.enumAppType.EvreDexEssentials, Configurations.Application.enumAppType.EvreDexStandard, Configurations.Application.enumAppType.EvreDexPremium : ApplicationType = IProfile.enumApplicationType.EvreDex
                 Case Else : ApplicationType = IProfile.enumApplicationType.QuavaTia
             End Select

@@ -109,11 +109,11 @@ Namespace Signing
         Private Function Validacoes(ByRef pdf As Byte(), signersIds As List(Of Integer)) As BError
             Dim myError = New BError()
             If pdf Is Nothing Then
-                myError.SetError("Ficheiro Pdf inválido!", BError.enumErrorType.E_Error)
+                myError.SetError("Ficheiro Pdf inválido!", BError.enumErrorType.Validate)
             End If
 
             If signersIds Is Nothing OrElse signersIds.Count <= 0 Then
-                myError.SetError("Sem utilizadores definidos para assinar o Pdf!", BError.enumErrorType.E_Error)
+                myError.SetError("Sem utilizadores definidos para assinar o Pdf!", BError.enumErrorType.Validate)
             End If
 
             Return myError
@@ -206,7 +206,7 @@ Namespace Signing
                             ' orders them by date. With the default 15-day window, a certificate
                             ' expiring 10 days from today triggers the warning.
                             If DateExpire.AddDays(CertificateValidWarning).ToString("yyyyMMdd") > ExpirationDate Then
-                                myError.SetArgs(myError.SetError("O Certificado com o Número de Série '{0}' irá expirar em breve!", BError.enumErrorType.W_Warning), builder.SerialId, BError.enumArgType.S_String)
+                                myError.SetArgs(myError.SetError("O Certificado com o Número de Série '{0}' irá expirar em breve!", BError.enumErrorType.Warning), builder.SerialId, BError.enumArgType.Value)
                             End If
 
 
@@ -231,7 +231,7 @@ Namespace Signing
                             End If
 
                             If Not String.IsNullOrEmpty(ErrorX509) Then
-                                myError.SetArgs(myError.SetError(ErrorX509, BError.enumErrorType.E_Error), builder.SerialId, BError.enumArgType.S_String)
+                                myError.SetArgs(myError.SetError(ErrorX509, BError.enumErrorType.Validate), builder.SerialId, BError.enumArgType.Value)
                             End If
                         End If
                     End If

@@ -109,7 +109,7 @@ Namespace Authentication.GalveTor
 
             Dim utilizador As Users.UtilizadorPassword = Users.GetUtilizadorPassword(Me.ConnectionString, New Users.UtilizadorPassword.Filter With {.Login = userName})
             If utilizador Is Nothing Then
-                err.SetError("Nome de utilizador ou palavra-passe inválidos.", BError.enumErrorType.Login)
+                err.SetError("Nome de utilizador ou palavra-passe inválidos.", BError.enumErrorType.Validate)
                 Return err
             End If
 
@@ -157,12 +157,12 @@ Namespace Authentication.GalveTor
                 If DBHelper.ExecuteScalar(Me.ConnectionString, stbQueryPass.ToString(), objParamPass) > 0 Then
                     Return err
                 Else
-                    err.SetError("Nome de utilizador ou palavra-passe inválidos.", BError.enumErrorType.Login)
+                    err.SetError("Nome de utilizador ou palavra-passe inválidos.", BError.enumErrorType.Validate)
                     Return err
                 End If
             Catch ex As Exception
                 BError.LogSystemError(ex)
-                err.SetError("Ocorreu um erro, por favor contacte a Lanletia.", BError.enumErrorType.Login)
+                err.SetError("Ocorreu um erro, por favor contacte a Lanletia.", BError.enumErrorType.Validate)
                 Return err
             End Try
         End Function

@@ -206,9 +206,9 @@ Namespace TwoFactorAuthentication.Services
 							ret.SetID(machine.ID)
 
 							If bUpdate Then
-								ret.SetSuccess(BError.enumOperSuccess.AddOrUpdateNewRecord, CStr(machine.ID))
+								ret.SetSuccess(BError.enumOperSuccess.CreatedRecord, CStr(machine.ID))
 							Else
-								ret.SetSuccess(BError.enumOperSuccess.UpdateRecord, CStr(machine.ID))
+								ret.SetSuccess(BError.enumOperSuccess.EditedRecord, CStr(machine.ID))
 							End If
 						End If
 					Next
@@ -231,7 +231,7 @@ Namespace TwoFactorAuthentication.Services
 
 						If trustworthyMachines IsNot Nothing AndAlso
 						trustworthyMachines.Count <> 1 Then
-							ret.SetSuccess(BError.enumOperSuccess.UpdateRecord)
+							ret.SetSuccess(BError.enumOperSuccess.EditedRecord)
 						End If
 					End If
 				End If
@@ -314,7 +314,7 @@ Namespace TwoFactorAuthentication.Services
 				End If
 
 				result.SetID(trustworthyMachine.ID)
-				result.SetSuccess(BError.enumOperSuccess.DeleteRecord, CStr(trustworthyMachine.ID))
+				result.SetSuccess(BError.enumOperSuccess.DeletedRecord, CStr(trustworthyMachine.ID))
 			End If
 
 			Return result
