@@ -26,7 +26,6 @@ CREATE TABLE WNotifDest (
     Tipo tinyint NOT NULL,
     Email varchar(500) NULL,
     ColabID int NULL,
-    Mensagem varchar(max) NULL,
     CONSTRAINT PK_WNotifDest PRIMARY KEY (NotifID, Ln)
 )
 GO
