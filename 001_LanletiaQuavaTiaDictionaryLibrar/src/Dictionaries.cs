@@ -597,10 +597,10 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
 
             if (repetidas != null && repetidas.Any())
             {
-                myErr.SetError("Existem valores repetidos.", BError.enumErrorType.Aviso);
+                myErr.SetError("Existem valores repetidos.", BError.enumErrorType.Validate);
                 repetidas.ForEach(key =>
                 {
-                    myErr.SetError($"'{key}'", BError.enumErrorType.Aviso);
+                    myErr.SetError($"'{key}'", BError.enumErrorType.Validate);
                 });
             }
 
@@ -1042,11 +1042,11 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
 
                             if (novoDicionario)
                             {
-                                err.SetSuccess(BError.enumOperSuccess.Inserir, entradaDicionario.ID);
+                                err.SetSuccess(BError.enumOperSuccess.CreatedRecord, entradaDicionario.ID);
                             }
                             else
                             {
-                                err.SetSuccess(BError.enumOperSuccess.Actualizar, entradaDicionario.ID);
+                                err.SetSuccess(BError.enumOperSuccess.EditedRecord, entradaDicionario.ID);
                             }
                         }
                     }
@@ -1077,7 +1077,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         }
 
                         if (dicionarios != null && dicionarios.Count != 1)
-                            err.SetSuccess(BError.enumOperSuccess.Actualizar);
+                            err.SetSuccess(BError.enumOperSuccess.EditedRecord);
                     }
                 }
             }
@@ -1265,7 +1265,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                     }
 
                     err.SetID(Convert.ToString(id));
-                    err.SetSuccess(BError.enumOperSuccess.Apagar, Convert.ToString(id));
+                    err.SetSuccess(BError.enumOperSuccess.DeletedRecord, Convert.ToString(id));
                 }
             }
 

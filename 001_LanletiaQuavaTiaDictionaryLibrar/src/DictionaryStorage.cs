@@ -83,7 +83,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
             // Error, Security and Information results are merged into Errors, skipping empty
             // groups. Groups are joined with "\n", while lines inside a group use
             // Environment.NewLine.
-            msg.Errors = string.Join("\n", new string[] { GetErrorsAsString(myErr, BError.enumErrorType.Error, moduloId, listagemId, listagemPath, culture), GetErrorsAsString(myErr, BError.enumErrorType.Security, moduloId, listagemId, listagemPath, culture), GetErrorsAsString(myErr, BError.enumErrorType.Information, moduloId, listagemId, listagemPath, culture) }.ToList().Where(s => !string.IsNullOrEmpty(s)));
+            msg.Errors = string.Join("\n", new string[] { GetErrorsAsString(myErr, BError.enumErrorType.Validate, moduloId, listagemId, listagemPath, culture), GetErrorsAsString(myErr, BError.enumErrorType.Audit, moduloId, listagemId, listagemPath, culture), GetErrorsAsString(myErr, BError.enumErrorType.Question, moduloId, listagemId, listagemPath, culture) }.ToList().Where(s => !string.IsNullOrEmpty(s)));
             msg.Id = myErr.GetID();
             return msg;
         }

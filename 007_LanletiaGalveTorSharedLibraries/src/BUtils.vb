@@ -86,10 +86,10 @@ Public Module BUtils
         Return CType(valor, Byte())
     End Function
 
-    ''' <summary>Value for a SQL parameter or a DataRow cell: Nothing gives DBNull.Value.</summary>
+    ''' <summary>Value for a SQL parameter or a DataRow cell: Nothing (and "" for text) gives DBNull.Value.</summary>
     <Extension>
     Public Function ACNullableStr(valor As String) As Object
-        If valor Is Nothing Then Return DBNull.Value
+        If String.IsNullOrEmpty(valor) Then Return DBNull.Value
         Return valor
     End Function
 
@@ -168,6 +168,16 @@ Public Module BUtils
         Dim desencriptada = New Cryptography.CryptGalveTorConnection().DesEncripta(texto)
         Return If(desencriptada = "§", texto, desencriptada)
     End Function
+
+#End Region
+
+#Region "Logs"
+
+    ''' <summary>Logs the exception as a system error (BError.LogSystemError), as ex.LogSystemError().</summary>
+    <Extension>
+    Public Sub LogSystemError(ex As Exception)
+        BError.LogSystemError(ex)
+    End Sub
 
 #End Region
 
