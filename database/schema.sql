@@ -503,17 +503,17 @@ CREATE TABLE AMS_Atributos (
     CodAtributo int NOT NULL PRIMARY KEY,
     Descricao varchar(100) NULL,
     DescricaoExterna varchar(100) NULL,
-    TipoAtributo int NULL,
+    TipoAtributo varchar(1) NULL,
     [SQL] nvarchar(max) NULL,
     ControlTs rowversion,
     IDConnstr int NULL,
     FormatoResultado varchar(250) NULL,
-    Obrigatorio bit NULL,
+    Obrigatorio varchar(1) NULL,
     IDFormulaCalculo int NULL,
-    TemplateFicheiro varbinary(max) NULL,
+    TemplateFicheiro nvarchar(max) NULL,
     SQLValueMember nvarchar(200) NULL,
     SQLDisplayMember nvarchar(200) NULL,
-    SQLLimitaLista bit NULL,
+    SQLLimitaLista varchar(1) NULL,
     SQLValida nvarchar(max) NULL,
     ValorDefeito nvarchar(max) NULL,
     IsReadOnly bit NULL,
@@ -535,10 +535,11 @@ CREATE TABLE AMS_AtributosModulo (
     CONSTRAINT PK_AMS_AtributosModulo PRIMARY KEY (CodAtributo, CodModulo)
 )
 GO
-CREATE TABLE AMS_GruposAtributos (IDGrupo int NOT NULL PRIMARY KEY, Descricao varchar(100) NULL, TipoGrupo int NULL)
+CREATE TABLE AMS_GruposAtributos (IDGrupo int NOT NULL PRIMARY KEY, Descricao varchar(100) NULL, TipoGrupo varchar(100) NULL, ControlTS rowversion)
 GO
 CREATE TABLE AMS_AtributosGrupo (
     IDGrupo int NOT NULL, Ln int NOT NULL, Descricao varchar(100) NULL, CodAtributo int NULL,
+    Sequencia int NULL, ValorDefault nvarchar(max) NULL, ValorDefaultRtf nvarchar(max) NULL, ControlTS rowversion,
     CONSTRAINT PK_AMS_AtributosGrupo PRIMARY KEY (IDGrupo, Ln)
 )
 GO
@@ -560,7 +561,6 @@ CREATE TABLE DL_Extensibility_Fields (
     ValueData datetime NULL,
     Mandatory bit NULL,
     Sequencia int NULL,
-    ControlTS rowversion,
     CONSTRAINT PK_DL_Extensibility_Fields PRIMARY KEY ([Key], Module, AttributeId)
 )
 GO
@@ -670,7 +670,7 @@ GO
 -------------------------------------------------------------------------------- 001/004: dictionary and translations
 CREATE TABLE Dictionaries (
     ID int NOT NULL PRIMARY KEY,
-    UnitID int NULL,
+    UnitID varchar(50) NULL,
     UserID int NULL,
     [Key] nvarchar(2000) NULL,
     Value nvarchar(max) NULL,
@@ -681,7 +681,7 @@ CREATE TABLE Dictionaries (
     ListagemPath varchar(1000) NULL,
     DataAlteracao datetime NULL,
     Sampling bit NULL,
-    Origem int NULL,
+    Origem varchar(500) NULL,
     Excluido bit NULL
 )
 GO
@@ -697,4 +697,19 @@ CREATE TABLE AMS_Descricao_Lingua (
 )
 GO
 CREATE TABLE AMS_DicionarioPalavras (Palavra nvarchar(200) NOT NULL PRIMARY KEY)
+GO
+
+-------------------------------------------------------------------------------- Part 003: Extensibility (issue 7)
+-- images of the multimedia galleries (Controladores.ControladorMultimedia), by module id and key
+CREATE TABLE AMS_Multimedia (
+    ID int NOT NULL PRIMARY KEY,
+    ModuloID int NOT NULL,
+    [Key] varchar(200) NOT NULL,
+    Nome nvarchar(500) NULL,
+    Notes_HTML nvarchar(max) NULL,
+    Notes_RTF nvarchar(max) NULL,
+    Notes_TXT nvarchar(max) NULL,
+    Photo varbinary(max) NULL,
+    Thumbnail varbinary(max) NULL
+)
 GO

@@ -21,10 +21,12 @@ Partial Public Class Extensibility
         Try
 
             Dim fieldKey = "CodAtributo"
+            Dim valueField = "Valor"
             ' DL_Extensibility_Fields keeps the attribute id in AttributeId, and every other
             ' table uses CodAtributo. The same rule recurs in each method here.
             If tableName_ = "DL_Extensibility_Fields" Then
                 fieldKey = "AttributeId"
+                valueField = "Value"
             End If
 
             Dim parameters As Object()
@@ -81,13 +83,12 @@ Partial Public Class Extensibility
                            Dim attribute = attributes.FirstOrDefault(Function(a) a.Id = CInt(r.Item(fieldKey)))
 
                            Select Case attribute.Type
-                               Case Attribute.enumType.[Boolean], Attribute.enumType.[Boolean], Attribute.enumType.List
+                               Case Attribute.enumType.[Boolean]
 
-                                   ' For the boolean-like types, a true value gives a value
-                                   ' built from attribute.ToString and a false one gives an
-                                   ' empty value.
-                                   If attribute.toBoolean(CStr(r.Item("ValueData"))) = True Then
-                                       Return Extensibility.AttributeValue.CreateValue(attribute, attribute.ToString)
+                                   ' A true value (S, 1, True) gives "True" and a false one
+                                   ' gives an empty value.
+                                   If attribute.toBoolean(BUtils.ACStr(r.Item(valueField))) = True Then
+                                       Return Extensibility.AttributeValue.CreateValue(attribute, Boolean.TrueString)
                                    Else
                                        Return Extensibility.AttributeValue.CreateValue(attribute)
                                    End If
@@ -96,47 +97,43 @@ Partial Public Class Extensibility
                                    ' CDate throws on DBNull or unparsable text. The value then
                                    ' becomes an empty Date? and the whole read does not fail.
                                    Try
-                                       Return Extensibility.AttributeValue.CreateValue(attribute, CDate(r.Item("ValueData")))
+                                       Return Extensibility.AttributeValue.CreateValue(attribute, CDate(r.Item(valueField)))
                                    Catch ex As Exception
                                        Return Extensibility.AttributeValue.CreateValue(attribute, New Date?)
                                    End Try
 
-                               Case Attribute.enumType.Number
-                                   ' A missing or non-integer value likewise gives an empty
-                                   ' Integer?.
-                                   Try
-                                       Return Extensibility.AttributeValue.CreateValue(attribute, CInt(r.Item("ValueData")))
-                                   Catch ex As Exception
-                                       Return Extensibility.AttributeValue.CreateValue(attribute, New Integer?)
-                                   End Try
                                Case Attribute.enumType.Number
                                    Try
                                        Dim dec As Decimal = Nothing
                                        ' TryParse uses the current culture. If it fails but
                                        ' CDec still converts the raw value, the decimal is
                                        ' stored with ";0" appended, so 12 becomes "12;0".
-                                       If Not Decimal.TryParse(CStr(r.Item("ValueData")), dec) Then
-                                           dec = CDec(r.Item("ValueData"))
+                                       If Not Decimal.TryParse(CStr(r.Item(valueField)), dec) Then
+                                           dec = CDec(r.Item(valueField))
                                            Return Extensibility.AttributeValue.CreateValue(attribute, dec & ";0")
                                        End If
 
                                        Return Extensibility.AttributeValue.CreateValue(attribute, dec.ToString)
                                    Catch ex As Exception
-                                       ' A DBNull ValueData makes CStr throw, which lands here
+                                       ' A DBNull value makes CStr throw, which lands here
                                        ' and gives an empty value.
                                        Return Extensibility.AttributeValue.CreateValue(attribute)
                                    End Try
                                Case Else
-                                   ' Other types take ValueData as text. A DBNull here is not
+                                   ' Other types take the stored value as text. A DBNull here is not
                                    ' caught locally and surfaces as a BErrorException.
-                                   Return Extensibility.AttributeValue.CreateValue(attribute, CStr(r.Item("ValueData")))
+                                   Return Extensibility.AttributeValue.CreateValue(attribute, CStr(r.Item(valueField)))
                            End Select
                        End Function).
                        ToList
 
+            ' The stored text of the rich value, the line and the key go with each value (same row order).
+            Dim rows = dSExtensibilityField.Tables(tableName_).AsEnumerable.Where(Function(r) attributes.Any(Function(a) a.Id = CInt(r.Item(fieldKey)))).ToList
             System.Threading.Tasks.Parallel.ForEach(values,
-                                                    Sub(f)
-
+                                                    Sub(f, state, i)
+                                                        f.ValorRtf = BUtils.ACStrNullable(rows(CInt(i)).Item(valueField & "Rtf"))
+                                                        f.Sequencia = BUtils.ACInt(rows(CInt(i)).Item("Sequencia"))
+                                                        f.Key = BUtils.ACStr(rows(CInt(i)).Item(keyField_))
                                                     End Sub)
 
             Return values
@@ -152,9 +149,7 @@ Partial Public Class Extensibility
 
 
     ''' <summary>
-    ''' Each attribute definition is built from the table's own columns, with no GetAttributes
-    ''' call, and is returned with no value. The table must expose Description, Type, Mandatory,
-    ''' TemplateFicheiro and the other columns read below, or Item throws.
+    ''' The attribute definitions of the values stored for the keys, returned with no value.
     ''' </summary>
     Public Shared Function GetOnlyAttributesValues(Transaction As SqlTransaction, ModuleName As String, TableName As String, KeyField As String, Keys As List(Of String)) As List(Of AttributeValue)
 
@@ -194,34 +189,12 @@ Partial Public Class Extensibility
 
             DBHelper.FillDataSet(Transaction, query.ToString(), parameters, dSExtensibilityField, tableName_)
 
-            ' The result has one entry per row, in row order. No rows gives an empty list.
+            ' The result has one entry per row whose attribute exists, in row order. No rows gives an
+            ' empty list. Each definition comes from AMS_Atributos (GetAttributes).
+            Dim attributes = Extensibility.GetAttributes(Transaction, New Extensibility.Attribute.Filter With {.IDs = dSExtensibilityField.Tables(tableName_).AsEnumerable.Select(Function(r) CInt(r.Item(fieldKey))).ToList})
             Return dSExtensibilityField.Tables(tableName_).AsEnumerable.
-                Select(Function(register)
-
-                           Dim attribute = AttributeValue.CreateAttribute(New AttributeValue.AttributeValueCreator() With {
-                                            .Id = CInt(register.Item(fieldKey)),
-                                            .Name = CStr(register.Item("Description")).Trim,
-                                            .NameLegal = If(IsNothing(register.Item("DescriptionLegal")), String.Empty, CStr(register.Item("DescriptionLegal")).Trim),
-                                            .Type = CType(register.Item("Type"), enumAttributeType),
-                                            .Mandatory = CBool(register.Item("Mandatory")),
-                                            .Order = If(IsNothing(register.Item("Ordem")), 0, CInt(register.Item("Ordem"))),
-                                            .TemplateFile = If(IsNothing(register.Item("TemplateFicheiro")), String.Empty, CStr(register.Item("TemplateFicheiro"))),
-                                            .SQLLimitaLista = If(IsNothing(register.Item("SQLLimitaLista")), String.Empty, CStr(register.Item("SQLLimitaLista"))),
-                                            .Sort = If(IsNothing(register.Item("Sort")), String.Empty, CStr(register.Item("Sort"))),
-                                            .CodModulo = If(IsNothing(register.Item("CodModulo")), String.Empty, CStr(register.Item("CodModulo"))),
-                                            .ChaveTipo = If(IsNothing(register.Item("ChaveTipo")), String.Empty, CStr(register.Item("ChaveTipo"))),
-                                            .ValorDefault = If(IsNothing(register.Item("ValorDefault")), String.Empty, CStr(register.Item("ValorDefault"))),
-                                            .DisplayFormat = If(IsNothing(register.Item("DisplayFormat")), String.Empty, CStr(register.Item("DisplayFormat"))),
-                                            .EditFormat = If(IsNothing(register.Item("EditFormat")), String.Empty, CStr(register.Item("EditFormat"))),
-                                            .MaskFormat = If(IsNothing(register.Item("MaskFormat")), String.Empty, CStr(register.Item("MaskFormat"))),
-                                            .EditMask = If(IsNothing(register.Item("EditMask")), String.Empty, CStr(register.Item("EditMask"))),
-                                            .SQLValida = If(IsNothing(register.Item("SQLValida")), String.Empty, CStr(register.Item("SQLValida"))),
-                                            .Width = If(IsNothing(register.Item("Width")), CInt((beUI.enumFieldWidth.Automatic)), CInt(register.Item("Width"))),
-                                            .MaxLength = If(IsNothing(register.Item("MaxLength")), 0, CType(register.Item("MaxLength"), Integer)),
-                                            .MaxOccurs = If(IsNothing(register.Item("MaxOccurs")), 0, CType(register.Item("MaxOccurs"), Integer))})
-
-                           Return Extensibility.AttributeValue.CreateAttributeValue(attribute, Nothing)
-                       End Function).
+                Where(Function(r) attributes.Any(Function(a) a.Id = CInt(r.Item(fieldKey)))).
+                Select(Function(register) New AttributeValue(ModuleName, attributes.First(Function(a) a.Id = CInt(register.Item(fieldKey))))).
                 ToList
 
         Catch ex As Exception
@@ -635,17 +608,11 @@ Partial Public Class Extensibility
 
         Dim bError_ = New BError
 
-        Dim AttributesHistory = New List(Of Extensibility.AttributeValue)
+        ' State of the save (Extensibility.8.vb); save.oh collects the values whose change goes to the history.
+        Dim save As New bu With {.nz = bError_, .oa = KeyField, .ob = Key, .oc = Transaction, .od = Attributes, .oe = [Module], .of = TableName, .og = UserId}
 
-        ' Separators carry no value and are not validated.
-        Attributes.Where(Function(a) a.Type <> Extensibility.Attribute.enumType.Separator).ToList.
-            ForEach(Sub(a)
-                        Dim match_ = AttributeValue.Validate(a)
-                        If match_.HasErrors = True Then
-                            bError_.Merge(match_)
-                        End If
-
-                    End Sub)
+        ' Separators carry no value and are not validated. Mandatory values and the validation SQL of each attribute.
+        Attributes.Where(Function(a) a.Type <> Extensibility.Attribute.enumType.Separator).ToList.ForEach(AddressOf save.oi)
 
         ' Every attribute except separators is validated first and all errors are collected.
         ' If any attribute fails, nothing is read or written.
@@ -675,22 +642,23 @@ Partial Public Class Extensibility
 
             DBHelper.FillDataSet(Transaction.Connection.ConnectionString, tmpSelect.ToArray, parameters, dSExtensibilityField, TableName)
 
-            ' Every stored row for this key goes through SetEmpty before CreateUpdate applies
-            ' the incoming values, so these two steps must keep this order.
-            dSExtensibilityField.Tables(TableName).Select.ToList.ForEach(Sub(r) AttributeValue.SetEmpty(r, CType(r.Item(fieldKey), Integer)))
+            ' Stored values of attributes no longer sent are deleted (with their image galleries)
+            ' before the incoming values are written, so these two steps must keep this order.
+            Dim rows As New bw(Nothing) With {.om = fieldKey, .oo = dSExtensibilityField, .op = dataAdaptners, .oq = save}
+            dSExtensibilityField.Tables(TableName).Select.ToList.ForEach(AddressOf rows.os)
 
             'os "permanetes" vão substituir o valor que estava lá 
             'Os que vêm com novo valor vão ser acrescentados 
 
-            Attributes.ForEach(Sub(a) AttributeValue.CreateUpdate(dSExtensibilityField.Tables(TableName), a, bError_, fieldKey))
+            Attributes.ForEach(AddressOf rows.ot)
 
 
-            ' Nothing is written when CreateUpdate reported an error. The errors are returned,
+            ' Nothing is written when a value reported an error. The errors are returned,
             ' and the connection-string overload then rolls the transaction back.
             If bError_.HasNoErrors = True Then
 
 
-                dataAdaptners.Keys.ToList.ForEach(Sub(da) dataAdaptners(da).Update(dSExtensibilityField.GetChanges))
+                dataAdaptners.Keys.ToList.ForEach(AddressOf rows.ou)
 
                 If TableName <> "DL_Extensibility_Fields" Then
                     dSExtensibilityField.Tables(TableName).Columns("ControlTS").ReadOnly = True
@@ -707,7 +675,7 @@ Partial Public Class Extensibility
                                             UserId,
                                             [Module],
                                             Key,
-                                            AttributesHistory))
+                                            save.oh))
 
             End If
 

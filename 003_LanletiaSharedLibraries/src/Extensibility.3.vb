@@ -6,73 +6,23 @@ Partial Public Class Extensibility
 #Region "Historic Module"
 
     ''' <summary>
-    ''' Upserts one history row per Key, CodAttribute and NumLine in the caller's transaction;
-    ''' nothing is committed here.
+    ''' Adds one history row (date, user, module, key, attribute, value) per value given, in the caller's
+    ''' transaction; nothing is committed here.
     ''' </summary>
     Public Shared Function SetAttributesValuesHistory(Transaction As SqlTransaction, UserId As Integer, [Module] As String, Key As String, AttributesHistory As List(Of AttributeValue)) As BError
         Dim result As New BError
-        Dim DADic As Dictionary(Of String, SqlDataAdapter)
+        ' Rows of the history (Extensibility.8.vb); every row saved in one call gets the same time.
+        Dim history As New bx(Nothing) With {.ov = New DataSet, .ow = TableNameHistory, .ox = DateTime.Now, .oy = UserId, .oz = [Module], .pa = Key,
+            .pb = New Dictionary(Of String, SqlDataAdapter), .pc = Transaction}
+        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, history.pb, history.ov, TableNameHistory)
 
-        Dim dataSet As DataSet
-        With TableNameHistory
-            dataSet = New DataSet
+        AttributesHistory.ForEach(AddressOf history.pd)
 
-            DADic = New Dictionary(Of String, SqlDataAdapter)
-            DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, DADic, dataSet, TableNameHistory)
-
-            ' Every row saved in one call gets this same creation and update time.
-            Dim dataTime = DateTime.Now
-
-            AttributesHistory.ForEach(Sub(Attribute)
-                                          Dim DataKey As Object() = Nothing
-
-                                          DBHelper.LimpaParametros(DataKey)
-                                          DBHelper.AdicionaParametros(DataKey, "Key", "", Key)
-                                          DBHelper.AdicionaParametros(DataKey, "CodAttribute", "", Attribute.CodAtributo)
-                                          DBHelper.AdicionaParametros(DataKey, "NumLine", "", Attribute.Sequencia)
-                                          DBHelper.FillDataSet(Transaction, $"select * from {TableNameHistory} where [Key]=@Key and [CodAttribute]=@CodAttribute and [NumLine]=@NumLine", DataKey, dataSet, TableNameHistory)
-
-                                          Dim rDataRow As DataRow = Nothing
-                                          If dataSet.Tables(TableNameHistory).Rows.Count.Equals(0) Then
-                                              rDataRow = dataSet.Tables(TableNameHistory).NewRow()
-
-                                              rDataRow(DBHelper.FieldName_UsrCreation) = UserId
-                                              rDataRow(DBHelper.FieldName_DatCreation) = dataTime
-                                          Else
-                                              rDataRow = dataSet.Tables(TableNameHistory).Rows(0)
-                                          End If
-
-                                          rDataRow(DBHelper.FieldName_UsrUpdate) = UserId
-                                          rDataRow(DBHelper.FieldName_DatUpdate) = dataTime
-                                          rDataRow(TableNameHistory & ".Key") = Key
-                                          ' The time of day is dropped, so a history entry is
-                                          ' dated to the day.
-                                          rDataRow(TableNameHistory & ".ValidOn") = Attribute.ValidOn.Date
-                                          rDataRow(TableNameHistory & ".CodAttribute") = Attribute.CodAtributo
-                                          rDataRow(TableNameHistory & ".Value") = Attribute.Valor
-                                          rDataRow(TableNameHistory & ".NumLine") = Attribute.Sequencia
-
-                                          ' The row is added only when NewRow created it; an
-                                          ' existing row is edited in place.
-                                          If dataSet.Tables(TableNameHistory).Rows.Count.Equals(0) Then
-                                              dataSet.Tables(TableNameHistory).Rows.Add(rDataRow)
-                                          Else
-                                              ' Assigning ItemArray writes every column, ControlTS
-                                              ' included, so its read-only flag is lifted for the
-                                              ' copy and set again straight after.
-                                              dataSet.Tables(TableNameHistory).Columns(DBHelper.FieldName_ControlTS).ReadOnly = False
-                                              dataSet.Tables(TableNameHistory).Rows(0).ItemArray = rDataRow.ItemArray
-                                              dataSet.Tables(TableNameHistory).Columns(DBHelper.FieldName_ControlTS).ReadOnly = True
-                                          End If
-
-                                      End Sub)
-
-            ' Each adapter is flushed inside the caller's transaction, and committing is left to
-            ' the caller.
-            DADic.Keys.ToList.ForEach(Sub(v)
-                                          DBHelper.BatchUpdate(Transaction, DADic(v), dataSet)
-                                      End Sub)
-        End With
+        ' Each adapter is flushed inside the caller's transaction, and committing is left to
+        ' the caller.
+        history.pb.Keys.ToList.ForEach(Sub(v)
+                                           DBHelper.BatchUpdate(Transaction, history.pb(v), history.ov)
+                                       End Sub)
 
         Return result
     End Function
@@ -280,10 +230,11 @@ Partial Public Class Extensibility
         End If
 
 
-        Dim modulesList As List(Of String) = GetModuleTypes(Transaction.Connection.ConnectionString).Select(Function(m) m.Identifier).ToList
+        ' Module lines of the attribute (Extensibility.8.vb).
+        Dim modulos As New bz(Nothing) With {.pf = GetModuleTypes(Transaction.Connection.ConnectionString), .pg = Attribute, .ph = Transaction}
 
         ' Every selected module must be one of the codes returned by GetModuleTypes.
-        If Attribute.Modules.Any(Function(m) Not modulesList.Contains(m.CodModulo)) Then
+        If Attribute.Modules.Any(AddressOf modulos.pi) Then
             result.SetError("Existem módulos selecionados que não são válidos.")
         End If
 
@@ -412,33 +363,11 @@ Partial Public Class Extensibility
 
             ' Stored module rows whose CodModulo is no longer in Attribute.Modules are marked for
             ' deletion. Select() returns an array, so deleting while iterating over it is allowed.
-            dsDataSet.Tables(TableName_Module).Select.ToList.ForEach(Sub(dr)
-                                                                         Dim ln = Attribute.Modules.FirstOrDefault(Function(m) m.CodModulo = dr("CodModulo"))
-                                                                         If ln Is Nothing Then
-                                                                             dr.Delete()
-                                                                         End If
-                                                                     End Sub)
+            dsDataSet.Tables(TableName_Module).Select.ToList.ForEach(AddressOf modulos.pj)
 
-            ' A module is matched by Ln when it has one, otherwise by CodModulo. A matched row is
-            ' left unchanged, and a module with no match is added as a new line.
-            Attribute.Modules.ForEach(Sub(m)
-                                          Dim t()
-                                          If m.Ln.HasValue Then
-                                              t = dsDataSet.Tables(TableName_Module).Select($"Ln={m.Ln}")
-                                          Else
-                                              t = dsDataSet.Tables(TableName_Module).Select($"CodModulo={m.CodModulo}")
-                                          End If
-
-
-                                          If t.Length = 0 Then
-                                              maxln = maxln + 1
-                                              Dim row = dsDataSet.Tables(TableName_Module).NewRow
-                                              row("CodAtributo") = Attribute.CodAtributo
-                                              row("CodModulo") = m.CodModulo
-                                              row("Ln") = maxln
-                                              dsDataSet.Tables(TableName_Module).Rows.Add(row)
-                                          End If
-                                      End Sub)
+            ' A module is matched by CodModulo: a matched row takes its Fixo and Ordem, and a
+            ' module with no match is added as a new line.
+            Attribute.Modules.ForEach(AddressOf New cd(Nothing) With {.po = dsDataSet, .pp = maxln, .pq = DADic, .pr = modulos}.ps)
 
             ' Attribute and module rows are saved through their own adapters within the same
             ' transaction.
@@ -521,7 +450,7 @@ Partial Public Class Extensibility
             If DBHelper.VerificaVariavelDeclarada(query, Match.Value) Then Continue For
 
             Dim varName = Match.Value.Substring(1)
-            If Not vars.Where(Function(v) v.Name.ToUpper.Equals(varName.ToUpper)).Any() Then
+            If Not vars.Any(AddressOf New ce(Nothing) With {.pu = varName}.pv) Then
                 vars.Add(New Key() With {.Name = varName, .Value = String.Empty, .Type = Match.Value.GetType()})
             End If
         Next
@@ -532,7 +461,7 @@ Partial Public Class Extensibility
                              If s.Length > 0 Then
                                  s.Append(", ")
                              End If
-                             s.AppendFormat("@{0}", v.Name)
+                             Call New cf(Nothing) With {.pw = s}.px(v)
                          End Sub)
         Else
             Return Nothing

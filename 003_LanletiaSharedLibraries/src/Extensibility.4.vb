@@ -252,7 +252,7 @@ Partial Public Class Extensibility
 
             ' A warning from the inner overload counts as an error here, so a refused delete
             ' leaves nothing committed.
-            If Not result.HasErrors Then
+            If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
                 transaction.Commit()
             Else
                 transaction.Rollback()
@@ -290,7 +290,7 @@ Partial Public Class Extensibility
             result.SetError(My.Resources.Messages.NotDeleteAtrib, BError.enumErrorType.Warning)
         End If
 
-        If Not result.HasErrors Then
+        If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
 
             ' Membership in any group also blocks deletion. The message lists every such group's
             ' description.
@@ -300,7 +300,7 @@ Partial Public Class Extensibility
                 result.SetError($"Não pode apagar o atributo porque já está a ser utilizado nos grupos: {String.Join(", ", groups.Select(Function(g) g.Descricao))}.", BError.enumErrorType.Warning)
             End If
 
-            If Not result.HasErrors Then
+            If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
 
                 Dim ds = New DataSet()
                 Dim da As Dictionary(Of String, SqlDataAdapter) = New Dictionary(Of String, SqlDataAdapter)
@@ -322,14 +322,9 @@ Partial Public Class Extensibility
                 ' Select() returns an array, so rows can be marked deleted while iterating it.
                 ds.Tables(TableName_Module).Select().ToList().ForEach(Sub(r) r.Delete())
 
-                da.Keys.ToList.ForEach(Sub(k)
-                                           ' SqlClient rejects a command on a connection with a
-                                           ' pending transaction unless the command carries that
-                                           ' transaction. This points each adapter's select
-                                           ' command at it.
-                                           da(k).SelectCommand.Connection = Transaction.Connection
-                                           da(k).SelectCommand.Transaction = Transaction
-                                       End Sub)
+                ' SqlClient rejects a command on a connection with a pending transaction unless the
+                ' command carries that transaction. This points each adapter's commands at it.
+                da.Keys.ToList.ForEach(AddressOf New cg(Nothing) With {.py = da, .pz = New ch(Nothing) With {.qb = Transaction}}.qa)
 
                 ' GetChanges returns Nothing when no row in either table changed.
                 Dim changes = ds.GetChanges()
@@ -372,7 +367,7 @@ Partial Public Class Extensibility
 
             result.Merge(Extensibility.SetGroup(transaction, EmployeeId, UserId, Group))
 
-            If Not result.HasErrors Then
+            If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
                 transaction.Commit()
             Else
                 transaction.Rollback()
@@ -421,7 +416,7 @@ Partial Public Class Extensibility
             result.SetError($"Os atributos {String.Join(", ", Group.Attributes.Where(Function(f) Not moduleAttributes.Any(Function(m) m.Id = f.CodAtributo)).Select(Function(m) attributes.First(Function(a) a.Id = m.CodAtributo).Descricao))} não pertencem ao tipo seleccionado.", BError.enumErrorType.Warning)
         End If
 
-        If Not result.HasErrors() Then
+        If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
 
             Dim ds = New DataSet()
             Dim da As Dictionary(Of String, SqlDataAdapter) = New Dictionary(Of String, SqlDataAdapter)
@@ -476,31 +471,15 @@ Partial Public Class Extensibility
                 ln = CInt(ds.Tables(TableName_Group_Attributes).Compute("max(Ln)", String.Empty))
             End If
 
-            ' Every existing line is marked for deletion and the whole list is re-added. Saving
-            ' always replaces the group's attribute lines.
-            ds.Tables(TableName_Group_Attributes).Select().ToList().ForEach(Sub(r) r.Delete)
+            ' Lines of attributes no longer in the group are deleted; the others are written over
+            ' (description, order and default value) or added with the next Ln (Extensibility.8.vb).
+            Dim linhas As New co(Nothing) With {.qs = ds, .qt = ln, .qu = da, .qv = New ci(Nothing) With {.qd = Group, .qe = Transaction}}
+            ds.Tables(TableName_Group_Attributes).Select().ToList().ForEach(AddressOf linhas.qv.qh)
+            Group.Attributes.ForEach(AddressOf linhas.qw)
 
-            Group.Attributes.ForEach(Sub(f)
-                                         Dim attributeRow = ds.Tables(TableName_Group_Attributes).NewRow()
-
-                                         attributeRow("IDGrupo") = Group.Id
-                                         ' Ln is ln + 1, and ln then advances by one per
-                                         ' attribute, so the new lines are numbered in list order.
-                                         attributeRow("Ln") = CInt(ln) + 1
-                                         attributeRow("Descricao") = f.Descricao
-                                         attributeRow("CodAtributo") = f.CodAtributo
-
-                                         ds.Tables(TableName_Group_Attributes).Rows.Add(attributeRow)
-                                         ln += 1
-
-                                     End Sub)
-
-            ' Same reason as in DeleteAttribute: the adapters' select commands must carry the open
+            ' Same reason as in DeleteAttribute: the adapters' commands must carry the open
             ' transaction.
-            da.Keys.ToList.ForEach(Sub(k)
-                                       da(k).SelectCommand.Connection = Transaction.Connection
-                                       da(k).SelectCommand.Transaction = Transaction
-                                   End Sub)
+            da.Keys.ToList.ForEach(AddressOf linhas.qx)
 
             ' Always holds at least the group row, because it is either added or reassigned above.
             Dim changes = ds.GetChanges()

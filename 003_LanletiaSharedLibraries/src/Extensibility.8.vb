@@ -415,6 +415,7 @@ Partial Public Class Extensibility
                 row = qs.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
             End If
             row("CodAtributo") = a.CodAtributo
+            row("Descricao") = a.Descricao
             row("Sequencia") = a.Sequencia
             row("ValorDefault") = a.ValorDefault
             row("ValorDefaultRtf") = a.ValorDefaultRtf

@@ -67,6 +67,7 @@ Partial Public Class Extensibility
             AdicionaParametros(params, "ToId", SqlDbType.Int, ACNullableInt(Filter.ToId))
             AdicionaParametros(params, "Description", SqlDbType.VarChar, GetTextForSQLLike(Filter.Description, True, True))
             AdicionaParametros(params, "Key", SqlDbType.VarChar, ACNullableStr(Filter.KeyValue))
+            AdicionaParametros(params, "Cultura", SqlDbType.VarChar, ACNullableStr(Filter.Cultura))
 
             Dim strSql As New StringBuilder
             strSql.AppendLine("select ")
@@ -180,6 +181,7 @@ Partial Public Class Extensibility
                 strSql.AppendLine("    defh.[Date],  ")
                 strSql.AppendLine("    defh.UserId,  ")
                 strSql.AppendLine("    defh.[Key],  ")
+                strSql.AppendLine("    defh.AttributeId,  ")
                 ' Falls back to the raw UserId when no user row has that ID.
                 strSql.AppendLine("	 isnull((select Nome from Utilizadores where ID = defh.UserId),  defh.UserId) as UserName, ")
                 strSql.AppendLine("    defh.[Value],  ")
@@ -196,7 +198,21 @@ Partial Public Class Extensibility
             End If
 
             Return (From DetailRow As DataRow In ds.Tables(TableName)
-                    Select New Extensibility.Attribute With {._CodAtributo = CType(DetailRow("CodAtributo"), Integer)}
+                    Select New Extensibility.Attribute(Transaction.Connection.ConnectionString) With {._CodAtributo = CType(DetailRow("CodAtributo"), Integer),
+                    .Descricao = BUtils.ACStr(DetailRow("Descricao")), .DescricaoExterna = BUtils.ACStr(DetailRow("DescricaoExterna")), .TipoAtributo = BUtils.ACStrNullable(DetailRow("TipoAtributo")),
+                    .SQL = BUtils.ACStrNullable(DetailRow("SQL")), .ControlTs = BUtils.ACByteNullable(DetailRow("ControlTs")), .IDConnstr = BUtils.ACIntNullable(DetailRow("IDConnstr")),
+                    .FormatoResultado = BUtils.ACStrNullable(DetailRow("FormatoResultado")), .Obrigatorio = If(BUtils.ACStrNullable(DetailRow("Obrigatorio")), "N"),
+                    .IDFormulaCalculo = BUtils.ACIntNullable(DetailRow("IDFormulaCalculo")), .FormulaResCalc = BUtils.ACStrNullable(DetailRow("FormulaResCalc")),
+                    .TemplateFicheiro = BUtils.ACStrNullable(DetailRow("TemplateFicheiro")), .SQLValueMember = BUtils.ACStrNullable(DetailRow("SQLValueMember")),
+                    .SQLDisplayMember = BUtils.ACStrNullable(DetailRow("SQLDisplayMember")), .SQLLimitaLista = BUtils.ACStrNullable(DetailRow("SQLLimitaLista")),
+                    .SQLValida = BUtils.ACStrNullable(DetailRow("SQLValida")), .ValorDefeito = BUtils.ACStrNullable(DetailRow("ValorDefeito")), .IsReadOnly = BUtils.ACBool(DetailRow("IsReadOnly")),
+                    .SurveyID = BUtils.ACIntNullable(DetailRow("SurveyID")), .DocID = BUtils.ACIntNullable(DetailRow("DocID")), .GrupoAtributosId = BUtils.ACIntNullable(DetailRow("GrupoAtributosId")),
+                    .NumeroMaximoLinhasTabela = BUtils.ACIntNullable(DetailRow("NumeroMaximoLinhasTabela")), .ListagemId = BUtils.ACIntNullable(DetailRow("ListagemId")),
+                    ._UtCriacao = BUtils.ACInt(DetailRow("UtCriacao")), ._DataCriacao = BUtils.ACDate(DetailRow("DataCriacao")), ._UtAlt = BUtils.ACInt(DetailRow("UtAlt")), ._DataAlt = BUtils.ACDate(DetailRow("DataAlt")),
+                    .Modules = (From m In ds.Tables(TableName_Module).Select($"CodAtributo={DetailRow("CodAtributo")}", "Ordem")
+                                Select New Extensibility.Attribute.Module(CInt(m("CodAtributo")), CStr(m("CodModulo")).ToUpper, BUtils.ACBool(m("Fixo")), BUtils.ACIntNullable(m("Ordem"))) With {.Ln = BUtils.ACIntNullable(m("Ln"))}).ToList,
+                    .AttributeHistory = If(Not Filter.LoadHistory, New List(Of AttributeChange), (From h In ds.Tables(TableNameHistory).Select($"AttributeId={DetailRow("CodAtributo")}", "Date")
+                                Select New AttributeChange With {.Date = BUtils.ACDate(h("Date")), .UserId = BUtils.ACInt(h("UserId")), .UserName = BUtils.ACStr(h("UserName")), .Value = BUtils.ACStrNullable(h("Value")), .ValueRtf = BUtils.ACStrNullable(h("ValueRTF"))}).ToList)}
                     ).ToList
         Catch ex As Exception
             ' Any error, including one from the SQL, is wrapped in BErrorException. The caller
@@ -310,7 +326,11 @@ Partial Public Class Extensibility
 
             Return (From DetailRow As DataRow In ds.Tables(TableName_Groups)
                     Select New Extensibility.Group With {
-                    ._IDGrupo = CType(DetailRow("IdGrupo"), Integer)
+                    ._IDGrupo = CType(DetailRow("IdGrupo"), Integer), .Descricao = BUtils.ACStr(DetailRow("Descricao")), .TipoGrupo = BUtils.ACStr(DetailRow("TipoGrupo")),
+                    .ControlTS = BUtils.ACByteNullable(DetailRow("ControlTS")),
+                    .Attributes = (From l In ds.Tables(TableName_Group_Attributes).Select($"IDGrupo={DetailRow("IDGrupo")}", "Ln")
+                                   Select New Extensibility.Group.Attribute With {.CodAtributo = BUtils.ACInt(l("CodAtributo")), .Ln = BUtils.ACInt(l("Ln")), .Descricao = BUtils.ACStr(l("Descricao")),
+                                   .Sequencia = BUtils.ACInt(l("Sequencia")), .ValorDefault = BUtils.ACStrNullable(l("ValorDefault")), .ValorDefaultRtf = BUtils.ACStrNullable(l("ValorDefaultRtf"))}).ToList
                     }
                     ).ToList()
         Catch ex As Exception

@@ -8,22 +8,53 @@ End Enum
 Namespace Controladores
 
     ''' <summary>
-    ''' Entry point for multimedia galleries: hands on to the IServicoMultimedia and IGaleria that the application
-    ''' sets (the product's implementations are not in this library).
+    ''' Entry point for multimedia galleries: the items (images with name, notes and thumbnail) are kept in AMS_Multimedia
+    ''' under a module id and a key; the gallery window is the IGaleria that the application sets (the product's window is
+    ''' not in this library).
     ''' </summary>
     Public Class ControladorMultimedia
 
-        Public Shared Property Servico As Interfaces.Multimedia.IServicoMultimedia
         Public Shared Property Galeria As Interfaces.Multimedia.IGaleria
 
+        ''' <summary>The items given become the ones under the module and key: others are deleted, known ids updated (the
+        ''' photo only when it was loaded), new ones added with the next id.</summary>
         Public Shared Function SetMultimedias(transacao As Microsoft.Data.SqlClient.SqlTransaction, moduloId As Integer, chave As String, multimedias As IEnumerable(Of Interfaces.Multimedia.IMultimedia)) As BError
-            If Servico Is Nothing Then Return New BError("Não está definido o serviço de multimédia.")
-            Return Servico.SetMultimedias(transacao, moduloId, chave, multimedias)
+            Dim result As New BError
+            Dim lista = If(multimedias, New List(Of Interfaces.Multimedia.IMultimedia)).ToList()
+            DBHelper.ExecuteUpdate(transacao, $"delete from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key and ID not in ({String.Join(",", lista.Select(Function(m) m.ID).Concat({0}))})", Parametros(moduloId, chave))
+            For Each m In lista
+                Dim p = Parametros(moduloId, chave)
+                Dim novo = m.ID = 0 OrElse BUtils.ACInt(DBHelper.ExecuteScalar(transacao, $"select count(1) from AMS_Multimedia where ID={m.ID}")) = 0
+                If m.ID = 0 Then m.ID = BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select isnull(max(ID), 0) + 1 from AMS_Multimedia"))
+                m.ModuloID = moduloId : m.Key = chave
+                DBHelper.AdicionaParametros(p, "ID", SqlDbType.Int, m.ID)
+                DBHelper.AdicionaParametros(p, "Nome", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Nome))
+                DBHelper.AdicionaParametros(p, "Notes_HTML", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Notes_HTML))
+                DBHelper.AdicionaParametros(p, "Notes_RTF", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Notes_RTF))
+                DBHelper.AdicionaParametros(p, "Notes_TXT", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Notes_TXT))
+                DBHelper.AdicionaParametros(p, "Photo", SqlDbType.VarBinary, If(CObj(m.Photo), DBNull.Value))
+                DBHelper.AdicionaParametros(p, "Thumbnail", SqlDbType.VarBinary, If(CObj(m.Thumbnail), DBNull.Value))
+                DBHelper.AdicionaParametros(p, "FotoCarregada", SqlDbType.Bit, novo OrElse m.FotoCarregada())
+                DBHelper.ExecuteUpdate(transacao, If(novo, "insert into AMS_Multimedia (ID, ModuloID, [Key], Nome, Notes_HTML, Notes_RTF, Notes_TXT, Photo, Thumbnail) values (@ID, @ModuloID, @Key, @Nome, @Notes_HTML, @Notes_RTF, @Notes_TXT, @Photo, @Thumbnail)",
+                    "update AMS_Multimedia set ModuloID=@ModuloID, [Key]=@Key, Nome=@Nome, Notes_HTML=@Notes_HTML, Notes_RTF=@Notes_RTF, Notes_TXT=@Notes_TXT, Photo=case when @FotoCarregada=1 then @Photo else Photo end, Thumbnail=case when @FotoCarregada=1 then @Thumbnail else Thumbnail end where ID=@ID"), p)
+            Next
+            result.SetSuccess(BError.enumOperSuccess.EditedRecord)
+            Return result
         End Function
 
         Public Shared Function ApagaMultimedias(transacao As Microsoft.Data.SqlClient.SqlTransaction, moduloId As Integer, chave As String) As BError
-            If Servico Is Nothing Then Return New BError("Não está definido o serviço de multimédia.")
-            Return Servico.ApagaMultimedias(transacao, moduloId, chave)
+            Dim result As New BError
+            DBHelper.ExecuteUpdate(transacao, "delete from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key", Parametros(moduloId, chave))
+            result.SetSuccess(BError.enumOperSuccess.DeletedRecord)
+            Return result
+        End Function
+
+        Private Shared Function Parametros(moduloId As Integer, chave As String) As Object()
+            Dim p() As Object = Nothing
+            DBHelper.LimpaParametros(p)
+            DBHelper.AdicionaParametros(p, "ModuloID", SqlDbType.Int, moduloId)
+            DBHelper.AdicionaParametros(p, "Key", SqlDbType.VarChar, chave)
+            Return p
         End Function
 
         Public Shared Function AbreGaleria(conexao As String, utilizadorId As Integer, contexto As ContextosMultimedia, soLeitura As Boolean, chave As String, multimedias As IEnumerable(Of Interfaces.Multimedia.IMultimedia), usaAtributos As Boolean, codGrupoAtributosGaleria As Integer?) As IEnumerable(Of Interfaces.Multimedia.IMultimedia)
