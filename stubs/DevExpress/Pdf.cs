@@ -138,9 +138,24 @@ namespace DevExpress.Pdf
             SystemFontResolver.Ensure();
             ownerPassword = password;
             signedEncrypted = null;
-            doc = password == null ? PdfReader.Open(new MemoryStream(bytes), PdfDocumentOpenMode.Modify)
-                                   : PdfReader.Open(new MemoryStream(bytes), password, PdfDocumentOpenMode.Modify);
             wrapper = null;
+            try
+            {
+                doc = password == null ? PdfReader.Open(new MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+                                       : PdfReader.Open(new MemoryStream(bytes), password, PdfDocumentOpenMode.Modify);
+            }
+            catch (Exception) when (password == null && IsSignedAndEncrypted(bytes))
+            {
+                // As after SaveDocument: PDFsharp cannot read such a file, so it is kept for text extraction only.
+                doc = null;
+                signedEncrypted = bytes;
+            }
+        }
+
+        private static bool IsSignedAndEncrypted(byte[] bytes)
+        {
+            string text = System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(bytes);
+            return text.Contains("/Encrypt") && text.Contains("/ByteRange");
         }
 
         private SharpDocument Doc => doc ?? throw new InvalidOperationException("No document is loaded.");

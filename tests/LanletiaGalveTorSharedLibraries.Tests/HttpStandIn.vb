@@ -6,6 +6,8 @@ Public Class HttpStandIn
     Private ReadOnly Escuta As New TcpListener(IPAddress.Loopback, 0)
     Private ReadOnly Resposta As Func(Of Uri, String)
     Public ReadOnly Property Porta As Integer
+    ''' <summary>The status of every answer (200 unless set).</summary>
+    Public Property Estado As HttpStatusCode = HttpStatusCode.OK
 
     Public Sub New(resposta As Func(Of Uri, String))
         Me.Resposta = resposta
@@ -24,7 +26,7 @@ Public Class HttpStandIn
                     While leitor.ReadLine() <> ""
                     End While
                     Dim corpo = Encoding.UTF8.GetBytes(Resposta(New Uri(New Uri("http://localhost/"), pedido)))
-                    Dim cabecalho = Encoding.ASCII.GetBytes($"HTTP/1.1 200 OK{vbCrLf}Content-Type: text/plain; charset=utf-8{vbCrLf}Content-Length: {corpo.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
+                    Dim cabecalho = Encoding.ASCII.GetBytes($"HTTP/1.1 {CInt(Estado)} {Estado}{vbCrLf}Content-Type: text/plain; charset=utf-8{vbCrLf}Content-Length: {corpo.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
                     canal.Write(cabecalho, 0, cabecalho.Length)
                     canal.Write(corpo, 0, corpo.Length)
                 End Using
