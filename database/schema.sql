@@ -155,7 +155,7 @@ CREATE TABLE Colab (
     Email varchar(200) NULL,
     Activo bit NOT NULL DEFAULT 1,
     externo bit NOT NULL DEFAULT 0,
-    DefaultEmail varchar(200) NULL,
+    DefaultEmail bit NULL,
     PeriodAlertasNotif int NULL,
     DataProxAlertasNotif datetime NULL,
     FotoThumb varbinary(max) NULL,
@@ -713,3 +713,6 @@ CREATE TABLE AMS_Multimedia (
     Thumbnail varbinary(max) NULL
 )
 GO
+
+-------------------------------------------------------------------------------- Part 003: audit log, configurations, layouts, scheduler, digest, integration (issue 6)
+-- Their tables, dbo.GetDataProxAlertasNotif and dbo.getSectoresByColab are in the 003 sections above; Colab.DefaultEmail is the bit the digest filters on.

@@ -426,6 +426,8 @@ Public Class AuditLog
             ' Uses the operation passed in, not the stored one. Only New and Change get an after
             ' snapshot, since a deleted record has nothing left to read.
             If operation = Audit.enumOperation.Change OrElse operation = Audit.enumOperation.New Then
+                ' An audit read back has only its keys as text ("[Id:5]|[Line:2]"); the snapshot needs them as keys.
+                If Not audit.Keys.Any AndAlso audit.KeysAsString <> String.Empty Then audit.Keys = audit.KeysAsString.Split("|"c).Select(Function(k) k.Trim("["c, "]"c).Split({":"c}, 2)).Select(Function(k) New Configuration.Key(k(0), k(1), GetType(String))).ToList()
                 audit._PosData = BUtils.Zip(GetData(transaction, userId, configuration, audit))
             End If
 

@@ -14,10 +14,11 @@ Public Module BUtils
         Return valor Is Nothing OrElse IsDBNull(valor)
     End Function
 
-    ''' <summary>Nothing and DBNull give "".</summary>
+    ''' <summary>Nothing and DBNull give ""; an enum gives its number (as CStr does), so it can be stored in an int column.</summary>
     <Extension>
     Public Function ACStr(valor As Object) As String
         If IsEmpty(valor) Then Return String.Empty
+        If TypeOf valor Is [Enum] Then Return CStr(valor)
         Return valor.ToString()
     End Function
 
@@ -160,11 +161,11 @@ Public Module BUtils
 
     ''' <summary>
     ''' A connection string stored encrypted (CryptGalveTorConnection) comes back decrypted; one stored as plain text
-    ''' (it holds "=") is used as written.
+    ''' (it holds "=" before its end; Base64 cipher text has "=" only as trailing padding) is used as written.
     ''' </summary>
     Public Function TrataConexaoDesencriptada(conexao As Object) As String
         Dim texto = ACStr(conexao)
-        If texto = String.Empty OrElse texto.Contains("=") Then Return texto
+        If texto = String.Empty OrElse texto.TrimEnd("="c).Contains("=") Then Return texto
         Dim desencriptada = New Cryptography.CryptGalveTorConnection().DesEncripta(texto)
         Return If(desencriptada = "§", texto, desencriptada)
     End Function

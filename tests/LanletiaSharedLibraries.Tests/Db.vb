@@ -44,7 +44,7 @@ Module Db
     ''' <summary>An active template of the type, the default mail account and the company language the notifications need.</summary>
     Public Sub Template(tipo As String, id As Integer, texto As String)
         Executa("delete from WNotifTemplates where Id=@p0; insert into WNotifTemplates (Id, [Description], Template, Active, [Default], Subject, [Type], Tipo) values (@p0, @p1, @p2, 1, 1, @p1, @p1, 1)", id, tipo, texto)
-        Executa("if not exists (select 1 from WNotifAccount where ID=1) insert into WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, IsDefault) values (1, 'Geral', 'lanletia@localhost', '127.0.0.1', 25, 1)")
+        Executa("if not exists (select 1 from WNotifAccount where ID=1) insert into WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, SMTPUserName, SMTPPassword, IsDefault) values (1, 'Geral', 'lanletia@localhost', '127.0.0.1', 25, 'lanletia', '', 1)")
     End Sub
 
 End Module
