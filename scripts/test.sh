@@ -7,4 +7,4 @@ export MONO_IOMAP=all
 dotnet build Lanletia.sln -nologo -v q
 bash stubs/SqlServer/run.sh start
 trap 'bash stubs/SqlServer/run.sh stop' EXIT
-xvfb-run -a dotnet test Lanletia.sln --no-build -nologo
+xvfb-run -a dotnet test Lanletia.sln --no-build -nologo -m:1

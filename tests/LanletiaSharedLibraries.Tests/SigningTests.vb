@@ -59,9 +59,9 @@ Public Class SigningTests
         Assert.Equal(pdf.Length, v(2) + v(3))
         Assert.Equal(AscW("<"c), CInt(pdf(v(1))))
         Dim conteudo = pdf.Take(v(1)).Concat(pdf.Skip(v(2)).Take(v(3))).ToArray()
-        Dim hex = texto.Substring(v(1) + 1, v(2) - v(1) - 2).TrimEnd("0"c)
-        If hex.Length Mod 2 = 1 Then hex &= "0"
-        Dim cms As New Org.BouncyCastle.Cms.CmsSignedData(New Org.BouncyCastle.Cms.CmsProcessableByteArray(conteudo), Org.BouncyCastle.Utilities.Encoders.Hex.Decode(hex))
+        ' The signature fills the start of the zero-padded /Contents; its DER length says where it ends.
+        Dim assinatura = New Org.BouncyCastle.Asn1.Asn1InputStream(Org.BouncyCastle.Utilities.Encoders.Hex.Decode(texto.Substring(v(1) + 1, v(2) - v(1) - 2))).ReadObject().GetEncoded()
+        Dim cms As New Org.BouncyCastle.Cms.CmsSignedData(New Org.BouncyCastle.Cms.CmsProcessableByteArray(conteudo), assinatura)
         Dim assinante = cms.GetSignerInfos().GetSigners().Single()
         Dim certificado = cms.GetCertificates().EnumerateMatches(assinante.SignerID).Single()
         Assert.True(assinante.Verify(certificado))
