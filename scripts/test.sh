@@ -7,4 +7,12 @@ export MONO_IOMAP=all
 dotnet build Lanletia.sln -nologo -v q
 bash stubs/SqlServer/run.sh start
 trap 'bash stubs/SqlServer/run.sh stop' EXIT
-xvfb-run -a dotnet test Lanletia.sln --no-build -nologo -m:1
+log="$(mktemp)"
+set +e
+xvfb-run -a dotnet test Lanletia.sln --no-build -nologo -m:1 | tee "$log"
+rc=${PIPESTATUS[0]}
+set -e
+awk '/^(Passed|Failed)!/ { for (i = 1; i < NF; i++) { if ($i == "Passed:") p += $(i + 1); if ($i == "Failed:") f += $(i + 1) } }
+     END { printf "tests: %d passed, %d failed\n", p, f }' "$log"
+rm -f "$log"
+exit "$rc"
