@@ -429,13 +429,11 @@ Partial Public Class Extensibility
 
 
                            Select Case attribute_.Type
-                               Case Extensibility.Attribute.enumType.[Boolean], Extensibility.Attribute.enumType.[Boolean]
+                               Case Extensibility.Attribute.enumType.[Boolean]
                                    attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CBool(register.Item("DefaultValueData")))
                                Case Extensibility.Attribute.enumType.[Date]
                                    attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CDate(register.Item("DefaultValueData")))
                                Case Extensibility.Attribute.enumType.Number
-                                   attributeValue = Extensibility.AttributeValue.CreateValue(attribute_, CInt(register.Item("DefaultValueData")))
-                               Case Extensibility.Attribute.enumType.Number, Extensibility.Attribute.enumType.Number
                                    Dim numericTmp As Decimal = Nothing
                                    ' An unconvertible default leaves numericTmp at 0.
                                    Try

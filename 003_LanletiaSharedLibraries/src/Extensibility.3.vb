@@ -450,7 +450,7 @@ Partial Public Class Extensibility
             If DBHelper.VerificaVariavelDeclarada(query, Match.Value) Then Continue For
 
             Dim varName = Match.Value.Substring(1)
-            If Not vars.Any(AddressOf New ce(Nothing) With {.pu = varName}.pv) Then
+            If Not vars.Where(Function(v) v.Name.ToUpper.Equals(varName.ToUpper)).Any() Then
                 vars.Add(New Key() With {.Name = varName, .Value = String.Empty, .Type = Match.Value.GetType()})
             End If
         Next

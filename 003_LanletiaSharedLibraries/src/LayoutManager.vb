@@ -420,11 +420,11 @@ Public Class LayoutManager
         End If
 
         If (Not Layout.UtilizadorPodeManipularLayout(Transaction, UserId)) Then
-            e.SetError("O layout atual foi gravado por um Supervisor, não pode ser alterado.", BError.enumErrorType.Validate)
+            e.SetError("O layout atual foi gravado por um Supervisor, não pode ser alterado.", BError.enumErrorType.Warning)
         End If
 
         If (Layout.UserId <> UserId) Then
-            e.SetError("Não pode gravar layouts de outro utilizador.", BError.enumErrorType.Validate)
+            e.SetError("Não pode gravar layouts de outro utilizador.", BError.enumErrorType.Warning)
         End If
 
         Dim layouts = GetLayouts(Transaction, UserId, New Layout.Filter() With {.ModuleName = Layout.ModuleName,
@@ -436,7 +436,7 @@ Public Class LayoutManager
         ' warning.
         If (defaultParaTodos Is Nothing OrElse defaultParaTodos) Then
             If (Not UtilizadorEAdmin(Transaction, UserId) AndAlso Not defaultParaTodos Is Nothing) Then
-                e.SetError("Já existe, para o mesmo componente, um layout que está visivel para todos e é default.", BError.enumErrorType.Validate)
+                e.SetError("Já existe, para o mesmo componente, um layout que está visivel para todos e é default.", BError.enumErrorType.Warning)
             End If
         End If
 
@@ -445,12 +445,12 @@ Public Class LayoutManager
         Layout.Users?.ForEach(Sub(u)
                                   If (UtilizadorTemLayoutSupervisorAtribuido(Transaction, u.UserId, New Layout.Filter() With {.ModuleName = Layout.ModuleName,
                                                                                                                 .Property = Layout.Property}, Layout.Id)) Then
-                                      Dim index As Integer = e.SetError("O utilizador {0} já tem um layout atribuído por supervisor.", BError.enumErrorType.Validate)
+                                      Dim index As Integer = e.SetError("O utilizador {0} já tem um layout atribuído por supervisor.", BError.enumErrorType.Warning)
                                       e.SetArgs(index, BUtils.ACStr(u.UserId), BError.enumArgType.Value)
                                   End If
                               End Sub)
 
-        If (Not e.HasErrors()) Then
+        If Not (e.HasErrors() OrElse e.HasErrors(BError.enumErrorType.Warning)) Then
 
             Dim ds As New DataSet()
             Dim dataAdapters As New Dictionary(Of String, SqlDataAdapter)
@@ -477,12 +477,12 @@ Public Class LayoutManager
 
                 If (Not UtilizadorPodeGravarNovoLayout(Transaction, UserId, New Layout.Filter() With {.ModuleName = Layout.ModuleName,
                                                                                                         .Property = Layout.Property})) Then
-                    e.SetError("Não tem permissões para gravar um novo layout.", BError.enumErrorType.Validate)
+                    e.SetError("Não tem permissões para gravar um novo layout.", BError.enumErrorType.Warning)
                 End If
 
             End If
 
-            If (e.HasNoErrors) Then
+            If Not (e.HasErrors() OrElse e.HasErrors(BError.enumErrorType.Warning)) Then
 
                 If (newLayout) Then
 
@@ -693,10 +693,10 @@ Public Class LayoutManager
 
         ' Only the owner may delete. Unlike SetLayout, the supervisor-saved flag is not checked.
         If (Layout.UserId <> UserId) Then
-            e.SetError("Não pode apagar o layout de outro utilizador.", BError.enumErrorType.Validate)
+            e.SetError("Não pode apagar o layout de outro utilizador.", BError.enumErrorType.Warning)
         End If
 
-        If (Not e.HasErrors()) Then
+        If Not (e.HasErrors() OrElse e.HasErrors(BError.enumErrorType.Warning)) Then
 
             Dim Parm As Object() = Nothing
             LimpaParametros(Parm)
@@ -912,7 +912,7 @@ Public Class LayoutManager
                     e.Merge(SetLayout(transacao, layout.UserId, layout))
                 End If
             Else
-                e.SetError("Não tem permissões para predefinir o layout.", BError.enumErrorType.Validate)
+                e.SetError("Não tem permissões para predefinir o layout.", BError.enumErrorType.Warning)
             End If
 
         Catch ex As Exception

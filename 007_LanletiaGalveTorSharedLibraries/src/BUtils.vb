@@ -136,7 +136,7 @@ Public Module BUtils
 
     ''' <summary>The database server's date and time.</summary>
     Public Function GetDataHoraAtual(transaction As SqlTransaction) As Date
-        Return CDate(DBHelper.ExecuteScalar(transaction, "select getdate()"))
+        Return DBHelper.GetDataBD(transaction)
     End Function
 
     Public Function GetDataHoraAtual(connectionString As String) As Date

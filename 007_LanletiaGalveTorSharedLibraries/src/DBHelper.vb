@@ -4,16 +4,6 @@ Imports Lanletia.GalveTor.Shared.Libraries.Performance
 
 Public Class DBHelper
 
-    ''' <summary>Names of the audit and row-version columns that the tables share.</summary>
-    Public Const FieldName_UsrCreation As String = "UtCriacao", FieldName_DatCreation As String = "DataCriacao",
-        FieldName_UsrUpdate As String = "UtAlt", FieldName_DatUpdate As String = "DataAlt", FieldName_ControlTS As String = "ControlTS"
-
-    ''' <summary>Writes the changes of the data set through the adapter, inside the transaction.</summary>
-    Public Shared Sub BatchUpdate(transaction As SqlTransaction, dataAdapter As SqlDataAdapter, data As DataSet)
-        SetDataAdapterTransaction(dataAdapter, transaction)
-        dataAdapter.Update(data)
-    End Sub
-
     Public Shared LogToPerformanceAPI As Boolean = False
 
     Public Class Parameter
@@ -1246,6 +1236,12 @@ Public Class DBHelper
             'só o primeiro registro.
             .UpdateBatchSize = 0
         End With
+    End Sub
+
+    ''' <summary>Writes the changes of the data set through the adapter, inside the transaction.</summary>
+    Public Shared Sub BatchUpdate(transaction As SqlTransaction, dataAdapter As SqlDataAdapter, data As DataSet)
+        SetDataAdapterTransaction(dataAdapter, transaction)
+        dataAdapter.Update(data)
     End Sub
 
 #End Region

@@ -31,11 +31,8 @@ Friend Delegate Sub checkVatApproxCompletedEventHandler(ByVal sender As Object, 
 Partial Public Class checkVatCompletedEventArgs
     Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-    Private results() As Object
-
-    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+    Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
         MyBase.New(exception, cancelled, userState)
-        Me.results = results
     End Sub
 End Class
 
@@ -44,10 +41,7 @@ End Class
 Partial Public Class checkVatApproxCompletedEventArgs
     Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-    Private results() As Object
-
-    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+    Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
         MyBase.New(exception, cancelled, userState)
-        Me.results = results
     End Sub
 End Class

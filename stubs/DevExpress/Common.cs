@@ -131,7 +131,6 @@ namespace DevExpress.Office.Utils
     public static class Units
     {
         public static float PixelsToDocumentsF(float value, float dpi) => value * 300f / dpi;
-        public static float DocumentsToPixelsF(float value, float dpi) => value * dpi / 300f;
     }
 }
 

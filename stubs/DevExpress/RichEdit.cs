@@ -87,7 +87,6 @@ namespace DevExpress.XtraRichEdit.API.Native
     {
         internal DocumentPosition(int pos) { Position = pos; }
         internal int Position { get; }
-        public int ToInt() => Position;
     }
 
     public class DocumentRange
@@ -119,7 +118,6 @@ namespace DevExpress.XtraRichEdit.API.Native
         public ShapeCollection Shapes { get; }
 
         public DocumentRange AppendText(string value) { int start = text.Length; text.Append(value); return new DocumentRange(start, (value ?? "").Length); }
-        public DocumentRange InsertText(DocumentPosition pos, string value) { text.Insert(Math.Min(pos.Position, text.Length), value); return new DocumentRange(pos.Position, (value ?? "").Length); }
 
         /// <summary>Formatting is kept for the whole sub-document (the stand-in formats text boxes as one run).</summary>
         public CharacterProperties BeginUpdateCharacters(DocumentRange range) => new CharacterProperties

@@ -44,26 +44,22 @@ namespace DevExpress.Spreadsheet
 
     public class DefinedName
     {
-        internal DefinedName(IName name) { Name = name.NameName; RefersTo = "=" + name.RefersToFormula; }
+        internal DefinedName(IName name) { Name = name.NameName; }
         public string Name { get; }
-        public string RefersTo { get; }
     }
 
-    /// <summary>One part (left, center, right) set of a page header or footer, written through to the sheet.</summary>
+    /// <summary>The center part of a page header or footer, written through to the sheet.</summary>
     public class HeaderFooterSection
     {
         private readonly Func<IHeaderFooter> target;
         internal HeaderFooterSection(Func<IHeaderFooter> target) { this.target = target; }
-        public string Left { get => target().Left; set => target().Left = value; }
         public string Center { get => target().Center; set => target().Center = value; }
-        public string Right { get => target().Right; set => target().Right = value; }
     }
 
     public class WorksheetHeaderFooterOptions
     {
         private readonly ISheet sheet;
         internal WorksheetHeaderFooterOptions(ISheet sheet) { this.sheet = sheet; }
-        public HeaderFooterSection OddHeader => new HeaderFooterSection(() => sheet.Header);
         public HeaderFooterSection OddFooter => new HeaderFooterSection(() => sheet.Footer);
         public bool DifferentFirst
         {

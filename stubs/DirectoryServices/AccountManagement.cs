@@ -10,10 +10,9 @@ using System.Linq;
 
 namespace System.DirectoryServices.AccountManagement
 {
-    public enum ContextType { Machine = 0, Domain = 1, ApplicationDirectory = 2 }
+    public enum ContextType { Domain = 1 }
 
-    [Flags]
-    public enum ContextOptions { Negotiate = 1, SimpleBind = 2, SecureSocketLayer = 4 }
+    public enum ContextOptions { Negotiate = 1 }
 
     public class PrincipalServerDownException : Exception
     {
@@ -33,10 +32,7 @@ namespace System.DirectoryServices.AccountManagement
                 .Select(l => l.Split('\t')).Where(f => f.Length >= 3 && string.Equals(f[0], name, StringComparison.OrdinalIgnoreCase)).ToList();
             if (Accounts.Count == 0) throw new PrincipalServerDownException("The server could not be contacted: " + name);
             if (password != null && !ValidateCredentials(userName, password)) throw new UnauthorizedAccessException("The user name or password is incorrect.");
-            Name = name;
         }
-
-        public string Name { get; }
 
         internal string[] Find(string account) =>
             Accounts.FirstOrDefault(f => string.Equals(f[1], account, StringComparison.OrdinalIgnoreCase));
@@ -54,7 +50,6 @@ namespace System.DirectoryServices.AccountManagement
 
     public class Principal
     {
-        public PrincipalContext Context { get; internal set; }
         public string Name { get; set; }
         public string SamAccountName { get; set; }
         public string DisplayName { get; set; }
@@ -75,16 +70,14 @@ namespace System.DirectoryServices.AccountManagement
     {
         private string[] groups = new string[0];
 
-        public UserPrincipal(PrincipalContext context) { Context = context; }
+        public UserPrincipal(PrincipalContext context) { }
 
-        public UserPrincipal(PrincipalContext context, string samAccountName, string password, bool enabled) : this(context)
+        public UserPrincipal(PrincipalContext context, string samAccountName, string password, bool enabled)
         {
             SamAccountName = Name = samAccountName;
-            Enabled = enabled;
         }
 
         public string EmailAddress { get; set; }
-        public bool? Enabled { get; set; }
 
         public static UserPrincipal FindByIdentity(PrincipalContext context, string identityValue)
         {
@@ -99,6 +92,6 @@ namespace System.DirectoryServices.AccountManagement
         }
 
         public PrincipalSearchResult<Principal> GetAuthorizationGroups() =>
-            new PrincipalSearchResult<Principal>(groups.Select(g => new GroupPrincipal { Name = g, SamAccountName = g, Context = Context }));
+            new PrincipalSearchResult<Principal>(groups.Select(g => new GroupPrincipal { Name = g, SamAccountName = g }));
     }
 }

@@ -1,4 +1,4 @@
-// Stand-in for Word automation (NetOffice.WordApi, and the late-bound COM "Word.Application"): a plain in-process class that
+// Stand-in for Word automation (NetOffice.WordApi): a plain in-process class that
 // opens, edits, saves and exports documents through the DevExpress RichEditDocumentServer stand-in (DocumentFormat.OpenXml, PDFsharp).
 using System;
 using System.Collections;
@@ -6,7 +6,6 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Runtime.InteropServices;
 using DevExpress.XtraRichEdit;
 using WordFormat = DevExpress.XtraRichEdit.DocumentFormat;
 using Xml = global::DocumentFormat.OpenXml;
@@ -20,28 +19,22 @@ namespace NetOffice.WordApi
     /// that is not a COM object, so CreateObject("Word.Application") fails as on a machine without Office and the callers' own fallback runs.</summary>
     public class Application : IDisposable
     {
-        public Application() { Documents = new Documents(this); }
-        public WdAlertLevel DisplayAlerts { get; set; } = WdAlertLevel.wdAlertsAll;
-        public bool Visible { get; set; }
+        public Application() { Documents = new Documents(); }
+        public WdAlertLevel DisplayAlerts { get; set; }
         public Documents Documents { get; }
-        public Document ActiveDocument => Documents.LastOrDefault() ?? throw new InvalidOperationException("No document is open.");
-        public void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { foreach (var d in Documents.ToList()) d.Close(false); }
+        public void Quit() { foreach (var d in Documents.ToList()) d.Close(false); }
         public void Dispose() { }
     }
 
     public class Documents : IEnumerable<Document>
     {
-        private readonly Application app;
         internal readonly List<Document> Open_ = new List<Document>();
-        internal Documents(Application app) { this.app = app; }
-        public int Count => Open_.Count;
-        public Document Open(object FileName, object ConfirmConversions = null, object ReadOnly = null, object AddToRecentFiles = null)
+        public Document OpenNoRepairDialog(string FileName)
         {
-            var d = new Document(this, Convert.ToString(FileName));
+            var d = new Document(this, FileName);
             Open_.Add(d);
             return d;
         }
-        public Document OpenNoRepairDialog(object FileName, object ConfirmConversions = null, object ReadOnly = null, object AddToRecentFiles = null) => Open(FileName);
         public IEnumerator<Document> GetEnumerator() => Open_.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -68,34 +61,19 @@ namespace NetOffice.WordApi
 
         public void Save() => SaveAs(FullName);
 
-        public void SaveAs(object FileName, object FileFormat = null)
+        /// <summary>wdFormatPDF exports the document as PDF; without a format it is saved in the format of its extension.</summary>
+        public void SaveAs(string FileName, WdSaveFormat? FileFormat = null)
         {
             Flush();
-            string path = Path.GetFullPath(Convert.ToString(FileName));
-            var format = FileFormat == null ? (WdSaveFormat?)null : (WdSaveFormat)Convert.ToInt32(FileFormat);
-            if (format == WdSaveFormat.wdFormatPDF) { using (var fs = File.Create(path)) Server.ExportToPdf(fs); return; }
-            var dx = format == WdSaveFormat.wdFormatXMLDocument || format == WdSaveFormat.wdFormatDocumentDefault ? WordFormat.OpenXml
-                   : format == WdSaveFormat.wdFormatXMLDocumentMacroEnabled ? WordFormat.Docm
-                   : format == WdSaveFormat.wdFormatXMLTemplate ? WordFormat.Dotx
-                   : format == WdSaveFormat.wdFormatXMLTemplateMacroEnabled ? WordFormat.Dotm
-                   : format == WdSaveFormat.wdFormatDocument ? WordFormat.Doc
-                   : format == WdSaveFormat.wdFormatTemplate ? WordFormat.Dot
-                   : format == WdSaveFormat.wdFormatRTF ? WordFormat.Rtf
-                   : format == WdSaveFormat.wdFormatText ? WordFormat.PlainText
-                   : format == WdSaveFormat.wdFormatHTML ? WordFormat.Html
-                   : RichEditDocumentServer.FormatOf(path);
+            string path = Path.GetFullPath(FileName);
+            if (FileFormat == WdSaveFormat.wdFormatPDF) { using (var fs = File.Create(path)) Server.ExportToPdf(fs); return; }
+            var dx = RichEditDocumentServer.FormatOf(path);
             if (dx == WordFormat.Undefined) dx = WordFormat.OpenXml;
             using (var fs = File.Create(path)) Server.SaveDocument(fs, dx);
             FullName = path;
         }
 
-        public void SaveAs2(object FileName, object FileFormat = null, object LockComments = null, object Password = null, object AddToRecentFiles = null,
-            object WritePassword = null, object ReadOnlyRecommended = null, object EmbedTrueTypeFonts = null, object SaveNativePictureFormat = null,
-            object SaveFormsData = null, object SaveAsAOCELetter = null, object Encoding = null, object InsertLineBreaks = null,
-            object AllowSubstitutions = null, object LineEnding = null, object AddBiDiMarks = null, object CompatibilityMode = null)
-            => SaveAs(FileName, FileFormat);
-
-        public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null)
+        public void Close(object SaveChanges = null)
         {
             if (SaveChanges is bool b && b) Save();
             owner.Open_.Remove(this);
@@ -108,8 +86,6 @@ namespace NetOffice.WordApi
     {
         private readonly List<Section> items;
         internal Sections(IEnumerable<Section> items) { this.items = items.ToList(); }
-        public int Count => items.Count;
-        public Section this[int index] => items[index - 1];
         public IEnumerator<Section> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -144,7 +120,6 @@ namespace NetOffice.WordApi
             items = new[] { WdHeaderFooterIndex.wdHeaderFooterPrimary, WdHeaderFooterIndex.wdHeaderFooterFirstPage, WdHeaderFooterIndex.wdHeaderFooterEvenPages }
                 .Select(i => new HeaderFooter(section, i, headers)).ToList();
         }
-        public int Count => items.Count;
         public HeaderFooter this[WdHeaderFooterIndex index] => items.First(h => h.Index == index);
         public IEnumerator<HeaderFooter> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -186,7 +161,6 @@ namespace NetOffice.WordApi
                 + r.Descendants<Xml.Wordprocessing.FieldChar>().Count(f => f.FieldCharType?.Value == Xml.Wordprocessing.FieldCharValues.Begin));
             items = Enumerable.Range(0, count).Select(_ => new Field(doc)).ToList();
         }
-        public int Count => items.Count;
         public int Update() { doc.Server.Document.UpdateAllFields(); return 0; }
         public IEnumerator<Field> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();

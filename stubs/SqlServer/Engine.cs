@@ -1,8 +1,8 @@
 // Stand-in for SQL Server used for running and testing this code base: runs T-SQL on SQLite. ScriptDom parses each
-// batch; statements are executed one by one (DECLARE/SET/IF/WHILE/BEGIN..END/TRY..CATCH/RAISERROR/THROW/PRINT/RETURN/
-// EXEC sp_executesql or a procedure from the schema, transactions) and each query is rewritten to SQLite by small text
+// batch; statements are executed one by one (DECLARE/SET/IF/BEGIN..END/RAISERROR/RETURN/EXEC sp_executesql,
+// transactions) and each query is rewritten to SQLite by small text
 // edits (Tx): TOP -> LIMIT, ISNULL -> COALESCE, + -> tsql_add (string or number at run time), CAST/CONVERT ->
-// tsql_convert (styles 0/1/2/23/101-114/120/121/126), LEFT/RIGHT, GETDATE family, DATEADD/DATEDIFF/DATEPART, N'..',
+// tsql_convert (styles 0/1/2/23/101-114/120/121/126), LEFT, GETDATE, DATEADD, N'..',
 // dbo./db.dbo. prefixes, table hints, OPTION(..), COLLATE, [col] = expr aliases, @@IDENTITY/SCOPE_IDENTITY/@@ROWCOUNT,
 // UPDATE alias .. FROM table alias, sys.objects, sys.dm_exec_describe_first_result_set, inline table functions; scalar
 // functions from the schema run on the interpreter. Types come from the schema catalog (database/schema.sql) or from the values.
@@ -20,8 +20,6 @@ class SqlErr : Exception
     public SqlErr(int number, int cls, int state, string msg) : base(msg) { Number = number; Class = cls; State = state; }
 }
 class ReturnSignal : Exception { public object Value; }
-class BreakSignal : Exception { }
-class ContinueSignal : Exception { }
 
 class SqlType
 {
@@ -78,7 +76,6 @@ class Routine { public string Name; public List<(string name, SqlType type, Scal
 class Ctx
 {
     public Session S; public TdsWriter W; public bool InProc; public Tx Tx; public Dictionary<string, Var> Vars = new(StringComparer.OrdinalIgnoreCase);
-    public SqlErr LastError; public int InTry;
 }
 
 static class Conv
@@ -186,8 +183,7 @@ class Tx : TSqlFragmentVisitor
     {
         string r = n.Name.ToUpperInvariant() switch
         {
-            "@@IDENTITY" => "@__identity", "@@ROWCOUNT" => "@__rowcount", "@@TRANCOUNT" => "@__trancount", "@@SPID" => "@__spid", "@@ERROR" => "@__error",
-            "@@VERSION" => "'Microsoft SQL Server 2022 (stand-in over SQLite)'", "@@SERVERNAME" or "@@SERVICENAME" => "'127.0.0.1'", _ => "NULL"
+            "@@IDENTITY" => "@__identity", "@@ROWCOUNT" => "@__rowcount", _ => "NULL"
         };
         Ed(n, n.StartOffset, n.Name.Length, r);
     }
@@ -204,15 +200,13 @@ class Tx : TSqlFragmentVisitor
         var name = n.FunctionName.Value.ToUpperInvariant();
         if (name is "SCOPE_IDENTITY" or "IDENT_CURRENT") { Ed(n, n.StartOffset, n.FragmentLength, "@__identity"); return; }
         if (n.CallTarget != null) Ed(n, n.StartOffset, n.FunctionName.StartOffset - n.StartOffset, "");
-        string rn = name switch { "ISNULL" => "COALESCE", "SUBSTRING" => "substr", "COUNT_BIG" => "count", "STRING_AGG" => "group_concat", "CEILING" => "tsql_ceiling", _ => null };
+        string rn = name switch { "ISNULL" => "COALESCE", "SUBSTRING" => "substr", _ => null };
         if (rn != null) Ed(n, n.FunctionName.StartOffset, n.FunctionName.FragmentLength, rn);
-        if (name is "DATEADD" or "DATEDIFF" or "DATEPART" or "DATENAME" or "DATEDIFF_BIG" && n.Parameters.Count > 0 && n.Parameters[0] is ColumnReferenceExpression or IdentifierLiteral)
+        if (name is "DATEADD" && n.Parameters.Count > 0 && n.Parameters[0] is ColumnReferenceExpression or IdentifierLiteral)
             Ed(n, n.Parameters[0].StartOffset, n.Parameters[0].FragmentLength, "'" + Text(n.Parameters[0]).Trim('[', ']') + "'");
     }
     public override void Visit(LeftFunctionCall n) => Ed(n, n.StartOffset, 4, "tsql_left");
-    public override void Visit(RightFunctionCall n) => Ed(n, n.StartOffset, 5, "tsql_right");
     public override void Visit(ConvertCall n) => Ed(n, n.StartOffset, n.Parameter.StartOffset - n.StartOffset, $"tsql_convert('{Text(n.DataType).Replace("[", "").Replace("]", "")}', ");
-    public override void Visit(TryConvertCall n) => Ed(n, n.StartOffset, n.Parameter.StartOffset - n.StartOffset, $"tsql_tryconvert('{Text(n.DataType).Replace("[", "").Replace("]", "")}', ");
     public override void Visit(CastCall n)
     {
         Ed(n, n.StartOffset, n.Parameter.StartOffset - n.StartOffset, $"tsql_convert('{Text(n.DataType).Replace("[", "").Replace("]", "")}', ");
@@ -352,8 +346,7 @@ class Engine
                             Exec($"INSERT INTO sys_objects(name, type) VALUES ('{name}', 'V')");
                             break;
                         }
-                    case CreateFunctionStatement cf: AddRoutine(cf.Name, cf.Parameters, cf.StatementList?.Statements, (cf.ReturnType as SelectFunctionReturnType)?.SelectStatement, tx, "FN"); break;
-                    case CreateProcedureStatement cp: AddRoutine(cp.ProcedureReference.Name, cp.Parameters, cp.StatementList?.Statements, null, tx, "P"); break;
+                    case CreateFunctionStatement cf: AddRoutine(cf.Name, cf.Parameters, cf.StatementList?.Statements, (cf.ReturnType as SelectFunctionReturnType)?.SelectStatement, tx); break;
                     case CreateIndexStatement ci:
                         Exec($"CREATE {(ci.Unique ? "UNIQUE " : "")}INDEX IF NOT EXISTS [{ci.Name.Value}] ON [{ci.OnName.BaseIdentifier.Value}] ({string.Join(", ", ci.Columns.Select(c => "[" + c.Column.MultiPartIdentifier.Identifiers.Last().Value + "]"))})");
                         break;
@@ -367,13 +360,13 @@ class Engine
         current = null;
     }
 
-    void AddRoutine(SchemaObjectName name, IList<ProcedureParameter> pars, IList<TSqlStatement> body, SelectStatement inline, Tx tx, string type)
+    void AddRoutine(SchemaObjectName name, IList<ProcedureParameter> pars, IList<TSqlStatement> body, SelectStatement inline, Tx tx)
     {
         var r = new Routine { Name = name.BaseIdentifier.Value, Tx = tx, Body = body, Inline = inline };
         foreach (var p in pars) r.Pars.Add((p.VariableName.Value, SqlType.Parse(tx.Text(p.DataType)), p.Value));
         Routines[r.Name] = r;
-        Exec($"INSERT INTO sys_objects(name, type) VALUES ('{r.Name}', '{type}')");
-        if (type == "FN" && inline == null && body != null)
+        Exec($"INSERT INTO sys_objects(name, type) VALUES ('{r.Name}', 'FN')");
+        if (inline == null && body != null)
             Db.CreateFunction(r.Name.ToLowerInvariant(), (object[] args) => Conv.ToDb(CallScalar(r, args)), false);
     }
 
@@ -472,7 +465,7 @@ class Engine
         foreach (var st in list)
         {
             try { Run(c, st); }
-            catch (SqlErr e) when (c.InTry == 0 && e.Number is 2627 or 515 or 547 or 8152 or 8134) { ErrorToken(c, e); } // ends the statement only
+            catch (SqlErr e) when (e.Number is 2627 or 515 or 547 or 8152 or 8134) { ErrorToken(c, e); } // ends the statement only
         }
     }
 
@@ -512,21 +505,7 @@ class Engine
                 if (Pred(c, ifs.Predicate)) Run(c, ifs.ThenStatement);
                 else if (ifs.ElseStatement != null) Run(c, ifs.ElseStatement);
                 break;
-            case WhileStatement ws:
-                for (int guard = 0; Pred(c, ws.Predicate); guard++)
-                {
-                    if (guard > 10_000_000) throw new SqlErr(50000, 16, 2, "WHILE loop limit reached.");
-                    try { Run(c, ws.Statement); } catch (BreakSignal) { break; } catch (ContinueSignal) { }
-                }
-                break;
-            case BreakStatement: throw new BreakSignal();
-            case ContinueStatement: throw new ContinueSignal();
             case BeginEndBlockStatement be: RunList(c, be.StatementList.Statements); break;
-            case TryCatchStatement tc:
-                c.InTry++;
-                try { RunList(c, tc.TryStatements.Statements); c.InTry--; }
-                catch (SqlErr e) { c.InTry--; c.LastError = e; RunList(c, tc.CatchStatements.Statements); }
-                break;
             case BeginTransactionStatement: BeginTran(s, c.W, ""); break;
             case CommitTransactionStatement: CommitTran(s, c.W, false); break;
             case RollbackTransactionStatement rb:
@@ -547,20 +526,11 @@ class Engine
                     int num = first is long id ? (int)id : 50000;
                     string msg = first is long ? $"Error {num}" : Printf(Conv.ToStr(first) ?? "", args);
                     if (sev <= 10) c.W.Message(false, num, state, sev, msg);
-                    else if (c.InTry > 0) throw new SqlErr(num, sev, state, msg);
                     else ErrorToken(c, new SqlErr(num, sev, state, msg));
                     break;
                 }
-            case ThrowStatement th:
-                if (th.ErrorNumber == null) throw c.LastError ?? new SqlErr(10704, 16, 1, "To rethrow an error, a THROW statement must be used inside a CATCH block.");
-                throw new SqlErr((int)Conv.ToLong(Eval(c, th.ErrorNumber)), 16, (int)Conv.ToLong(Eval(c, th.State)), Conv.ToStr(Eval(c, th.Message)));
-            case PrintStatement pr: c.W.Message(false, 0, 1, 0, Conv.ToStr(Eval(c, pr.Expression))); break;
             case ReturnStatement ret: throw new ReturnSignal { Value = ret.Expression == null ? null : Eval(c, ret.Expression) };
             case ExecuteStatement ex: Execute(c, ex.ExecuteSpecification); break;
-            case CreateTableStatement ct: CreateTable(ct, c.Tx); break;
-            case DropTableStatement dt:
-                foreach (var o in dt.Objects) { Exec($"DROP TABLE {(dt.IsIfExists ? "IF EXISTS " : "")}[{o.BaseIdentifier.Value}]"); Tables.Remove(o.BaseIdentifier.Value); }
-                break;
             case SetTransactionIsolationLevelStatement or UseStatement or SetCommandStatement or SetRowCountStatement or SetIdentityInsertStatement
                 or SetStatisticsStatement or SetErrorLevelStatement or SetOnOffStatement or SetTextSizeStatement or AlterTableConstraintModificationStatement:
                 break;
@@ -625,15 +595,9 @@ class Engine
 
     void Execute(Ctx c, ExecuteSpecification spec)
     {
-        if (spec.ExecutableEntity is ExecutableStringList sl)
-        {
-            var sql = string.Concat(sl.Strings.Select(x => Conv.ToStr(Eval(c, x))));
-            Nested(c, c.Tx, null, sql, new());
-            return;
-        }
-        var pr = (ExecutableProcedureReference)spec.ExecutableEntity;
-        var name = pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value;
-        var pars = pr.Parameters;
+        var pr = spec.ExecutableEntity as ExecutableProcedureReference;
+        var name = pr?.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value;
+        var pars = pr?.Parameters;
         if (string.Equals(name, "sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
             var sql = Conv.ToStr(Eval(c, pars[0].ParameterValue));
@@ -645,34 +609,22 @@ class Engine
                 var def = defs.FirstOrDefault(x => string.Equals(x.Item1, n, StringComparison.OrdinalIgnoreCase));
                 vars[n] = new Var { Type = def.Item2 != null ? SqlType.Parse(def.Item2) : null, Value = Eval(c, pars[i].ParameterValue) };
             }
-            Nested(c, null, null, sql, vars);
+            Nested(c, sql, vars);
             return;
         }
-        if (!Routines.TryGetValue(name, out var r) || r.Body == null) throw new SqlErr(2812, 16, 62, $"Could not find stored procedure '{name}'.");
-        var pv = new Dictionary<string, Var>(StringComparer.OrdinalIgnoreCase);
-        for (int i = 0; i < r.Pars.Count; i++)
-        {
-            var given = pars.FirstOrDefault(p => string.Equals(p.Variable?.Name, r.Pars[i].name, StringComparison.OrdinalIgnoreCase)) ?? (i < pars.Count && pars[i].Variable == null ? pars[i] : null);
-            var v = given != null ? Eval(c, given.ParameterValue) : r.Pars[i].def != null ? EvalIn(c, r.Tx, r.Pars[i].def) : null;
-            pv[r.Pars[i].name] = new Var { Type = r.Pars[i].type, Value = Coerce(v, r.Pars[i].type) };
-        }
-        Nested(c, r.Tx, r.Body, null, pv);
+        throw new SqlErr(2812, 16, 62, $"Could not find stored procedure '{name}'.");
     }
 
-    void Nested(Ctx c, Tx tx, IList<TSqlStatement> body, string sql, Dictionary<string, Var> vars)
+    void Nested(Ctx c, string sql, Dictionary<string, Var> vars)
     {
-        var n = new Ctx { S = c.S, W = c.W, InProc = true, Tx = tx, InTry = c.InTry, Vars = vars };
+        var (script, tx) = Parse(sql);
+        var n = new Ctx { S = c.S, W = c.W, InProc = true, Tx = tx, Vars = vars };
         var saved = (c.S.FmtOnly, c.S.NoBrowse, c.S.NoCount);
-        try
-        {
-            if (sql != null) { var (script, t) = Parse(sql); n.Tx = t; foreach (var b in script.Batches) RunList(n, b.Statements); }
-            else RunList(n, body);
-        }
+        try { foreach (var b in script.Batches) RunList(n, b.Statements); }
         catch (ReturnSignal) { }
         finally { (c.S.FmtOnly, c.S.NoBrowse, c.S.NoCount) = saved; }
     }
 
-    object EvalIn(Ctx c, Tx tx, ScalarExpression e) { var old = c.Tx; c.Tx = tx; try { return Eval(c, e); } finally { c.Tx = old; } }
     object Eval(Ctx c, ScalarExpression e)
     {
         if (e is IntegerLiteral il) return long.Parse(il.Value);
@@ -696,9 +648,6 @@ class Engine
         foreach (var kv in c.Vars) cmd.Parameters.AddWithValue(kv.Key.ToLowerInvariant(), Conv.ToDb(kv.Value.Value));
         cmd.Parameters.AddWithValue("@__identity", (object)c.S.Identity ?? DBNull.Value);
         cmd.Parameters.AddWithValue("@__rowcount", c.S.RowCount);
-        cmd.Parameters.AddWithValue("@__trancount", (long)c.S.TranCount);
-        cmd.Parameters.AddWithValue("@__spid", (long)c.S.Id);
-        cmd.Parameters.AddWithValue("@__error", (long)(c.LastError?.Number ?? 0));
         return cmd;
     }
 
@@ -771,7 +720,7 @@ class Engine
         ConvertCall cv => SqlType.Parse(current.Tx.Text(cv.DataType)),
         FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "GETDATE" or "GETUTCDATE" or "DATEADD" => new SqlType { Name = "datetime" },
         FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "SYSDATETIME" => new SqlType { Name = "datetime2" },
-        FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "COUNT" or "DATEDIFF" or "LEN" or "CHARINDEX" => new SqlType { Name = "int" },
+        FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "COUNT" or "LEN" => new SqlType { Name = "int" },
         FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "NEWID" => new SqlType { Name = "uniqueidentifier" },
         FunctionCall f when f.FunctionName.Value.ToUpperInvariant() is "HASHBYTES" => new SqlType { Name = "varbinary", Len = 8000 },
         ParenthesisExpression p => Hint(p.Expression),
@@ -1001,32 +950,6 @@ class Engine
         };
         return dt;
     }
-    static object DateDiff(object part, object a, object b)
-    {
-        if (Conv.IsNull(a) || Conv.IsNull(b)) return null;
-        DateTime x = Conv.ToDate(a), y = Conv.ToDate(b);
-        return Part(part) switch
-        {
-            "yy" => (long)(y.Year - x.Year), "qq" => (long)((y.Year - x.Year) * 4 + (y.Month - 1) / 3 - (x.Month - 1) / 3),
-            "mm" => (long)((y.Year - x.Year) * 12 + y.Month - x.Month), "dy" or "dd" or "dw" => (long)(y.Date - x.Date).TotalDays,
-            "wk" => (long)((y.Date.AddDays(-(int)y.DayOfWeek) - x.Date.AddDays(-(int)x.DayOfWeek)).TotalDays / 7),
-            "hh" => (Trunc(y, TimeSpan.TicksPerHour) - Trunc(x, TimeSpan.TicksPerHour)).Ticks / TimeSpan.TicksPerHour,
-            "mi" => (Trunc(y, TimeSpan.TicksPerMinute) - Trunc(x, TimeSpan.TicksPerMinute)).Ticks / TimeSpan.TicksPerMinute,
-            "ss" => (Trunc(y, TimeSpan.TicksPerSecond) - Trunc(x, TimeSpan.TicksPerSecond)).Ticks / TimeSpan.TicksPerSecond,
-            _ => (Trunc(y, TimeSpan.TicksPerMillisecond) - Trunc(x, TimeSpan.TicksPerMillisecond)).Ticks / TimeSpan.TicksPerMillisecond
-        };
-    }
-    static object DatePart(object part, object d)
-    {
-        if (Conv.IsNull(d)) return null;
-        var dt = Conv.ToDate(d);
-        return (long)(Part(part) switch
-        {
-            "yy" => dt.Year, "qq" => (dt.Month - 1) / 3 + 1, "mm" => dt.Month, "dy" => dt.DayOfYear, "dd" => dt.Day,
-            "wk" => (dt.DayOfYear + (int)new DateTime(dt.Year, 1, 1).DayOfWeek - 1) / 7 + 1, "dw" => (int)dt.DayOfWeek + 1,
-            "hh" => dt.Hour, "mi" => dt.Minute, "ss" => dt.Second, _ => dt.Millisecond
-        });
-    }
 
     static string DateStyle(DateTime d, long? style)
     {
@@ -1096,9 +1019,6 @@ class Engine
     void Functions()
     {
         Fn("getdate", a => DateTime.Now);
-        Fn("sysdatetime", a => DateTime.Now);
-        Fn("getutcdate", a => DateTime.UtcNow);
-        Fn("sysutcdatetime", a => DateTime.UtcNow);
         Fn("tsql_rv", a => BitConverter.GetBytes(Interlocked.Increment(ref rowVersion)).Reverse().ToArray());
         Fn("tsql_add", a => Add(a[0], a[1]));
         Fn("tsql_div", a =>
@@ -1129,44 +1049,11 @@ class Engine
         }
         Fn("like", a => a[0] == null || a[1] == null ? null : Like(Conv.ToStr(a[0]), a.Length > 2 ? Conv.ToStr(a[2]) : null).IsMatch(Conv.ToStr(a[1])) ? 1L : 0L);
         Fn("tsql_convert", a => Convert_(SqlType.Parse(Conv.ToStr(a[0])), a[1], a.Length > 2 && a[2] != null ? Conv.ToLong(a[2]) : null));
-        Fn("tsql_tryconvert", a => { try { return Convert_(SqlType.Parse(Conv.ToStr(a[0])), a[1], a.Length > 2 && a[2] != null ? Conv.ToLong(a[2]) : null); } catch (SqlErr) { return null; } });
         Fn("tsql_left", a => a[0] == null || a[1] == null ? null : Conv.ToStr(a[0]) is var s && s.Length > (int)Conv.ToLong(a[1]) ? s[..(int)Math.Max(0, Conv.ToLong(a[1]))] : Conv.ToStr(a[0]));
-        Fn("tsql_right", a => a[0] == null || a[1] == null ? null : Conv.ToStr(a[0]) is var s && s.Length > (int)Conv.ToLong(a[1]) ? s[^(int)Math.Max(0, Conv.ToLong(a[1]))..] : Conv.ToStr(a[0]));
-        Fn("tsql_ceiling", a => a[0] == null ? null : a[0] is long ? a[0] : Math.Ceiling(Conv.ToDouble(a[0])));
-        Fn("floor", a => a[0] == null ? null : a[0] is long ? a[0] : Math.Floor(Conv.ToDouble(a[0])));
-        Fn("power", a => a[0] == null || a[1] == null ? null : Math.Pow(Conv.ToDouble(a[0]), Conv.ToDouble(a[1])));
         Fn("len", a => a[0] == null ? null : (long)Conv.ToStr(a[0]).TrimEnd(' ').Length);
-        Fn("datalength", a => a[0] == null ? null : a[0] is byte[] b ? b.Length : a[0] is long ? 8L : (long)Conv.ToStr(a[0]).Length);
-        Fn("charindex", a =>
-        {
-            if (a[0] == null || a[1] == null) return null;
-            int start = a.Length > 2 && a[2] != null ? Math.Max(1, (int)Conv.ToLong(a[2])) : 1; var s = Conv.ToStr(a[1]);
-            return start > s.Length ? 0L : (long)(s.IndexOf(Conv.ToStr(a[0]), start - 1, StringComparison.OrdinalIgnoreCase) + 1);
-        });
         Fn("upper", a => Conv.ToStr(a[0])?.ToUpperInvariant());
-        Fn("lower", a => Conv.ToStr(a[0])?.ToLowerInvariant());
-        Fn("replicate", a => a[0] == null || a[1] == null ? null : string.Concat(Enumerable.Repeat(Conv.ToStr(a[0]), (int)Math.Max(0, Conv.ToLong(a[1])))));
-        Fn("space", a => a[0] == null ? null : new string(' ', (int)Math.Max(0, Conv.ToLong(a[0]))));
-        Fn("reverse", a => a[0] == null ? null : new string(Conv.ToStr(a[0]).Reverse().ToArray()));
-        Fn("stuff", a =>
-        {
-            if (a[0] == null) return null; var s = Conv.ToStr(a[0]); int st = (int)Conv.ToLong(a[1]) - 1, n = (int)Conv.ToLong(a[2]);
-            if (st < 0 || st > s.Length) return null;
-            return s[..st] + Conv.ToStr(a[3]) + s[Math.Min(s.Length, st + n)..];
-        });
-        Fn("concat", a => string.Concat(a.Select(x => Conv.ToStr(x) ?? "")));
         Fn("dateadd", a => DateAdd(a[0], a[1], a[2]));
-        Fn("datediff", a => DateDiff(a[0], a[1], a[2]));
-        Fn("datediff_big", a => DateDiff(a[0], a[1], a[2]));
-        Fn("datepart", a => DatePart(a[0], a[1]));
-        Fn("datename", a => a[1] == null ? null : Part(a[0]) switch { "mm" => Conv.ToDate(a[1]).ToString("MMMM", CultureInfo.InvariantCulture), "dw" => Conv.ToDate(a[1]).DayOfWeek.ToString(), _ => Conv.ToStr(DatePart(a[0], a[1])) });
-        Fn("year", a => DatePart("yy", a[0]));
-        Fn("month", a => DatePart("mm", a[0]));
-        Fn("day", a => DatePart("dd", a[0]));
-        Fn("eomonth", a => { if (a[0] == null) return null; var d = Conv.ToDate(a[0]).Date; return new DateTime(d.Year, d.Month, 1).AddMonths(1).AddDays(-1); });
-        Fn("newid", a => Guid.NewGuid().ToString().ToUpperInvariant());
         Fn("isnumeric", a => a[0] is long or double ? 1L : a[0] is string s && double.TryParse(s.Trim(), NumberStyles.Float | NumberStyles.AllowThousands | NumberStyles.AllowCurrencySymbol, CultureInfo.InvariantCulture, out _) ? 1L : 0L);
-        Fn("isdate", a => a[0] is string s && (Conv.DatePattern.IsMatch(s) || DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.None, out _)) ? 1L : 0L);
         Fn("hashbytes", a =>
         {
             if (a[1] == null) return null;
@@ -1177,21 +1064,5 @@ class Engine
                 _ => throw new SqlErr(50000, 16, 2, "HASHBYTES algorithm not supported.")
             };
         });
-        Fn("object_id", a =>
-        {
-            var n = Conv.ToStr(a[0]); if (n == null) return null;
-            n = n.Split('.').Last().Trim('[', ']');
-            using var c = Db.CreateCommand(); c.CommandText = "SELECT object_id FROM sys_objects WHERE name = $n"; c.Parameters.AddWithValue("$n", n);
-            return c.ExecuteScalar();
-        });
-        Fn("db_name", a => current?.S.Database ?? "master");
-        Fn("suser_sname", a => "sa");
-        Fn("user_name", a => "dbo");
-        Fn("host_name", a => Environment.MachineName);
-        Fn("error_message", a => current?.LastError?.Message);
-        Fn("error_number", a => (long?)current?.LastError?.Number);
-        Fn("error_severity", a => (long?)current?.LastError?.Class);
-        Fn("error_state", a => (long?)current?.LastError?.State);
-        Fn("str", a => a[0] == null ? null : Math.Round(Conv.ToDouble(a[0]), a.Length > 2 ? (int)Conv.ToLong(a[2]) : 0).ToString(CultureInfo.InvariantCulture).PadLeft(a.Length > 1 ? (int)Conv.ToLong(a[1]) : 10));
     }
 }

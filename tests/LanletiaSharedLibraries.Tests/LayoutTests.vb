@@ -32,7 +32,7 @@ Public Class LayoutTests
     <Fact>
     Public Sub DeleteLayout_OfAnotherUser_IsRefused()
         Dim alheio = Grava(6203, "Alheio")
-        Assert.Contains("outro utilizador", LayoutManager.DeleteLayout(Conexao, 6204, alheio).GetErrorsAsString())
+        Assert.Contains("outro utilizador", LayoutManager.DeleteLayout(Conexao, 6204, alheio).GetErrorsAsString(BError.enumErrorType.Warning))
         Assert.NotNull(LayoutManager.GetLayout(Conexao, 6203, alheio.Id))
     End Sub
 

@@ -200,11 +200,6 @@ Namespace Authentication
                 Return _Email
             End Get
         End Property
-        Public ReadOnly Property Photo As Byte()
-            Get
-                Return _Photo
-            End Get
-        End Property
         Public ReadOnly Property HasTwoFactorAuthentication As Boolean Implements IProfile.HasTwoFactorAuthentication
             Get
                 Return _HasTwoFactorAuthentication

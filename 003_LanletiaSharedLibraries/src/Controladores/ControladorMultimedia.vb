@@ -21,12 +21,19 @@ Namespace Controladores
         Public Shared Function SetMultimedias(transacao As Microsoft.Data.SqlClient.SqlTransaction, moduloId As Integer, chave As String, multimedias As IEnumerable(Of Interfaces.Multimedia.IMultimedia)) As BError
             Dim result As New BError
             Dim lista = If(multimedias, New List(Of Interfaces.Multimedia.IMultimedia)).ToList()
-            DBHelper.ExecuteUpdate(transacao, $"delete from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key and ID not in ({String.Join(",", lista.Select(Function(m) m.ID).Concat({0}))})", Parametros(moduloId, chave))
+            Dim mantidos = Parametros(moduloId, chave)
+            For i = 0 To lista.Count - 1
+                DBHelper.AdicionaParametros(mantidos, "ID" & i, SqlDbType.Int, lista(i).ID)
+            Next
+            DBHelper.ExecuteUpdate(transacao, "delete from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key and ID not in (0" & String.Concat(lista.Select(Function(m, i) ", @ID" & i)) & ")", mantidos)
             For Each m In lista
-                Dim p = Parametros(moduloId, chave)
-                Dim novo = m.ID = 0 OrElse BUtils.ACInt(DBHelper.ExecuteScalar(transacao, $"select count(1) from AMS_Multimedia where ID={m.ID}")) = 0
+                Dim existe() As Object = Nothing
+                DBHelper.LimpaParametros(existe)
+                DBHelper.AdicionaParametros(existe, "ID", SqlDbType.Int, m.ID)
+                Dim novo = m.ID = 0 OrElse BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select count(1) from AMS_Multimedia where ID=@ID", existe)) = 0
                 If m.ID = 0 Then m.ID = BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select isnull(max(ID), 0) + 1 from AMS_Multimedia"))
                 m.ModuloID = moduloId : m.Key = chave
+                Dim p = Parametros(moduloId, chave)
                 DBHelper.AdicionaParametros(p, "ID", SqlDbType.Int, m.ID)
                 DBHelper.AdicionaParametros(p, "Nome", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Nome))
                 DBHelper.AdicionaParametros(p, "Notes_HTML", SqlDbType.NVarChar, BUtils.ACNullableStr(m.Notes_HTML))

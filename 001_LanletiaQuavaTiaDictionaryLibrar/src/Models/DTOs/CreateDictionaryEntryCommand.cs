@@ -6,8 +6,6 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Models.DTOs
     /// </summary>
     public class CreateDictionaryEntryCommand
     {
-        public CreateDictionaryEntryCommand() { }
-
         public CreateDictionaryEntryCommand(string codeLang, string key, string origem)
         {
             this.CodeLang = codeLang;
