@@ -182,6 +182,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal readonly DataGridView View = new DataGridView();
         private readonly BindingSource binding = new BindingSource();
         private object dataSource;
+        private DataView ownedView;
         private string dataMember = "";
         private bool initializing, bound, rowsDirty = true, applying;
         private List<UltraGridRow> rows = new List<UltraGridRow>();
@@ -201,7 +202,7 @@ namespace Infragistics.Win.UltraWinGrid
             Controls.Add(View);
 
             binding.ListChanged += OnListChanged;
-            binding.PositionChanged += (s, e) => AfterRowActivate?.Invoke(this, EventArgs.Empty);
+            binding.PositionChanged += (s, e) => RaiseAfterRowActivate();
             View.CellDoubleClick += (s, e) => { var r = RowAt(e.RowIndex); if (r != null) DoubleClickRow?.Invoke(this, new DoubleClickRowEventArgs(r)); };
             View.CellMouseEnter += (s, e) => MouseEnterElement?.Invoke(this, new UIElementEventArgs(ElementAt(e.RowIndex, e.ColumnIndex)));
             View.SelectionChanged += (s, e) => ReadSelection();
@@ -259,11 +260,19 @@ namespace Infragistics.Win.UltraWinGrid
         {
             if (initializing) return;
             IList list = null;
-            try { list = ResolveList(dataSource, dataMember); } catch (ArgumentException) { }
+            bool createdView = false;
+            try { list = ResolveList(dataSource, dataMember, out createdView); } catch (ArgumentException) { }
             bound = true;
             rowCache.Clear();
             rows = new List<UltraGridRow>();
+            var view = list as DataView;
+            string filter = view?.RowFilter, sort = view?.Sort;
             binding.DataSource = list;
+            if (ownedView != null && ownedView != list) ownedView.Dispose();
+            ownedView = createdView ? view : null;
+            // Keep the view's own filter and sort if binding reset them.
+            if (view != null && view.RowFilter != filter) view.RowFilter = filter;
+            if (view != null && view.Sort != sort) view.Sort = sort;
             var band = DisplayLayout.BandList.Count > 0 ? DisplayLayout.BandList[0]
                 : DisplayLayout.AddBand(new UltraGridBand(list is DataView dv ? dv.Table?.TableName : dataMember, -1));
             if (string.IsNullOrEmpty(band.Key)) band.Key = dataMember;
@@ -272,21 +281,31 @@ namespace Infragistics.Win.UltraWinGrid
                 ApplySort(c);
             InitializeLayout?.Invoke(this, new InitializeLayoutEventArgs(DisplayLayout));
             rowsDirty = true;
-            EnsureRows(null);
+            EnsureRows();
             ApplySettings();
         }
 
-        private static IList ResolveList(object source, string member)
+        private static IList ResolveList(object source, string member, out bool createdView)
         {
+            createdView = false;
             if (source == null) return null;
             if (source is BindingSource b && string.IsNullOrEmpty(b.DataMember) && !string.IsNullOrEmpty(member) && b.DataSource != null)
                 source = b.DataSource;
-            if (source is DataSet ds && !string.IsNullOrEmpty(member) && ds.Tables.Contains(member))
-                return ds.Tables[member].DefaultView;
-            if (source is DataViewManager m && !string.IsNullOrEmpty(member) && m.DataSet.Tables.Contains(member))
-                return m.CreateDataView(m.DataSet.Tables[member]);
-            if (source is DataSet ds0 && string.IsNullOrEmpty(member) && ds0.Tables.Count > 0)
-                return ds0.Tables[0].DefaultView;
+            if (source is DataSet ds) source = ds.DefaultViewManager;
+            if (source is DataViewManager m && m.DataSet != null)
+            {
+                var table = string.IsNullOrEmpty(member) ? (m.DataSet.Tables.Count > 0 ? m.DataSet.Tables[0] : null)
+                    : m.DataSet.Tables.Contains(member) ? m.DataSet.Tables[member] : null;
+                if (table == null) return null;
+                // A data set's tables show through its view manager's settings for them (filter, sort).
+                var view = new DataView(table);
+                var settings = m.DataViewSettings[table];
+                if (!string.IsNullOrEmpty(settings.RowFilter)) view.RowFilter = settings.RowFilter;
+                if (!string.IsNullOrEmpty(settings.Sort)) view.Sort = settings.Sort;
+                view.RowStateFilter = settings.RowStateFilter;
+                createdView = true;
+                return view;
+            }
             return ListBindingHelper.GetList(source, member) as IList;
         }
 
@@ -315,7 +334,7 @@ namespace Infragistics.Win.UltraWinGrid
                 case ListChangedType.ItemChanged:
                     var row = e.NewIndex >= 0 && e.NewIndex < rows.Count && !rowsDirty ? rows[e.NewIndex] : null;
                     if (row != null && ReferenceEquals(row.ListObject, binding[e.NewIndex])) RaiseInitializeRow(row, true);
-                    else { rowsDirty = true; EnsureRows(null); }
+                    else { rowsDirty = true; EnsureRows(); }
                     break;
                 case ListChangedType.PropertyDescriptorAdded:
                 case ListChangedType.PropertyDescriptorDeleted:
@@ -324,15 +343,16 @@ namespace Infragistics.Win.UltraWinGrid
                     break;
                 default:
                     rowsDirty = true;
-                    EnsureRows(null);
+                    EnsureRows();
                     break;
             }
+            RaiseAfterRowActivate();
         }
 
-        internal List<UltraGridRow> RowList { get { EnsureBound(); EnsureRows(null); return rows; } }
+        internal List<UltraGridRow> RowList { get { EnsureBound(); EnsureRows(); return rows; } }
 
         /// <summary>Rebuilds the row list from the bound list, keeping each object's row; new rows raise InitializeRow.</summary>
-        private void EnsureRows(object unused)
+        private void EnsureRows()
         {
             if (!rowsDirty || !bound) return;
             rowsDirty = false;
@@ -352,6 +372,17 @@ namespace Infragistics.Win.UltraWinGrid
             rows = fresh;
             rowCache = cache;
             foreach (var row in created) RaiseInitializeRow(row, false);
+        }
+
+        private UltraGridRow lastActive;
+
+        /// <summary>AfterRowActivate is raised when the active row becomes another row.</summary>
+        private void RaiseAfterRowActivate()
+        {
+            var row = ActiveRow;
+            if (row == lastActive) return;
+            lastActive = row;
+            if (row != null) AfterRowActivate?.Invoke(this, EventArgs.Empty);
         }
 
         private void RaiseInitializeRow(UltraGridRow row, bool reInitialize)
@@ -486,7 +517,8 @@ namespace Infragistics.Win.UltraWinGrid
                 e.CellStyle.Font = new Font(e.CellStyle.Font, e.CellStyle.Font.Style | FontStyle.Italic);
             if (e.Value is byte[] bytes && View.Columns[e.ColumnIndex] is DataGridViewImageColumn)
             {
-                try { e.Value = Image.FromStream(new System.IO.MemoryStream(bytes)); e.FormattingApplied = true; } catch (ArgumentException) { }
+                try { e.Value = Image.FromStream(new System.IO.MemoryStream(bytes)); } catch (ArgumentException) { e.Value = null; }
+                e.FormattingApplied = true;
             }
         }
 
