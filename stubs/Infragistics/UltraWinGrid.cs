@@ -254,6 +254,12 @@ namespace Infragistics.Win.UltraWinGrid
         public void BeginInit() => initializing = true;
         public void EndInit() { initializing = false; Bind(); }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) { binding.Dispose(); ownedView?.Dispose(); }
+            base.Dispose(disposing);
+        }
+
         internal void EnsureBound() { if (!bound && !initializing && dataSource != null) Bind(); }
 
         private void Bind()
@@ -363,10 +369,10 @@ namespace Infragistics.Win.UltraWinGrid
             for (int i = 0; i < binding.Count; i++)
             {
                 var item = binding[i];
-                if (item == null) continue;
-                if (!rowCache.TryGetValue(item, out var row)) { row = new UltraGridRow(this, band, item); created.Add(row); }
-                row.Index = fresh.Count;
-                cache[item] = row;
+                UltraGridRow row = null;
+                if (item == null || !rowCache.TryGetValue(item, out row)) { row = new UltraGridRow(this, band, item); created.Add(row); }
+                row.Index = i;
+                if (item != null) cache[item] = row;
                 fresh.Add(row);
             }
             rows = fresh;
