@@ -170,7 +170,7 @@ namespace Infragistics.Win.UltraWinGrid
         public SelectedRowsCollection Rows { get; }
     }
 
-    internal sealed class SameObject : IEqualityComparer<object>
+    internal sealed partial class SameObject : IEqualityComparer<object>
     {
         public new bool Equals(object x, object y) => ReferenceEquals(x, y);
         public int GetHashCode(object o) => RuntimeHelpers.GetHashCode(o);
