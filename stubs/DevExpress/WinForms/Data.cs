@@ -1,0 +1,99 @@
+// Stand-in for DevExpress.Data (WinForms side): summaries, unbound columns, sort orders, row event args, custom
+// filter functions (CriteriaOperator keeps the registered functions) and the mask manager base.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+namespace DevExpress.Data
+{
+    public enum ColumnSortOrder { None, Ascending, Descending }
+    public enum SummaryItemType { Sum, Min, Max, Count, Average, Custom, None }
+    public enum CustomSummaryProcess { Start, Calculate, Finalize }
+    public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
+    public enum ExpressionEditorMode { Default, Standard, AdvancedAutoComplete, VisualAndText }
+    public enum SelectionChangedAction { Add, Remove, Refresh }
+
+    public partial class CustomSummaryEventArgs : EventArgs
+    {
+        public CustomSummaryEventArgs() { }
+        public CustomSummaryEventArgs(int rowHandle, object fieldValue, object item, CustomSummaryProcess process, int groupLevel)
+        { RowHandle = rowHandle; FieldValue = fieldValue; Item = item; SummaryProcess = process; GroupLevel = groupLevel; }
+        public int RowHandle { get; set; }
+        public object FieldValue { get; set; }
+        public object Item { get; set; }
+        public CustomSummaryProcess SummaryProcess { get; set; }
+        public int GroupLevel { get; set; }
+        public object TotalValue { get; set; }
+        public bool TotalValueReady { get; set; }
+        public bool IsTotalSummary => GroupLevel < 0;
+    }
+
+    public partial class RowDeletedEventArgs : EventArgs
+    {
+        public RowDeletedEventArgs(int rowHandle, object row) { RowHandle = rowHandle; Row = row; }
+        public int RowHandle { get; }
+        public object Row { get; }
+    }
+
+    public partial class SelectionChangedEventArgs : EventArgs
+    {
+        public SelectionChangedEventArgs() : this(SelectionChangedAction.Refresh, -1) { }
+        public SelectionChangedEventArgs(SelectionChangedAction action, int controllerRow) { Action = action; ControllerRow = controllerRow; }
+        public SelectionChangedAction Action { get; }
+        public int ControllerRow { get; }
+    }
+}
+
+namespace DevExpress.Data.Filtering
+{
+    /// <summary>A function that filter and unbound expressions may call by name.</summary>
+    public interface ICustomFunctionOperator
+    {
+        string Name { get; }
+        object Evaluate(params object[] operands);
+        Type ResultType(params Type[] operands);
+    }
+
+    public interface ICustomFunctionOperatorBrowsable : ICustomFunctionOperator
+    {
+        int MinOperandCount { get; }
+        int MaxOperandCount { get; }
+        string Description { get; }
+        bool IsValidOperandCount(int count);
+        bool IsValidOperandType(int operandIndex, int operandCount, Type type);
+    }
+
+    /// <summary>Base of filter criteria; keeps the custom functions registered for expression evaluation.</summary>
+    public abstract partial class CriteriaOperator
+    {
+        static readonly Dictionary<string, ICustomFunctionOperator> customFunctions = new Dictionary<string, ICustomFunctionOperator>(StringComparer.OrdinalIgnoreCase);
+
+        public static void RegisterCustomFunction(ICustomFunctionOperator customFunction)
+        {
+            if (customFunction == null) throw new ArgumentNullException(nameof(customFunction));
+            lock (customFunctions) customFunctions[customFunction.Name] = customFunction;
+        }
+
+        public static bool UnregisterCustomFunction(string functionName) { lock (customFunctions) return customFunctions.Remove(functionName); }
+
+        public static ICustomFunctionOperator GetCustomFunction(string functionName)
+        {
+            lock (customFunctions) return functionName != null && customFunctions.TryGetValue(functionName, out var f) ? f : null;
+        }
+
+        public static ICustomFunctionOperator[] GetCustomFunctions() { lock (customFunctions) return customFunctions.Values.ToArray(); }
+    }
+}
+
+namespace DevExpress.Data.Mask
+{
+    /// <summary>Holds an editor's value while a mask formats it; mask kinds override the text conversion.</summary>
+    public partial class MaskManager
+    {
+        object value;
+        public event EventHandler EditTextChanged;
+        public virtual void SetInitialEditValue(object initialEditValue) { value = initialEditValue; EditTextChanged?.Invoke(this, EventArgs.Empty); }
+        public virtual object GetCurrentEditValue() => value;
+        public virtual string GetCurrentEditText() => Convert.ToString(value);
+    }
+}
