@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.ComponentModel;
 
 namespace DevExpress.Data
 {
@@ -11,7 +12,10 @@ namespace DevExpress.Data
     public enum CustomSummaryProcess { Start, Calculate, Finalize }
     public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
     public enum ExpressionEditorMode { Default, Standard, AdvancedAutoComplete, VisualAndText }
-    public enum SelectionChangedAction { Add, Remove, Refresh }
+
+    public delegate void CustomSummaryEventHandler(object sender, CustomSummaryEventArgs e);
+    public delegate void RowDeletedEventHandler(object sender, RowDeletedEventArgs e);
+    public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
 
     public partial class CustomSummaryEventArgs : EventArgs
     {
@@ -37,9 +41,9 @@ namespace DevExpress.Data
 
     public partial class SelectionChangedEventArgs : EventArgs
     {
-        public SelectionChangedEventArgs() : this(SelectionChangedAction.Refresh, -1) { }
-        public SelectionChangedEventArgs(SelectionChangedAction action, int controllerRow) { Action = action; ControllerRow = controllerRow; }
-        public SelectionChangedAction Action { get; }
+        public SelectionChangedEventArgs() : this(CollectionChangeAction.Refresh, -1) { }
+        public SelectionChangedEventArgs(CollectionChangeAction action, int controllerRow) { Action = action; ControllerRow = controllerRow; }
+        public CollectionChangeAction Action { get; }
         public int ControllerRow { get; }
     }
 }

@@ -15,10 +15,11 @@ namespace DevExpress.Utils.Behaviors
     {
         public object Target { get; private set; }
         public BehaviorManager Manager { get; internal set; }
-        internal void AttachTo(object target) { Target = target; OnAttach(); }
+        internal void AttachTo(object target, object source) { Target = target; OnAttach(source); }
         internal void DetachFrom() { OnDetach(); Target = null; }
-        protected virtual void OnAttach() { }
-        protected virtual void OnDetach() { }
+        /// <summary>Called when attached; source is the registered behaviour source for the target, or the target itself.</summary>
+        protected internal virtual void OnAttach(object source) { }
+        protected internal virtual void OnDetach() { }
         protected virtual Behavior Clone() => (Behavior)MemberwiseClone();
         internal Behavior CloneBehavior() => Clone();
         public virtual void Dispose() { if (Target != null) DetachFrom(); }
@@ -33,7 +34,7 @@ namespace DevExpress.Utils.Behaviors
         public BehaviorManager(IContainer container) : this() { container?.Add(this); }
 
         /// <summary>Registers how a behaviour of type TBehavior finds its source for a target of type TTarget.</summary>
-        public static void Register<TTarget, TBehavior, TSource>(Func<TTarget, TSource> createSource) where TBehavior : Behavior
+        public static void Register<TTarget, TBehavior, TSource>(Func<TTarget, TSource> createSource)
         {
             lock (sources)
             {
@@ -42,13 +43,19 @@ namespace DevExpress.Utils.Behaviors
             }
         }
 
-        /// <summary>The registered source for a behaviour on a target (the latest matching registration), or null.</summary>
+        /// <summary>The registered source for a behaviour on a target (the registration for the behaviour's own type and the
+        /// most derived target type wins), or null.</summary>
         public static object GetRegisteredSource(Type behaviorType, object target)
         {
+            if (target == null) return null;
             Tuple<Type, Type, Func<object, object>> hit;
-            lock (sources) hit = sources.LastOrDefault(t => t.Item2.IsAssignableFrom(behaviorType) && t.Item1.IsInstanceOfType(target));
+            lock (sources)
+                hit = sources.Where(t => t.Item2.IsAssignableFrom(behaviorType) && t.Item1.IsInstanceOfType(target))
+                    .OrderByDescending(t => t.Item2 == behaviorType).ThenByDescending(t => Depth(t.Item1)).FirstOrDefault();
             return hit?.Item3(target);
         }
+
+        static int Depth(Type t) { int d = 0; for (; t != null; t = t.BaseType) d++; return d; }
 
         public void Attach<TBehavior>(object target, Action<TBehavior> behaviorSettings = null) where TBehavior : Behavior
         {
@@ -77,7 +84,7 @@ namespace DevExpress.Utils.Behaviors
         {
             behavior.Manager = this;
             attached.Add(Tuple.Create(target, behavior));
-            behavior.AttachTo(target);
+            behavior.AttachTo(target, GetRegisteredSource(behavior.GetType(), target) ?? target);
         }
 
         public void BeginInit() { }
@@ -186,7 +193,7 @@ namespace DevExpress.Utils.DragDrop
         public event DragDropEventHandler DragDrop;
         public event EndDragDropEventHandler EndDragDrop;
 
-        protected override void OnAttach()
+        protected internal override void OnAttach(object source)
         {
             if (sourceType != null)
             {
@@ -198,7 +205,7 @@ namespace DevExpress.Utils.DragDrop
             control.ControlAdded += OnChildAdded;
         }
 
-        protected override void OnDetach()
+        protected internal override void OnDetach()
         {
             if (control == null) return;
             control.ControlAdded -= OnChildAdded;

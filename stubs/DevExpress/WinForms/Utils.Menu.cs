@@ -29,6 +29,7 @@ namespace DevExpress.Utils.Menu
         public DXMenuItemCollection() { }
         public DXMenuItemCollection(DXSubMenuItem owner) { Owner = owner; }
         public DXSubMenuItem Owner { get; }
+        public new DXMenuItem this[int index] { get => base[index]; set => base[index] = value; }
         public new DXMenuItem Add(DXMenuItem item) { base.Add(item); return item; }
         public void AddRange(System.Collections.Generic.IEnumerable<DXMenuItem> items) { foreach (var i in items) base.Add(i); }
         protected override void InsertItem(int index, DXMenuItem item) { item.Collection = this; base.InsertItem(index, item); }

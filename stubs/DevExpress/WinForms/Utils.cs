@@ -53,6 +53,8 @@ namespace DevExpress.Utils
         public Image Image { get; set; }
         public AppearanceOptions Options { get; } = new AppearanceOptions();
         public TextOptions TextOptions { get; } = new TextOptions();
+        public void BeginUpdate() { }
+        public void EndUpdate() { }
     }
 
     public partial class SerializableAppearanceObject : AppearanceObject { }
@@ -75,6 +77,8 @@ namespace DevExpress.Utils
         public KeyShortcut() { }
         public KeyShortcut(Keys key) { Key = key; }
         public Keys Key { get; set; }
+        public static implicit operator Keys(KeyShortcut k) => k?.Key ?? Keys.None;
+        public static implicit operator KeyShortcut(Keys k) => new KeyShortcut(k);
     }
 
     public partial class DXMouseEventArgs : MouseEventArgs
@@ -83,6 +87,8 @@ namespace DevExpress.Utils
         public bool Handled { get; set; }
         public static DXMouseEventArgs GetMouseArgs(MouseEventArgs e) => e as DXMouseEventArgs ?? new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
     }
+
+    public delegate void HyperlinkClickEventHandler(object sender, HyperlinkClickEventArgs e);
 
     public partial class HyperlinkClickEventArgs : EventArgs
     {
@@ -139,6 +145,8 @@ namespace DevExpress.Utils
         public ToolTipIconType IconType { get; set; }
         public ToolTipType ToolTipType { get; set; }
     }
+
+    public partial class SuperToolTip { }
 
     public partial class ToolTipControllerGetActiveObjectInfoEventArgs : EventArgs
     {

@@ -96,6 +96,7 @@ namespace DevExpress.XtraNavBar
 
     public partial class NavLinkCollection : Collection<NavBarItemLink>
     {
+        public new NavBarItemLink this[int index] { get => base[index]; set => base[index] = value; }
         readonly NavBarGroup group;
         internal NavLinkCollection(NavBarGroup group) { this.group = group; }
         public NavBarItemLink Add(NavBarItem item) { var l = new NavBarItemLink(item); Add(l); return l; }
@@ -121,6 +122,7 @@ namespace DevExpress.XtraNavBar
 
     public partial class NavGroupCollection : Collection<NavBarGroup>
     {
+        public new NavBarGroup this[int index] { get => base[index]; set => base[index] = value; }
         readonly NavBarControl owner;
         internal NavGroupCollection(NavBarControl owner) { this.owner = owner; }
         public NavBarGroup Add(string caption) { var g = new NavBarGroup(caption); Add(g); return g; }
@@ -130,6 +132,7 @@ namespace DevExpress.XtraNavBar
 
     public partial class NavItemCollection : Collection<NavBarItem>
     {
+        public new NavBarItem this[int index] { get => base[index]; set => base[index] = value; }
         readonly NavBarControl owner;
         internal NavItemCollection(NavBarControl owner) { this.owner = owner; }
         public void AddRange(NavBarItem[] items) { foreach (var i in items) Add(i); }
