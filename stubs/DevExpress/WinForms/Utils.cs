@@ -306,3 +306,13 @@ namespace DevExpress.Utils.Win
         Control PopupWindow { get; }
     }
 }
+
+namespace DevExpress.Utils.Extensions
+{
+    public static partial class RectangleExtensions
+    {
+        /// <summary>The rectangle shrunk by the padding (left, top, right, bottom).</summary>
+        public static Rectangle ApplyPadding(this Rectangle rect, Padding padding)
+            => new Rectangle(rect.Left + padding.Left, rect.Top + padding.Top, Math.Max(0, rect.Width - padding.Horizontal), Math.Max(0, rect.Height - padding.Vertical));
+    }
+}
