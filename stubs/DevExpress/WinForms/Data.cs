@@ -19,17 +19,12 @@ namespace DevExpress.Data
 
     public partial class CustomSummaryEventArgs : EventArgs
     {
-        public CustomSummaryEventArgs() { }
-        public CustomSummaryEventArgs(int rowHandle, object fieldValue, object item, CustomSummaryProcess process, int groupLevel)
-        { RowHandle = rowHandle; FieldValue = fieldValue; Item = item; SummaryProcess = process; GroupLevel = groupLevel; }
         public int RowHandle { get; set; }
         public object FieldValue { get; set; }
         public object Item { get; set; }
         public CustomSummaryProcess SummaryProcess { get; set; }
         public int GroupLevel { get; set; }
         public object TotalValue { get; set; }
-        public bool TotalValueReady { get; set; }
-        public bool IsTotalSummary => GroupLevel < 0;
     }
 
     public partial class RowDeletedEventArgs : EventArgs
@@ -58,15 +53,6 @@ namespace DevExpress.Data.Filtering
         Type ResultType(params Type[] operands);
     }
 
-    public interface ICustomFunctionOperatorBrowsable : ICustomFunctionOperator
-    {
-        int MinOperandCount { get; }
-        int MaxOperandCount { get; }
-        string Description { get; }
-        bool IsValidOperandCount(int count);
-        bool IsValidOperandType(int operandIndex, int operandCount, Type type);
-    }
-
     /// <summary>Base of filter criteria; keeps the custom functions registered for expression evaluation.</summary>
     public abstract partial class CriteriaOperator
     {
@@ -78,14 +64,10 @@ namespace DevExpress.Data.Filtering
             lock (customFunctions) customFunctions[customFunction.Name] = customFunction;
         }
 
-        public static bool UnregisterCustomFunction(string functionName) { lock (customFunctions) return customFunctions.Remove(functionName); }
-
         public static ICustomFunctionOperator GetCustomFunction(string functionName)
         {
             lock (customFunctions) return functionName != null && customFunctions.TryGetValue(functionName, out var f) ? f : null;
         }
-
-        public static ICustomFunctionOperator[] GetCustomFunctions() { lock (customFunctions) return customFunctions.Values.ToArray(); }
     }
 }
 
@@ -95,8 +77,7 @@ namespace DevExpress.Data.Mask
     public partial class MaskManager
     {
         object value;
-        public event EventHandler EditTextChanged;
-        public virtual void SetInitialEditValue(object initialEditValue) { value = initialEditValue; EditTextChanged?.Invoke(this, EventArgs.Empty); }
+        public virtual void SetInitialEditValue(object initialEditValue) => value = initialEditValue;
         public virtual object GetCurrentEditValue() => value;
         public virtual string GetCurrentEditText() => Convert.ToString(value);
     }

@@ -11,7 +11,7 @@ using System.Windows.Forms;
 namespace DevExpress.Utils.Behaviors
 {
     /// <summary>A behaviour attached to one target (a control or a component such as a grid view).</summary>
-    public abstract partial class Behavior : IDisposable
+    public abstract partial class Behavior
     {
         public object Target { get; private set; }
         public BehaviorManager Manager { get; internal set; }
@@ -22,7 +22,6 @@ namespace DevExpress.Utils.Behaviors
         protected internal virtual void OnDetach() { }
         protected virtual Behavior Clone() => (Behavior)MemberwiseClone();
         internal Behavior CloneBehavior() => Clone();
-        public virtual void Dispose() { if (Target != null) DetachFrom(); }
     }
 
     public partial class BehaviorManager : Component, ISupportInitialize
@@ -64,15 +63,8 @@ namespace DevExpress.Utils.Behaviors
             AttachBehavior(target, behavior);
         }
 
-        public void Detach<TBehavior>(object target) where TBehavior : Behavior
-        {
-            foreach (var t in attached.Where(t => t.Item1 == target && t.Item2 is TBehavior).ToList()) { t.Item2.DetachFrom(); attached.Remove(t); }
-        }
-
         public TBehavior GetBehavior<TBehavior>(object target) where TBehavior : Behavior
             => attached.Where(t => ReferenceEquals(t.Item1, target)).Select(t => t.Item2).OfType<TBehavior>().FirstOrDefault();
-
-        public Behavior[] GetBehaviors(object target) => attached.Where(t => ReferenceEquals(t.Item1, target)).Select(t => t.Item2).ToArray();
 
         public void SetBehaviors(object target, Behavior[] behaviors)
         {
@@ -125,7 +117,6 @@ namespace DevExpress.Utils.DragDrop
         public DragDropActions Action { get; set; } = DragDropActions.Move;
         public bool AllowDrop { get; set; } = true;
         public bool Handled { get; set; }
-        public object Tag { get; set; }
         internal Action<DragDropEventArgs> DefaultAction { get; set; }
         /// <summary>Runs the source's own handling of the drop (for a grid view: the source's Drop, if it has one).</summary>
         public void Default() { if (!Handled) { DefaultAction?.Invoke(this); Handled = true; } }

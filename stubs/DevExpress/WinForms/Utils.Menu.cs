@@ -19,7 +19,6 @@ namespace DevExpress.Utils.Menu
     {
         public Image Image { get; set; }
         public SvgImage SvgImage { get; set; }
-        public Size SvgImageSize { get; set; }
     }
 
     public partial class DXSubMenuItemImageOptions : DXMenuItemImageOptions { }
@@ -31,7 +30,6 @@ namespace DevExpress.Utils.Menu
         public DXSubMenuItem Owner { get; }
         public new DXMenuItem this[int index] { get => base[index]; set => base[index] = value; }
         public new DXMenuItem Add(DXMenuItem item) { base.Add(item); return item; }
-        public void AddRange(System.Collections.Generic.IEnumerable<DXMenuItem> items) { foreach (var i in items) base.Add(i); }
         protected override void InsertItem(int index, DXMenuItem item) { item.Collection = this; base.InsertItem(index, item); }
     }
 
@@ -41,19 +39,16 @@ namespace DevExpress.Utils.Menu
         public DXMenuItem(string caption) { Caption = caption; }
         public DXMenuItem(string caption, EventHandler click) : this(caption) { if (click != null) Click += click; }
         public DXMenuItem(string caption, EventHandler click, Image image) : this(caption, click) { Image = image; }
-        public DXMenuItem(string caption, EventHandler click, Image image, Image imageDisabled) : this(caption, click, image) { }
         public event EventHandler Click;
         public string Caption { get; set; } = "";
         public bool Enabled { get; set; } = true;
         public bool Visible { get; set; } = true;
         public bool BeginGroup { get; set; }
         public object Tag { get; set; }
-        public Keys Shortcut { get; set; }
         DXMenuItemImageOptions imageOptions;
         public DXMenuItemImageOptions ImageOptions => imageOptions ?? (imageOptions = CreateImageOptions());
         protected virtual DXMenuItemImageOptions CreateImageOptions() => new DXMenuItemImageOptions();
         public Image Image { get => ImageOptions.Image; set => ImageOptions.Image = value; }
-        public SvgImage SvgImage { get => ImageOptions.SvgImage; set => ImageOptions.SvgImage = value; }
         public DXMenuItemCollection Collection { get; internal set; }
         /// <summary>Raises Click as a user's choice does.</summary>
         public virtual void GenerateClickEvent() => OnClick(EventArgs.Empty);
@@ -61,7 +56,7 @@ namespace DevExpress.Utils.Menu
 
         internal virtual ToolStripItem CreateToolStripItem()
         {
-            var t = new ToolStripMenuItem(Caption, Image) { Enabled = Enabled, ShortcutKeys = Shortcut, Tag = this };
+            var t = new ToolStripMenuItem(Caption, Image) { Enabled = Enabled, Tag = this };
             t.Click += (s, e) => GenerateClickEvent();
             return t;
         }
@@ -70,8 +65,6 @@ namespace DevExpress.Utils.Menu
     public partial class DXMenuCheckItem : DXMenuItem
     {
         public DXMenuCheckItem() { }
-        public DXMenuCheckItem(string caption) : base(caption) { }
-        public DXMenuCheckItem(string caption, bool check) : base(caption) { Checked = check; }
         public DXMenuCheckItem(string caption, bool check, Image image, EventHandler checkedChanged) : base(caption, null, image) { Checked = check; if (checkedChanged != null) CheckedChanged += checkedChanged; }
         bool isChecked;
         public event EventHandler CheckedChanged;
@@ -116,7 +109,6 @@ namespace DevExpress.Utils.Menu
         public DXPopupMenu() { }
         public DXPopupMenu(EventHandler beforePopup) : base("", beforePopup) { }
         public MenuViewType MenuViewType { get; set; }
-        public event EventHandler CloseUp;
 
         /// <summary>Shows the items as a ContextMenuStrip at a point of the control.</summary>
         public void ShowPopup(Control control, Point pos)
@@ -124,7 +116,7 @@ namespace DevExpress.Utils.Menu
             RaiseBeforePopup();
             var strip = new ContextMenuStrip();
             FillItems(strip.Items);
-            strip.Closed += (s, e) => { CloseUp?.Invoke(this, EventArgs.Empty); control?.BeginInvoke((Action)strip.Dispose); };
+            strip.Closed += (s, e) => control?.BeginInvoke((Action)strip.Dispose);
             if (control != null) strip.Show(control, pos); else strip.Show(pos);
         }
     }

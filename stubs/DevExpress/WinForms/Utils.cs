@@ -13,19 +13,16 @@ namespace DevExpress.Utils
     public enum HorzAlignment { Default, Near, Center, Far }
     public enum VertAlignment { Default, Top, Center, Bottom }
     public enum WordWrap { Default, Wrap, NoWrap }
-    public enum Trimming { Default, None, Character, Word, EllipsisCharacter, EllipsisWord, EllipsisPath }
     public enum Locations { Default, Left, Top, Right, Bottom }
     public enum FormatType { None, Numeric, DateTime, Custom }
     public enum ToolTipAnchor { Default, Object, Cursor }
     public enum ToolTipIconType { None, Application, Asterisk, Error, Exclamation, Hand, Information, Question, Warning, WindLogo }
-    public enum ToolTipType { Default, Standard, SuperTip, Flyout }
 
     public partial class TextOptions
     {
         public HorzAlignment HAlignment { get; set; }
         public VertAlignment VAlignment { get; set; }
         public WordWrap WordWrap { get; set; }
-        public Trimming Trimming { get; set; }
     }
 
     public partial class AppearanceOptions
@@ -49,7 +46,6 @@ namespace DevExpress.Utils
         Font font;
         public Font Font { get => font ?? Control.DefaultFont; set => font = value; }
         public FontStyle FontStyleDelta { get; set; }
-        public float FontSizeDelta { get; set; }
         public Image Image { get; set; }
         public AppearanceOptions Options { get; } = new AppearanceOptions();
         public TextOptions TextOptions { get; } = new TextOptions();
@@ -63,13 +59,6 @@ namespace DevExpress.Utils
     {
         public string FormatString { get; set; } = "";
         public FormatType FormatType { get; set; }
-        public IFormatProvider Format { get; set; }
-        public string GetDisplayText(object val)
-        {
-            if (val == null || val is DBNull) return "";
-            if (FormatType == FormatType.None || string.IsNullOrEmpty(FormatString)) return Convert.ToString(val);
-            return string.Format(Format, FormatString.Contains("{") ? FormatString : "{0:" + FormatString + "}", val);
-        }
     }
 
     public partial class KeyShortcut
@@ -78,14 +67,12 @@ namespace DevExpress.Utils
         public KeyShortcut(Keys key) { Key = key; }
         public Keys Key { get; set; }
         public static implicit operator Keys(KeyShortcut k) => k?.Key ?? Keys.None;
-        public static implicit operator KeyShortcut(Keys k) => new KeyShortcut(k);
     }
 
     public partial class DXMouseEventArgs : MouseEventArgs
     {
         public DXMouseEventArgs(MouseButtons button, int clicks, int x, int y, int delta) : base(button, clicks, x, y, delta) { }
         public bool Handled { get; set; }
-        public static DXMouseEventArgs GetMouseArgs(MouseEventArgs e) => e as DXMouseEventArgs ?? new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
     }
 
     public delegate void HyperlinkClickEventHandler(object sender, HyperlinkClickEventArgs e);
@@ -100,7 +87,6 @@ namespace DevExpress.Utils
     public partial class OptionsLayoutBase
     {
         public static OptionsLayoutBase FullLayout => new OptionsLayoutBase();
-        public string LayoutVersion { get; set; } = "";
     }
 
     public partial class OptionsColumnLayout
@@ -117,7 +103,6 @@ namespace DevExpress.Utils
         public bool StoreAppearance { get; set; }
         public bool StoreFormatRules { get; set; }
         public bool StoreVisualOptions { get; set; } = true;
-        public bool StoreDataSettings { get; set; } = true;
     }
 
     public partial class LayoutAllowEventArgs : EventArgs
@@ -142,8 +127,6 @@ namespace DevExpress.Utils
         public object Object { get; set; }
         public string Text { get; set; }
         public string Title { get; set; }
-        public ToolTipIconType IconType { get; set; }
-        public ToolTipType ToolTipType { get; set; }
     }
 
     public partial class SuperToolTip { }
@@ -169,15 +152,8 @@ namespace DevExpress.Utils
         public ToolTipController(IContainer container) : this() { container?.Add(this); }
         public static ToolTipController DefaultController => defaultController ?? (defaultController = new ToolTipController());
         public event ToolTipControllerGetActiveObjectInfoEventHandler GetActiveObjectInfo;
-        public bool AllowHtmlText { get; set; }
-        public ToolTipAnchor ToolTipAnchor { get; set; }
-        public ToolTipType ToolTipType { get; set; }
-        public int InitialDelay { get => tip.InitialDelay; set => tip.InitialDelay = value; }
-        public int AutoPopDelay { get => tip.AutoPopDelay; set => tip.AutoPopDelay = value; }
         public void SetToolTip(Control control, string text) => tip.SetToolTip(control, text);
-        public string GetToolTip(Control control) => tip.GetToolTip(control);
-        public void SetAllowHtmlText(Control control, DefaultBoolean value) { }
-        /// <summary>Asks the handlers what to show for a control at a point and shows it.</summary>
+        /// <summary>Asks the GetActiveObjectInfo handlers what to show for a control at a point and shows it (for controls to call on hover).</summary>
         public void ShowHint(Control control, Point controlMousePosition)
         {
             var e = new ToolTipControllerGetActiveObjectInfoEventArgs(control, null, null, controlMousePosition);
@@ -191,9 +167,7 @@ namespace DevExpress.Utils
     {
         public DefaultToolTipController() { }
         public DefaultToolTipController(IContainer container) : this() { container?.Add(this); }
-        public ToolTipController DefaultController => ToolTipController.DefaultController;
         public void SetAllowHtmlText(Control control, DefaultBoolean value) { }
-        public void SetToolTip(Control control, string text) => DefaultController.SetToolTip(control, text);
     }
 
     // ---- image collections: placeholders of the collection's size ----
@@ -239,17 +213,10 @@ namespace DevExpress.Utils.Design
 
 namespace DevExpress.Utils.Svg
 {
-    /// <summary>An SVG image: kept as its source text; renders as a blank placeholder of the size asked.</summary>
+    /// <summary>An SVG image (kept as its source text; not drawn).</summary>
     public partial class SvgImage
     {
-        public SvgImage() { }
-        public SvgImage(System.IO.Stream stream) { using (var r = new System.IO.StreamReader(stream)) Source = r.ReadToEnd(); }
         public string Source { get; set; }
-        public double Width { get; set; } = 16;
-        public double Height { get; set; } = 16;
-        public static SvgImage FromFile(string path) { using (var s = System.IO.File.OpenRead(path)) return new SvgImage(s); }
-        public static SvgImage FromStream(System.IO.Stream stream) => new SvgImage(stream);
-        public Image Render(Size size) => new Bitmap(Math.Max(1, size.Width), Math.Max(1, size.Height));
     }
 }
 
@@ -265,7 +232,6 @@ namespace DevExpress.Utils.Drawing
         public System.Drawing.Text.TextRenderingHint TextRenderingHint { get => Graphics.TextRenderingHint; set => Graphics.TextRenderingHint = value; }
         public SizeF CalcTextSize(string text, Font font) => Graphics.MeasureString(text ?? "", font);
         public void DrawString(string text, Font font, Brush brush, PointF point) => Graphics.DrawString(text, font, brush, point);
-        public void DrawString(string text, Font font, Brush brush, RectangleF bounds) => Graphics.DrawString(text, font, brush, bounds);
         public void FillRectangle(Brush brush, Rectangle rect) => Graphics.FillRectangle(brush, rect);
         public void Dispose() { }
     }
@@ -273,17 +239,6 @@ namespace DevExpress.Utils.Drawing
     public partial class ObjectInfoArgs
     {
         public ObjectState State { get; set; }
-        public Rectangle Bounds { get; set; }
-        public GraphicsCache Cache { get; set; }
-    }
-
-    public partial class CustomDrawEventArgs : EventArgs
-    {
-        public CustomDrawEventArgs(GraphicsCache cache, Rectangle bounds) { Cache = cache; Bounds = bounds; }
-        public GraphicsCache Cache { get; }
-        public Graphics Graphics => Cache?.Graphics;
-        public Rectangle Bounds { get; }
-        public bool Handled { get; set; }
     }
 }
 

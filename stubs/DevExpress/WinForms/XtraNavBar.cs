@@ -35,9 +35,6 @@ namespace DevExpress.XtraNavBar
         public AppearanceObject GroupHeaderActive { get; } = new AppearanceObject();
         public AppearanceObject Hint { get; } = new AppearanceObject();
         public AppearanceObject NavigationPaneHeader { get; } = new AppearanceObject();
-        public AppearanceObject Item { get; } = new AppearanceObject();
-        public AppearanceObject ItemHotTracked { get; } = new AppearanceObject();
-        public AppearanceObject ItemPressed { get; } = new AppearanceObject();
     }
 
     public partial class NavPaneOptions
@@ -52,11 +49,9 @@ namespace DevExpress.XtraNavBar
     public partial class NavBarItemImageOptions
     {
         public int LargeImageIndex { get; set; } = -1;
-        public int SmallImageIndex { get; set; } = -1;
         public Size LargeImageSize { get; set; }
         public Size SmallImageSize { get; set; }
         public Image LargeImage { get; set; }
-        public Image SmallImage { get; set; }
     }
 
     public abstract partial class NavElement : Component
@@ -65,7 +60,6 @@ namespace DevExpress.XtraNavBar
         public string Caption { get => caption; set { caption = value ?? ""; NavBar?.RefreshLinks(); } }
         public string Name { get; set; }
         public object Tag { get; set; }
-        public string Hint { get; set; }
         public bool Visible { get; set; } = true;
         internal NavBarControl NavBar { get; set; }
     }
@@ -73,16 +67,13 @@ namespace DevExpress.XtraNavBar
     public partial class NavBarItem : NavElement
     {
         public NavBarItem() { }
-        public NavBarItem(string caption) { Caption = caption; }
         public event NavBarLinkEventHandler LinkPressed;
-        public event NavBarLinkEventHandler LinkClicked;
         public NavBarItemImageOptions ImageOptions { get; } = new NavBarItemImageOptions();
         public Image LargeImage { get => ImageOptions.LargeImage; set { ImageOptions.LargeImage = value; NavBar?.RefreshLinks(); } }
-        public Image SmallImage { get => ImageOptions.SmallImage; set => ImageOptions.SmallImage = value; }
         public bool Enabled { get; set; } = true;
         internal readonly List<NavBarItemLink> links = new List<NavBarItemLink>();
         public ReadOnlyCollection<NavBarItemLink> Links => links.AsReadOnly();
-        internal void RaiseLinkPressed(NavBarItemLink link) { LinkPressed?.Invoke(this, new NavBarLinkEventArgs(link)); LinkClicked?.Invoke(this, new NavBarLinkEventArgs(link)); }
+        internal void RaiseLinkPressed(NavBarItemLink link) { LinkPressed?.Invoke(this, new NavBarLinkEventArgs(link)); }
     }
 
     public partial class NavBarItemLink
@@ -99,7 +90,6 @@ namespace DevExpress.XtraNavBar
         public new NavBarItemLink this[int index] { get => base[index]; set => base[index] = value; }
         readonly NavBarGroup group;
         internal NavLinkCollection(NavBarGroup group) { this.group = group; }
-        public NavBarItemLink Add(NavBarItem item) { var l = new NavBarItemLink(item); Add(l); return l; }
         public void AddRange(NavBarItemLink[] links) { foreach (var l in links) Add(l); }
         protected override void InsertItem(int index, NavBarItemLink item) { item.Group = group; base.InsertItem(index, item); group.NavBar?.RefreshLinks(); }
         protected override void RemoveItem(int index) { base.RemoveItem(index); group.NavBar?.RefreshLinks(); }
@@ -109,7 +99,6 @@ namespace DevExpress.XtraNavBar
     {
         int selectedIndex = -1;
         public NavBarGroup() { ItemLinks = new NavLinkCollection(this); }
-        public NavBarGroup(string caption) : this() { Caption = caption; }
         public NavLinkCollection ItemLinks { get; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceBackground { get; } = new AppearanceObject();
@@ -125,7 +114,6 @@ namespace DevExpress.XtraNavBar
         public new NavBarGroup this[int index] { get => base[index]; set => base[index] = value; }
         readonly NavBarControl owner;
         internal NavGroupCollection(NavBarControl owner) { this.owner = owner; }
-        public NavBarGroup Add(string caption) { var g = new NavBarGroup(caption); Add(g); return g; }
         public void AddRange(NavBarGroup[] groups) { foreach (var g in groups) Add(g); }
         protected override void InsertItem(int index, NavBarGroup item) { item.NavBar = owner; foreach (var l in item.ItemLinks) if (l.Item != null) l.Item.NavBar = owner; base.InsertItem(index, item); owner.RefreshLinks(); }
     }
@@ -164,7 +152,6 @@ namespace DevExpress.XtraNavBar
         public bool ExplorerBarShowGroupButtons { get; set; } = true;
         public bool HideGroupCaptions { get; set; }
         public object LargeImages { get; set; }
-        public object SmallImages { get; set; }
         public LinkSelectionModeType LinkSelectionMode { get; set; }
         public NavBarViewKind PaintStyleKind { get; set; }
         public bool ShowGroupHint { get; set; } = true;
