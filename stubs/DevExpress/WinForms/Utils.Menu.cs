@@ -116,7 +116,7 @@ namespace DevExpress.Utils.Menu
             RaiseBeforePopup();
             var strip = new ContextMenuStrip();
             FillItems(strip.Items);
-            strip.Closed += (s, e) => control?.BeginInvoke((Action)strip.Dispose);
+            strip.Closed += (s, e) => { if (control != null && control.IsHandleCreated) control.BeginInvoke((Action)strip.Dispose); };
             if (control != null) strip.Show(control, pos); else strip.Show(pos);
         }
     }
