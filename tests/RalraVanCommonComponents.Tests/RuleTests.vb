@@ -1,0 +1,57 @@
+''' <summary>Rules that part 004's own code carries: text replace, SQL parameters, field translations, grid layouts.</summary>
+Public Class RuleTests
+
+    <Fact>
+    Public Sub MyReplace_ReplacesEachWholeMatchOnce()
+        Assert.Equal("bb", FindAndReplaceForm.MyReplace("aaaa", "aa", "b", StringComparison.Ordinal))
+        Assert.Equal("x-x-x", FindAndReplaceForm.MyReplace("ab-AB-Ab", "ab", "x", StringComparison.OrdinalIgnoreCase))
+        Assert.Equal("ab-ABAB", FindAndReplaceForm.MyReplace("ab-AB", "AB", "ABAB", StringComparison.Ordinal))
+        Assert.Equal("texto", FindAndReplaceForm.MyReplace("texto", "", "z", StringComparison.Ordinal))
+    End Sub
+
+    <Fact>
+    Public Sub GetParametrosSql_NamesEachUndeclaredVariableOnce()
+        Dim sql = "declare @total int; select @total = count(*) from Colab where ID = @Id or Nome like @cliente.nome or ID = @id"
+        Dim parametros = ExtensibilitySQL.GetParametrosSql(sql, False).Cast(Of SqlParameter)().ToList()
+        Assert.Equal({"@Id", "@cliente_nome"}, parametros.Select(Function(p) p.ParameterName))
+        Assert.All(parametros, Sub(p) Assert.Equal("", p.Value))
+    End Sub
+
+    <Fact>
+    Public Sub TranslatedField_StoredPerLanguage_ChangedAndDropped()
+        Executa("delete from AMS_Descricao_Lingua where Modulo='T13Modulo'")
+        Executa("if not exists (select 1 from WLanguages where Code='en-GB') insert into WLanguages (ID, Descr, Code) values (9131, 'English', 'en-GB')")
+        Dim campo As New TranslationBLL.TranslateField With {.ID = "7", .Modulo = "T13Modulo", .Atributo = "Descricao"}
+        campo.Translations.Add(New TranslationBLL.TranslatedValues With {.LanguageCode = "en-GB", .Text = "Blue"})
+        campo.Translations.Add(New TranslationBLL.TranslatedValues With {.LanguageCode = "es-ES", .Text = "Azul"})
+        Assert.False(TranslationBLL.SetTranslateField(Conexao, campo).HasErrors)
+
+        Dim lido = TranslationBLL.GetTranslatedField(Conexao, "7", "T13Modulo", "Descricao")
+        Assert.Equal("7", lido.ID)
+        Assert.Equal({"en-GB:Blue:English", "es-ES:Azul:"}, lido.Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}:{t.LanguageDescr}").OrderBy(Function(s) s))
+        Assert.Contains(TranslationBLL.GetLanguages(Conexao), Function(l) l.LanguageCode = "en-GB" AndAlso l.LanguageDescr = "English")
+
+        lido.Translations.RemoveAll(Function(t) t.LanguageCode = "es-ES")
+        lido.Translations(0).Text = "Navy"
+        Assert.False(TranslationBLL.SetTranslateField(Conexao, lido).HasErrors)
+        Assert.Equal({"en-GB:Navy"}, TranslationBLL.GetTranslatedField(Conexao, "7", "T13Modulo", "Descricao").Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}"))
+    End Sub
+
+    <Fact>
+    Public Sub GridLayout_SavedOverwrittenReadAndCleared()
+        LayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
+        Assert.Null(LayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha"))
+
+        LayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {1, 2}, "<a/>")
+        LayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {3})
+        Dim linha = LayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha")
+        Assert.Equal("", linha("XML"))
+        Assert.Equal(New Byte() {3}, LayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
+        Assert.Null(LayoutManager.GetXML(Conexao, "T13Menu", 1302, "grelha"))
+
+        LayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
+        Assert.Null(LayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
+        Assert.NotEmpty(LayoutManager.GetResourceMsg(LayoutManager.enumMsgType.SaveLayout))
+    End Sub
+
+End Class
