@@ -128,7 +128,7 @@ namespace DevExpress.Docs.Stub
 namespace DevExpress.Office.Utils
 {
     /// <summary>Stand-in: conversions between pixels and document units (1/300 inch).</summary>
-    public static class Units
+    public static partial class Units
     {
         public static float PixelsToDocumentsF(float value, float dpi) => value * 300f / dpi;
     }

@@ -83,7 +83,7 @@ namespace DevExpress.XtraRichEdit.API.Native
     public enum HeaderFooterType { First, Odd, Even, Primary = Odd }
     public enum TextBoxSizeRule { Auto, Exact, AtLeast }
 
-    public class DocumentPosition
+    public partial class DocumentPosition
     {
         internal DocumentPosition(int pos) { Position = pos; }
         internal int Position { get; }
@@ -107,7 +107,7 @@ namespace DevExpress.XtraRichEdit.API.Native
     }
 
     /// <summary>Part of a document that holds text and text boxes (a header, or a text box's content).</summary>
-    public class SubDocument
+    public partial class SubDocument
     {
         internal readonly StringBuilder text = new StringBuilder();
         internal CharacterProperties format = new CharacterProperties { FontName = "Calibri", FontSize = 11, ForeColor = Color.Black, Bold = false, Italic = false };
@@ -151,13 +151,13 @@ namespace DevExpress.XtraRichEdit.API.Native
         public PointF Offset { get; set; }
     }
 
-    public class SectionPage
+    public partial class SectionPage
     {
         public float Width { get; set; }
         public float Height { get; set; }
     }
 
-    public class Section
+    public partial class Section
     {
         private readonly Document owner;
         internal readonly SectionProperties Properties;
@@ -263,7 +263,7 @@ namespace DevExpress.XtraRichEdit.API.Native
     }
 
     /// <summary>The document of a RichEditDocumentServer, kept as an open in-memory .docx package.</summary>
-    public class Document : SubDocument
+    public partial class Document : SubDocument
     {
         private MemoryStream stream;
         private WordprocessingDocument package;
