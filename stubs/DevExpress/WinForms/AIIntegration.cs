@@ -11,7 +11,6 @@ using System.Threading.Tasks;
 using System.Windows.Forms;
 using DevExpress.AIIntegration.Desktop;
 using DevExpress.AIIntegration.Extensions;
-using DevExpress.AIIntegration.Internal;
 using DevExpress.AIIntegration.WinForms;
 using DevExpress.AIIntegration.WinForms.Controls;
 using DevExpress.Utils.Behaviors;
@@ -162,11 +161,6 @@ namespace DevExpress.AIIntegration.Desktop
     public enum CustomAIRequestControlButtons { None = 0, Copy = 1, Replace = 2, InsertAbove = 4, InsertBelow = 8, Custom = 16, All = Copy | Replace | InsertAbove | InsertBelow }
 }
 
-namespace DevExpress.AIIntegration.Internal
-{
-    public interface IAIBehaviorSource { CustomAIRequestControlButtons ControlButtons { get; } }
-}
-
 namespace DevExpress.AIIntegration.Localization
 {
     public enum AIIntegrationStringId { DXAIBehavior_CustomPromptCaption, DXAIBehavior_ChangeStyleCaption, DXAIBehavior_ChangeToneCaption, DXAIBehavior_ExpandCaption,
@@ -186,6 +180,9 @@ namespace DevExpress.AIIntegration.Localization
 
 namespace DevExpress.AIIntegration.WinForms
 {
+    /// <summary>What the request dialog needs of a behaviour source.</summary>
+    public interface IAIBehaviorSource { CustomAIRequestControlButtons ControlButtons { get; } }
+
     public partial class CustomizeMenuEventArgs : EventArgs
     {
         public CustomizeMenuEventArgs() { }
@@ -220,22 +217,30 @@ namespace DevExpress.AIIntegration.WinForms
 
         public virtual void Dispose() { }
 
-        /// <summary>Raises CustomizeMenu on a right click in the control (or its inner editor) and shows the items that were added.</summary>
-        internal void HookRightClick(Control control)
+        /// <summary>Raises CustomizeMenu when the control's shared right-click menu (see ControlMenus) opens.</summary>
+        internal void HookRightClick(Control control) => ControlMenus.For(control).Showing += menu => RaiseCustomizeMenu(control, new CustomizeMenuEventArgs(menu));
+    }
+
+    /// <summary>One right-click menu per plain control (and its inner editors), filled by every AI source attached to it.</summary>
+    internal sealed class ControlMenus
+    {
+        private static readonly System.Runtime.CompilerServices.ConditionalWeakTable<Control, ControlMenus> menus = new System.Runtime.CompilerServices.ConditionalWeakTable<Control, ControlMenus>();
+        internal event Action<DXPopupMenu> Showing;
+
+        internal static ControlMenus For(Control control) => menus.GetValue(control, c =>
         {
+            var hook = new ControlMenus();
             MouseEventHandler up = (s, e) =>
             {
                 if (e.Button != MouseButtons.Right) return;
-                var args = new CustomizeMenuEventArgs(new DXPopupMenu());
-                RaiseCustomizeMenu(control, args);
-                if (args.Menu.Items.Count == 0) return;
-                var strip = new ContextMenuStrip();
-                foreach (DXMenuItem item in args.Menu.Items) strip.Items.Add(XtraRichEdit.MenuStrips.ToStripItem(item));
-                strip.Show((Control)s, e.Location);
+                var menu = new DXPopupMenu();
+                hook.Showing?.Invoke(menu);
+                if (menu.Items.Count > 0) menu.ShowPopup((Control)s, e.Location);
             };
-            control.MouseUp += up;
-            foreach (Control child in control.Controls) child.MouseUp += up;
-        }
+            c.MouseUp += up;
+            foreach (Control child in c.Controls) child.MouseUp += up;
+            return hook;
+        });
     }
 
     /// <summary>A RichEditControl as an AI source: its text is sent, and the answer replaces it or goes above/below it.</summary>
@@ -292,9 +297,12 @@ namespace DevExpress.AIIntegration.WinForms
         /// <summary>System prompt of a built-in behaviour (null: the behaviour builds its own requests).</summary>
         internal virtual string SystemPrompt => null;
 
+        /// <summary>Takes the registered source, or wraps a RichEditControl / text edit target that has none.</summary>
         protected internal override void OnAttach(object source)
         {
-            BehaviorSource = source as ChangeTextBehaviorSourceBase;
+            BehaviorSource = source as ChangeTextBehaviorSourceBase
+                ?? (source is XtraRichEdit.RichEditControl rich ? new RichEditTextModificationBehaviorSourceBase(rich)
+                : source is XtraEditors.TextEdit text ? new MemoEditChangeTextBehaviorSourceBase((Control)text) : (ChangeTextBehaviorSourceBase)null);
             if (BehaviorSource != null) BehaviorSource.CustomizeMenu += OnCustomizeMenu;
         }
 

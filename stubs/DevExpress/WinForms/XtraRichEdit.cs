@@ -129,10 +129,7 @@ namespace DevExpress.XtraRichEdit
         {
             var args = new PopupMenuShowingEventArgs(new DXPopupMenu());
             PopupMenuShowing?.Invoke(this, args);
-            if (args.Menu == null || args.Menu.Items.Count == 0) return;
-            var strip = new ContextMenuStrip();
-            foreach (DXMenuItem item in args.Menu.Items) strip.Items.Add(MenuStrips.ToStripItem(item));
-            strip.Show(box, location);
+            if (args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(box, location);
         }
 
         private void RefreshView()
@@ -154,18 +151,6 @@ namespace DevExpress.XtraRichEdit
             internal readonly List<IUriProvider> Providers = new List<IUriProvider>();
             public void RegisterProvider(IUriProvider provider) => Providers.Insert(0, provider);
             public void UnregisterProvider(IUriProvider provider) => Providers.Remove(provider);
-        }
-    }
-
-    internal static class MenuStrips
-    {
-        /// <summary>A DXMenuItem (or sub-menu) shown as a WinForms menu item that raises the item's click.</summary>
-        internal static ToolStripItem ToStripItem(DXMenuItem item)
-        {
-            var strip = new ToolStripMenuItem(item.Caption) { Enabled = item.Enabled, Visible = item.Visible };
-            if (item is DXSubMenuItem sub) foreach (DXMenuItem child in sub.Items) strip.DropDownItems.Add(ToStripItem(child));
-            else strip.Click += (s, e) => item.GenerateClickEvent();
-            return strip;
         }
     }
 }

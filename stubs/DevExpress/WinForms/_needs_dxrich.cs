@@ -8,7 +8,7 @@ namespace DevExpress.Utils.Behaviors
 {
     public abstract partial class Behavior
     {
-        protected abstract Behavior Clone();
+        protected virtual Behavior Clone() => null;
         protected internal virtual void OnAttach(object source) { }
         protected internal virtual void OnDetach() { }
     }
@@ -27,19 +27,16 @@ namespace DevExpress.Utils.Menu
         public DXMenuItem(string caption, EventHandler click) { }
         public DXMenuItem(string caption, EventHandler click, Image image) { }
         public string Caption { get; set; }
-        public bool Enabled { get; set; }
-        public bool Visible { get; set; }
         public bool BeginGroup { get; set; }
-        public void GenerateClickEvent() { }
     }
-    public partial class DXMenuItemCollection : System.Collections.CollectionBase { public void Add(DXMenuItem item) { } }
+    public partial class DXMenuItemCollection : System.Collections.ObjectModel.Collection<DXMenuItem> { }
     public partial class DXSubMenuItem : DXMenuItem
     {
         public DXSubMenuItem() { }
         public DXSubMenuItem(string caption) { }
         public DXMenuItemCollection Items { get; } = new DXMenuItemCollection();
     }
-    public partial class DXPopupMenu : DXSubMenuItem { }
+    public partial class DXPopupMenu : DXSubMenuItem { public void ShowPopup(Control control, Point pos) { } }
 }
 
 namespace DevExpress.Drawing
@@ -54,17 +51,54 @@ namespace DevExpress.Drawing.Printing
 
 namespace DevExpress.XtraBars
 {
-    public partial class BarItem : Component { }
+    public enum BarItemVisibility { Always, Never, OnlyInCustomizing, OnlyInRuntime }
+    public enum BarItemPaintStyle { Standard, Caption, CaptionInMenu, CaptionGlyph }
+    public partial class BarShortcut { public BarShortcut(Keys key) { } }
+    public partial class LinkPersistInfo { public LinkPersistInfo(BarItem item) { } public LinkPersistInfo(BarItem item, bool beginGroup) { } }
+    public partial class LinksInfo : System.Collections.CollectionBase { public void AddRange(LinkPersistInfo[] items) { } }
+    public partial class BarItemLink { public string Caption { get; } }
+    public partial class BarItemLinkCollection : System.Collections.CollectionBase
+    {
+        public BarItemLinkCollection() { }
+        public BarItemLink this[int index] => null;
+        public void Add(BarItem item) { }
+        public void Remove(BarItemLink link) { }
+    }
+    public partial class BarItem : Component
+    {
+        public int Id { get; set; }
+        public string Name { get; set; }
+        public string Caption { get; set; }
+        public BarShortcut ItemShortcut { get; set; }
+        public BarItemVisibility Visibility { get; set; }
+        public BarItemPaintStyle PaintStyle { get; set; }
+    }
     public partial class BarButtonItem : BarItem { }
     public partial class BarCheckItem : BarItem { }
-    public partial class BarSubItem : BarItem { }
-    public partial class BarItemLinkCollection { public BarItemLinkCollection() { } }
+    public partial class BarSubItem : BarItem { public LinksInfo LinksPersistInfo { get; } = new LinksInfo(); }
+}
+
+namespace DevExpress.Utils
+{
+    public enum DefaultBoolean { True, False, Default }
 }
 
 namespace DevExpress.XtraBars.Ribbon
 {
-    public partial class RibbonPage : Component { }
-    public partial class RibbonPageGroup : Component { }
+    public partial class RibbonPageGroupCollection : System.Collections.CollectionBase { public void AddRange(RibbonPageGroup[] groups) { } }
+    public partial class RibbonPage : Component
+    {
+        public string Name { get; set; }
+        public bool Visible { get; set; }
+        public RibbonPageGroupCollection Groups { get; } = new RibbonPageGroupCollection();
+    }
+    public partial class RibbonPageGroup : Component
+    {
+        public string Name { get; set; }
+        public bool Visible { get; set; }
+        public DevExpress.Utils.DefaultBoolean CaptionButtonVisible { get; set; }
+        public BarItemLinkCollection ItemLinks { get; } = new BarItemLinkCollection();
+    }
 }
 
 namespace DevExpress.XtraEditors
