@@ -45,9 +45,7 @@ namespace DevExpress.XtraPdfViewer
 
         public object MenuManager { get; set; }
         public PdfZoomMode ZoomMode { get; set; } = PdfZoomMode.PageLevel;
-        public float ZoomFactor { get; set; } = 100f;
         public int PageCount => pages.Count;
-        public bool IsDocumentOpened => pages.Count > 0;
 
         /// <summary>1-based number of the page shown; 0 when no document is open.</summary>
         public int CurrentPageNumber
@@ -57,16 +55,13 @@ namespace DevExpress.XtraPdfViewer
             {
                 current = pages.Count == 0 ? 0 : Math.Max(1, Math.Min(value, pages.Count));
                 box.Text = current == 0 ? "" : pages[current - 1];
-                CurrentPageChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 
         public event PdfPopupMenuShowingEventHandler PopupMenuShowing;
-        public event EventHandler CurrentPageChanged;
 
         public void LoadDocument(string fileName) => Open(File.ReadAllBytes(fileName));
         public void LoadDocument(Stream stream) => Open(DevExpress.Pdf.PdfDocumentProcessor.ReadAll(stream));
-        public void CloseDocument() { pages = new List<string>(); CurrentPageNumber = 0; }
 
         private void Open(byte[] bytes)
         {

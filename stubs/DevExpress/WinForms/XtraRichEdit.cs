@@ -43,7 +43,6 @@ namespace DevExpress.XtraRichEdit
         public RichEditMailMergeOptions MailMerge { get; } = new RichEditMailMergeOptions();
         public HorizontalRulerOptions HorizontalRuler { get; } = new HorizontalRulerOptions();
         public VerticalRulerOptions VerticalRuler { get; } = new VerticalRulerOptions();
-        public AnnotationOptions Annotations { get; } = new AnnotationOptions();
     }
 
     public partial class DraftView { public Padding Padding { get; set; } }
@@ -88,12 +87,16 @@ namespace DevExpress.XtraRichEdit
         public RichEditViewType ActiveViewType { get; set; } = RichEditViewType.PrintLayout;
         public DocumentUnit Unit { get => Document.Unit; set => Document.Unit = value; }
         public float DpiX => 96f;
-        public float DpiY => 96f;
         public object MenuManager { get; set; }
         public XtraSpellChecker.SpellChecker SpellChecker { get; set; }
         public bool ReadOnly { get => box.ReadOnly; set => box.ReadOnly = value; }
 
-        public override string Text { get => Document.Text; set { server.Text = value ?? ""; RefreshView(); } }
+        /// <summary>Setting an empty text starts a new empty document (EmptyDocumentCreated).</summary>
+        public override string Text
+        {
+            get => Document.Text;
+            set { server.Text = value ?? ""; RefreshView(); if (string.IsNullOrEmpty(value)) EmptyDocumentCreated?.Invoke(this, EventArgs.Empty); }
+        }
         public string RtfText { get => server.RtfText; set { server.RtfText = value; RefreshView(); } }
         public string HtmlText { get => server.HtmlText; set { server.HtmlText = value; RefreshView(); } }
 
@@ -101,14 +104,11 @@ namespace DevExpress.XtraRichEdit
         public event EventHandler DocumentLoaded;
         public event EventHandler EmptyDocumentCreated;
 
-        public void CreateNewDocument() { server.Text = ""; RefreshView(); EmptyDocumentCreated?.Invoke(this, EventArgs.Empty); }
         public void LoadDocument(string fileName) { server.LoadDocument(fileName); Loaded(); }
         public void LoadDocument(string fileName, DocumentFormat format) { server.LoadDocument(fileName, format); Loaded(); }
         public void LoadDocument(Stream stream, DocumentFormat format) { server.LoadDocument(stream, format); Loaded(); }
         public void SaveDocument(string fileName, DocumentFormat format) => server.SaveDocument(fileName, format);
         public void SaveDocument(Stream stream, DocumentFormat format) => server.SaveDocument(stream, format);
-        public void ExportToPdf(string fileName) => server.ExportToPdf(fileName);
-        public void ExportToPdf(Stream stream) => server.ExportToPdf(stream);
         private void Loaded() { RefreshView(); DocumentLoaded?.Invoke(this, EventArgs.Empty); }
 
         /// <summary>Services the editor offers (the URI provider service used by HTML export).</summary>

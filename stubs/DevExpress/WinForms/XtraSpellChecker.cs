@@ -1,6 +1,7 @@
 // Stand-in for DevExpress XtraSpellChecker (WinForms): a SpellChecker component that checks words against the Hunspell dictionaries
-// and custom word lists it is given (WeCantSpell.Hunspell). Check(control) walks the control's misspelled words in a plain dialog
-// (Ignore / Add to dictionary / Cancel; adding raises WordAdded); as-you-type underlining and the options form are not rebuilt.
+// and custom word lists it is given (WeCantSpell.Hunspell). Check(control) - also on the "Check Spelling" item of the controls given
+// SetShowSpellCheckMenu - walks the control's misspelled words in a plain dialog (Ignore / Add to dictionary / Cancel; adding
+// raises WordAdded); as-you-type underlining and the options form are not rebuilt.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -9,6 +10,7 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
+using DevExpress.Utils.Menu;
 using WeCantSpell.Hunspell;
 
 namespace DevExpress.XtraSpellChecker
@@ -52,13 +54,8 @@ namespace DevExpress.XtraSpellChecker
 
     public partial class DictionaryCollection : List<SpellCheckerDictionaryBase> { }
 
-    public partial class OptionsSpelling
-    {
-        public bool IgnoreUpperCaseWords { get; set; } = true;
-        public bool IgnoreWordsWithNumbers { get; set; } = true;
-        public bool IgnoreUri { get; set; } = true;
-        public bool IgnoreEmails { get; set; } = true;
-    }
+    /// <summary>Per-control spelling options (plain).</summary>
+    public partial class OptionsSpelling { }
 
     public partial class CheckAsYouTypeOptions { public bool CheckControlsInParentContainer { get; set; } }
 
@@ -133,7 +130,6 @@ namespace DevExpress.XtraSpellChecker
 
     public partial class SpellChecker : SpellCheckerBase, ISupportInitialize
     {
-        private readonly Dictionary<Control, OptionsSpelling> options = new Dictionary<Control, OptionsSpelling>();
         private readonly HashSet<Control> showMenu = new HashSet<Control>();
         private readonly HashSet<string> ignored = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
 
@@ -146,20 +142,21 @@ namespace DevExpress.XtraSpellChecker
         public CheckAsYouTypeOptions CheckAsYouTypeOptions { get; } = new CheckAsYouTypeOptions();
 
         public event FormShowingEventHandler OptionsFormShowing;
-        public event FormShowingEventHandler SpellingFormShowing;
 
-        public void SetSpellCheckerOptions(Control control, OptionsSpelling value) => options[control] = value;
-        public OptionsSpelling GetSpellCheckerOptions(Control control) => options.TryGetValue(control, out var o) ? o : null;
-        public void SetShowSpellCheckMenu(Control control, bool value) { if (value) showMenu.Add(control); else showMenu.Remove(control); }
-        public bool GetShowSpellCheckMenu(Control control) => showMenu.Contains(control);
+        public void SetSpellCheckerOptions(Control control, OptionsSpelling value) { }
+        /// <summary>Adds "Check Spelling" to the control's right-click menu (once), which runs Check(control).</summary>
+        public void SetShowSpellCheckMenu(Control control, bool value)
+        {
+            if (!value || control == null || !showMenu.Add(control)) return;
+            DXMenuItem Item() => new DXMenuItem("Check Spelling", (s, e) => Check(control));
+            if (control is XtraRichEdit.RichEditControl rich) rich.PopupMenuShowing += (s, e) => e.Menu?.Items.Add(Item());
+            else AIIntegration.WinForms.ControlMenus.For(control).Showing += menu => menu.Items.Add(Item());
+        }
 
         /// <summary>Walks the control's misspelled words, asking for each: Yes adds it to the dictionary, No ignores it, Cancel stops.</summary>
         public void Check(Control control)
         {
             if (control == null) return;
-            var args = new FormShowingEventArgs();
-            SpellingFormShowing?.Invoke(this, args);
-            if (args.Cancel) return;
             foreach (var word in GetMisspelledWords(control.Text).Distinct())
             {
                 if (ignored.Contains(word)) continue;
