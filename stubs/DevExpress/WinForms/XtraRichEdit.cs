@@ -45,7 +45,7 @@ namespace DevExpress.XtraRichEdit
         public VerticalRulerOptions VerticalRuler { get; } = new VerticalRulerOptions();
     }
 
-    public partial class DraftView { public Padding Padding { get; set; } }
+    public partial class DraftView { public DevExpress.Portable.PortablePadding Padding { get; set; } }
     public partial class PrintLayoutView { public float ZoomFactor { get; set; } = 1f; }
     public partial class RichEditViewRepository
     {

@@ -106,3 +106,8 @@ namespace DevExpress.XtraEditors
     public partial class TextEdit : Control { }
     public partial class MemoEdit : TextEdit { }
 }
+
+namespace DevExpress.Portable
+{
+    public partial struct PortablePadding { public PortablePadding(int left, int top, int right, int bottom) { } }
+}
