@@ -44,8 +44,7 @@ namespace DevExpress.AIIntegration
         /// <summary>The extension registered for a request type (built-in: custom prompts), or null.</summary>
         public object GetExtension(Type requestType)
         {
-            if (extensions.TryGetValue(requestType, out var make)) return make(this);
-            return requestType == typeof(CustomPromptRequest) ? new CustomPromptExtension(this) : null;
+            return extensions.TryGetValue(requestType, out var make) ? make(this) : null;
         }
 
         public object GetService(Type serviceType)
@@ -62,11 +61,9 @@ namespace DevExpress.AIIntegration
         }
     }
 
-    public partial class AIExtensionsContainerDefault : AIExtensionsStorage { }
-
     public static partial class AIExtensionsContainerDesktop
     {
-        public static AIExtensionsContainerDefault Default { get; } = new AIExtensionsContainerDefault();
+        public static AIExtensionsStorage Default { get; } = new AIExtensionsStorage();
         public static void RegisterChatClient(this AIExtensionsStorage container, IChatClient client) => container.ChatClient = client;
         public static void RegisterAIExceptionHandler(this AIExtensionsStorage container, IAIExceptionHandler handler) => container.ExceptionHandler = handler;
     }
@@ -86,7 +83,6 @@ namespace DevExpress.AIIntegration.Extensions
     public partial class RequestOptions
     {
         public float? Temperature { get; set; }
-        public int? MaxTokens { get; set; }
     }
 
     public partial class TextRequest
@@ -125,7 +121,7 @@ namespace DevExpress.AIIntegration.Extensions
             var options = new ChatOptions
             {
                 Temperature = request.Options.Temperature ?? AIIntegration.ChatTemperatureDefault,
-                MaxOutputTokens = request.Options.MaxTokens ?? AIIntegration.ChatMaxTokensDefault,
+                MaxOutputTokens = AIIntegration.ChatMaxTokensDefault,
             };
             var response = await client.GetResponseAsync(messages, options, cancellationToken).ConfigureAwait(true);
             return new TextResponse(response.Text);
@@ -163,9 +159,7 @@ namespace DevExpress.AIIntegration.Desktop
 
 namespace DevExpress.AIIntegration.Localization
 {
-    public enum AIIntegrationStringId { DXAIBehavior_CustomPromptCaption, DXAIBehavior_ChangeStyleCaption, DXAIBehavior_ChangeToneCaption, DXAIBehavior_ExpandCaption,
-        DXAIBehavior_ExplainCaption, DXAIBehavior_ProofreadCaption, DXAIBehavior_ShortenCaption, DXAIBehavior_SummarizeCaption, DXAIBehavior_TranslateCaption,
-        DXAIBehavior_GenerateImageDescriptionCaption }
+    public enum AIIntegrationStringId { DXAIBehavior_CustomPromptCaption }
 
     public static partial class AIIntegrationLocalizer
     {

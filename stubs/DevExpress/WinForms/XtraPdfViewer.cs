@@ -9,6 +9,7 @@ using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraBars;
 using UglyToad.PdfPig;
+using UglyToad.PdfPig.DocumentLayoutAnalysis.TextExtractor;
 
 namespace DevExpress.XtraPdfViewer
 {
@@ -66,7 +67,7 @@ namespace DevExpress.XtraPdfViewer
         private void Open(byte[] bytes)
         {
             using (var doc = PdfDocument.Open(bytes))
-                pages = doc.GetPages().Select(p => string.Join(" ", p.GetWords().Select(w => w.Text))).ToList();
+                pages = doc.GetPages().Select(p => ContentOrderTextExtractor.GetText(p).Replace("\n", Environment.NewLine)).ToList();
             CurrentPageNumber = 1;
         }
 

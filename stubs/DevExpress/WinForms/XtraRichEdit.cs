@@ -74,6 +74,7 @@ namespace DevExpress.XtraRichEdit
         {
             server.Document.Changed = RefreshView;
             server.Document.Caret = () => box.SelectionStart;
+            server.Document.MoveCaret = p => box.SelectionStart = Math.Min(p, box.TextLength);
             box.TextChanged += (s, e) => { if (!syncing) { shown = box.Text; server.Text = box.Text; } };
             box.KeyDown += OnBoxKeyDown;
             box.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
@@ -222,6 +223,7 @@ namespace DevExpress.XtraRichEdit.API.Native
     {
         internal Action Changed;
         internal Func<int> Caret;
+        internal Action<int> MoveCaret;
 
         public DocumentUnit Unit { get; set; } = DocumentUnit.Document;
         public CharacterProperties DefaultCharacterProperties { get; } = new CharacterProperties { FontName = "Calibri", FontSize = 11 };
@@ -247,6 +249,7 @@ namespace DevExpress.XtraRichEdit.API.Native
             int at = Math.Max(0, Math.Min(pos?.Position ?? text.Length, text.Length));
             SetParagraphs(TextFormats.FromPlainText(text.Insert(at, value)));
             Changed?.Invoke();
+            MoveCaret?.Invoke(at + value.Length);
             return new DocumentRange(at, value.Length);
         }
     }
