@@ -212,7 +212,12 @@ namespace DevExpress.AIIntegration.WinForms
         public virtual void Dispose() { }
 
         /// <summary>Raises CustomizeMenu when the control's shared right-click menu (see ControlMenus) opens.</summary>
-        internal void HookRightClick(Control control) => ControlMenus.For(control).Showing += menu => RaiseCustomizeMenu(control, new CustomizeMenuEventArgs(menu));
+        internal Action<DXPopupMenu> HookRightClick(Control control)
+        {
+            Action<DXPopupMenu> hook = menu => RaiseCustomizeMenu(control, new CustomizeMenuEventArgs(menu));
+            ControlMenus.For(control).Showing += hook;
+            return hook;
+        }
     }
 
     /// <summary>One right-click menu per plain control (and its inner editors), filled by every AI source attached to it.</summary>
@@ -259,8 +264,10 @@ namespace DevExpress.AIIntegration.WinForms
     public partial class MemoEditChangeTextBehaviorSourceBase : ChangeTextBehaviorSourceBase
     {
         private readonly Control edit;
+        private readonly Action<DXPopupMenu> hook;
         public MemoEditChangeTextBehaviorSourceBase(XtraEditors.MemoEdit source) : this((Control)source) { }
-        internal MemoEditChangeTextBehaviorSourceBase(Control source) { edit = source; HookRightClick(source); }
+        internal MemoEditChangeTextBehaviorSourceBase(Control source) { edit = source; hook = HookRightClick(source); }
+        public override void Dispose() => ControlMenus.For(edit).Showing -= hook;
         public override Control Control => edit;
         public override string GetText() => edit.Text;
         public override void ReplaceText(string text) => edit.Text = text;
@@ -302,7 +309,7 @@ namespace DevExpress.AIIntegration.WinForms
 
         protected internal override void OnDetach()
         {
-            if (BehaviorSource != null) BehaviorSource.CustomizeMenu -= OnCustomizeMenu;
+            if (BehaviorSource != null) { BehaviorSource.CustomizeMenu -= OnCustomizeMenu; BehaviorSource.Dispose(); }
             BehaviorSource = null;
         }
 
