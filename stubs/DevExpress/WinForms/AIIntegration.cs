@@ -532,7 +532,7 @@ namespace DevExpress.AIIntegration.WinForms.Controls
         private readonly FlowLayoutPanel buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, Height = 36, FlowDirection = FlowDirection.RightToLeft };
         internal TextExecutor Executor;
         internal ChangeTextBehaviorSourceBase Source;
-        internal AIExtensionsStorage Container;
+        internal AIExtensionsStorage Storage;
         internal bool RunOnShow;
 
         public AIRequestControl()
@@ -580,7 +580,7 @@ namespace DevExpress.AIIntegration.WinForms.Controls
                 UseWaitCursor = true;
                 result.Text = (await Executor.ExecuteAsync(prompt.Visible ? prompt.Text : null, CancellationToken.None))?.Text ?? "";
             }
-            catch (Exception ex) { if (Container != null) Container.HandleException(ex); else throw; }
+            catch (Exception ex) { if (Storage != null) Storage.HandleException(ex); else throw; }
             finally { UseWaitCursor = false; }
         }
     }
@@ -589,7 +589,7 @@ namespace DevExpress.AIIntegration.WinForms.Controls
     {
         public AIRequestDialogForm(TextExecutor executor, ChangeTextBehaviorSourceBase source, AIExtensionsStorage container)
         {
-            RequestControl = new AIRequestControl { Dock = DockStyle.Fill, Executor = executor, Source = source, Container = container };
+            RequestControl = new AIRequestControl { Dock = DockStyle.Fill, Executor = executor, Source = source, Storage = container };
             Controls.Add(RequestControl);
             Size = new Size(640, 480);
             StartPosition = FormStartPosition.CenterParent;

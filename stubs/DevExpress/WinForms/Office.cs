@@ -31,6 +31,5 @@ namespace DevExpress.Office.Services
     public interface IUriProviderService
     {
         void RegisterProvider(IUriProvider provider);
-        void UnregisterProvider(IUriProvider provider);
     }
 }

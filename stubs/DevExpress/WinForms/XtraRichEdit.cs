@@ -65,7 +65,6 @@ namespace DevExpress.XtraRichEdit
     {
         private readonly RichEditDocumentServer server = new RichEditDocumentServer();
         private readonly TextBox box = new TextBox { Multiline = true, ScrollBars = ScrollBars.Both, Dock = DockStyle.Fill, AcceptsTab = true, AcceptsReturn = true, WordWrap = true };
-        private readonly Dictionary<Keys, Commands.RichEditCommandId> shortcuts = new Dictionary<Keys, Commands.RichEditCommandId>();
         private readonly UriProviderService uriService = new UriProviderService();
         private bool syncing;
         private string shown = "";
@@ -76,7 +75,6 @@ namespace DevExpress.XtraRichEdit
             server.Document.Caret = () => box.SelectionStart;
             server.Document.MoveCaret = p => box.SelectionStart = Math.Min(p, box.TextLength);
             box.TextChanged += (s, e) => { if (!syncing) { shown = box.Text; server.Text = box.Text; } };
-            box.KeyDown += OnBoxKeyDown;
             box.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
             Controls.Add(box);
             RefreshView();
@@ -116,15 +114,8 @@ namespace DevExpress.XtraRichEdit
         public T GetService<T>() where T : class => uriService as T;
         protected override object GetService(Type service) => service.IsInstanceOfType(uriService) ? uriService : base.GetService(service);
 
-        public void AssignShortcutKeyToCommand(Keys key, Keys modifier, Commands.RichEditCommandId command) => shortcuts[key | modifier] = command;
-
-        private void OnBoxKeyDown(object sender, KeyEventArgs e)
-        {
-            if (!shortcuts.TryGetValue(e.KeyData, out var command) || box.ReadOnly) return;
-            // Paragraphs and line breaks are both new lines in the plain view; the document keeps one paragraph per line.
-            box.SelectedText = Environment.NewLine;
-            e.Handled = e.SuppressKeyPress = true;
-        }
+        /// <summary>Plain: paragraphs and line breaks are both new lines in the text view, which Enter and Shift+Enter already insert.</summary>
+        public void AssignShortcutKeyToCommand(Keys key, Keys modifier, Commands.RichEditCommandId command) { }
 
         private void ShowMenu(Point location)
         {
@@ -151,7 +142,6 @@ namespace DevExpress.XtraRichEdit
         {
             internal readonly List<IUriProvider> Providers = new List<IUriProvider>();
             public void RegisterProvider(IUriProvider provider) => Providers.Insert(0, provider);
-            public void UnregisterProvider(IUriProvider provider) => Providers.Remove(provider);
         }
     }
 }

@@ -141,7 +141,8 @@ namespace DevExpress.XtraSpellChecker
         public Control ParentContainer { get; set; }
         public CheckAsYouTypeOptions CheckAsYouTypeOptions { get; } = new CheckAsYouTypeOptions();
 
-        public event FormShowingEventHandler OptionsFormShowing;
+        /// <summary>The options form is not rebuilt, so it never shows.</summary>
+        public event FormShowingEventHandler OptionsFormShowing { add { } remove { } }
 
         public void SetSpellCheckerOptions(Control control, OptionsSpelling value) { }
         /// <summary>Adds "Check Spelling" to the control's right-click menu (once), which runs Check(control).</summary>
