@@ -733,7 +733,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                     DBHelper.SetDataAdapterTransaction(ref dataAdapter, ref Transaction);
                 });
 
-                myDataAdapters[myTableName].Update(myDataChanges);
+                if (myDataChanges != null)
+                    myDataAdapters[myTableName].Update(myDataChanges);
             }
             return myErr;
         }

@@ -54,10 +54,11 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                 // exactly as passed.
                 string url = "http://api.microsofttranslator.com/v2/Http.svc/Translate?appId=" + AzureAppId + "&text=" + Uri.EscapeDataString(toBeTranslated ?? string.Empty) + "&from=" + fromLang + "&to=" + toLang;
                 WebRequest translationWebRequest = WebRequest.Create(url);
-                WebResponse response = translationWebRequest.GetResponse();
-                Stream stream = response.GetResponseStream();
-                StreamReader translatedStream = new StreamReader(stream);
-                string result = translatedStream.ReadToEnd();
+                string result;
+                using (WebResponse response = translationWebRequest.GetResponse())
+                using (Stream stream = response.GetResponseStream())
+                using (StreamReader translatedStream = new StreamReader(stream))
+                    result = translatedStream.ReadToEnd();
 
                 XmlDocument xmldoc = new XmlDocument();
                 // No resolver is set, so DTDs or external entities in the response are never

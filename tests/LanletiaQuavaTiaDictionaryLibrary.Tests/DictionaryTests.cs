@@ -88,6 +88,9 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Tests
             fechar.Value = "Shut";
             SemErros(Dictionaries.SetDictionariesManutencao(Conexao, new List<Dictionaries.Dictionary> { fechar }, null));
             Assert.Equal("Shut", new DictionaryStorage(Conexao, null, null, null, lingua, new List<string> { "Fechar" }, null, false).Translate("Fechar"));
+            // A row whose value was cleared is skipped: saving it alone changes nothing and reports no error.
+            fechar.Value = "";
+            SemErros(Dictionaries.SetDictionariesManutencao(Conexao, new List<Dictionaries.Dictionary> { fechar }, null));
 
             SemErros(Dictionaries.SetDictionariesExcluded(Conexao, new List<string> { "Abrir" }));
             Assert.Equal(new[] { "Fechar" }, Manutencao(lingua).Select(d => d.Key));

@@ -97,6 +97,10 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Tests
                     Assert.Equal("Table", Translation.Translate("pt-PT", "en-GB", "Mesa"));
                     Assert.Equal("api.microsofttranslator.com", api.Pedidos.Take().Endereco.Host);
                     Assert.Equal("", Translation.Translate("pt-PT", "en-GB", "Cadeira"));
+                    // Each answer gives its connection back: more calls in the same process still get answers.
+                    var mais = System.Threading.Tasks.Task.Run(() => new[] { Translation.Translate("pt-PT", "en-GB", "Mesa"), Translation.Translate("pt-PT", "en-GB", "Mesa") });
+                    Assert.True(mais.Wait(TimeSpan.FromSeconds(20)));
+                    Assert.Equal(new[] { "Table", "Table" }, mais.Result);
                 }
                 finally
                 {
