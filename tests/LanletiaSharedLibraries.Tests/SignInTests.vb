@@ -157,7 +157,8 @@ Public Class SignInTests
     <Fact>
     Public Sub ActiveDirectory_SignInSyncsTheUserAndItsGroups()
         Dim ficheiro = IO.Path.GetTempFileName()
-        IO.File.WriteAllText(ficheiro, "lanletia.test" & vbTab & "t_ad" & vbTab & "Ad#Segredo" & vbTab & "Ana Directory" & vbTab & "ana@lanletia.test" & vbTab & "Laboratorio,Outros" & vbLf)
+        IO.File.WriteAllText(ficheiro, "lanletia.test" & vbTab & "t_ad" & vbTab & "Ad#Segredo" & vbTab & "Ana Directory" & vbTab & "ana@lanletia.test" & vbTab & "Laboratorio,Outros" & vbLf &
+                                       "lanletia.test" & vbTab & "t_ad_novo" & vbTab & "Ad#Novo" & vbTab & "Rui Directory" & vbTab & "rui@lanletia.test" & vbTab & "Outros" & vbLf)
         Environment.SetEnvironmentVariable("LANLETIA_DIRECTORY", ficheiro)
         Dim id = NovoUtilizador("t_ad", "", modo:=3)
         Configura("Global", "AUTHURL", "lanletia.test")
@@ -169,6 +170,13 @@ Public Class SignInTests
         Assert.True(perfil.IsAuthenticated)
         Assert.Equal("Ana Directory", perfil.Name)
         Assert.Equal(901, CInt(Executa("select GrupoUtID from UtilizadoresLn where UtilizadorID=@p0", id)))
+
+        ' A directory user with no user row yet gets one at the first sign-in, and that sign-in succeeds.
+        Executa("delete from Utilizadores where [Login]='t_ad_novo'")
+        Configura("Global", "AUTHTYPE", "2")
+        Dim novo = Db.Perfil().SetLogin("t_ad_novo", "Ad#Novo")
+        Assert.True(novo.HasNoErrors, novo.GetErrorsAsString())
+        Executa("delete from AMS_Configuracoes_Modulo where Modulo='Global' and Chave='AUTHTYPE'")
     End Sub
 
 End Class

@@ -140,7 +140,7 @@ Namespace Authentication
                 ' hexadecimal text.
                 query.Append("UPDATE Utilizadores ")
                 query.Append("SET IntegrityCheck = ( ")
-                query.Append("		SELECT CONVERT(VARCHAR(128), Hashbytes('MD5', (Cast(ID AS VARCHAR) + [Login] + [Password] + cast(EntID AS VARCHAR) + Cast(ColabID AS VARCHAR))), 2) ")
+                query.Append("		SELECT CONVERT(VARCHAR(128), Hashbytes('MD5', (Cast(ID AS VARCHAR) + [Login] + ISNULL([Password], '') + cast(ISNULL(EntID, 0) AS VARCHAR) + Cast(ISNULL(ColabID, 0) AS VARCHAR))), 2) ")
                 query.Append("		) ")
                 query.Append("WHERE id = @id ")
                 query.Append(" ")
