@@ -425,6 +425,8 @@ namespace DevExpress.Pdf
                 {
                     DigitalSignatureHandler.ForDocument(doc, new CmsSigner(builder.Signer, builder.Name), builder.ToOptions());
                     var ms = new MemoryStream();
+                    // A later signature is an update written after the earlier bytes, which the earlier signatures keep framing.
+                    if (System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(bytes).Contains("/ByteRange")) ms.Write(bytes, 0, bytes.Length);
                     doc.Save(ms, false);
                     bytes = ms.ToArray();
                 }

@@ -48,15 +48,17 @@ Public Class SigningTests
     End Function
 
     ''' <summary>
-    ''' Checks the last signature of the file: its byte range covers the whole file but the signature itself, and the
-    ''' CMS signature over those bytes verifies with the certificate it carries. Returns that certificate's serial number.
+    ''' Checks the last signature of the file (or the one at indice): its byte range covers the whole file (for an earlier
+    ''' one, the bytes then signed) but the signature itself, and the CMS signature over those bytes verifies with the
+    ''' certificate it carries. Returns that certificate's serial number.
     ''' </summary>
-    Private Shared Function VerificaAssinatura(pdf As Byte()) As String
+    Private Shared Function VerificaAssinatura(pdf As Byte(), Optional indice As Integer = -1) As String
         Dim texto = Encoding.GetEncoding("ISO-8859-1").GetString(pdf)
-        Dim intervalo = Text.RegularExpressions.Regex.Matches(texto, "/ByteRange\s*\[\s*(\d+)\s+(\d+)\s+(\d+)\s+(\d+)\s*\]").Cast(Of Text.RegularExpressions.Match)().Last()
+        Dim intervalos = Text.RegularExpressions.Regex.Matches(texto, "/ByteRange\s*\[\s*(\d+)\s+(\d+)\s+(\d+)\s+(\d+)\s*\]").Cast(Of Text.RegularExpressions.Match)().ToList()
+        Dim intervalo = If(indice < 0, intervalos.Last(), intervalos(indice))
         Dim v = Enumerable.Range(1, 4).Select(Function(i) CInt(intervalo.Groups(i).Value)).ToArray()
         Assert.Equal(0, v(0))
-        Assert.Equal(pdf.Length, v(2) + v(3))
+        If indice < 0 Then Assert.Equal(pdf.Length, v(2) + v(3))
         Assert.Equal(AscW("<"c), CInt(pdf(v(1))))
         Dim conteudo = pdf.Take(v(1)).Concat(pdf.Skip(v(2)).Take(v(3))).ToArray()
         ' The signature fills the start of the zero-padded /Contents; its DER length says where it ends.
@@ -129,13 +131,20 @@ Public Class SigningTests
                 s.Open(OpenFlags.ReadWrite)
             End Using
         Next
+        ' A second user signs the same PDF: both signatures verify.
+        Dim pfx2 = NovoPfx("Lanletia Revisor", Now.AddDays(-30), Now.AddYears(1))
+        Dim cert2 As New X509Certificate2(pfx2, Senha)
+        Executa("delete from CertDigConfig where CertID=902; insert into CertDigConfig (CertID, ContactInfo, Reason, Location, SerialID, BinarioCertificado, PasswordCertificado) values (902, 'revisao@lanletia.test', 'Revisto', 'Porto', @p0, @p1, @p2)",
+                cert2.SerialNumber, pfx2, New RalraVan.CryptDecrypt().Cryptar(Senha))
+        Executa("delete from Utilizadores where ID=@p0; insert into Utilizadores (ID, [Login], Nome, Activo, CertDigID) values (@p0, 't_revisor', 'Revisor', 1, 902)", id + 1)
         Dim pdf = NovoPdf("Certificado de calibração").ToArray()
 
-        Dim resultado = New DevExpressSigning(Conexao).SignPdf(pdf, New List(Of Integer) From {id})
+        Dim resultado = New DevExpressSigning(Conexao).SignPdf(pdf, New List(Of Integer) From {id, id + 1})
 
         Assert.True(resultado.HasNoErrors, resultado.GetErrorsAsString())
         Assert.Contains(cert.SerialNumber, resultado.GetErrorsAsString(BError.enumErrorType.Warning))
-        Assert.Equal(Serie(cert), VerificaAssinatura(pdf))
+        Assert.Equal(Serie(cert), VerificaAssinatura(pdf, 0))
+        Assert.Equal(Serie(cert2), VerificaAssinatura(pdf))
         Assert.Contains("Certificado de calibração", PDFTools.extractTextFromPDF(New MemoryStream(pdf), 1))
     End Sub
 
