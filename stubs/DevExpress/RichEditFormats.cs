@@ -184,15 +184,19 @@ namespace DevExpress.Docs.Stub
                 if ((fc & 0x40000000) != 0) text.Append(Encoding.GetEncoding(1252).GetString(word, (int)((fc & 0x3FFFFFFF) / 2), count));
                 else text.Append(Encoding.Unicode.GetString(word, (int)fc, count * 2));
             }
-            // Drop field codes (between 0x13 and 0x14), keep field results; cell/row marks become tabs.
+            // Drop field codes (between 0x13 and 0x14), keep field results; cell marks become tabs, and the row-end mark
+            // (the cell mark right after a row's last cell mark) ends the row's paragraph.
             var clean = new StringBuilder();
             int depth = 0;
+            char previous = '\0';
             foreach (char c in text.ToString())
             {
                 if (c == '\u0013') { depth++; continue; }
                 if (c == '\u0014' || c == '\u0015') { if (depth > 0) depth--; continue; }
                 if (depth > 0) continue;
-                clean.Append(c == '\u0007' ? '\t' : c == '\u000B' || c == '\u000C' ? '\r' : c);
+                bool rowEnd = c == '\u0007' && previous == '\u0007';
+                clean.Append(rowEnd ? '\r' : c == '\u0007' ? '\t' : c == '\u000B' || c == '\u000C' ? '\r' : c);
+                previous = rowEnd ? '\r' : c;
             }
             var paragraphs = clean.ToString().TrimEnd('\r').Split('\r').ToList();
             return paragraphs;

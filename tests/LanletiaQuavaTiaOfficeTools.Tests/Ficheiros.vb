@@ -60,6 +60,24 @@ Public Module Ficheiros
         End Using
     End Function
 
+    ''' <summary>A Word 97-2003 binary document (NPOI's compound file) whose main text is texto, 8-bit, in one piece.</summary>
+    Public Function Doc97(texto As String) As Byte()
+        Dim palavra = New Byte(&H400 + texto.Length - 1) {}, tabela = New Byte(20) {}
+        BitConverter.GetBytes(CUShort(&H200)).CopyTo(palavra, &HA)          ' the piece table is in 1Table
+        BitConverter.GetBytes(texto.Length).CopyTo(palavra, &H4C)           ' ccpText
+        Text.Encoding.GetEncoding(1252).GetBytes(texto).CopyTo(palavra, &H400)
+        tabela(0) = 2                                                       ' Clx: Pcdt of one piece, cp 0 to ccpText
+        BitConverter.GetBytes(16).CopyTo(tabela, 1)
+        BitConverter.GetBytes(texto.Length).CopyTo(tabela, 9)
+        BitConverter.GetBytes(&H40000000 Or (&H400 * 2)).CopyTo(tabela, 15)
+        Dim fs As New NPOI.POIFS.FileSystem.POIFSFileSystem()
+        fs.CreateDocument(New MemoryStream(palavra), "WordDocument")
+        fs.CreateDocument(New MemoryStream(tabela), "1Table")
+        Dim ms As New MemoryStream
+        fs.WriteFileSystem(ms)
+        Return ms.ToArray()
+    End Function
+
     ''' <summary>The text of every cell, keyed "Sheet!A1".</summary>
     Public Function Celulas(xlsx As Byte()) As Dictionary(Of String, String)
         Dim resultado As New Dictionary(Of String, String)

@@ -155,6 +155,13 @@ Public Class OfficeToolsTests
         Using doc = WordprocessingDocument.Open(New MemoryStream(convertido.Item2), False)
             Assert.Equal(Frase, doc.MainDocumentPart.Document.Body.InnerText)
         End Using
+
+        ' A .doc table: each row (cells ending in cell marks, then the row-end mark) is a paragraph of its own.
+        Dim tabela = OfficeTools.ConverteWord2003ParaWord2013(Doc97("Item" & ChrW(7) & "Qtd" & ChrW(7) & ChrW(7) & "Mesa" & ChrW(7) & "2" & ChrW(7) & ChrW(7) & Frase & vbCr), "contrato.doc")
+        Using doc = WordprocessingDocument.Open(New MemoryStream(tabela.Item2), False)
+            Assert.Equal({"Item" & vbTab & "Qtd" & vbTab, "Mesa" & vbTab & "2" & vbTab, Frase},
+                         doc.MainDocumentPart.Document.Body.Elements(Of W.Paragraph)().Select(Function(p) String.Concat(p.Descendants().Select(Function(e) If(TypeOf e Is W.TabChar, vbTab, If(TypeOf e Is W.Text, e.InnerText, ""))))).ToArray())
+        End Using
     End Sub
 
     <Fact>
