@@ -39,7 +39,7 @@ namespace DevExpress.XtraRichEdit
         public float DpiY => 96f;
 
         public string Text { get => Document.Text; set => Document.SetParagraphs(TextFormats.FromPlainText(value)); }
-        public string RtfText { get => TextFormats.ToRtf(Document.Paragraphs(false), Document.HeaderTexts()); set => Document.SetParagraphs(TextFormats.FromRtf(value ?? "")); }
+        public string RtfText { get => TextFormats.ToRtf(Document.Paragraphs(false), Document.HeaderTexts()); set => Document.SetRtf(value ?? ""); }
         public string HtmlText { get => TextFormats.ToHtml(Document.Paragraphs(false)); set => Document.SetParagraphs(TextFormats.FromHtml(value)); }
 
         public void LoadDocument(Stream stream, DocumentFormat format) => Document.Load(PdfReadAll(stream), format);
@@ -282,7 +282,7 @@ namespace DevExpress.XtraRichEdit.API.Native
             switch (kind == "text" && format == XtraRichEdit.DocumentFormat.Html ? "html" : kind)
             {
                 case "ole": SetParagraphs(TextFormats.FromWordBinary(bytes)); break;
-                case "rtf": SetParagraphs(TextFormats.FromRtf(Encoding.GetEncoding(1252).GetString(bytes))); break;
+                case "rtf": SetRtf(Encoding.GetEncoding(1252).GetString(bytes)); break;
                 case "html": SetParagraphs(TextFormats.FromHtml(Encoding.UTF8.GetString(bytes))); break;
                 default: SetParagraphs(TextFormats.FromPlainText(Encoding.UTF8.GetString(bytes).TrimStart('\uFEFF'))); break;
             }
@@ -294,6 +294,15 @@ namespace DevExpress.XtraRichEdit.API.Native
             stream = new MemoryStream();
             stream.Write(bytes, 0, bytes.Length);
             package = WordprocessingDocument.Open(stream, true);
+        }
+
+        /// <summary>Replaces the whole document by the RTF's paragraphs, and its header text in a primary header.</summary>
+        internal void SetRtf(string rtf)
+        {
+            var header = new List<string>();
+            SetParagraphs(TextFormats.FromRtf(rtf, header));
+            var text = string.Join(" ", header.Where(l => l.Length > 0));
+            if (text.Length > 0) { var h = new HeaderDocument(HeaderFooterType.Primary); h.AppendText(text); WriteHeader(Sections[0], h); }
         }
 
         /// <summary>Replaces the whole document by plain paragraphs on an A4 page.</summary>

@@ -20,19 +20,28 @@ namespace DevExpress.Docs.Stub
             "footerf", "listtable", "listoverridetable", "rsidtbl", "generator", "themedata", "colorschememapping", "datastore",
             "latentstyles", "xmlnstbl", "object", "fldinst", "filetbl", "revtbl", "pgdsctbl", "mmathPr", "nonshppict", "shpinst" });
 
-        public static List<string> FromRtf(string rtf)
+        /// <summary>The paragraphs of the RTF's text; the header groups' paragraphs go into header when it is given.</summary>
+        public static List<string> FromRtf(string rtf, List<string> header = null)
         {
             var paragraphs = new List<string>();
             var current = new StringBuilder();
             var skip = new Stack<bool>();
             bool skipping = false;
+            List<string> body = paragraphs;     // the header's paragraphs are read into their own list
+            StringBuilder bodyCurrent = current;
+            int headerDepth = 0;
             int uc = 1, pendingSkip = 0;
             Encoding ansi = Encoding.GetEncoding(1252);
             for (int i = 0; i < rtf.Length; i++)
             {
                 char c = rtf[i];
                 if (c == '{') { skip.Push(skipping); continue; }
-                if (c == '}') { skipping = skip.Count > 0 && skip.Pop(); continue; }
+                if (c == '}')
+                {
+                    skipping = skip.Count > 0 && skip.Pop();
+                    if (headerDepth > skip.Count) { if (current.Length > 0) paragraphs.Add(current.ToString()); paragraphs = body; current = bodyCurrent; headerDepth = 0; }
+                    continue;
+                }
                 if (c == '\r' || c == '\n') continue;
                 if (c != '\\')
                 {
@@ -65,6 +74,13 @@ namespace DevExpress.Docs.Stub
                 if (i < rtf.Length && (rtf[i] == '-' || char.IsDigit(rtf[i]))) { i++; while (i < rtf.Length && char.IsDigit(rtf[i])) i++; }
                 int? param = i > numStart ? int.Parse(rtf.Substring(numStart, i - numStart)) : (int?)null;
                 if (i >= rtf.Length || rtf[i] != ' ') i--;
+                if (header != null && headerDepth == 0 && !skipping && word.StartsWith("header") && SkippedDestinations.Contains(word))
+                {
+                    headerDepth = skip.Count;
+                    paragraphs = header;
+                    current = new StringBuilder();
+                    continue;
+                }
                 if (SkippedDestinations.Contains(word)) { skipping = true; continue; }
                 if (skipping) continue;
                 switch (word)

@@ -41,6 +41,10 @@ Public Class OfficeToolsTests
             Assert.Contains("RASCUNHO", String.Concat(doc.MainDocumentPart.HeaderParts.Select(Function(h) h.Header.OuterXml)))
             Assert.Contains(Frase, doc.MainDocumentPart.Document.Body.InnerText)
         End Using
+
+        ' A .doc keeps the watermark in its header when it is read again, here to make a PDF.
+        Dim doc2003 = OfficeTools.WordWithWaterMark(Text.Encoding.ASCII.GetBytes("{\rtf1\ansi " & Frase & "\par}"), "contrato.doc", "RASCUNHO", tipo)
+        Assert.Contains("RASCUNHO", TextoPdf(OfficeTools.WordToPDF(doc2003, "contrato.doc", tipo)))
     End Sub
 
     <Fact>
