@@ -34,7 +34,8 @@ namespace DevExpress.Spreadsheet
         public static string FontSize(int size) => "&" + size.ToString(CultureInfo.InvariantCulture);
         public static string Font(string fontName, SpreadsheetFontStyle style)
             => $"&\"{fontName},{(style == SpreadsheetFontStyle.BoldItalic ? "Bold Italic" : style.ToString())}\"";
-        internal static string Strip(string text) => Regex.Replace(text ?? "", "&(K[0-9A-Fa-f]{6}|\"[^\"]*\"|\\d+|[A-Za-z])", "").Replace("&&", "&");
+        /// <summary>The text without its codes; the page-number field (&P) prints page.</summary>
+        internal static string Strip(string text, int page) => Regex.Replace(text ?? "", "&(K[0-9A-Fa-f]{6}|\"[^\"]*\"|\\d+|[A-Za-z])", m => m.Value == "&P" ? page.ToString(CultureInfo.InvariantCulture) : "").Replace("&&", "&");
     }
 
     public class WorksheetCopyOptions
@@ -300,18 +301,20 @@ namespace DevExpress.Spreadsheet
         {
             var formatter = new DataFormatter(CultureInfo.CurrentCulture);
             var evaluator = Book.GetCreationHelper().CreateFormulaEvaluator();
-            var font = new XFont("Calibri", 9);
             string footer = "";
+            int pageNo = 0;
             var writer = new TextPdfWriter(842, 595, 36, (g, page) =>
             {
-                if (footer.Length > 0) g.DrawString(footer, new XFont("Calibri", 9), XBrushes.Black, new XRect(36, 595 - 30, 842 - 72, 14), XStringFormats.Center);
+                string text = HeaderFooterCode.Strip(footer, ++pageNo);
+                if (text.Length > 0) g.DrawString(text, new XFont("Calibri", 9), XBrushes.Black, new XRect(36, 595 - 30, 842 - 72, 14), XStringFormats.Center);
             });
+            var font = new XFont("Calibri", 9);   // after the writer, which installs the font resolver
             bool first = true;
             for (int i = 0; i < Book.NumberOfSheets; i++)
             {
                 if (Book.IsSheetHidden(i) || Book.IsSheetVeryHidden(i)) continue;
                 var sheet = Book.GetSheetAt(i);
-                footer = HeaderFooterCode.Strip(string.Join("  ", new[] { sheet.Footer.Left, sheet.Footer.Center, sheet.Footer.Right }.Where(s => !string.IsNullOrEmpty(s))));
+                footer = string.Join("  ", new[] { sheet.Footer.Left, sheet.Footer.Center, sheet.Footer.Right }.Where(s => !string.IsNullOrEmpty(s)));
                 if (!first) writer.PageBreak();
                 first = false;
                 int lastCol = Enumerable.Range(sheet.FirstRowNum, Math.Max(0, sheet.LastRowNum - sheet.FirstRowNum + 1)).Select(sheet.GetRow).Where(r => r != null).Select(r => (int)r.LastCellNum).DefaultIfEmpty(0).Max();

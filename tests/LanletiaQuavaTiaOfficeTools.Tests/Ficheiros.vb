@@ -52,6 +52,16 @@ Public Module Ficheiros
         Return ms.ToArray()
     End Function
 
+    ''' <summary>A copy of xlsx whose (only) sheet prints the footer, in Excel's header/footer codes.</summary>
+    Public Function ComRodape(xlsx As Byte(), rodape As String) As Byte()
+        Dim ms As New MemoryStream
+        ms.Write(xlsx, 0, xlsx.Length)
+        Using doc = SpreadsheetDocument.Open(ms, True)
+            doc.WorkbookPart.WorksheetParts.Single().Worksheet.AppendChild(New S.HeaderFooter(New S.OddFooter(rodape)))
+        End Using
+        Return ms.ToArray()
+    End Function
+
     ''' <summary>The same sheet as Xlsx, saved as an Excel 97-2003 workbook.</summary>
     Public Function Xls(folha As String, textos As String()) As Byte()
         Using livro As New DevExpress.Spreadsheet.Workbook

@@ -19,6 +19,9 @@ Public Class OfficeToolsTests
         Dim pdf = OfficeToolsFactory.GetOfficeTools(Xlsx("Folha1", {"Mapa de vendas"}), "mapa.xlsx", tipo).ExcelToPDF()
 
         Assert.Contains("Mapa de vendas", TextoPdf(pdf))
+
+        ' A page-number field in the footer prints the page's number.
+        Assert.Contains("Página 1", TextoPdf(OfficeToolsFactory.GetOfficeTools(ComRodape(Xlsx("Folha1", {"Mapa de vendas"}), "&CPágina &P"), "mapa.xlsx", tipo).ExcelToPDF()))
     End Sub
 
     <Theory>
