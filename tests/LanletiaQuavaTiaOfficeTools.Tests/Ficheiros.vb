@@ -52,12 +52,40 @@ Public Module Ficheiros
         Return ms.ToArray()
     End Function
 
+    ''' <summary>A copy of xlsx whose (only) sheet prints the footer, in Excel's header/footer codes.</summary>
+    Public Function ComRodape(xlsx As Byte(), rodape As String) As Byte()
+        Dim ms As New MemoryStream
+        ms.Write(xlsx, 0, xlsx.Length)
+        Using doc = SpreadsheetDocument.Open(ms, True)
+            doc.WorkbookPart.WorksheetParts.Single().Worksheet.AppendChild(New S.HeaderFooter(New S.OddFooter(rodape)))
+        End Using
+        Return ms.ToArray()
+    End Function
+
     ''' <summary>The same sheet as Xlsx, saved as an Excel 97-2003 workbook.</summary>
     Public Function Xls(folha As String, textos As String()) As Byte()
         Using livro As New DevExpress.Spreadsheet.Workbook
             livro.LoadDocument(Xlsx(folha, textos))
             Return livro.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xls)
         End Using
+    End Function
+
+    ''' <summary>A Word 97-2003 binary document (NPOI's compound file) whose main text is texto, 8-bit, in one piece.</summary>
+    Public Function Doc97(texto As String) As Byte()
+        Dim palavra = New Byte(&H400 + texto.Length - 1) {}, tabela = New Byte(20) {}
+        BitConverter.GetBytes(CUShort(&H200)).CopyTo(palavra, &HA)          ' the piece table is in 1Table
+        BitConverter.GetBytes(texto.Length).CopyTo(palavra, &H4C)           ' ccpText
+        Text.Encoding.GetEncoding(1252).GetBytes(texto).CopyTo(palavra, &H400)
+        tabela(0) = 2                                                       ' Clx: Pcdt of one piece, cp 0 to ccpText
+        BitConverter.GetBytes(16).CopyTo(tabela, 1)
+        BitConverter.GetBytes(texto.Length).CopyTo(tabela, 9)
+        BitConverter.GetBytes(&H40000000 Or (&H400 * 2)).CopyTo(tabela, 15)
+        Dim fs As New NPOI.POIFS.FileSystem.POIFSFileSystem()
+        fs.CreateDocument(New MemoryStream(palavra), "WordDocument")
+        fs.CreateDocument(New MemoryStream(tabela), "1Table")
+        Dim ms As New MemoryStream
+        fs.WriteFileSystem(ms)
+        Return ms.ToArray()
     End Function
 
     ''' <summary>The text of every cell, keyed "Sheet!A1".</summary>

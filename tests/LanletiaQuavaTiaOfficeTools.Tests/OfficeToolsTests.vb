@@ -19,6 +19,9 @@ Public Class OfficeToolsTests
         Dim pdf = OfficeToolsFactory.GetOfficeTools(Xlsx("Folha1", {"Mapa de vendas"}), "mapa.xlsx", tipo).ExcelToPDF()
 
         Assert.Contains("Mapa de vendas", TextoPdf(pdf))
+
+        ' A page-number field in the footer prints the page's number.
+        Assert.Contains("Página 1", TextoPdf(OfficeToolsFactory.GetOfficeTools(ComRodape(Xlsx("Folha1", {"Mapa de vendas"}), "&CPágina &P"), "mapa.xlsx", tipo).ExcelToPDF()))
     End Sub
 
     <Theory>
@@ -41,6 +44,10 @@ Public Class OfficeToolsTests
             Assert.Contains("RASCUNHO", String.Concat(doc.MainDocumentPart.HeaderParts.Select(Function(h) h.Header.OuterXml)))
             Assert.Contains(Frase, doc.MainDocumentPart.Document.Body.InnerText)
         End Using
+
+        ' A .doc keeps the watermark in its header when it is read again, here to make a PDF.
+        Dim doc2003 = OfficeTools.WordWithWaterMark(Text.Encoding.ASCII.GetBytes("{\rtf1\ansi " & Frase & "\par}"), "contrato.doc", "RASCUNHO", tipo)
+        Assert.Contains("RASCUNHO", TextoPdf(OfficeTools.WordToPDF(doc2003, "contrato.doc", tipo)))
     End Sub
 
     <Fact>
@@ -154,6 +161,13 @@ Public Class OfficeToolsTests
         Assert.Equal(".docx", convertido.Item1)
         Using doc = WordprocessingDocument.Open(New MemoryStream(convertido.Item2), False)
             Assert.Equal(Frase, doc.MainDocumentPart.Document.Body.InnerText)
+        End Using
+
+        ' A .doc table: each row (cells ending in cell marks, then the row-end mark) is a paragraph of its own.
+        Dim tabela = OfficeTools.ConverteWord2003ParaWord2013(Doc97("Item" & ChrW(7) & "Qtd" & ChrW(7) & ChrW(7) & "Mesa" & ChrW(7) & "2" & ChrW(7) & ChrW(7) & Frase & vbCr), "contrato.doc")
+        Using doc = WordprocessingDocument.Open(New MemoryStream(tabela.Item2), False)
+            Assert.Equal({"Item" & vbTab & "Qtd" & vbTab, "Mesa" & vbTab & "2" & vbTab, Frase},
+                         doc.MainDocumentPart.Document.Body.Elements(Of W.Paragraph)().Select(Function(p) String.Concat(p.Descendants().Select(Function(e) If(TypeOf e Is W.TabChar, vbTab, If(TypeOf e Is W.Text, e.InnerText, ""))))).ToArray())
         End Using
     End Sub
 
