@@ -4,51 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
-namespace DevExpress.Utils.Behaviors
-{
-    public abstract partial class Behavior
-    {
-        protected virtual Behavior Clone() => null;
-        protected internal virtual void OnAttach(object source) { }
-        protected internal virtual void OnDetach() { }
-    }
-    public partial class BehaviorManager : Component
-    {
-        public static void Register<TControl, TBehavior, TSource>(Func<TControl, TSource> factory) { }
-    }
-}
-
-namespace DevExpress.Utils.Menu
-{
-    public partial class DXMenuItem
-    {
-        public DXMenuItem() { }
-        public DXMenuItem(string caption) { }
-        public DXMenuItem(string caption, EventHandler click) { }
-        public DXMenuItem(string caption, EventHandler click, Image image) { }
-        public string Caption { get; set; }
-        public bool BeginGroup { get; set; }
-    }
-    public partial class DXMenuItemCollection : System.Collections.ObjectModel.Collection<DXMenuItem> { }
-    public partial class DXSubMenuItem : DXMenuItem
-    {
-        public DXSubMenuItem() { }
-        public DXSubMenuItem(string caption) { }
-        public DXMenuItemCollection Items { get; } = new DXMenuItemCollection();
-    }
-    public partial class DXPopupMenu : DXSubMenuItem { public void ShowPopup(Control control, Point pos) { } }
-}
-
-namespace DevExpress.Drawing
-{
-    public partial class DXImage { }
-}
-
-namespace DevExpress.Drawing.Printing
-{
-    public enum DXPaperKind { A4, A5 }
-}
-
 namespace DevExpress.XtraBars
 {
     public enum BarItemVisibility { Always, Never, OnlyInCustomizing, OnlyInRuntime }
@@ -78,11 +33,6 @@ namespace DevExpress.XtraBars
     public partial class BarSubItem : BarItem { public LinksInfo LinksPersistInfo { get; } = new LinksInfo(); }
 }
 
-namespace DevExpress.Utils
-{
-    public enum DefaultBoolean { True, False, Default }
-}
-
 namespace DevExpress.XtraBars.Ribbon
 {
     public partial class RibbonPageGroupCollection : System.Collections.CollectionBase { public void AddRange(RibbonPageGroup[] groups) { } }
@@ -107,7 +57,3 @@ namespace DevExpress.XtraEditors
     public partial class MemoEdit : TextEdit { }
 }
 
-namespace DevExpress.Portable
-{
-    public partial struct PortablePadding { public PortablePadding(int left, int top, int right, int bottom) { } }
-}
