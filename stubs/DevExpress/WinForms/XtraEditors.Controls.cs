@@ -205,6 +205,7 @@ namespace DevExpress.XtraEditors.Controls
 
     public partial class ImageComboBoxItemCollection : Collection<ImageComboBoxItem>
     {
+        public ImageComboBoxItem Add(string description, object value, int imageIndex) { var i = new ImageComboBoxItem(description, value, imageIndex); Add(i); return i; }
         public void AddRange(ImageComboBoxItem[] items) { foreach (var i in items) Add(i); }
         public void AddRange(object[] items) { foreach (var i in items) Add(i as ImageComboBoxItem ?? new ImageComboBoxItem(i)); }
         public void BeginUpdate() { }

@@ -288,7 +288,7 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemPopupBase();
         public new RepositoryItemPopupBase Properties => (RepositoryItemPopupBase)base.Properties;
         public event EventHandler Popup;
-        public event CancelEventHandler QueryPopUp;
+        public event CancelEventHandler BeforePopup;
         public event CloseUpEventHandler CloseUp;
         public event ClosedEventHandler Closed;
         public bool IsPopupOpen => popup != null && popup.Visible;
@@ -307,7 +307,7 @@ namespace DevExpress.XtraEditors
             if (IsPopupOpen || Properties.ReadOnly) return;
             var ce = new CancelEventArgs();
             Properties.RaiseBeforePopup(this, ce);
-            QueryPopUp?.Invoke(this, ce);
+            BeforePopup?.Invoke(this, ce);
             if (ce.Cancel) return;
             popup = CreatePopupForm();
             popup.FormBorderStyle = FormBorderStyle.SizableToolWindow;

@@ -110,7 +110,7 @@ namespace DevExpress.XtraEditors
 
     public partial class LabelControl : Label
     {
-        public event HyperlinkClickEventHandler HyperlinkClick;
+        public event EventHandler<HyperlinkClickEventArgs> HyperlinkClick;
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceHovered { get; } = new AppearanceObject();
         public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
@@ -135,14 +135,6 @@ namespace DevExpress.XtraEditors
             var m = Regex.Match(Text, "<href\\s*=\\s*\"?([^\">]*)\"?>(.*?)</href>", RegexOptions.IgnoreCase);
             if (m.Success) HyperlinkClick(this, new HyperlinkClickEventArgs { Link = m.Groups[1].Value, Text = m.Groups[2].Value });
         }
-    }
-
-    public delegate void HyperlinkClickEventHandler(object sender, HyperlinkClickEventArgs e);
-    public partial class HyperlinkClickEventArgs : EventArgs
-    {
-        public string Link { get; set; }
-        public string Text { get; set; }
-        public MouseEventArgs MouseArgs { get; set; }
     }
 
     public partial class LabelControlImageOptions

@@ -7,6 +7,7 @@ namespace DevExpress.Utils
     public enum DefaultBoolean { True, False, Default }
     public enum HorzAlignment { Default, Near, Center, Far }
     public partial class AppearanceObject { }
+    public partial class HyperlinkClickEventArgs : EventArgs { public string Link { get; set; } public string Text { get; set; } }
     public partial class ToolTipController : System.ComponentModel.Component { }
 }
 
