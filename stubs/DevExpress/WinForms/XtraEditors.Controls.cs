@@ -149,6 +149,8 @@ namespace DevExpress.XtraEditors.Controls
         public LookUpColumnInfo(string fieldName, string caption) : this(fieldName) { Caption = caption; }
         public LookUpColumnInfo(string fieldName, string caption, int width) : this(fieldName, caption) { Width = width; }
         public LookUpColumnInfo(string fieldName, int width, string caption) : this(fieldName, caption, width) { }
+        public LookUpColumnInfo(string fieldName, string caption, int width, object formatType, string formatString, bool visible, object alignment, object sortOrder, object allowSort)
+            : this(fieldName, caption, width) { FormatString = formatString; Visible = visible; }
         public string FieldName { get; set; }
         public string Caption { get; set; }
         public int Width { get; set; } = 20;

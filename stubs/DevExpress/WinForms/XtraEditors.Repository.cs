@@ -17,9 +17,11 @@ using DevExpress.XtraEditors.Mask;
 namespace DevExpress.XtraEditors.Repository
 {
     /// <summary>Settings of an editor; shared by the editor that owns it and by grid columns that use it as cell editor.</summary>
-    public partial class RepositoryItem : Component
+    public partial class RepositoryItem : Component, ISupportInitialize
     {
         public RepositoryItem() { }
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
         public BaseEdit OwnerEdit { get; private set; }
         internal void SetOwner(BaseEdit owner) => OwnerEdit = owner;
 

@@ -181,8 +181,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A list box; Items may hold plain objects, DataSource binds a list (DisplayMember / ValueMember).</summary>
-    public partial class ListBoxControl : ListBox
+    public partial class ListBoxControl : ListBox, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public object StyleController { get; set; }
         public new BorderStyles BorderStyle { get; set; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -192,8 +194,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A list of check boxes. Items are CheckedListBoxItem values; DataSource fills them (ValueMember / DisplayMember).</summary>
-    public partial class CheckedListBoxControl : CheckedListBox
+    public partial class CheckedListBoxControl : CheckedListBox, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         object dataSource; string valueMember = "", displayMember = "";
         public CheckedListBoxControl() { base.ItemCheck += (s, e) => OnItemCheckChanged(e); }
         public new event DevExpress.XtraEditors.Controls.ItemCheckEventHandler ItemCheck;
