@@ -112,6 +112,7 @@ namespace DevExpress.XtraEditors
             ErrorText = e.ExceptionMode == ExceptionMode.NoAction || e.ExceptionMode == ExceptionMode.Ignore ? ErrorText : e.ErrorText;
         }
 
+        protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); PropertiesChanged?.Invoke(this, EventArgs.Empty); }
         public void BeginInit() { initializing = true; }
         public void EndInit() { initializing = false; ApplyProperties(); }
         public virtual void Reset() => EditValue = null;

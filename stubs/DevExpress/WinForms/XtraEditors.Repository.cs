@@ -20,7 +20,8 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItem : Component, ISupportInitialize
     {
         public RepositoryItem() { }
-        public void BeginInit() => BeginUpdate();
+        /// <summary>Designer code starts here and then lists every button itself, so the default button is dropped.</summary>
+        public void BeginInit() { BeginUpdate(); (this as RepositoryItemButtonEdit)?.DropDefaultButton(); }
         public void EndInit() => EndUpdate();
         public BaseEdit OwnerEdit { get; private set; }
         internal void SetOwner(BaseEdit owner) => OwnerEdit = owner;
@@ -67,7 +68,8 @@ namespace DevExpress.XtraEditors.Repository
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
         public string EditorTypeName => GetType().Name.Replace("RepositoryItem", "");
 
-        /// <summary>Copies the settings of another item of the same kind (public properties that can be written, and the mask).</summary>
+        /// <summary>Copies the settings of another item: its public settable properties, the contents of its collections
+        /// (buttons, items, columns), the mask, and its event handlers (so an editor made from a grid column's item raises the item's events).</summary>
         public virtual void Assign(RepositoryItem item)
         {
             if (item == null || item == this) return;
@@ -76,14 +78,33 @@ namespace DevExpress.XtraEditors.Repository
             {
                 foreach (var p in GetType().GetProperties())
                 {
-                    if (!p.CanWrite || p.GetIndexParameters().Length > 0 || p.DeclaringType == typeof(Component) || p.Name == "Site") continue;
+                    if (p.GetIndexParameters().Length > 0 || p.DeclaringType == typeof(Component) || p.Name == "Site") continue;
                     var src = item.GetType().GetProperty(p.Name);
-                    if (src == null || !src.CanRead || !p.PropertyType.IsAssignableFrom(src.PropertyType)) continue;
-                    try { p.SetValue(this, src.GetValue(item)); } catch { }
+                    if (src == null || !src.CanRead) continue;
+                    if (p.GetSetMethod() != null && p.PropertyType.IsAssignableFrom(src.PropertyType)) { try { p.SetValue(this, src.GetValue(item)); } catch (Exception) { } }
+                    else if (p.GetSetMethod() == null && typeof(IList).IsAssignableFrom(p.PropertyType) && p.PropertyType == src.PropertyType
+                             && p.GetValue(this) is IList to && src.GetValue(item) is IList from && !to.IsReadOnly && !to.IsFixedSize)
+                    { to.Clear(); foreach (var x in from) to.Add(x); }
                 }
                 if (this is RepositoryItemTextEdit t && item is RepositoryItemTextEdit s) t.Mask.Assign(s.Mask);
+                for (var type = item.GetType(); type != typeof(Component); type = type.BaseType)
+                {
+                    if (!type.IsInstanceOfType(this)) continue;
+                    foreach (var f in type.GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.DeclaredOnly))
+                        if (typeof(Delegate).IsAssignableFrom(f.FieldType) && f.GetValue(item) is Delegate d)
+                            f.SetValue(this, Delegate.Combine(f.GetValue(this) as Delegate, d));
+                }
             }
             finally { EndUpdate(); }
+        }
+
+        /// <summary>Creates the editor this item configures (TextEdit for RepositoryItemTextEdit, ...), with a copy of these settings.</summary>
+        public virtual BaseEdit CreateEditor()
+        {
+            var type = typeof(BaseEdit).Assembly.GetType("DevExpress.XtraEditors." + EditorTypeName) ?? typeof(TextEdit);
+            var editor = (BaseEdit)Activator.CreateInstance(type);
+            editor.Properties.Assign(this);
+            return editor;
         }
 
         /// <summary>The text shown for a value: formatting (mask used as display format, DisplayFormat), then CustomDisplayText.</summary>
@@ -124,7 +145,6 @@ namespace DevExpress.XtraEditors.Repository
 
         protected virtual object ConvertText(string text) => text;
 
-        public virtual RepositoryItem CreateEditorCopy() { var r = (RepositoryItem)Activator.CreateInstance(GetType()); r.Assign(this); return r; }
     }
 
     /// <summary>Format settings (DisplayFormat / EditFormat).</summary>
@@ -208,7 +228,9 @@ namespace DevExpress.XtraEditors.Repository
 
     public partial class RepositoryItemButtonEdit : RepositoryItemTextEdit
     {
-        public RepositoryItemButtonEdit() { Buttons.CollectionChanged += (s, e) => OnPropertiesChanged(); Buttons.Add(new EditorButton()); }
+        readonly EditorButton defaultButton;
+        public RepositoryItemButtonEdit() { Buttons.CollectionChanged += (s, e) => OnPropertiesChanged(); Buttons.Add(defaultButton = new EditorButton()); }
+        internal void DropDefaultButton() { if (Buttons.Count == 1 && Buttons[0] == defaultButton) Buttons.Clear(); }
         public event ButtonPressedEventHandler ButtonClick;
         internal void RaiseButtonClick(object sender, ButtonPressedEventArgs e) { ButtonClick?.Invoke(sender, e); }
         public EditorButtonCollection Buttons { get; } = new EditorButtonCollection();
@@ -221,7 +243,7 @@ namespace DevExpress.XtraEditors.Repository
 
     public partial class RepositoryItemPopupBase : RepositoryItemButtonEdit
     {
-        public RepositoryItemPopupBase() { Buttons[0].Kind = ButtonPredefines.Combo; }
+        public RepositoryItemPopupBase() { if (Buttons.Count > 0) Buttons[0].Kind = ButtonPredefines.Combo; }
         public event CancelEventHandler BeforePopup;
         public event EventHandler Popup;
         public event CloseUpEventHandler CloseUp;
