@@ -1,5 +1,5 @@
 // Stand-in for DevExpress XtraEditors (WinForms): the data editors (BaseEdit and TextEdit, MemoEdit, ButtonEdit, SpinEdit, DateEdit,
-// TimeEdit, ComboBoxEdit, ImageComboBoxEdit, LookUpEdit, SearchLookUpEdit, CheckedComboBoxEdit, CheckEdit, ToggleSwitch, PictureEdit,
+// ComboBoxEdit, ImageComboBoxEdit, LookUpEdit, SearchLookUpEdit, CheckedComboBoxEdit, CheckEdit, ToggleSwitch, PictureEdit,
 // ProgressBarControl) over plain WinForms controls. EditValue is the value; the inner control shows its display text; typing parses
 // the text back into EditValue; EditValueChanging (cancelable) and EditValueChanged are raised on the editor and its Properties.
 using System;
@@ -72,17 +72,13 @@ namespace DevExpress.XtraEditors
         }
 
         public bool ReadOnly { get => Properties.ReadOnly; set => Properties.ReadOnly = value; }
-        public bool IsModified { get; set; }
         public string ErrorText { get; set; } = "";
-        public ErrorIconAlignment ErrorIconAlignment { get; set; }
         public object StyleController { get; set; }
         public object MenuManager { get; set; }
         public ToolTipController ToolTipController { get; set; }
         public string ToolTip { get; set; } = "";
-        public string ToolTipTitle { get; set; } = "";
         public BorderStyles BorderStyle { get; set; }
         public bool IsDesignMode => DesignMode;
-        public bool EnterMoveNextControl { get; set; }
 
         /// <summary>The text the editor shows for its current value.</summary>
         public virtual string GetDisplayText() => DisplayTextOf(EditValue);
@@ -116,9 +112,7 @@ namespace DevExpress.XtraEditors
         public void BeginInit() { initializing = true; }
         public void EndInit() { initializing = false; ApplyProperties(); }
         public virtual void Reset() => EditValue = null;
-        public virtual bool DoValidate() => true;
         public virtual void SelectAll() { }
-        public void SendKey(object message, KeyEventArgs e) { }
     }
 
     /// <summary>Text editor over a TextBox (the MaskBox): MaxLength, PasswordChar, CharacterCasing, ReadOnly and the mask apply to it.</summary>
@@ -154,7 +148,6 @@ namespace DevExpress.XtraEditors
             object v = Properties.ParseText(box.Text);
             updatingDisplay = true;
             try { SetEditValueCore(v); } finally { updatingDisplay = false; }
-            IsModified = true;
             OnTextChanged(EventArgs.Empty);
         }
 
@@ -189,11 +182,6 @@ namespace DevExpress.XtraEditors
         public string SelectedText { get => box.SelectedText; set => box.SelectedText = value; }
         public override void SelectAll() => box.SelectAll();
         public void Select(int start, int length) => box.Select(start, length);
-        public void DeselectAll() => box.DeselectAll();
-        public void ScrollToCaret() => box.ScrollToCaret();
-        public void Paste() => box.Paste();
-        public void Copy() => box.Copy();
-        public void Cut() => box.Cut();
         public new bool Focus() => box.Focus();
         public override bool Focused => box.Focused;
     }
@@ -211,7 +199,6 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemMemoEdit();
         public new RepositoryItemMemoEdit Properties => (RepositoryItemMemoEdit)base.Properties;
         public bool UseOptimizedRendering { get; set; }
-        public string[] Lines { get => MaskBox.Lines; set => MaskBox.Lines = value; }
         protected internal override void ApplyProperties()
         {
             if (MaskBox != null && Properties is RepositoryItemMemoEdit m) { MaskBox.ScrollBars = m.ScrollBars; MaskBox.WordWrap = m.WordWrap; }
@@ -275,12 +262,6 @@ namespace DevExpress.XtraEditors
         }
     }
 
-    public partial class HyperLinkEdit : ButtonEdit
-    {
-        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemHyperLinkEdit();
-        public new RepositoryItemHyperLinkEdit Properties => (RepositoryItemHyperLinkEdit)base.Properties;
-    }
-
     /// <summary>Editor with a drop-down window: ShowPopup opens it (BeforePopup may cancel), ClosePopup closes it (CloseUp, Closed).</summary>
     public partial class PopupBaseEdit : ButtonEdit, DevExpress.Utils.Win.IPopupControl
     {
@@ -329,7 +310,6 @@ namespace DevExpress.XtraEditors
 
         /// <summary>Closes the drop-down accepting its value.</summary>
         public void ClosePopup() => ClosePopup(PopupCloseMode.Normal);
-        public void CancelPopup() => ClosePopup(PopupCloseMode.Cancel);
 
         protected internal virtual void ClosePopup(PopupCloseMode closeMode)
         {
@@ -416,10 +396,7 @@ namespace DevExpress.XtraEditors
     {
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemLookUpEditBase();
         public new RepositoryItemLookUpEditBase Properties => (RepositoryItemLookUpEditBase)base.Properties;
-        /// <summary>The data source row of the current value.</summary>
-        public object GetSelectedDataRow() => Properties.GetDataSourceRowByKeyValue(EditValue);
         public int ItemIndex { get => Properties.GetIndexByKeyValue(EditValue); set => EditValue = Properties.GetKeyValue(value); }
-        public object GetColumnValue(string fieldName) { int i = ItemIndex; return i < 0 ? null : Properties.GetDataSourceValue(fieldName, i); }
     }
 
     public partial class LookUpEdit : LookUpEditBase
@@ -449,24 +426,16 @@ namespace DevExpress.XtraEditors
         public SearchLookUpEdit() { }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemSearchLookUpEdit();
         public new RepositoryItemSearchLookUpEdit Properties => (RepositoryItemSearchLookUpEdit)base.Properties;
-        public event ButtonPressedEventHandler ButtonPressed;
-        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); OnLoaded(); }
         bool loaded;
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); if (!loaded) { loaded = true; OnLoaded(); } }
         /// <summary>Called once when the editor is first shown.</summary>
-        protected virtual void OnLoaded() { loaded = true; }
-        public bool IsLoaded => loaded;
+        protected virtual void OnLoaded() { }
         protected override Form CreatePopupForm() => new Popup.PopupSearchLookUpEditForm(this);
         protected override object GetPopupValue()
         {
             var row = Properties.View.GetFocusedRow();
             return row == null ? EditValue : Repository.ListData.Field(row, Properties.ValueMember);
         }
-    }
-
-    public partial class GridLookUpEdit : GridLookUpEditBase
-    {
-        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemGridLookUpEdit();
-        public new RepositoryItemGridLookUpEdit Properties => (RepositoryItemGridLookUpEdit)base.Properties;
     }
 
     /// <summary>Drop-down of check boxes over Properties.Items; EditValue holds the checked values joined by SeparatorChar.</summary>
@@ -478,8 +447,6 @@ namespace DevExpress.XtraEditors
         /// <summary>Checks the items listed in the value and makes it the EditValue.</summary>
         public void SetEditValue(object value) => EditValue = value;
         protected override void OnEditValueSet() => Properties.CheckFromValue(EditValue);
-        public void CheckAll() { foreach (var i in Properties.Items) i.CheckState = CheckState.Checked; EditValue = Properties.GetCheckedItems(); }
-        public void RefreshEditValue() => EditValue = Properties.GetCheckedItems();
 
         public override void ShowPopup() => base.ShowPopup();
 
@@ -508,8 +475,6 @@ namespace DevExpress.XtraEditors
         public new RepositoryItemDateEdit Properties => (RepositoryItemDateEdit)base.Properties;
         /// <summary>The value as a date (DateTime.MinValue when empty).</summary>
         public DateTime DateTime { get => EditValue is DateTime d ? d : DateTime.MinValue; set => EditValue = value; }
-        public event EventHandler DateTimeChanged;
-        protected override void OnEditValueChanged() { base.OnEditValueChanged(); DateTimeChanged?.Invoke(this, EventArgs.Empty); }
         protected override Form CreatePopupForm()
         {
             var form = new Form();
@@ -525,13 +490,6 @@ namespace DevExpress.XtraEditors
             var t = EditValue is DateTime d ? d.TimeOfDay : TimeSpan.Zero;
             return calendar.SelectionStart.Date + t;
         }
-    }
-
-    public partial class TimeEdit : ButtonEdit
-    {
-        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemTimeEdit();
-        public new RepositoryItemTimeEdit Properties => (RepositoryItemTimeEdit)base.Properties;
-        public DateTime Time { get => EditValue is DateTime d ? d : DateTime.MinValue; set => EditValue = value; }
     }
 
     /// <summary>Numeric editor: EditValue is a Decimal kept within MinValue/MaxValue; the up/down keys step by Increment.</summary>
@@ -576,7 +534,6 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemCheckEdit();
         public new RepositoryItemCheckEdit Properties => (RepositoryItemCheckEdit)base.Properties;
         public event EventHandler CheckedChanged;
-        public event EventHandler CheckStateChanged;
         public bool Checked { get => CheckState == CheckState.Checked; set => EditValue = Properties.ValueOf(value ? CheckState.Checked : CheckState.Unchecked); }
         public CheckState CheckState { get => Properties.StateOf(EditValue); set => EditValue = Properties.ValueOf(value); }
         public override string Text { get => Properties.Caption; set => Properties.Caption = value; }
@@ -584,7 +541,6 @@ namespace DevExpress.XtraEditors
         {
             base.OnEditValueChanged();
             CheckedChanged?.Invoke(this, EventArgs.Empty);
-            CheckStateChanged?.Invoke(this, EventArgs.Empty);
         }
         protected override void UpdateDisplay()
         {
@@ -600,7 +556,6 @@ namespace DevExpress.XtraEditors
             finally { updatingDisplay = false; }
         }
         protected virtual string CaptionText() => Properties.Caption;
-        public void Toggle() => Checked = !Checked;
     }
 
     public partial class ToggleSwitch : CheckEdit
@@ -608,9 +563,6 @@ namespace DevExpress.XtraEditors
         public ToggleSwitch() { UpdateDisplay(); }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemToggleSwitch();
         public new RepositoryItemToggleSwitch Properties => (RepositoryItemToggleSwitch)base.Properties;
-        public bool IsOn { get => Checked; set => Checked = value; }
-        public event EventHandler Toggled;
-        protected override void OnEditValueChanged() { base.OnEditValueChanged(); Toggled?.Invoke(this, EventArgs.Empty); }
         protected override string CaptionText()
             => Properties is RepositoryItemToggleSwitch p && p.ShowText ? (Checked ? p.OnText : p.OffText) : "";
     }
@@ -638,8 +590,6 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemProgressBar();
         public new RepositoryItemProgressBar Properties => (RepositoryItemProgressBar)base.Properties;
         public int Position { get => EditValue == null ? 0 : Convert.ToInt32(EditValue, CultureInfo.InvariantCulture); set => EditValue = value; }
-        public void Increment(int value) => Position += value;
-        public void PerformStep() => Position += Properties.Step;
         protected override void UpdateDisplay()
         {
             if (bar == null) return;

@@ -205,15 +205,13 @@ namespace DevExpress.XtraEditors.Repository
         }
     }
 
-    public partial class AdvancedModeOptions { public string Label { get; set; } public bool AllowCaretAnimation { get; set; } public bool AllowSelectionAnimation { get; set; } }
+    public partial class AdvancedModeOptions { public string Label { get; set; } }
 
     /// <summary>Mask settings in the newer MaskSettings form; Set(name, value) keeps the pairs.</summary>
     public partial class MaskSettings
     {
         readonly Dictionary<string, object> values = new Dictionary<string, object>();
         public void Set(string name, object value) => values[name] = value;
-        public object Get(string name) => values.TryGetValue(name, out var v) ? v : null;
-        public string MaskExpression { get => Get("mask") as string; set => Set("mask", value); }
     }
 
     public partial class RepositoryItemMemoEdit : RepositoryItemTextEdit
@@ -221,9 +219,6 @@ namespace DevExpress.XtraEditors.Repository
         ScrollBars scrollBars = ScrollBars.Vertical;
         public ScrollBars ScrollBars { get => scrollBars; set { scrollBars = value; OnPropertiesChanged(); } }
         public bool WordWrap { get; set; } = true;
-        public bool AcceptsReturn { get; set; } = true;
-        public bool AcceptsTab { get; set; }
-        public int LinesCount { get; set; }
     }
 
     public partial class RepositoryItemButtonEdit : RepositoryItemTextEdit
@@ -304,7 +299,6 @@ namespace DevExpress.XtraEditors.Repository
 
         /// <summary>The rows of the data source (DataTable/DataView rows as DataRowView, list items as they are).</summary>
         public IList GetRows() => ListData.GetRows(DataSource);
-        public int GetDataSourceRowCount() => GetRows().Count;
         public object GetDataSourceValue(string fieldName, int rowIndex)
         {
             var rows = GetRows();
@@ -317,7 +311,6 @@ namespace DevExpress.XtraEditors.Repository
             for (int i = 0; i < rows.Count; i++) if (ListData.ValueEquals(ListData.Field(rows[i], ValueMember), keyValue)) return i;
             return -1;
         }
-        public object GetDataSourceRowByKeyValue(object keyValue) { int i = GetIndexByKeyValue(keyValue); return i < 0 ? null : GetRows()[i]; }
         public object GetKeyValue(int rowIndex) => GetDataSourceValue(ValueMember, rowIndex);
         public object GetKeyValueByDisplayText(string displayText)
         {
@@ -327,7 +320,6 @@ namespace DevExpress.XtraEditors.Repository
                     return ListData.Field(r, ValueMember);
             return null;
         }
-        public object GetDisplayValueByKeyValue(object keyValue) { var row = GetDataSourceRowByKeyValue(keyValue); return row == null ? null : ListData.Field(row, DisplayMember); }
 
         protected override string FormatValue(object value)
         {
@@ -381,8 +373,6 @@ namespace DevExpress.XtraEditors.Repository
         public PopupFilterMode PopupFilterMode { get; set; }
         public bool ShowFooter { get; set; }
     }
-
-    public partial class RepositoryItemGridLookUpEdit : RepositoryItemGridLookUpEditBase { }
 
     public partial class RepositoryItemSearchLookUpEdit : RepositoryItemGridLookUpEditBase
     {
@@ -513,7 +503,6 @@ namespace DevExpress.XtraEditors.Repository
     {
         public int Minimum { get; set; }
         public int Maximum { get; set; } = 100;
-        public int Step { get; set; } = 10;
         public bool ShowTitle { get; set; }
     }
 
@@ -523,9 +512,6 @@ namespace DevExpress.XtraEditors.Repository
         public bool ShowCaretInReadOnly { get; set; } = true;
     }
 
-    public partial class RepositoryItemHyperLinkEdit : RepositoryItemButtonEdit { public string Caption { get; set; } }
-    public partial class RepositoryItemMemoExEdit : RepositoryItemPopupBase { }
-    public partial class RepositoryItemColorEdit : RepositoryItemPopupBase { }
 
     public partial class RepositoryItemCollection : System.Collections.ObjectModel.Collection<RepositoryItem>
     {

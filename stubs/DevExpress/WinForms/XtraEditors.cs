@@ -51,22 +51,14 @@ namespace DevExpress.XtraEditors
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
     }
 
-    public partial class XtraScrollableControl : ScrollableControl
-    {
-        public XtraScrollableControl() { AutoScroll = true; }
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-    }
-
     public partial class SimpleButton : Button
     {
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceHovered { get; } = new AppearanceObject();
         public SimpleButtonImageOptions ImageOptions { get; } = new SimpleButtonImageOptions();
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public BorderStyles ButtonStyle { get; set; }
         public bool ShowFocusRectangle { get; set; }
         public object StyleController { get; set; }
-        public bool AllowFocus { get => TabStop; set => TabStop = value; }
     }
 
     public partial class SimpleButtonImageOptions
@@ -87,7 +79,6 @@ namespace DevExpress.XtraEditors
         bool isChecked;
         public event EventHandler CheckedChanged;
         public int GroupIndex { get; set; } = -1;
-        public bool AllowAllUnchecked { get; set; }
         public bool Checked
         {
             get => isChecked;
@@ -103,7 +94,7 @@ namespace DevExpress.XtraEditors
         }
         protected override void OnClick(EventArgs e)
         {
-            if (GroupIndex == -1 || !Checked || AllowAllUnchecked) Checked = !Checked;
+            if (GroupIndex == -1 || !Checked) Checked = !Checked;
             base.OnClick(e);
         }
     }
@@ -113,8 +104,6 @@ namespace DevExpress.XtraEditors
         public event EventHandler<HyperlinkClickEventArgs> HyperlinkClick;
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceHovered { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
-        public AppearanceObject AppearancePressed { get; } = new AppearanceObject();
         public LabelControlImageOptions ImageOptions { get; } = new LabelControlImageOptions();
         public bool AllowHtmlString { get; set; }
         public LabelAutoSizeMode AutoSizeMode { get => AutoSize ? LabelAutoSizeMode.Horizontal : LabelAutoSizeMode.None; set => AutoSize = value == LabelAutoSizeMode.Horizontal || value == LabelAutoSizeMode.Default; }
@@ -160,7 +149,6 @@ namespace DevExpress.XtraEditors
     public partial class GroupControl : PanelControl
     {
         public GroupControl() { Padding = new Padding(2, 20, 2, 2); }
-        public AppearanceObject AppearanceCaption { get; } = new AppearanceObject();
         public bool ShowCaption { get => Padding.Top > 2; set => Padding = new Padding(2, value ? 20 : 2, 2, 2); }
         public override string Text { get => base.Text; set { base.Text = value; Invalidate(); } }
         protected override void OnPaint(PaintEventArgs e)
@@ -168,16 +156,6 @@ namespace DevExpress.XtraEditors
             base.OnPaint(e);
             if (ShowCaption) TextRenderer.DrawText(e.Graphics, Text, Font, new Rectangle(4, 2, Width - 8, 16), ForeColor, TextFormatFlags.Left);
         }
-    }
-
-    public partial class StyleController : Component
-    {
-        public StyleController() { }
-        public StyleController(IContainer container) { container?.Add(this); }
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceFocused { get; } = new AppearanceObject();
-        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
-        public BorderStyles BorderStyle { get; set; }
     }
 
     /// <summary>A list box; Items may hold plain objects, DataSource binds a list (DisplayMember / ValueMember).</summary>
@@ -190,7 +168,6 @@ namespace DevExpress.XtraEditors
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public object GetItemValue(int index) => index < 0 || index >= Items.Count ? null : (Items[index] is ListBoxItem li ? li.Value : FilterItemOnValue(Items[index]));
         object FilterItemOnValue(object item) => string.IsNullOrEmpty(ValueMember) ? item : Repository.ListData.Field(item, ValueMember);
-        public string GetItemText(int index) => index < 0 || index >= Items.Count ? "" : GetItemText(Items[index]);
     }
 
     /// <summary>A list of check boxes. Items are CheckedListBoxItem values; DataSource fills them (ValueMember / DisplayMember).</summary>
@@ -236,10 +213,7 @@ namespace DevExpress.XtraEditors
         void Sync(int index) { if (base.Items[index] is CheckedListBoxItem it) it.CheckState = GetItemCheckState(index); }
         public void CheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, true); }
         public void UnCheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, false); }
-        public CheckedItemsView CheckedItemsList => new CheckedItemsView(this);
     }
-
-    public partial class CheckedItemsView : ReadOnlyCollection<object> { public CheckedItemsView(CheckedListBox box) : base(box.CheckedItems.Cast<object>().ToList()) { } }
 
     // ----- message box -----
 
@@ -411,7 +385,6 @@ namespace DevExpress.XtraEditors
         public HorzAlignment HorizontalContentAlignment { get; set; }
         public bool ShowGroupText { get; set; }
         public TileItem SelectedItem { get; set; }
-        public AppearanceObject AppearanceText { get; } = new AppearanceObject();
         public void SuspendAnimation() { }
         public void ResumeAnimation() { }
         public void SuspendAnimationCore() { }
@@ -488,7 +461,6 @@ namespace DevExpress.XtraEditors
         public DefaultBoolean AllowHtmlText { get; set; }
         public TileItemSize ItemSize { get; set; }
         public TileItemContentAlignment TextAlignment { get; set; }
-        public TileItemContentAlignment ImageAlignment { get; set; }
         public Collection<TileItemElement> Elements { get; } = new Collection<TileItemElement>();
         public Collection<TileItemFrame> Frames { get; } = new Collection<TileItemFrame>();
         public TileItemAppearances AppearanceItem { get; } = new TileItemAppearances();
@@ -532,7 +504,6 @@ namespace DevExpress.XtraEditors
 namespace DevExpress.XtraEditors.Mask
 {
     public enum MaskType { None, DateTime, DateTimeAdvancingCaret, Numeric, RegEx, Regular, Simple, TimeSpan, TimeSpanAdvancingCaret, DateOnly, TimeOnly, Custom }
-    public enum AutoCompleteType { Default, None, Strong, Optimistic }
 
     /// <summary>The mask of a text editor: MaskType and EditMask; with UseMaskAsDisplayFormat the mask also formats the shown value.</summary>
     public partial class MaskProperties
@@ -543,18 +514,10 @@ namespace DevExpress.XtraEditors.Mask
         public MaskType MaskType { get => maskType; set { maskType = value; OnChanged(); } }
         public string EditMask { get => editMask; set { editMask = value ?? ""; OnChanged(); } }
         public bool UseMaskAsDisplayFormat { get => useAsDisplay; set { useAsDisplay = value; OnChanged(); } }
-        public bool IgnoreMaskBlank { get; set; } = true;
-        public bool SaveLiteral { get; set; } = true;
-        public bool ShowPlaceHolders { get; set; } = true;
-        public char PlaceHolder { get; set; } = '_';
-        public bool BeepOnError { get; set; }
-        public AutoCompleteType AutoComplete { get; set; }
-        public CultureInfo Culture { get; set; }
         public void Assign(MaskProperties source)
         {
             if (source == null) return;
-            maskType = source.maskType; editMask = source.editMask; useAsDisplay = source.useAsDisplay; IgnoreMaskBlank = source.IgnoreMaskBlank;
-            SaveLiteral = source.SaveLiteral; ShowPlaceHolders = source.ShowPlaceHolders; PlaceHolder = source.PlaceHolder; Culture = source.Culture;
+            maskType = source.maskType; editMask = source.editMask; useAsDisplay = source.useAsDisplay;
             OnChanged();
         }
         /// <summary>A manager that formats and parses values by this mask; throws ArgumentException when the mask cannot be used with its type.</summary>
@@ -568,7 +531,7 @@ namespace DevExpress.XtraEditors.Mask
         object value;
         public MaskValueManager(MaskProperties p)
         {
-            type = p.MaskType; mask = p.EditMask ?? ""; culture = p.Culture ?? CultureInfo.CurrentCulture;
+            type = p.MaskType; mask = p.EditMask ?? ""; culture = CultureInfo.CurrentCulture;
             switch (type)
             {
                 case MaskType.Numeric: 1.5m.ToString(mask, culture); break;
@@ -600,7 +563,6 @@ namespace DevExpress.XtraEditors.DXErrorProvider
     public partial class DXErrorProvider : Component
     {
         readonly ErrorProvider provider = new ErrorProvider();
-        readonly Dictionary<Control, ErrorType> types = new Dictionary<Control, ErrorType>();
         public DXErrorProvider() { }
         public DXErrorProvider(IContainer container) { container?.Add(this); }
         public ContainerControl ContainerControl { get => provider.ContainerControl; set => provider.ContainerControl = value; }
@@ -608,12 +570,8 @@ namespace DevExpress.XtraEditors.DXErrorProvider
         public void SetError(Control control, string errorText, ErrorType errorType)
         {
             provider.SetError(control, errorType == ErrorType.None ? "" : errorText ?? "");
-            types[control] = errorType;
-        }
+                    }
         public string GetError(Control control) => provider.GetError(control);
-        public ErrorType GetErrorType(Control control) => types.TryGetValue(control, out var t) ? t : ErrorType.None;
-        public bool HasErrors => types.Keys.Any(c => !string.IsNullOrEmpty(provider.GetError(c)));
-        public void ClearErrors() { foreach (var c in types.Keys.ToList()) provider.SetError(c, ""); types.Clear(); }
         protected override void Dispose(bool disposing) { if (disposing) provider.Dispose(); base.Dispose(disposing); }
     }
 }
@@ -625,7 +583,6 @@ namespace DevExpress.XtraTab
     {
         public XtraTabPageCollection TabPages => new XtraTabPageCollection(this);
         public XtraTabPage SelectedTabPage { get => SelectedTab as XtraTabPage; set { if (value != null) SelectedTab = value; } }
-        public int SelectedTabPageIndex { get => SelectedIndex; set => SelectedIndex = value; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         internal readonly List<XtraTabPage> allPages = new List<XtraTabPage>();
         public void BeginInit() { }
@@ -661,7 +618,6 @@ namespace DevExpress.XtraTab
         public XtraTabPageImageOptions ImageOptions { get; } = new XtraTabPageImageOptions();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public bool PageVisible { get => visible; set { visible = value; Owner?.UpdateVisible(this); } }
-        public bool PageEnabled { get => Enabled; set => Enabled = value; }
     }
 
     public partial class XtraTabPageImageOptions { public Image Image { get; set; } public DevExpress.Utils.Svg.SvgImage SvgImage { get; set; } }
