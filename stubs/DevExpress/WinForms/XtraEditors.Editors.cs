@@ -119,20 +119,23 @@ namespace DevExpress.XtraEditors
     public partial class TextEdit : BaseEdit
     {
         readonly TextBoxMaskBox box;
+        readonly Label prompt = new Label { Dock = DockStyle.Fill, ForeColor = SystemColors.GrayText, Visible = false, AutoSize = false };
 
         public TextEdit()
         {
             box = CreateMaskBox();
             box.Dock = DockStyle.Fill;
             box.TextChanged += (s, e) => OnMaskBoxTextChanged();
-            box.Leave += (s, e) => UpdateDisplay();
+            box.LostFocus += (s, e) => UpdateDisplay();
+            prompt.Click += (s, e) => box.Focus();
+            Controls.Add(prompt);
             box.KeyDown += (s, e) => { OnKeyDown(e); Properties.RaiseKeyDown(this, e); };
             box.KeyUp += (s, e) => OnKeyUp(e);
             box.KeyPress += (s, e) => OnKeyPress(e);
             box.Click += (s, e) => { OnClick(e); Properties.RaiseClick(this, e); };
             box.DoubleClick += (s, e) => { OnDoubleClick(e); Properties.RaiseDoubleClick(this, e); };
             box.MouseUp += (s, e) => OnMouseUp(e);
-            box.GotFocus += (s, e) => OnGotFocus(e);
+            box.GotFocus += (s, e) => { UpdateDisplay(); OnGotFocus(e); };
             Controls.Add(box);
             ApplyProperties();
         }
@@ -151,10 +154,15 @@ namespace DevExpress.XtraEditors
             OnTextChanged(EventArgs.Empty);
         }
 
+        /// <summary>Shows the display text (the edit text while focused); an empty editor shows NullValuePrompt over the box.</summary>
         protected override void UpdateDisplay()
         {
-            if (updatingDisplay) return;
-            string text = box.Focused && Properties.Mask.MaskType != Mask.MaskType.None ? EditTextOf(EditValue) : GetDisplayText();
+            if (updatingDisplay || box == null) return;
+            bool empty = EditValue == null || EditValue is DBNull || EditValue as string == "";
+            prompt.Text = Properties.NullValuePrompt;
+            prompt.Visible = empty && prompt.Text.Length > 0 && box.Visible && (!box.Focused || Properties.ShowNullValuePromptWhenFocused);
+            if (prompt.Visible) prompt.BringToFront();
+            string text = box.Focused ? EditTextOf(EditValue) : GetDisplayText();
             if (box.Text == text) return;
             updatingDisplay = true;
             try { box.Text = text; } finally { updatingDisplay = false; }
