@@ -170,26 +170,28 @@ namespace DevExpress.XtraEditors
         object FilterItemOnValue(object item) => string.IsNullOrEmpty(ValueMember) ? item : Repository.ListData.Field(item, ValueMember);
     }
 
-    /// <summary>A list of check boxes. Items are CheckedListBoxItem values; DataSource fills them (ValueMember / DisplayMember).</summary>
+    /// <summary>A list of check boxes. Items are CheckedListBoxItem values; DataSource fills them (ValueMember / DisplayMember).
+    /// ItemCheck is raised after an item's state changed, also for changes made in code (SetItemChecked, CheckAll, UnCheckAll).</summary>
     public partial class CheckedListBoxControl : CheckedListBox, ISupportInitialize
     {
+        object dataSource; string valueMember = "", displayMember = "";
+        bool settingState;
+        public CheckedListBoxControl() { base.ItemCheck += (s, e) => OnBaseItemCheck(e); }
         public void BeginInit() { }
         public void EndInit() { }
-        object dataSource; string valueMember = "", displayMember = "";
-        public CheckedListBoxControl() { base.ItemCheck += (s, e) => OnItemCheckChanged(e); }
         public new event DevExpress.XtraEditors.Controls.ItemCheckEventHandler ItemCheck;
-        bool raising;
-        void OnItemCheckChanged(System.Windows.Forms.ItemCheckEventArgs e)
+
+        void OnBaseItemCheck(System.Windows.Forms.ItemCheckEventArgs e)
         {
-            if (raising) return;
-            if (e.Index >= 0 && e.Index < base.Items.Count && base.Items[e.Index] is CheckedListBoxItem it)
+            if (settingState) return;
+            if (base.Items[e.Index] is CheckedListBoxItem it)
             {
                 if (!it.Enabled) { e.NewValue = e.CurrentValue; return; }
                 it.CheckState = e.NewValue;
             }
-            BeginInvokeIfPossible(() => ItemCheck?.Invoke(this, new DevExpress.XtraEditors.Controls.ItemCheckEventArgs(e.Index, e.NewValue)));
+            var args = new DevExpress.XtraEditors.Controls.ItemCheckEventArgs(e.Index, e.NewValue);
+            if (IsHandleCreated) BeginInvoke((Action)(() => ItemCheck?.Invoke(this, args))); else ItemCheck?.Invoke(this, args);
         }
-        void BeginInvokeIfPossible(Action a) { if (IsHandleCreated) BeginInvoke(a); else a(); }
 
         public new object DataSource { get => dataSource; set { dataSource = value; Fill(); } }
         public new string ValueMember { get => valueMember; set { valueMember = value ?? ""; Fill(); } }
@@ -207,10 +209,18 @@ namespace DevExpress.XtraEditors
             }
         }
 
+        /// <summary>The values of the checked items (ListBoxItem.Value; in bound mode the ValueMember field).</summary>
+        public new List<object> CheckedItems => CheckedIndices.Cast<int>().Select(GetItemValue).ToList();
         public object GetItemValue(int index) => index < 0 || index >= base.Items.Count ? null : base.Items[index] is ListBoxItem li ? li.Value : base.Items[index];
-        public void SetItemChecked(int index, bool value) { raising = true; try { SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked); Sync(index); } finally { raising = false; } }
-        public new void SetItemCheckState(int index, CheckState state) { base.SetItemCheckState(index, state); Sync(index); }
-        void Sync(int index) { if (base.Items[index] is CheckedListBoxItem it) it.CheckState = GetItemCheckState(index); }
+        public void SetItemChecked(int index, bool value) => SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked);
+        public new void SetItemCheckState(int index, CheckState state)
+        {
+            if (GetItemCheckState(index) == state) return;
+            settingState = true;
+            try { base.SetItemCheckState(index, state); } finally { settingState = false; }
+            if (base.Items[index] is CheckedListBoxItem it) it.CheckState = state;
+            ItemCheck?.Invoke(this, new DevExpress.XtraEditors.Controls.ItemCheckEventArgs(index, state));
+        }
         public void CheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, true); }
         public void UnCheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, false); }
     }
