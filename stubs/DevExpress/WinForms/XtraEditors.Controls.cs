@@ -119,7 +119,6 @@ namespace DevExpress.XtraEditors.Controls
         public Image Image { get => ImageOptions.Image; set => ImageOptions.Image = value; }
         public EditorButtonImageOptions ImageOptions { get; set; } = new EditorButtonImageOptions();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public int Index => Collection?.IndexOf(this) ?? -1;
         internal EditorButtonCollection Collection;
     }
 
@@ -212,7 +211,7 @@ namespace DevExpress.XtraEditors.Controls
         public void AddRange(object[] items) { foreach (var i in items) Add(i as ImageComboBoxItem ?? new ImageComboBoxItem(i)); }
         public void BeginUpdate() { }
         public void EndUpdate() { }
-        public ImageComboBoxItem GetItem(object value) { foreach (var i in this) if (Equals(i.Value, value)) return i; return null; }
+        internal ImageComboBoxItem GetItem(object value) { foreach (var i in this) if (Equals(i.Value, value)) return i; return null; }
     }
 
     /// <summary>The items of a ComboBoxEdit: plain objects shown with ToString.</summary>

@@ -404,7 +404,7 @@ namespace DevExpress.XtraEditors
     {
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemLookUpEditBase();
         public new RepositoryItemLookUpEditBase Properties => (RepositoryItemLookUpEditBase)base.Properties;
-        public int ItemIndex { get => Properties.GetIndexByKeyValue(EditValue); set => EditValue = Properties.GetKeyValue(value); }
+        protected int ItemIndex => Properties.GetIndexByKeyValue(EditValue);
     }
 
     public partial class LookUpEdit : LookUpEditBase
@@ -601,7 +601,7 @@ namespace DevExpress.XtraEditors
         protected override void UpdateDisplay()
         {
             if (bar == null) return;
-            bar.Minimum = Properties.Minimum; bar.Maximum = Math.Max(Properties.Minimum, Properties.Maximum);
+            bar.Maximum = Math.Max(0, Properties.Maximum);
             bar.Value = Math.Min(bar.Maximum, Math.Max(bar.Minimum, Position));
         }
     }

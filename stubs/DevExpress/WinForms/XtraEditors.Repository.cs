@@ -63,7 +63,6 @@ namespace DevExpress.XtraEditors.Repository
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceFocused { get; } = new AppearanceObject();
         public AppearanceObject AppearanceReadOnly { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
         public string EditorTypeName => GetType().Name.Replace("RepositoryItem", "");
@@ -132,7 +131,7 @@ namespace DevExpress.XtraEditors.Repository
             => format.Contains("{0") ? string.Format(CultureInfo.CurrentCulture, format, value) : value.ToString(format, CultureInfo.CurrentCulture);
 
         /// <summary>Turns typed text into an edit value: ParseEditValue handlers first, then the editor's own conversion.</summary>
-        public object ParseText(string text)
+        internal object ParseText(string text)
         {
             if (ParseEditValue != null)
             {
@@ -298,7 +297,7 @@ namespace DevExpress.XtraEditors.Repository
         protected virtual void OnDataSourceChanged() => OnPropertiesChanged();
 
         /// <summary>The rows of the data source (DataTable/DataView rows as DataRowView, list items as they are).</summary>
-        public IList GetRows() => ListData.GetRows(DataSource);
+        internal IList GetRows() => ListData.GetRows(DataSource);
         public object GetDataSourceValue(string fieldName, int rowIndex)
         {
             var rows = GetRows();
@@ -311,8 +310,8 @@ namespace DevExpress.XtraEditors.Repository
             for (int i = 0; i < rows.Count; i++) if (ListData.ValueEquals(ListData.Field(rows[i], ValueMember), keyValue)) return i;
             return -1;
         }
-        public object GetKeyValue(int rowIndex) => GetDataSourceValue(ValueMember, rowIndex);
-        public object GetKeyValueByDisplayText(string displayText)
+        internal object GetKeyValue(int rowIndex) => GetDataSourceValue(ValueMember, rowIndex);
+        internal object GetKeyValueByDisplayText(string displayText)
         {
             var rows = GetRows();
             foreach (var r in rows)
@@ -471,7 +470,7 @@ namespace DevExpress.XtraEditors.Repository
         public bool AllowGrayed { get; set; }
         public StyleIndeterminate NullStyle { get; set; }
         /// <summary>The check state a value stands for: ValueChecked / ValueUnchecked / ValueGrayed, else a Boolean reading of the value.</summary>
-        public CheckState StateOf(object value)
+        internal CheckState StateOf(object value)
         {
             if (ListData.ValueEquals(value, ValueChecked)) return CheckState.Checked;
             if (ListData.ValueEquals(value, ValueUnchecked)) return CheckState.Unchecked;
@@ -479,7 +478,7 @@ namespace DevExpress.XtraEditors.Repository
             if (value == null || value is DBNull) return NullStyle == StyleIndeterminate.Checked ? CheckState.Checked : CheckState.Unchecked;
             try { return Convert.ToBoolean(value, CultureInfo.InvariantCulture) ? CheckState.Checked : CheckState.Unchecked; } catch { return CheckState.Unchecked; }
         }
-        public object ValueOf(CheckState state) => state == CheckState.Checked ? ValueChecked : state == CheckState.Indeterminate ? ValueGrayed : ValueUnchecked;
+        internal object ValueOf(CheckState state) => state == CheckState.Checked ? ValueChecked : state == CheckState.Indeterminate ? ValueGrayed : ValueUnchecked;
         protected override string FormatValue(object value) => StateOf(value) == CheckState.Checked ? "Checked" : "Unchecked";
     }
 
@@ -501,7 +500,6 @@ namespace DevExpress.XtraEditors.Repository
 
     public partial class RepositoryItemProgressBar : RepositoryItem
     {
-        public int Minimum { get; set; }
         public int Maximum { get; set; } = 100;
         public bool ShowTitle { get; set; }
     }

@@ -33,22 +33,16 @@ namespace DevExpress.XtraEditors
         public Color InactiveGlowColor { get; set; }
         public FormBorderEffect FormBorderEffect { get; set; }
         public FormIconOptions IconOptions { get; } = new FormIconOptions();
-        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
     }
 
     public partial class FormIconOptions
     {
         public bool ShowIcon { get; set; } = true;
-        public Icon Icon { get; set; }
-        public Image Image { get; set; }
         public DevExpress.Utils.Svg.SvgImage SvgImage { get; set; }
     }
 
     public partial class XtraUserControl : UserControl
     {
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
     }
 
     public partial class SimpleButton : Button
@@ -131,13 +125,10 @@ namespace DevExpress.XtraEditors
         public Image Image { get; set; }
         public ContentAlignment Alignment { get; set; }
         public DevExpress.Utils.Svg.SvgImage SvgImage { get; set; }
-        public Size SvgImageSize { get; set; }
     }
 
     public partial class PanelControl : Panel, ISupportInitialize
     {
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public new BorderStyles BorderStyle { get => borderStyle; set { borderStyle = value; base.BorderStyle = value == BorderStyles.NoBorder ? System.Windows.Forms.BorderStyle.None : System.Windows.Forms.BorderStyle.FixedSingle; } }
         BorderStyles borderStyle;
         public PanelControl() { base.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle; }
@@ -149,12 +140,11 @@ namespace DevExpress.XtraEditors
     public partial class GroupControl : PanelControl
     {
         public GroupControl() { Padding = new Padding(2, 20, 2, 2); }
-        public bool ShowCaption { get => Padding.Top > 2; set => Padding = new Padding(2, value ? 20 : 2, 2, 2); }
         public override string Text { get => base.Text; set { base.Text = value; Invalidate(); } }
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
-            if (ShowCaption) TextRenderer.DrawText(e.Graphics, Text, Font, new Rectangle(4, 2, Width - 8, 16), ForeColor, TextFormatFlags.Left);
+            TextRenderer.DrawText(e.Graphics, Text, Font, new Rectangle(4, 2, Width - 8, 16), ForeColor, TextFormatFlags.Left);
         }
     }
 
@@ -165,7 +155,6 @@ namespace DevExpress.XtraEditors
         public void EndInit() { }
         public object StyleController { get; set; }
         public new BorderStyles BorderStyle { get; set; }
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
         public object GetItemValue(int index) => index < 0 || index >= Items.Count ? null : (Items[index] is ListBoxItem li ? li.Value : FilterItemOnValue(Items[index]));
         object FilterItemOnValue(object item) => string.IsNullOrEmpty(ValueMember) ? item : Repository.ListData.Field(item, ValueMember);
     }
@@ -212,7 +201,7 @@ namespace DevExpress.XtraEditors
         /// <summary>The values of the checked items (ListBoxItem.Value; in bound mode the ValueMember field).</summary>
         public new List<object> CheckedItems => CheckedIndices.Cast<int>().Select(GetItemValue).ToList();
         public object GetItemValue(int index) => index < 0 || index >= base.Items.Count ? null : base.Items[index] is ListBoxItem li ? li.Value : base.Items[index];
-        public void SetItemChecked(int index, bool value) => SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked);
+        public new void SetItemChecked(int index, bool value) => SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked);
         public new void SetItemCheckState(int index, CheckState state)
         {
             if (GetItemCheckState(index) == state) return;
@@ -420,7 +409,7 @@ namespace DevExpress.XtraEditors
                         SelectedItem = it;
                         var args = new TileItemEventArgs(it);
                         if (e.Button == MouseButtons.Right) RightItemClick?.Invoke(this, args);
-                        else { it.RaiseItemClick(args); ItemClick?.Invoke(this, args); }
+                        else ItemClick?.Invoke(this, args);
                     };
                     panel.Controls.Add(b);
                 }
@@ -445,7 +434,6 @@ namespace DevExpress.XtraEditors
         public string Name { get; set; }
         public string Text { get; set; }
         public object Tag { get; set; }
-        public bool Visible { get; set; } = true;
     }
 
     public partial class TileItemCollection : Collection<TileItem>
@@ -460,17 +448,13 @@ namespace DevExpress.XtraEditors
 
     public partial class TileItem : Component
     {
-        public event TileItemClickEventHandler ItemClick;
-        internal void RaiseItemClick(TileItemEventArgs e) => ItemClick?.Invoke(this, e);
         public string Name { get; set; }
         public string Text { get; set; }
         public int Id { get; set; }
         public object Tag { get; set; }
         public Image Image { get; set; }
-        public bool Visible { get; set; } = true;
         public DefaultBoolean AllowHtmlText { get; set; }
         public TileItemSize ItemSize { get; set; }
-        public TileItemContentAlignment TextAlignment { get; set; }
         public Collection<TileItemElement> Elements { get; } = new Collection<TileItemElement>();
         public Collection<TileItemFrame> Frames { get; } = new Collection<TileItemFrame>();
         public TileItemAppearances AppearanceItem { get; } = new TileItemAppearances();
@@ -479,17 +463,12 @@ namespace DevExpress.XtraEditors
     public partial class TileItemAppearances
     {
         public AppearanceObject Normal { get; } = new AppearanceObject();
-        public AppearanceObject Hovered { get; } = new AppearanceObject();
-        public AppearanceObject Selected { get; } = new AppearanceObject();
-        public AppearanceObject Pressed { get; } = new AppearanceObject();
     }
 
     public partial class TileItemElement
     {
         public string Text { get; set; }
         public TileItemContentAlignment TextAlignment { get; set; }
-        public Image Image { get; set; }
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
     }
 
     public partial class TileItemFrame
@@ -501,7 +480,6 @@ namespace DevExpress.XtraEditors
         public Image Image { get; set; }
         public string Text { get; set; }
         public bool UseText { get; set; }
-        public Collection<TileItemElement> Elements { get; } = new Collection<TileItemElement>();
     }
 
     public partial class TileItemEventArgs : EventArgs
@@ -584,51 +562,4 @@ namespace DevExpress.XtraEditors.DXErrorProvider
         public string GetError(Control control) => provider.GetError(control);
         protected override void Dispose(bool disposing) { if (disposing) provider.Dispose(); base.Dispose(disposing); }
     }
-}
-
-namespace DevExpress.XtraTab
-{
-    /// <summary>Tab control over WinForms' TabControl; pages are XtraTabPage (TabPage). PageVisible=False takes a page out of the tab strip.</summary>
-    public partial class XtraTabControl : TabControl, ISupportInitialize
-    {
-        public XtraTabPageCollection TabPages => new XtraTabPageCollection(this);
-        public XtraTabPage SelectedTabPage { get => SelectedTab as XtraTabPage; set { if (value != null) SelectedTab = value; } }
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        internal readonly List<XtraTabPage> allPages = new List<XtraTabPage>();
-        public void BeginInit() { }
-        public void EndInit() { }
-        internal void UpdateVisible(XtraTabPage page)
-        {
-            if (!allPages.Contains(page)) return;
-            if (page.PageVisible && !base.TabPages.Contains(page))
-            {
-                int pos = allPages.Where(p => p.PageVisible).ToList().IndexOf(page);
-                base.TabPages.Insert(Math.Min(pos, base.TabPages.Count), page);
-            }
-            else if (!page.PageVisible && base.TabPages.Contains(page)) base.TabPages.Remove(page);
-        }
-    }
-
-    public partial class XtraTabPageCollection
-    {
-        readonly XtraTabControl owner;
-        public XtraTabPageCollection(XtraTabControl owner) { this.owner = owner; }
-        public void Add(XtraTabPage page) { owner.allPages.Add(page); page.Owner = owner; if (page.PageVisible) owner.Controls.Add(page); }
-        public void AddRange(XtraTabPage[] pages) { foreach (var p in pages) Add(p); }
-        public void Remove(XtraTabPage page) { owner.allPages.Remove(page); owner.Controls.Remove(page); }
-        public int Count => owner.allPages.Count;
-        public XtraTabPage this[int index] => owner.allPages[index];
-        public IEnumerator<XtraTabPage> GetEnumerator() => owner.allPages.GetEnumerator();
-    }
-
-    public partial class XtraTabPage : TabPage
-    {
-        bool visible = true;
-        internal XtraTabControl Owner;
-        public XtraTabPageImageOptions ImageOptions { get; } = new XtraTabPageImageOptions();
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public bool PageVisible { get => visible; set { visible = value; Owner?.UpdateVisible(this); } }
-    }
-
-    public partial class XtraTabPageImageOptions { public Image Image { get; set; } public DevExpress.Utils.Svg.SvgImage SvgImage { get; set; } }
 }
