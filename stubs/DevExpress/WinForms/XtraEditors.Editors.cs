@@ -273,7 +273,7 @@ namespace DevExpress.XtraEditors
     /// <summary>Editor with a drop-down window: ShowPopup opens it (BeforePopup may cancel), ClosePopup closes it (CloseUp, Closed).</summary>
     public partial class PopupBaseEdit : ButtonEdit, DevExpress.Utils.Win.IPopupControl
     {
-        Form popup;
+        Form popup, kept;
         public PopupBaseEdit() { }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemPopupBase();
         public new RepositoryItemPopupBase Properties => (RepositoryItemPopupBase)base.Properties;
@@ -299,17 +299,22 @@ namespace DevExpress.XtraEditors
             Properties.RaiseBeforePopup(this, ce);
             BeforePopup?.Invoke(this, ce);
             if (ce.Cancel) return;
-            popup = CreatePopupForm();
-            popup.FormBorderStyle = FormBorderStyle.SizableToolWindow;
-            popup.ControlBox = false;
-            popup.ShowInTaskbar = false;
-            popup.StartPosition = FormStartPosition.Manual;
+            if (kept != null && !kept.IsDisposed) { popup = kept; PreparePopupForm(popup); }
+            else
+            {
+                popup = CreatePopupForm();
+                if (KeepPopupForm) kept = popup;
+                popup.FormBorderStyle = FormBorderStyle.SizableToolWindow;
+                popup.ControlBox = false;
+                popup.ShowInTaskbar = false;
+                popup.StartPosition = FormStartPosition.Manual;
+                popup.Deactivate += (s, e) => { if (IsPopupOpen) ClosePopup(PopupCloseMode.Normal); };
+                popup.KeyPreview = true;
+                popup.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) ClosePopup(PopupCloseMode.Cancel); };
+            }
             var size = Properties.PopupFormSize;
             popup.Size = new Size(size.Width > 0 ? size.Width : Math.Max(Width, 200), size.Height > 0 ? size.Height : 220);
             if (IsHandleCreated) popup.Location = PointToScreen(new Point(0, Height));
-            popup.Deactivate += (s, e) => { if (IsPopupOpen) ClosePopup(PopupCloseMode.Normal); };
-            popup.KeyPreview = true;
-            popup.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) ClosePopup(PopupCloseMode.Cancel); };
             var owner = FindForm();
             if (owner != null && owner.Visible) popup.Show(owner); else popup.Show();
             Popup?.Invoke(this, EventArgs.Empty);
@@ -330,13 +335,17 @@ namespace DevExpress.XtraEditors
             Properties.RaiseCloseUp(this, e);
             if (e.AcceptValue) EditValue = e.Value;
             form.Hide();
-            form.Dispose();
+            if (form != kept) form.Dispose();
             var ce = new ClosedEventArgs(closeMode);
             Closed?.Invoke(this, ce);
             Properties.RaiseClosed(this, ce);
         }
 
         protected virtual Form CreatePopupForm() => new Form();
+        /// <summary>True for editors whose popup form is made once and shown again each time.</summary>
+        protected virtual bool KeepPopupForm => false;
+        protected virtual void PreparePopupForm(Form form) { }
+        protected override void Dispose(bool disposing) { if (disposing) kept?.Dispose(); base.Dispose(disposing); }
         protected virtual object GetPopupValue() => EditValue;
 
         /// <summary>A popup form listing the given texts; choosing one closes the popup.</summary>
@@ -439,6 +448,8 @@ namespace DevExpress.XtraEditors
         /// <summary>Called once when the editor is first shown.</summary>
         protected virtual void OnLoaded() { }
         protected override Form CreatePopupForm() => new Popup.PopupSearchLookUpEditForm(this);
+        protected override bool KeepPopupForm => true;
+        protected override void PreparePopupForm(Form form) => ((Popup.PopupSearchLookUpEditForm)form).Bind();
         protected override object GetPopupValue()
         {
             var row = Properties.View.GetFocusedRow();
@@ -615,16 +626,30 @@ namespace DevExpress.XtraEditors.Popup
         public PopupSearchLookUpEditForm(SearchLookUpEdit ownerEdit)
         {
             OwnerEdit = ownerEdit;
-            var find = new TextEdit { Name = "teFind", Dock = DockStyle.Top };
-            var grid = new DevExpress.XtraGrid.GridControl { Dock = DockStyle.Fill };
-            var view = ownerEdit.Properties.View;
-            grid.MainView = view;
-            grid.DataSource = ownerEdit.Properties.DataSource;
-            find.EditValueChanged += (s, e) => view.ApplyFindFilter(Convert.ToString(find.EditValue));
-            view.DoubleClick += (s, e) => ownerEdit.ClosePopup();
+            find.EditValueChanged += (s, e) => OwnerEdit.Properties.View.ApplyFindFilter(Convert.ToString(find.EditValue));
             Controls.Add(grid);
             Controls.Add(find);
+            Bind();
         }
+
+        readonly TextEdit find = new TextEdit { Name = "teFind", Dock = DockStyle.Top };
+        readonly DevExpress.XtraGrid.GridControl grid = new DevExpress.XtraGrid.GridControl { Dock = DockStyle.Fill };
+        DevExpress.XtraGrid.Views.Grid.GridView boundView;
+
+        /// <summary>Shows the owner's current view and data source; a double click on a row picks it.</summary>
+        internal void Bind()
+        {
+            var view = OwnerEdit.Properties.View;
+            if (view != boundView)
+            {
+                if (boundView != null) boundView.DoubleClick -= ViewDoubleClick;
+                view.DoubleClick += ViewDoubleClick;
+                grid.MainView = boundView = view;
+            }
+            grid.DataSource = OwnerEdit.Properties.DataSource;
+        }
+
+        void ViewDoubleClick(object sender, EventArgs e) => OwnerEdit.ClosePopup();
         public SearchLookUpEdit OwnerEdit { get; }
     }
 }
