@@ -51,7 +51,7 @@ namespace DevExpress.XtraEditors
         /// <summary>Sets the value: EditValueChanging may cancel or replace it; the display is refreshed; EditValueChanged follows.</summary>
         protected void SetEditValueCore(object value)
         {
-            if (Equals(value, editValue) && (value != null || editValue == null)) { UpdateDisplay(); return; }
+            if (Equals(value, editValue)) { UpdateDisplay(); return; }
             var e = new ChangingEventArgs(editValue, value);
             Properties.RaiseEditValueChanging(this, e);
             EditValueChanging?.Invoke(this, e);
@@ -111,7 +111,6 @@ namespace DevExpress.XtraEditors
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); PropertiesChanged?.Invoke(this, EventArgs.Empty); }
         public void BeginInit() { initializing = true; }
         public void EndInit() { initializing = false; ApplyProperties(); }
-        public virtual void Reset() => EditValue = null;
         public virtual void SelectAll() { }
     }
 
@@ -149,6 +148,9 @@ namespace DevExpress.XtraEditors
         {
             if (updatingDisplay) return;
             object v = Properties.ParseText(box.Text);
+            var mt = Properties.Mask.MaskType;
+            if (v is string t && t.Length > 0 && mt != Mask.MaskType.None && mt != Mask.MaskType.RegEx && mt != Mask.MaskType.Regular && mt != Mask.MaskType.Simple && mt != Mask.MaskType.Custom)
+                RaiseInvalidValue("Invalid value", t);
             updatingDisplay = true;
             try { SetEditValueCore(v); } finally { updatingDisplay = false; }
             OnTextChanged(EventArgs.Empty);
@@ -242,7 +244,7 @@ namespace DevExpress.XtraEditors
         {
             if (buttonPanel != null && Properties is RepositoryItemButtonEdit p)
             {
-                buttonPanel.Controls.Clear();
+                foreach (var old in buttonPanel.Controls.Cast<Control>().ToList()) old.Dispose();
                 foreach (var b in p.Buttons.Where(x => x.Visible))
                 {
                     var eb = b;
