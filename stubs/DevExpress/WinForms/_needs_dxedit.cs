@@ -2,29 +2,6 @@
 using System;
 using System.Windows.Forms;
 
-namespace DevExpress.Utils
-{
-    public enum DefaultBoolean { True, False, Default }
-    public enum HorzAlignment { Default, Near, Center, Far }
-    public partial class AppearanceObject { }
-    public partial class HyperlinkClickEventArgs : EventArgs { public string Link { get; set; } public string Text { get; set; } }
-    public partial class ToolTipController : System.ComponentModel.Component { }
-}
-
-namespace DevExpress.Utils.Svg { public partial class SvgImage { } }
-namespace DevExpress.Utils.Html { public partial class DxHtmlElementMouseEventArgs : EventArgs { } }
-namespace DevExpress.Utils.Win { public interface IPopupControl { Control PopupWindow { get; } } }
-namespace DevExpress.LookAndFeel { public partial class UserLookAndFeel { } }
-
-namespace DevExpress.Data.Mask
-{
-    public abstract partial class MaskManager
-    {
-        public abstract void SetInitialEditValue(object initialEditValue);
-        public abstract object GetCurrentEditValue();
-    }
-}
-
 namespace DevExpress.XtraGrid
 {
     public partial class GridControl : Control

@@ -51,9 +51,3 @@ namespace DevExpress.XtraBars.Ribbon
     }
 }
 
-namespace DevExpress.XtraEditors
-{
-    public partial class TextEdit : Control { }
-    public partial class MemoEdit : TextEdit { }
-}
-
