@@ -1,0 +1,77 @@
+// Minimal declarations of other helpers' types that the XtraBars/XtraLayout/XtraScheduler stand-ins use (deleted at merge: the
+// owners' declarations win). No logic beyond what the members need to exist.
+using System;
+using System.Collections.ObjectModel;
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace DevExpress.Utils
+{
+    public enum DefaultBoolean { True, False, Default }
+    public enum Locations { Default, Left, Top, Right, Bottom }
+    public enum HorzAlignment { Default, Near, Center, Far }
+    public enum VertAlignment { Default, Top, Center, Bottom }
+
+    public partial class AppearanceObject { }
+
+    public partial class LayoutUpgradeEventArgs : EventArgs
+    {
+        public LayoutUpgradeEventArgs(string previousVersion) { }
+        public object[] NewHiddenItems { get; }
+    }
+
+    public partial class LayoutAllowEventArgs : LayoutUpgradeEventArgs
+    {
+        public LayoutAllowEventArgs(string previousVersion) : base(previousVersion) { }
+        public bool Allow { get; set; } = true;
+    }
+}
+
+namespace DevExpress.Utils.Menu
+{
+    public partial class DXMenuItem
+    {
+        public DXMenuItem() { }
+        public DXMenuItem(string caption, EventHandler click) { Caption = caption; Click += click; }
+        public string Caption { get; set; }
+        public Image Image { get; set; }
+        public bool Enabled { get; set; } = true;
+        public bool BeginGroup { get; set; }
+        public event EventHandler Click;
+        public void GenerateClickEvent() => Click?.Invoke(this, EventArgs.Empty);
+    }
+
+    public partial class DXMenuItemCollection : Collection<DXMenuItem> { }
+
+    public partial class DXSubMenuItem : DXMenuItem
+    {
+        public DXMenuItemCollection Items { get; } = new DXMenuItemCollection();
+    }
+
+    public partial class DXPopupMenu : DXSubMenuItem { }
+}
+
+namespace DevExpress.XtraEditors
+{
+    public partial class CheckedListBoxControl : Control
+    {
+        public Controls.CheckedListBoxItemCollection Items { get; } = new Controls.CheckedListBoxItemCollection();
+        public void BeginUpdate() { }
+        public void EndUpdate() { }
+    }
+}
+
+namespace DevExpress.XtraEditors.Controls
+{
+    public partial class CheckedListBoxItemCollection
+    {
+        public void Clear() { }
+        public int Add(object value, bool isChecked) => 0;
+    }
+}
+
+namespace DevExpress.XtraEditors.Repository
+{
+    public partial class RepositoryItemTimeEdit { }
+}
