@@ -20,7 +20,10 @@ namespace DevExpress.XtraBars.Docking
         public bool ShowMaximizeButton { get; set; } = true;
     }
 
-    public partial class ControlContainer : Panel { }
+    public partial class ControlContainer : Panel
+    {
+        public ControlContainer() { Dock = DockStyle.Fill; }
+    }
 
     public partial class AutoHideContainer : Panel { }
 

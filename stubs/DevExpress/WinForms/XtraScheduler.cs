@@ -887,7 +887,7 @@ namespace DevExpress.XtraScheduler
             if (e.Handled) { RefreshList(); return e.DialogResult; }
             if (OptionsCustomization.AllowDisplayAppointmentForm == AllowDisplayAppointmentForm.Never) return DialogResult.None;
             bool readOnly = apt.Owner != null && !Allowed(AllowAppointmentEdit, OptionsCustomization.AllowAppointmentEdit, apt);
-            using (var form = new UI.PlainAppointmentForm(new UI.AppointmentFormController(this, apt), readOnly))
+            using (var form = new UI.AppointmentForm(this, apt) { ReadOnly = readOnly })
             {
                 var result = form.ShowDialog(FindForm());
                 RefreshList();
@@ -977,39 +977,49 @@ namespace DevExpress.XtraScheduler.UI
         public void ApplyChanges() => new Native.AppointmentCopyHelper().Assign(EditedAppointmentCopy, SourceAppointment);
     }
 
-    /// <summary>The plain edit window the control opens when no EditAppointmentFormShowing handler shows one.</summary>
-    internal sealed class PlainAppointmentForm : Form
+    /// <summary>The plain edit window (subject, location, start, end, all day, description) the control opens when no
+    /// EditAppointmentFormShowing handler shows one; OK applies the edits to the appointment through its controller.</summary>
+    public partial class AppointmentForm : XtraEditors.XtraForm
     {
-        public PlainAppointmentForm(AppointmentFormController controller, bool readOnly)
+        public AppointmentForm(SchedulerControl control, Appointment apt) : this(control, apt, false) { }
+        public AppointmentForm(SchedulerControl control, Appointment apt, bool openRecurrenceForm)
         {
-            var a = controller.EditedAppointmentCopy;
-            Text = a.Subject;
+            Controller = new AppointmentFormController(control, apt);
+            Text = apt.Subject;
             StartPosition = FormStartPosition.CenterParent;
             Size = new Size(420, 320);
+        }
+        protected AppointmentFormController Controller { get; }
+        public bool ReadOnly { get; set; }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            var a = Controller.EditedAppointmentCopy;
             var grid = new TableLayoutPanel { Dock = DockStyle.Fill, ColumnCount = 2 };
-            var subject = new TextBox { Text = a.Subject, Dock = DockStyle.Fill, ReadOnly = readOnly };
-            var location = new TextBox { Text = a.Location, Dock = DockStyle.Fill, ReadOnly = readOnly };
-            var start = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.Start < DateTimePicker.MinimumDateTime ? DateTime.Now : a.Start, Enabled = !readOnly };
-            var end = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.End < DateTimePicker.MinimumDateTime ? DateTime.Now : a.End, Enabled = !readOnly };
-            var allDay = new CheckBox { Checked = a.AllDay, Enabled = !readOnly };
-            var description = new TextBox { Text = a.Description, Multiline = true, Dock = DockStyle.Fill, Height = 80, ReadOnly = readOnly };
+            var subject = new TextBox { Text = a.Subject, Dock = DockStyle.Fill, ReadOnly = ReadOnly };
+            var location = new TextBox { Text = a.Location, Dock = DockStyle.Fill, ReadOnly = ReadOnly };
+            var start = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.Start < DateTimePicker.MinimumDateTime ? DateTime.Now : a.Start, Enabled = !ReadOnly };
+            var end = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.End < DateTimePicker.MinimumDateTime ? DateTime.Now : a.End, Enabled = !ReadOnly };
+            var allDay = new CheckBox { Checked = a.AllDay, Enabled = !ReadOnly };
+            var description = new TextBox { Text = a.Description, Multiline = true, Dock = DockStyle.Fill, Height = 80, ReadOnly = ReadOnly };
             foreach (var (caption, control) in new (string, Control)[] { ("Subject", subject), ("Location", location), ("Start", start), ("End", end), ("All day", allDay), ("Description", description) })
             {
                 grid.Controls.Add(new Label { Text = caption, AutoSize = true });
                 grid.Controls.Add(control);
             }
-            var ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Enabled = !readOnly };
+            var ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Enabled = !ReadOnly };
             var cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel };
             var buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, FlowDirection = FlowDirection.RightToLeft, AutoSize = true };
             buttons.Controls.Add(cancel); buttons.Controls.Add(ok);
             Controls.Add(grid); Controls.Add(buttons);
             AcceptButton = ok; CancelButton = cancel;
-            ok.Click += (s, e) =>
+            ok.Click += (s, ev) =>
             {
                 a.Subject = subject.Text; a.Location = location.Text; a.Start = start.Value; a.End = end.Value;
                 a.AllDay = allDay.Checked; a.Description = description.Text;
-                controller.ApplyChanges();
+                Controller.ApplyChanges();
             };
+            base.OnLoad(e);
         }
     }
 

@@ -54,8 +54,14 @@ namespace DevExpress.Utils.Menu
 
 namespace DevExpress.XtraEditors
 {
+    public partial class XtraForm : Form { }
+
     public partial class CheckedListBoxControl : Control
     {
+        public bool CheckOnClick { get; set; }
+        public System.Collections.Generic.List<int> CheckedIndices { get; } = new System.Collections.Generic.List<int>();
+        public void CheckAll() { }
+        public void UnCheckAll() { }
         public Controls.CheckedListBoxItemCollection Items { get; } = new Controls.CheckedListBoxItemCollection();
         public void BeginUpdate() { }
         public void EndUpdate() { }
