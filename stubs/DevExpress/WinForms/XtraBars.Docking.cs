@@ -51,7 +51,9 @@ namespace DevExpress.XtraBars.Docking
         public int SavedIndex { get; set; }
         public DockPanel SavedParent { get; set; }
         public bool FloatVertical { get; set; }
-        public bool DockedAsTabbedDocument { get; set; }
+        bool tabbed;
+        /// <summary>A panel shown as a tabbed document fills the form's remaining area.</summary>
+        public bool DockedAsTabbedDocument { get => tabbed; set { tabbed = value; if (value) base.Dock = DockStyle.Fill; } }
         public DockManager DockManager { get; internal set; }
         DockVisibility visibility;
         public DockVisibility Visibility { get => visibility; set { visibility = value; Visible = value != DockVisibility.Hidden; } }
@@ -85,7 +87,17 @@ namespace DevExpress.XtraBars.Docking
             panel.Dispose();
         }
         public void BeginInit() { }
-        public void EndInit() { }
+
+        /// <summary>Puts root panels that no designer line added (tabbed documents) on the form, a tabbed document in front so it fills.</summary>
+        public void EndInit()
+        {
+            if (Form == null) return;
+            foreach (var panel in RootPanels.Where(p => p.Parent == null))
+            {
+                Form.Controls.Add(panel);
+                if (panel.DockedAsTabbedDocument) panel.BringToFront();
+            }
+        }
     }
 }
 

@@ -129,7 +129,10 @@ namespace DevExpress.XtraLayout
         public Utils.Padding Padding { get; set; }
         public LayoutGroupCaptionImageOptions CaptionImageOptions { get; } = new LayoutGroupCaptionImageOptions();
         internal LayoutControl RootOwner { get; set; }
-        internal int CaptionHeight => GroupBordersVisible && TextVisible && Parent != null ? 20 : 0;
+        internal bool HasBorder => GroupBordersVisible && Parent != null;
+        internal int CaptionHeight => HasBorder && TextVisible ? 20 : 0;
+        // Where the group's items start inside it: a border's indent, plus the caption line.
+        internal Point ContentOffset => HasBorder ? new Point(12, 12 + CaptionHeight) : Point.Empty;
         internal IEnumerable<BaseLayoutItem> AllItems() =>
             Items.SelectMany(i => new[] { i }.Concat(i is LayoutGroup g ? g.AllItems() : Enumerable.Empty<BaseLayoutItem>()));
     }
@@ -216,13 +219,14 @@ namespace DevExpress.XtraLayout
         Rectangle AbsoluteBounds(BaseLayoutItem item)
         {
             var p = item.Location;
-            for (var g = item.Parent; g != null && g != root; g = g.Parent) p.Offset(g.Location.X, g.Location.Y + g.CaptionHeight);
+            for (var g = item.Parent; g != null && g != root; g = g.Parent) p.Offset(g.Location.X + g.ContentOffset.X, g.Location.Y + g.ContentOffset.Y);
             return new Rectangle(p, item.Size);
         }
 
         Rectangle CaptionlessBounds(BaseLayoutItem item)
         {
             var r = AbsoluteBounds(item);
+            r.Inflate(-2, -2);
             if (!item.TextVisible || string.IsNullOrEmpty(item.Text) || item is LayoutGroup) return r;
             if (item.TextLocation == Locations.Top) { int h = Math.Max(item.TextSize.Height, Font.Height); r.Y += h; r.Height -= h; }
             else { int w = item.TextSize.Width > 0 ? item.TextSize.Width + 4 : TextRenderer.MeasureText(item.Text, Font).Width + 4; r.X += w; r.Width -= w; }
@@ -236,7 +240,7 @@ namespace DevExpress.XtraLayout
             foreach (var item in root.AllItems().Where(i => i.IsShown && i.TextVisible && !string.IsNullOrEmpty(i.Text) && !(i is EmptySpaceItem)))
             {
                 var r = AbsoluteBounds(item);
-                if (item is LayoutGroup g) { if (g.CaptionHeight > 0) TextRenderer.DrawText(e.Graphics, item.Text, Font, r.Location, ForeColor); continue; }
+                if (item is LayoutGroup g) { if (g.CaptionHeight > 0) { TextRenderer.DrawText(e.Graphics, item.Text, Font, new Point(r.X + 8, r.Y + 6), ForeColor); e.Graphics.DrawRectangle(SystemPens.ControlDark, r.X + 2, r.Y + 2, r.Width - 5, r.Height - 5); } continue; }
                 TextRenderer.DrawText(e.Graphics, item.Text, Font, new Rectangle(r.X, r.Y, r.Width, Math.Max(Font.Height, item.TextSize.Height)), ForeColor, TextFormatFlags.Left | TextFormatFlags.VerticalCenter);
             }
         }
