@@ -268,6 +268,8 @@ namespace DevExpress.XtraScheduler
         public object Id { get; set; }
         public string Caption { get; set; }
         public Image Image { get; set; }
+        /// <summary>A hidden resource's appointments are not listed while the control groups (by date or resource).</summary>
+        public bool Visible { get; set; } = true;
         public bool IsDisposed => false;
     }
 
@@ -737,10 +739,15 @@ namespace DevExpress.XtraScheduler
         public SchedulerViewType ActiveViewType
         {
             get => activeViewType;
-            set { if (activeViewType == value) return; activeViewType = value; ActiveViewChanged?.Invoke(this, EventArgs.Empty); }
+            set { if (activeViewType == value) return; activeViewType = value; ActiveViewChanged?.Invoke(this, EventArgs.Empty); FetchVisible(); }
         }
-        public SchedulerGroupType GroupType { get; set; }
-        public DateTime Start { get; set; } = DateTime.Today;
+        SchedulerGroupType groupType;
+        public SchedulerGroupType GroupType { get => groupType; set { groupType = value; RefreshList(); } }
+        DateTime start = DateTime.Today;
+        /// <summary>The first day shown; moving it asks the storage for the newly visible interval's appointments.</summary>
+        public DateTime Start { get => start; set { if (start == value) return; start = value; FetchVisible(); } }
+
+        void FetchVisible() { if (updateCount == 0 && storage != null) storage.RefreshData(); }
         public object MenuManager { get; set; }
         public SchedulerOptionsBehavior OptionsBehavior { get; } = new SchedulerOptionsBehavior();
         public SchedulerOptionsCustomization OptionsCustomization { get; } = new SchedulerOptionsCustomization();
@@ -810,10 +817,11 @@ namespace DevExpress.XtraScheduler
         {
             if (updateCount > 0) return;
             var selected = SelectedAppointments.Select(a => a.Id).Where(id => id != null).Select(Convert.ToString).ToList();
+            ResourceList?.SyncVisibility();
             list.BeginUpdate();
             list.Items.Clear();
             if (storage != null)
-                foreach (var a in storage.Appointments.OrderBy(a => a.Start))
+                foreach (var a in storage.Appointments.OrderBy(a => a.Start).Where(IsShown))
                 {
                     var e = new AppointmentDisplayTextEventArgs(a, a.Subject, a.Description);
                     InitAppointmentDisplayText?.Invoke(this, e);
@@ -828,6 +836,11 @@ namespace DevExpress.XtraScheduler
                 }
             list.EndUpdate();
         }
+
+        internal UI.ResourcesCheckedListBoxControl ResourceList;
+
+        bool IsShown(Appointment a) =>
+            GroupType == SchedulerGroupType.None || a.ResourceIds.Any(r => storage.Resources.GetResourceById(r)?.Visible == true);
 
         bool Allowed(AppointmentOperationEventHandler handler, UsedAppointmentType allowed, Appointment a)
         {
@@ -1038,7 +1051,20 @@ namespace DevExpress.XtraScheduler.UI
         public SchedulerControl SchedulerControl
         {
             get => schedulerControl;
-            set { schedulerControl = value; Attach(value?.DataStorage); }
+            set
+            {
+                if (schedulerControl != null) schedulerControl.ResourceList = null;
+                schedulerControl = value;
+                if (value != null) value.ResourceList = this;
+                Attach(value?.DataStorage);
+            }
+        }
+
+        /// <summary>Shows the checked resources and hides the others.</summary>
+        internal void SyncVisibility()
+        {
+            for (int i = 0; i < Items.Count; i++)
+                if (Items[i].Value is ResourceCheckedListBoxItem item) item.Resource.Visible = Items[i].CheckState == CheckState.Checked;
         }
 
         void Attach(SchedulerDataStorage s)

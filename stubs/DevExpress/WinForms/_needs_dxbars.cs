@@ -70,8 +70,16 @@ namespace DevExpress.XtraEditors
 
 namespace DevExpress.XtraEditors.Controls
 {
+    public partial class CheckedListBoxItem
+    {
+        public object Value { get; set; }
+        public CheckState CheckState { get; set; }
+    }
+
     public partial class CheckedListBoxItemCollection
     {
+        public int Count => 0;
+        public CheckedListBoxItem this[int index] => null;
         public void Clear() { }
         public int Add(object value, bool isChecked) => 0;
     }
