@@ -170,6 +170,8 @@ namespace DevExpress.XtraLayout
         LayoutControlGroup root;
         string defaultLayout;
         int initCount;
+        // Controls hidden because their item was hidden: shown again when it is (a control the code hid itself stays hidden).
+        readonly HashSet<Control> hidden = new HashSet<Control>();
 
         public LayoutControl() { Root = new LayoutControlGroup { Name = "Root", TextVisible = false, GroupBordersVisible = false }; }
 
@@ -208,10 +210,9 @@ namespace DevExpress.XtraLayout
             foreach (var item in root.AllItems().OfType<LayoutControlItem>().Where(i => i.Control != null))
             {
                 var c = item.Control;
-                if (!item.IsShown) { c.Visible = false; continue; }
-                var r = CaptionlessBounds(item);
-                c.Bounds = r;
-                c.Visible = true;
+                if (!item.IsShown) { c.Visible = false; hidden.Add(c); continue; }
+                c.Bounds = CaptionlessBounds(item);
+                if (hidden.Remove(c)) c.Visible = true;
             }
             Invalidate();
         }
