@@ -240,6 +240,7 @@ namespace DevExpress.XtraBars.Docking2010.Customization
     {
         public FlyoutDialog(Form owner, FlyoutAction action)
         {
+            SetStyle(ControlStyles.SupportsTransparentBackColor, true); // callers give the dialog a transparent back colour
             Owner = owner;
             Info = new FlyoutInfo { Action = action };
             StartPosition = owner != null ? FormStartPosition.CenterParent : FormStartPosition.CenterScreen;
