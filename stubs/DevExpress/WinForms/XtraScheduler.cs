@@ -457,7 +457,13 @@ namespace DevExpress.XtraScheduler
                         row = type != null ? Activator.CreateInstance(type) : null;
                         if (row != null) list.Add(row);
                     }
-                    if (row != null) { Write(a, row); (row as IEditableObject)?.EndEdit(); a.Row = row; }
+                    if (row != null)
+                    {
+                        Write(a, row);
+                        (row as IEditableObject)?.EndEdit();
+                        (list as ICancelAddNew)?.EndNew(list.IndexOf(row));
+                        a.Row = row;
+                    }
                 });
             storage.RaiseAppointmentsInserted(new PersistentObjectsEventArgs(new[] { a }));
             return items.Count - 1;
