@@ -253,7 +253,7 @@ namespace DevExpress.XtraLayout
             var item = root?.AllItems().LastOrDefault(i => i.IsShown && AbsoluteBounds(i).Contains(e.Location));
             var args = new PopupMenuShowingEventArgs(new DXPopupMenu(), item);
             PopupMenuShowing?.Invoke(this, args);
-            if (args.Allow && args.Menu != null) MenuStrips.Show(args.Menu, this, e.Location);
+            if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(this, e.Location);
         }
 
         protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); if (root != null && Dock == DockStyle.Fill) root.Size = ClientSize; }
@@ -261,8 +261,15 @@ namespace DevExpress.XtraLayout
         // Layout persistence: a plain XML of this stand-in's own (one element per item, in order within its group).
         public void SaveLayoutToStream(Stream stream) => LayoutXml().Save(stream);
         public void SaveLayoutToXml(string xmlFile) => LayoutXml().Save(xmlFile);
-        public void RestoreLayoutFromStream(Stream stream) => ApplyLayout(XDocument.Load(stream));
-        public void RestoreLayoutFromXml(string xmlFile) => ApplyLayout(XDocument.Load(xmlFile));
+        public void RestoreLayoutFromStream(Stream stream) => ApplyLayout(Load(() => XDocument.Load(stream)));
+        public void RestoreLayoutFromXml(string xmlFile) => ApplyLayout(Load(() => XDocument.Load(xmlFile)));
+
+        // A layout this stand-in did not write (e.g. one saved by the real library) is left unapplied.
+        static XDocument Load(Func<XDocument> load)
+        {
+            try { var doc = load(); return doc.Root?.Name == "LayoutControl" ? doc : null; }
+            catch (System.Xml.XmlException) { return null; }
+        }
 
         /// <summary>Remembers the current layout so RestoreDefaultLayout can return to it.</summary>
         public void SetDefaultLayout() { using (var w = new StringWriter()) { LayoutXml().Save(w); defaultLayout = w.ToString(); } }
@@ -289,13 +296,19 @@ namespace DevExpress.XtraLayout
                     storeText && i.Text != null ? new XAttribute("Text", i.Text) : null))));
         }
 
+        /// <summary>Applies a saved layout; named items the layout does not know (added to the form since) are hidden, as
+        /// BeforeLoadLayout's NewHiddenItems tells the handler, which may refuse the layout.</summary>
         void ApplyLayout(XDocument doc)
         {
-            var args = new LayoutAllowEventArgs("");
-            BeforeLoadLayout?.Invoke(this, args);
-            if (!args.Allow || root == null) return;
+            if (root == null || doc == null) return;
             var all = root.AllItems().Where(i => !string.IsNullOrEmpty(i.Name)).ToDictionary(i => i.Name);
             var saved = doc.Root.Elements("Item").ToList();
+            var known = new HashSet<string>(saved.Select(x => (string)x.Attribute("Name")));
+            var newItems = all.Values.Where(i => !known.Contains(i.Name)).ToList();
+            if (!string.IsNullOrEmpty(root.Name)) all[root.Name] = root;
+            var args = new LayoutUpgradeEventArgs("", newItems.Cast<object>().ToArray());
+            BeforeLoadLayout?.Invoke(this, args);
+            if (!args.Allow) return;
             initCount++;
             try
             {
@@ -321,35 +334,11 @@ namespace DevExpress.XtraLayout
                 }
             }
             finally { initCount--; }
+            foreach (var item in newItems) item.Visibility = LayoutVisibility.Never;
             ArrangeItems();
         }
 
         public void BeginInit() { initCount++; }
         public void EndInit() { initCount--; ArrangeItems(); }
-    }
-
-    /// <summary>Shows a DXPopupMenu as a WinForms context menu (sub-menus included); a click raises the menu item's Click.</summary>
-    internal static class MenuStrips
-    {
-        public static void Show(DXSubMenuItem menu, Control control, Point location)
-        {
-            var strip = new ContextMenuStrip();
-            Fill(strip.Items, menu);
-            if (strip.Items.Count == 0) { strip.Dispose(); return; }
-            strip.Closed += (s, e) => strip.BeginInvoke((Action)strip.Dispose);
-            strip.Show(control, location);
-        }
-
-        static void Fill(ToolStripItemCollection target, DXSubMenuItem menu)
-        {
-            foreach (DXMenuItem item in menu.Items)
-            {
-                if (item.BeginGroup && target.Count > 0) target.Add(new ToolStripSeparator());
-                var mi = new ToolStripMenuItem(item.Caption, item.Image) { Enabled = item.Enabled };
-                if (item is DXSubMenuItem sub) Fill(mi.DropDownItems, sub);
-                else mi.Click += (s, e) => item.GenerateClickEvent();
-                target.Add(mi);
-            }
-        }
     }
 }

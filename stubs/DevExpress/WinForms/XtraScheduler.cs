@@ -882,7 +882,7 @@ namespace DevExpress.XtraScheduler
                     menu.Items.Add(new SchedulerMenuItem("New Appointment", (s, a) => CreateNewAppointment()));
             }
             PopupMenuShowing?.Invoke(this, new PopupMenuShowingEventArgs(menu));
-            XtraLayout.MenuStrips.Show(menu, list, e.Location);
+            if (menu.Items.Count > 0) menu.ShowPopup(list, e.Location);
         }
 
         /// <summary>Creates an appointment for the selected interval, lets InitNewAppointment fill it and opens the edit form;

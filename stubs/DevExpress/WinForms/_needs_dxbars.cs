@@ -15,16 +15,15 @@ namespace DevExpress.Utils
 
     public partial class AppearanceObject { }
 
-    public partial class LayoutUpgradeEventArgs : EventArgs
+    public partial class LayoutAllowEventArgs : EventArgs
     {
-        public LayoutUpgradeEventArgs(string previousVersion) { }
-        public object[] NewHiddenItems { get; }
+        public LayoutAllowEventArgs(string previousVersion) { }
+        public bool Allow { get; set; } = true;
     }
 
-    public partial class LayoutAllowEventArgs : LayoutUpgradeEventArgs
+    public partial class LayoutUpgradeEventArgs : LayoutAllowEventArgs
     {
-        public LayoutAllowEventArgs(string previousVersion) : base(previousVersion) { }
-        public bool Allow { get; set; } = true;
+        public LayoutUpgradeEventArgs(string previousVersion, System.Collections.IEnumerable newHiddenItems) : base(previousVersion) { }
     }
 }
 
@@ -49,7 +48,10 @@ namespace DevExpress.Utils.Menu
         public DXMenuItemCollection Items { get; } = new DXMenuItemCollection();
     }
 
-    public partial class DXPopupMenu : DXSubMenuItem { }
+    public partial class DXPopupMenu : DXSubMenuItem
+    {
+        public void ShowPopup(Control control, Point pos) { }
+    }
 }
 
 namespace DevExpress.XtraEditors
