@@ -1070,7 +1070,8 @@ namespace DevExpress.XtraScheduler.UI
         internal void SyncVisibility()
         {
             for (int i = 0; i < Items.Count; i++)
-                if (Items[i].Value is ResourceCheckedListBoxItem item) item.Resource.Visible = Items[i].CheckState == CheckState.Checked;
+                if (Items[i] is XtraEditors.Controls.CheckedListBoxItem it && it.Value is ResourceCheckedListBoxItem item)
+                    item.Resource.Visible = it.CheckState == CheckState.Checked;
         }
 
         void Attach(SchedulerDataStorage s)
@@ -1085,7 +1086,7 @@ namespace DevExpress.XtraScheduler.UI
         {
             BeginUpdate();
             Items.Clear();
-            if (storage != null) foreach (var r in storage.Resources) Items.Add(new ResourceCheckedListBoxItem(r), true);
+            if (storage != null) foreach (var r in storage.Resources) Items.Add(new XtraEditors.Controls.CheckedListBoxItem(new ResourceCheckedListBoxItem(r), true), true);
             EndUpdate();
         }
 

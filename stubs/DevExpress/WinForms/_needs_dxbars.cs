@@ -74,6 +74,7 @@ namespace DevExpress.XtraEditors.Controls
 {
     public partial class CheckedListBoxItem
     {
+        public CheckedListBoxItem(object value, bool isChecked) { }
         public object Value { get; set; }
         public CheckState CheckState { get; set; }
     }
@@ -81,9 +82,9 @@ namespace DevExpress.XtraEditors.Controls
     public partial class CheckedListBoxItemCollection
     {
         public int Count => 0;
-        public CheckedListBoxItem this[int index] => null;
+        public object this[int index] => null;
         public void Clear() { }
-        public int Add(object value, bool isChecked) => 0;
+        public int Add(object item, bool isChecked) => 0;
     }
 }
 
