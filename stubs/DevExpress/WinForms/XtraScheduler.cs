@@ -527,7 +527,12 @@ namespace DevExpress.XtraScheduler
             }
         }
 
-        void SourceListChanged(object sender, ListChangedEventArgs e) => Reload();
+        // A change to an unmapped member (e.g. a check box column of the same rows) leaves the resources as they are.
+        void SourceListChanged(object sender, ListChangedEventArgs e)
+        {
+            var member = e.ListChangedType == ListChangedType.ItemChanged ? e.PropertyDescriptor?.Name : null;
+            if (member == null || member == Mappings.Id || member == Mappings.Caption || member == Mappings.Image) Reload();
+        }
 
         void Reload()
         {
@@ -745,7 +750,14 @@ namespace DevExpress.XtraScheduler
         public SchedulerViewType ActiveViewType
         {
             get => activeViewType;
-            set { if (activeViewType == value) return; activeViewType = value; ActiveViewChanged?.Invoke(this, EventArgs.Empty); FetchVisible(); }
+            set
+            {
+                if (activeViewType == value) return;
+                activeViewType = value;
+                if (initializing) return;
+                ActiveViewChanged?.Invoke(this, EventArgs.Empty);
+                FetchVisible();
+            }
         }
         SchedulerGroupType groupType;
         public SchedulerGroupType GroupType { get => groupType; set { groupType = value; RefreshList(); } }
@@ -936,8 +948,9 @@ namespace DevExpress.XtraScheduler
         }
         public void ShowPrintPreview() => ShowPrintPreview(PrintStyles[SchedulerPrintStyleKind.Default]);
 
-        public void BeginInit() { updateCount++; }
-        public void EndInit() { EndUpdate(); }
+        bool initializing;
+        public void BeginInit() { initializing = true; updateCount++; }
+        public void EndInit() { initializing = false; EndUpdate(); }
     }
 
     /// <summary>A date picker (MonthCalendar) that moves its SchedulerControl's Start to the picked date.</summary>
@@ -1084,9 +1097,19 @@ namespace DevExpress.XtraScheduler.UI
 
         void ResourcesChanged(object sender, EventArgs e)
         {
+            // Resources listed before keep their check state; new ones come checked.
+            var uncheckedIds = new HashSet<string>();
+            for (int i = 0; i < Items.Count; i++)
+                if (Items[i] is XtraEditors.Controls.CheckedListBoxItem it && it.Value is ResourceCheckedListBoxItem old && it.CheckState != CheckState.Checked)
+                    uncheckedIds.Add(Convert.ToString(old.Resource.Id));
             BeginUpdate();
             Items.Clear();
-            if (storage != null) foreach (var r in storage.Resources) Items.Add(new XtraEditors.Controls.CheckedListBoxItem(new ResourceCheckedListBoxItem(r), true), true);
+            if (storage != null)
+                foreach (var r in storage.Resources)
+                {
+                    bool isChecked = !uncheckedIds.Contains(Convert.ToString(r.Id));
+                    Items.Add(new XtraEditors.Controls.CheckedListBoxItem(new ResourceCheckedListBoxItem(r), isChecked), isChecked);
+                }
             EndUpdate();
         }
 
