@@ -54,7 +54,6 @@ namespace DevExpress.XtraBars.Docking
         bool tabbed;
         /// <summary>A panel shown as a tabbed document fills the form's remaining area.</summary>
         public bool DockedAsTabbedDocument { get => tabbed; set { tabbed = value; if (value) base.Dock = DockStyle.Fill; } }
-        public DockManager DockManager { get; internal set; }
         DockVisibility visibility;
         public DockVisibility Visibility { get => visibility; set { visibility = value; Visible = value != DockVisibility.Hidden; } }
         public void Close() { Visibility = DockVisibility.Hidden; }
@@ -113,7 +112,6 @@ namespace DevExpress.XtraBars.Docking2010
         public DocumentManager() { }
         public DocumentManager(IContainer container) { container?.Add(this); }
         public ContainerControl ContainerControl { get; set; }
-        public object MenuManager { get; set; }
         public Views.BaseView View { get; set; }
         public ViewCollection ViewCollection { get; } = new ViewCollection();
         public void BeginInit() { }
@@ -135,9 +133,7 @@ namespace DevExpress.XtraBars.Docking2010.Views
     {
         public BaseDocument() { }
         public BaseDocument(IContainer container) { container?.Add(this); }
-        public string Caption { get; set; }
         public string ControlName { get; set; }
-        public Control Control { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
     }
@@ -221,7 +217,6 @@ namespace DevExpress.XtraBars.Docking2010.Views.WindowsUI
     public partial class FlyoutAction
     {
         public string Caption { get; set; }
-        public string Description { get; set; }
         public IList<FlyoutCommand> Commands { get; } = new List<FlyoutCommand>();
     }
 }
@@ -268,8 +263,5 @@ namespace DevExpress.XtraBars.Docking2010.Customization
             Controls.Add(buttons);
             base.OnLoad(e);
         }
-
-        public static DialogResult Show(Form owner, FlyoutAction action) { using (var d = new FlyoutDialog(owner, action)) return d.ShowDialog(owner); }
-        public static DialogResult Show(Form owner, Control control) { using (var d = new FlyoutDialog(owner, null) { FlyoutControl = control }) return d.ShowDialog(owner); }
     }
 }

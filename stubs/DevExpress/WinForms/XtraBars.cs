@@ -16,7 +16,6 @@ namespace DevExpress.XtraBars
     public enum BarItemVisibility { Always, Never, OnlyInCustomizing, OnlyInRuntime }
 
     public delegate void ItemClickEventHandler(object sender, ItemClickEventArgs e);
-    public delegate void ItemCancelEventHandler(object sender, ItemCancelEventArgs e);
 
     public partial class ItemClickEventArgs : EventArgs
     {
@@ -54,8 +53,6 @@ namespace DevExpress.XtraBars
         public int Id { get; set; }
         public string Name { get; set; }
         public string Hint { get; set; }
-        public object Tag { get; set; }
-        public bool Enabled { get; set; } = true;
         public BarItemVisibility Visibility { get; set; }
         public BarShortcut ItemShortcut { get; set; }
         public BarManager Manager { get; set; }
@@ -68,7 +65,6 @@ namespace DevExpress.XtraBars
     public partial class BarButtonItem : BarItem
     {
         public BarButtonItem() { }
-        public BarButtonItem(BarManager manager, string caption) : base(manager, caption) { }
         public BarButtonItem(BarManager manager, string caption, int imageIndex) : base(manager, caption) { }
         public new BarButtonItemImageOptions ImageOptions => (BarButtonItemImageOptions)base.ImageOptions;
         public BarButtonStyle ButtonStyle { get; set; }
@@ -76,21 +72,9 @@ namespace DevExpress.XtraBars
         public Ribbon.RibbonItemStyles RibbonStyle { get; set; }
     }
 
-    public partial class BarCheckItem : BarItem
-    {
-        public bool Checked { get; set; }
-    }
+    public partial class BarCheckItem : BarItem { }
 
-    public partial class BarStaticItem : BarItem { }
-
-    public partial class BarEditItem : BarItem
-    {
-        public object Edit { get; set; }
-        public object EditValue { get; set; }
-        public int EditWidth { get; set; }
-        public event ItemCancelEventHandler ShowingEditor;
-        protected void RaiseShowingEditor(ItemCancelEventArgs e) => ShowingEditor?.Invoke(this, e);
-    }
+    public partial class BarEditItem : BarItem { }
 
     public partial class BarSubItem : BarItem
     {
@@ -110,7 +94,6 @@ namespace DevExpress.XtraBars
     public partial class BarItemLinkCollection : Collection<BarItemLink>
     {
         public BarItemLink Add(BarItem item) { var l = new BarItemLink(item); Add(l); return l; }
-        public BarItemLink Add(BarItem item, bool beginGroup) { var l = Add(item); l.BeginGroup = beginGroup; return l; }
         public void Remove(BarItem item) { foreach (var l in this.Where(l => l.Item == item).ToList()) Remove(l); }
     }
 
@@ -175,14 +158,12 @@ namespace DevExpress.XtraBars
     {
         public PopupMenu() { }
         public PopupMenu(IContainer container) { container?.Add(this); }
-        public PopupMenu(BarManager manager) { Manager = manager; }
         public string Name { get; set; }
         public BarManager Manager { get; set; }
         public Ribbon.RibbonControl Ribbon { get; set; }
         public LinksInfo LinksPersistInfo { get; } = new LinksInfo();
         public BarItemLinkCollection ItemLinks { get; } = new BarItemLinkCollection();
         public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
-        public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
 
         /// <summary>Shows the links (persisted ones first) as a context menu at a screen point; a click raises the item's ItemClick.</summary>
         public void ShowPopup(Point screenPoint)
@@ -193,7 +174,7 @@ namespace DevExpress.XtraBars
             {
                 if (link.BeginGroup && strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
                 var item = link.Item;
-                var mi = new ToolStripMenuItem(item.Caption, item.ImageOptions.Image) { Enabled = item.Enabled };
+                var mi = new ToolStripMenuItem(item.Caption, item.ImageOptions.Image);
                 mi.Click += (s, e) => item.PerformClick();
                 strip.Items.Add(mi);
             }
@@ -213,8 +194,6 @@ namespace DevExpress.XtraBars.Ribbon
 
     public partial class RibbonPageGroup : Component
     {
-        public RibbonPageGroup() { }
-        public RibbonPageGroup(string text) { Text = text; }
         public string Name { get; set; }
         public string Text { get; set; }
         public bool Visible { get; set; } = true;
@@ -229,8 +208,6 @@ namespace DevExpress.XtraBars.Ribbon
 
     public partial class RibbonPage : Component
     {
-        public RibbonPage() { }
-        public RibbonPage(string text) { Text = text; }
         public string Name { get; set; }
         public string Text { get; set; }
         public bool Visible { get; set; } = true;
@@ -282,7 +259,7 @@ namespace DevExpress.XtraBars.Ribbon
         public RibbonPageGroup GetGroupByName(string name) =>
             Pages.SelectMany(p => p.Groups).FirstOrDefault(g => g.Name == name);
 
-        public void RefreshItems()
+        internal void RefreshItems()
         {
             strip.Items.Clear();
             foreach (var group in Pages.Where(p => p.Visible).SelectMany(p => p.Groups).Where(g => g.Visible))
@@ -290,7 +267,7 @@ namespace DevExpress.XtraBars.Ribbon
                 if (strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
                 foreach (var item in group.ItemLinks.Select(l => l.Item).Where(i => i != null && i.IsShown))
                 {
-                    var b = new ToolStripButton(item.Caption, item.ImageOptions.Image) { Enabled = item.Enabled, ToolTipText = item.Hint };
+                    var b = new ToolStripButton(item.Caption, item.ImageOptions.Image) { ToolTipText = item.Hint };
                     b.Click += (s, e) => item.PerformClick();
                     strip.Items.Add(b);
                 }
@@ -374,8 +351,6 @@ namespace DevExpress.XtraBars.Alerter
 
     public partial class AlertControl : Component
     {
-        public AlertControl() { }
-        public AlertControl(IContainer container) { container?.Add(this); }
         public bool AllowHotTrack { get; set; }
         public bool AllowHtmlText { get; set; }
         public int AutoFormDelay { get; set; } = 7000;
@@ -386,9 +361,6 @@ namespace DevExpress.XtraBars.Alerter
         public AlertButtonCollection Buttons { get; } = new AlertButtonCollection();
         public event AlertFormEventHandler BeforeFormShow;
         public event AlertButtonClickEventHandler ButtonClick;
-
-        public void Show(Form owner, string caption, string text) => Show(owner, new AlertInfo(caption, text));
-        public void Show(Form owner, string caption, string text, Image image) => Show(owner, new AlertInfo(caption, text, image));
 
         /// <summary>Shows the alert in a plain window at the chosen corner of the screen and closes it after AutoFormDelay ms.</summary>
         public void Show(Form owner, AlertInfo info)

@@ -47,9 +47,8 @@ namespace DevExpress.XtraLayout
 
     public partial class PopupMenuShowingEventArgs : EventArgs
     {
-        public PopupMenuShowingEventArgs(DXPopupMenu menu, BaseLayoutItem item) { Menu = menu; Item = item; }
+        public PopupMenuShowingEventArgs(DXPopupMenu menu) { Menu = menu; }
         public DXPopupMenu Menu { get; set; }
-        public BaseLayoutItem Item { get; }
         public bool Allow { get; set; } = true;
     }
 
@@ -83,8 +82,6 @@ namespace DevExpress.XtraLayout
 
     public partial class LayoutControlItem : BaseLayoutItem
     {
-        public LayoutControlItem() { }
-        public LayoutControlItem(LayoutControl layoutControl, Control control) { Control = control; }
         Control control;
         public Control Control { get => control; set { control = value; Owner?.ArrangeItems(); } }
         public Size MinSize { get; set; }
@@ -117,7 +114,6 @@ namespace DevExpress.XtraLayout
         public void AddRange(BaseLayoutItem[] items) { foreach (var i in items) Add(i); }
         protected override void InsertItem(int index, BaseLayoutItem item) { item.Parent = group; base.InsertItem(index, item); group.Owner?.ArrangeItems(); }
         protected override void RemoveItem(int index) { this[index].Parent = null; base.RemoveItem(index); group.Owner?.ArrangeItems(); }
-        public BaseLayoutItem FindByName(string name) => this.FirstOrDefault(i => i.Name == name);
     }
 
     public partial class LayoutGroup : BaseLayoutItem
@@ -141,8 +137,6 @@ namespace DevExpress.XtraLayout
     {
         public LayoutControlGroup() { }
     }
-
-    public partial class TabbedControlGroup : LayoutGroup { }
 
     public partial class ReadOnlyItemCollection : ReadOnlyCollection<BaseLayoutItem>
     {
@@ -192,17 +186,6 @@ namespace DevExpress.XtraLayout
 
         public LayoutControlItem GetItemByControl(Control control) => Items.OfType<LayoutControlItem>().FirstOrDefault(i => i.Control == control);
 
-        /// <summary>Adds an item for a control to the root group; a nameless item gets its name through RequestUniqueName.</summary>
-        public LayoutControlItem AddItem(string text, Control control)
-        {
-            var item = new LayoutControlItem { Text = text, Control = control };
-            var e = new UniqueNameRequestArgs(item, new HashSet<string>(Items.Select(i => i.Name).Where(n => n != null)));
-            RequestUniqueName?.Invoke(this, e);
-            if (control != null && control.Parent != this) Controls.Add(control);
-            root.Items.Add(item);
-            return item;
-        }
-
         /// <summary>Places each visible item's control at the item's bounds (offset by its groups), leaving room for a left or top caption.</summary>
         internal void ArrangeItems()
         {
@@ -250,8 +233,7 @@ namespace DevExpress.XtraLayout
         {
             base.OnMouseUp(e);
             if (e.Button != MouseButtons.Right || !AllowCustomization) return;
-            var item = root?.AllItems().LastOrDefault(i => i.IsShown && AbsoluteBounds(i).Contains(e.Location));
-            var args = new PopupMenuShowingEventArgs(new DXPopupMenu(), item);
+            var args = new PopupMenuShowingEventArgs(new DXPopupMenu());
             PopupMenuShowing?.Invoke(this, args);
             if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(this, e.Location);
         }

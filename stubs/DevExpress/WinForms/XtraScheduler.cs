@@ -90,15 +90,11 @@ namespace DevExpress.XtraScheduler
     {
         public TimeInterval() { }
         public TimeInterval(DateTime start, DateTime end) { Start = start; End = end; }
-        public TimeInterval(DateTime start, TimeSpan duration) : this(start, start + duration) { }
         public DateTime Start { get; set; }
         public DateTime End { get; set; }
-        public TimeSpan Duration => End - Start;
-        public bool IntersectsWith(TimeInterval other) => other != null && Start < other.End && other.Start < End;
-        public override string ToString() => $"{Start} - {End}";
     }
 
-    public partial class TimeRuler { public string Caption { get; set; } }
+    public partial class TimeRuler { }
     public partial class TimeRulerCollection : Collection<TimeRuler> { }
 
     /// <summary>Marks an appointment with no resource assigned.</summary>
@@ -142,7 +138,6 @@ namespace DevExpress.XtraScheduler
         public string Location { get => location_; set => Set(ref location_, value); }
         public DateTime Start { get => start_; set => Set(ref start_, value); }
         public DateTime End { get => end_; set => Set(ref end_, value); }
-        public TimeSpan Duration { get => End - Start; set => End = Start + value; }
         public bool AllDay { get => allDay_; set => Set(ref allDay_, value); }
         public object LabelKey { get => labelKey_; set => Set(ref labelKey_, value); }
         public object StatusKey { get => statusKey_; set => Set(ref statusKey_, value); }
@@ -155,14 +150,12 @@ namespace DevExpress.XtraScheduler
         public CustomFieldCollection CustomFields { get; } = new CustomFieldCollection();
 
         public void BeginUpdate() { if (updateCount++ == 0) before = new Snapshot(this); }
-        public void CancelUpdate() { if (updateCount > 0 && --updateCount == 0) before.Restore(this); }
         public void EndUpdate()
         {
             if (updateCount == 0 || --updateCount > 0) return;
             var snap = before;
             if (Owner != null && !snap.SameAs(this) && !Owner.CommitChange(this)) snap.Restore(this);
         }
-        public void Delete() => Owner?.Remove(this);
         public Appointment Copy() { var a = new Appointment(Type); new Native.AppointmentCopyHelper().Assign(this, a); return a; }
 
         void Set<T>(ref T field, T value)
@@ -209,20 +202,6 @@ namespace DevExpress.XtraScheduler
         public AppointmentLabel GetById(object id) => this.FirstOrDefault(l => Equals(l.Id?.ToString(), id?.ToString()));
     }
 
-    public partial class AppointmentStatus
-    {
-        public AppointmentStatus() { }
-        public AppointmentStatus(object id, string displayName, Color color) { Id = id; DisplayName = displayName; Color = color; }
-        public object Id { get; set; }
-        public string DisplayName { get; set; }
-        public Color Color { get; set; }
-    }
-
-    public partial class AppointmentStatusCollection : Collection<AppointmentStatus>
-    {
-        public void AddRange(IEnumerable<AppointmentStatus> statuses) { foreach (var s in statuses.ToList()) Add(s); }
-    }
-
     public partial class AppointmentMappingInfo
     {
         public string AppointmentId { get; set; }
@@ -235,9 +214,6 @@ namespace DevExpress.XtraScheduler
         public string Label { get; set; }
         public string Status { get; set; }
         public string ResourceId { get; set; }
-        public string Type { get; set; }
-        public string RecurrenceInfo { get; set; }
-        public string ReminderInfo { get; set; }
     }
 
     public partial class ResourceMappingInfo
@@ -245,7 +221,6 @@ namespace DevExpress.XtraScheduler
         public string Id { get; set; }
         public string Caption { get; set; }
         public string Image { get; set; }
-        public string Color { get; set; }
     }
 
     public partial class AppointmentCustomFieldMapping
@@ -256,10 +231,7 @@ namespace DevExpress.XtraScheduler
         public string Member { get; set; }
     }
 
-    public partial class AppointmentCustomFieldMappingCollection : Collection<AppointmentCustomFieldMapping>
-    {
-        public void AddRange(AppointmentCustomFieldMapping[] mappings) { foreach (var m in mappings) Add(m); }
-    }
+    public partial class AppointmentCustomFieldMappingCollection : Collection<AppointmentCustomFieldMapping> { }
 
     public partial class Resource : IPersistentObject
     {
@@ -339,13 +311,10 @@ namespace DevExpress.XtraScheduler
         public AppointmentMappingInfo Mappings { get; } = new AppointmentMappingInfo();
         public AppointmentCustomFieldMappingCollection CustomFieldMappings { get; } = new AppointmentCustomFieldMappingCollection();
         public AppointmentLabelCollection Labels { get; } = new AppointmentLabelCollection();
-        public AppointmentStatusCollection Statuses { get; } = new AppointmentStatusCollection();
         public bool CommitIdToDataSource { get; set; } = true;
         public bool ResourceSharing { get; set; }
-        public string DataMember { get; set; }
         public int Count => items.Count;
         public Appointment this[int index] => items[index];
-        public AppointmentBaseCollection Items { get { var c = new AppointmentBaseCollection(); foreach (var a in items) c.Add(a); return c; } }
 
         public object DataSource
         {
@@ -469,8 +438,6 @@ namespace DevExpress.XtraScheduler
             return items.Count - 1;
         }
 
-        public void AddRange(Appointment[] appointments) { foreach (var a in appointments) Add(a); }
-
         /// <summary>Removes an appointment: AppointmentDeleting may cancel it; otherwise its row leaves the data source.</summary>
         public void Remove(Appointment a)
         {
@@ -499,7 +466,6 @@ namespace DevExpress.XtraScheduler
             id == null ? null : items.FirstOrDefault(a => a.Id != null && string.Equals(Convert.ToString(a.Id, CultureInfo.InvariantCulture), Convert.ToString(id, CultureInfo.InvariantCulture)));
 
         public Appointment CreateAppointment(AppointmentType type) => new Appointment(type);
-        public Appointment CreateAppointment(AppointmentType type, DateTime start, DateTime end) => new Appointment(type) { Start = start, End = end };
 
         public IEnumerator<Appointment> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -513,8 +479,6 @@ namespace DevExpress.XtraScheduler
 
         public ResourceStorage(SchedulerDataStorage storage) { this.storage = storage; }
         public ResourceMappingInfo Mappings { get; } = new ResourceMappingInfo();
-        public int Count => items.Count;
-        public Resource this[int index] => items[index];
         public object DataSource
         {
             get => dataSource;
@@ -555,7 +519,6 @@ namespace DevExpress.XtraScheduler
             try { return Image.FromStream(new System.IO.MemoryStream(bytes)); } catch (ArgumentException) { return null; }
         }
 
-        public void Add(Resource resource) { items.Add(resource); storage.OnResourcesChanged(); }
         public void Clear() { items.Clear(); storage.OnResourcesChanged(); }
         public Resource GetResourceById(object id) => items.FirstOrDefault(r => Equals(Convert.ToString(r.Id), Convert.ToString(id)));
         public IEnumerator<Resource> GetEnumerator() => items.GetEnumerator();
@@ -672,9 +635,6 @@ namespace DevExpress.XtraScheduler
     }
 
     public partial class WorkWeekView : DayView { }
-    public partial class WeekView : SchedulerViewBase { }
-    public partial class MonthView : SchedulerViewBase { }
-    public partial class TimelineView : SchedulerViewBase { }
     public partial class GanttView : SchedulerViewBase { }
     public partial class YearView : SchedulerViewBase { public bool UseOptimizedScrolling { get; set; } }
 
@@ -682,9 +642,6 @@ namespace DevExpress.XtraScheduler
     {
         public DayView DayView { get; } = new DayView();
         public WorkWeekView WorkWeekView { get; } = new WorkWeekView();
-        public WeekView WeekView { get; } = new WeekView();
-        public MonthView MonthView { get; } = new MonthView();
-        public TimelineView TimelineView { get; } = new TimelineView();
         public GanttView GanttView { get; } = new GanttView();
         public YearView YearView { get; } = new YearView();
     }
@@ -773,9 +730,6 @@ namespace DevExpress.XtraScheduler
         public SchedulerViewRepository Views { get; } = new SchedulerViewRepository();
         public DayView DayView => Views.DayView;
         public WorkWeekView WorkWeekView => Views.WorkWeekView;
-        public WeekView WeekView => Views.WeekView;
-        public MonthView MonthView => Views.MonthView;
-        public TimelineView TimelineView => Views.TimelineView;
         public SchedulerServices Services { get; } = new SchedulerServices();
         public SchedulerPrintStyleCollection PrintStyles { get; } = new SchedulerPrintStyleCollection();
 
@@ -790,7 +744,7 @@ namespace DevExpress.XtraScheduler
         public event PopupMenuShowingEventHandler PopupMenuShowing;
 
         /// <summary>The interval the active view shows from Start (a day, a work week, a week, six weeks for a month or timeline).</summary>
-        public TimeInterval VisibleInterval
+        internal TimeInterval VisibleInterval
         {
             get
             {
@@ -827,7 +781,6 @@ namespace DevExpress.XtraScheduler
 
         public void BeginUpdate() => updateCount++;
         public void EndUpdate() { if (updateCount > 0 && --updateCount == 0) RefreshList(); }
-        public new void Refresh() { RefreshList(); base.Refresh(); }
 
         void StorageChanged(object sender, EventArgs e) => RefreshList();
 
@@ -946,7 +899,6 @@ namespace DevExpress.XtraScheduler
                 dialog.ShowDialog(FindForm());
             }
         }
-        public void ShowPrintPreview() => ShowPrintPreview(PrintStyles[SchedulerPrintStyleKind.Default]);
 
         bool initializing;
         public void BeginInit() { initializing = true; updateCount++; }
@@ -996,14 +948,11 @@ namespace DevExpress.XtraScheduler.UI
     {
         public AppointmentFormController(SchedulerControl control, Appointment apt)
         {
-            Control = control;
             SourceAppointment = apt;
             EditedAppointmentCopy = apt.Copy();
         }
-        public SchedulerControl Control { get; }
         public Appointment SourceAppointment { get; }
         public Appointment EditedAppointmentCopy { get; }
-        public bool IsNewAppointment => SourceAppointment.Owner == null;
 
         /// <summary>Copies the edited values into the source appointment (raising the storage's change events when stored).</summary>
         public void ApplyChanges() => new Native.AppointmentCopyHelper().Assign(EditedAppointmentCopy, SourceAppointment);
@@ -1183,7 +1132,6 @@ namespace DevExpress.XtraScheduler.Exchange
     {
         public ExchangeExceptionEventArgs(Exception exception) { OriginalException = exception; }
         public Exception OriginalException { get; }
-        public bool Handled { get; set; }
     }
 
     public abstract partial class AppointmentExportSynchronizer
@@ -1204,9 +1152,6 @@ namespace DevExpress.XtraScheduler.Exchange
             if (OnException == null) throw ex;
             OnException(this, new ExchangeExceptionEventArgs(ex));
         }
-        protected void RaiseGetAppointmentForeignId(ExchangeAppointmentEventArgs e) => GetAppointmentForeignId?.Invoke(this, e);
-        protected void RaiseAppointmentSynchronizing(AppointmentSynchronizingEventArgs e) => AppointmentSynchronizing?.Invoke(this, e);
-        protected void RaiseAppointmentSynchronized(AppointmentSynchronizedEventArgs e) => AppointmentSynchronized?.Invoke(this, e);
     }
 }
 
