@@ -178,7 +178,7 @@ namespace DevExpress.XtraBars
                 mi.Click += (s, e) => item.PerformClick();
                 strip.Items.Add(mi);
             }
-            strip.Closed += (s, e) => strip.BeginInvoke((Action)strip.Dispose);
+            strip.Closed += (s, e) => { if (strip.IsHandleCreated) strip.BeginInvoke((Action)strip.Dispose); };
             strip.Show(screenPoint);
         }
         public void BeginInit() { }
@@ -266,13 +266,32 @@ namespace DevExpress.XtraBars.Ribbon
             {
                 if (strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
                 foreach (var item in group.ItemLinks.Select(l => l.Item).Where(i => i != null && i.IsShown))
-                {
-                    var b = new ToolStripButton(item.Caption, item.ImageOptions.Image) { ToolTipText = item.Hint };
-                    b.Click += (s, e) => item.PerformClick();
-                    strip.Items.Add(b);
-                }
+                    strip.Items.Add(ToolItem(item));
             }
         }
+        /// <summary>A button for an item; a sub item or a drop-down button lists its links (or its drop-down menu's) under an arrow.</summary>
+        static ToolStripItem ToolItem(BarItem item)
+        {
+            var links = item is BarSubItem sub ? sub.LinksPersistInfo.Select(l => l.Item)
+                : item is BarButtonItem b && b.ButtonStyle == BarButtonStyle.DropDown && b.DropDownControl is PopupMenu menu
+                    ? menu.LinksPersistInfo.Select(l => l.Item).Concat(menu.ItemLinks.Select(l => l.Item)) : null;
+            if (links == null)
+            {
+                var button = new ToolStripButton(item.Caption, item.ImageOptions.Image) { ToolTipText = item.Hint };
+                button.Click += (s, e) => item.PerformClick();
+                return button;
+            }
+            var split = new ToolStripSplitButton(item.Caption, item.ImageOptions.Image) { ToolTipText = item.Hint };
+            split.ButtonClick += (s, e) => item.PerformClick();
+            foreach (var child in links.Where(i => i != null && i.IsShown))
+            {
+                var mi = new ToolStripMenuItem(child.Caption, child.ImageOptions.Image);
+                mi.Click += (s, e) => child.PerformClick();
+                split.DropDownItems.Add(mi);
+            }
+            return split;
+        }
+
         protected override void OnVisibleChanged(EventArgs e) { if (Visible) RefreshItems(); base.OnVisibleChanged(e); }
         public void BeginInit() { }
         public void EndInit() { RefreshItems(); }
