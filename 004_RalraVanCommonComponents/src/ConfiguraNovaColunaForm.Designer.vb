@@ -101,7 +101,7 @@ Partial Class ConfiguraNovaColunaForm
         Me.editTipoDado.StConnection = ""
         Me.editTipoDado.StyleController = Me.LayoutControl1
         Me.editTipoDado.TabIndex = 108
-        Me.editTipoDado.TipoCampo = Global.TpCampos.Texto
+        Me.editTipoDado.TipoCampo = Global.RalraVan.CommonComponents.TpCampos.Texto
         Me.editTipoDado.UtilizadorId = 0
         Me.editTipoDado.ValorDefeito = Nothing
         Me.editTipoDado.Value = Nothing
@@ -124,7 +124,7 @@ Partial Class ConfiguraNovaColunaForm
         Me.txtOkCancelOperation.HasSaveAndNew = False
         Me.txtOkCancelOperation.HasSaveButton = True
         Me.txtOkCancelOperation.Location = New System.Drawing.Point(12, 205)
-        Me.txtOkCancelOperation.Mode = Global.Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Alteracao
+        Me.txtOkCancelOperation.Mode = Global.Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveAndNewIcon = CType(resources.GetObject("txtOkCancelOperation.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveAndNewText = "Guardar e Novo"

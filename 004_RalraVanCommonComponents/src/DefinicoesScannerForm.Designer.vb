@@ -84,7 +84,7 @@ Partial Class DefinicoesScannerForm
         Me.txtOkCancel.HasSaveAndNew = False
         Me.txtOkCancel.HasSaveButton = True
         resources.ApplyResources(Me.txtOkCancel, "txtOkCancel")
-        Me.txtOkCancel.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Editar
+        Me.txtOkCancel.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.txtOkCancel.Name = "txtOkCancel"
         Me.txtOkCancel.SaveAndNewIcon = CType(resources.GetObject("txtOkCancel.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancel.SaveAndNewText = "Guardar e Novo"

@@ -141,7 +141,7 @@ Partial Class Dictionary
         Me.txtOkCancelOperation.HasSaveAndNew = False
         Me.txtOkCancelOperation.HasSaveButton = True
         resources.ApplyResources(Me.txtOkCancelOperation, "txtOkCancelOperation")
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.None
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveAndNewIcon = CType(resources.GetObject("txtOkCancelOperation.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveAndNewText = "Guardar e Novo"
@@ -165,7 +165,7 @@ Partial Class Dictionary
         Me.comboLinguas.HasReloadOption = False
         resources.ApplyResources(Me.comboLinguas, "comboLinguas")
         Me.comboLinguas.ModuleInput = ""
-        Me.comboLinguas.ModuleLinkAction = enumModuleLinkAction.None
+        Me.comboLinguas.ModuleLinkAction = Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Nenhum
         Me.comboLinguas.ModuleModuloID = 0
         Me.comboLinguas.ModuleName = Nothing
         Me.comboLinguas.Name = "comboLinguas"

@@ -97,7 +97,7 @@ Partial Class ExtensibilitySQL
         Me.txtConnStr.HasReloadOption = False
         Me.txtConnStr.Location = New System.Drawing.Point(12, 128)
         Me.txtConnStr.ModuleInput = ""
-        Me.txtConnStr.ModuleLinkAction = RalraVan.CommonComponents.ComponentesVisuais.LinkAction.Novo
+        Me.txtConnStr.ModuleLinkAction = Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Novo
         Me.txtConnStr.ModuleModuloID = 0
         Me.txtConnStr.ModuleName = Nothing
         Me.txtConnStr.Name = "txtConnStr"
@@ -109,7 +109,7 @@ Partial Class ExtensibilitySQL
         Me.txtConnStr.StConnection = ""
         Me.txtConnStr.StyleController = Me.LayoutControl1
         Me.txtConnStr.TabIndex = 9
-        Me.txtConnStr.TipoCampo = RalraVan.CommonComponents.ComponentesVisuais.TpCampos.Texto
+        Me.txtConnStr.TipoCampo = RalraVan.CommonComponents.TpCampos.Texto
         Me.txtConnStr.UtilizadorId = 0
         Me.txtConnStr.ValorDefeito = Nothing
         Me.txtConnStr.Value = Nothing
@@ -133,7 +133,7 @@ Partial Class ExtensibilitySQL
         Me.cmbValor.HasReloadOption = False
         Me.cmbValor.Location = New System.Drawing.Point(12, 88)
         Me.cmbValor.ModuleInput = ""
-        Me.cmbValor.ModuleLinkAction = RalraVan.CommonComponents.ComponentesVisuais.LinkAction.Novo
+        Me.cmbValor.ModuleLinkAction = Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Novo
         Me.cmbValor.ModuleModuloID = 0
         Me.cmbValor.ModuleName = Nothing
         Me.cmbValor.Name = "cmbValor"
@@ -145,7 +145,7 @@ Partial Class ExtensibilitySQL
         Me.cmbValor.StConnection = ""
         Me.cmbValor.StyleController = Me.LayoutControl1
         Me.cmbValor.TabIndex = 7
-        Me.cmbValor.TipoCampo = RalraVan.CommonComponents.ComponentesVisuais.TpCampos.Texto
+        Me.cmbValor.TipoCampo = RalraVan.CommonComponents.TpCampos.Texto
         Me.cmbValor.UtilizadorId = 0
         Me.cmbValor.ValorDefeito = Nothing
         Me.cmbValor.Value = Nothing
@@ -231,7 +231,7 @@ Partial Class ExtensibilitySQL
         Me.cmbDescricao.HasReloadOption = False
         Me.cmbDescricao.Location = New System.Drawing.Point(187, 88)
         Me.cmbDescricao.ModuleInput = ""
-        Me.cmbDescricao.ModuleLinkAction = RalraVan.CommonComponents.ComponentesVisuais.LinkAction.Novo
+        Me.cmbDescricao.ModuleLinkAction = Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Novo
         Me.cmbDescricao.ModuleModuloID = 0
         Me.cmbDescricao.ModuleName = Nothing
         Me.cmbDescricao.Name = "cmbDescricao"
@@ -243,7 +243,7 @@ Partial Class ExtensibilitySQL
         Me.cmbDescricao.StConnection = ""
         Me.cmbDescricao.StyleController = Me.LayoutControl1
         Me.cmbDescricao.TabIndex = 7
-        Me.cmbDescricao.TipoCampo = RalraVan.CommonComponents.ComponentesVisuais.TpCampos.Texto
+        Me.cmbDescricao.TipoCampo = RalraVan.CommonComponents.TpCampos.Texto
         Me.cmbDescricao.UtilizadorId = 0
         Me.cmbDescricao.ValorDefeito = Nothing
         Me.cmbDescricao.Value = Nothing

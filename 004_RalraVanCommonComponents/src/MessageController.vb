@@ -843,7 +843,7 @@ Public Class MessageController
     Private Sub ReiniciaAplicacao(nomeUtilizador As String, baseDadosDescricao As String, conexao As String)
         ' The quotes keep a description containing spaces as a single command-line argument.
         baseDadosDescricao = """" & baseDadosDescricao & """"
-        Process.Start(Application.ExecutablePath, $"-u:{nomeUtilizador} -gm:{Authentication.Profile.SpecialPass}_false -d:{baseDadosDescricao} ")
+        Process.Start(Application.ExecutablePath, $"-u:{nomeUtilizador} -gm:{Lanletia.Shared.Libraries.Authentication.Profile.SpecialPass}_false -d:{baseDadosDescricao} ")
         ' Environment.Exit ends this process right after the new one starts, without the
         ' normal form closing sequence.
         Environment.Exit(0)

@@ -172,7 +172,7 @@ Partial Class NotificationForm
         Me.txtTemplateID.HasReloadOption = False
         Me.txtTemplateID.MenuManager = Me.txtBarManager
         Me.txtTemplateID.ModuleInput = ""
-        Me.txtTemplateID.ModuleLinkAction = Global.RalraVan.CommonTypes.eLinkButtonAction.Opcional
+        Me.txtTemplateID.ModuleLinkAction = Global.Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Opcional
         Me.txtTemplateID.ModuleModuloID = 0
         Me.txtTemplateID.ModuleName = Nothing
         Me.txtTemplateID.Name = "txtTemplateID"
@@ -184,7 +184,7 @@ Partial Class NotificationForm
         Me.txtTemplateID.State = True
         Me.txtTemplateID.StConnection = ""
         Me.txtTemplateID.StyleController = Me.LayoutControl1
-        Me.txtTemplateID.TipoCampo = Global.RalraVan.CommonTypes.TpCampos.Texto
+        Me.txtTemplateID.TipoCampo = Global.RalraVan.CommonComponents.TpCampos.Texto
         Me.txtTemplateID.UtilizadorId = 0
         Me.txtTemplateID.ValorDefeito = Nothing
         Me.txtTemplateID.Value = Nothing
@@ -251,7 +251,7 @@ Partial Class NotificationForm
         Me.txtAccountID.HasReloadOption = False
         Me.txtAccountID.MenuManager = Me.txtBarManager
         Me.txtAccountID.ModuleInput = ""
-        Me.txtAccountID.ModuleLinkAction = Global.RalraVan.CommonTypes.eLinkButtonAction.Opcional
+        Me.txtAccountID.ModuleLinkAction = Global.Lanletia.GalveTor.Shared.Libraries.BUtils.enCorrelationLinkOptions.Opcional
         Me.txtAccountID.ModuleModuloID = 0
         Me.txtAccountID.ModuleName = Nothing
         Me.txtAccountID.Name = "txtAccountID"
@@ -263,7 +263,7 @@ Partial Class NotificationForm
         Me.txtAccountID.State = True
         Me.txtAccountID.StConnection = ""
         Me.txtAccountID.StyleController = Me.LayoutControl1
-        Me.txtAccountID.TipoCampo = Global.RalraVan.CommonTypes.TpCampos.Texto
+        Me.txtAccountID.TipoCampo = Global.RalraVan.CommonComponents.TpCampos.Texto
         Me.txtAccountID.UtilizadorId = 0
         Me.txtAccountID.ValorDefeito = Nothing
         Me.txtAccountID.Value = Nothing

@@ -206,4 +206,51 @@ Public Module BUtils
 
 #End Region
 
+#Region "Images"
+
+    ''' <summary>
+    ''' The image in bytes scaled to fit within largura x altura, keeping its proportions (it is never enlarged), as PNG.
+    ''' </summary>
+    Public Function ResizeFoto(foto As Byte(), largura As Integer, altura As Integer) As Byte()
+        Using origem As New MemoryStream(foto), imagem = Drawing.Image.FromStream(origem)
+            Dim escala = Math.Min(1.0, Math.Min(largura / imagem.Width, altura / imagem.Height))
+            Using reduzida As New Drawing.Bitmap(imagem, Math.Max(1, CInt(imagem.Width * escala)), Math.Max(1, CInt(imagem.Height * escala))), destino As New MemoryStream()
+                reduzida.Save(destino, Drawing.Imaging.ImageFormat.Png)
+                Return destino.ToArray()
+            End Using
+        End Using
+    End Function
+
+#End Region
+
+#Region "Modes"
+
+    ''' <summary>Mode of a dialog and of its OK/Cancel buttons (OkCancelOperation.Mode, APopUpForm.Mode).</summary>
+    Public Enum enumMode
+        Normal = 0
+        Edit
+        Add
+        Update
+        Search
+        ''' <summary>Read only: the dialog only closes.</summary>
+        View
+    End Enum
+
+    ''' <summary>Value of a lookup's ModuleLinkAction (an Integer; 0 = no link).</summary>
+    Public Enum enCorrelationLinkOptions
+        Nenhum = 0
+        Novo
+        Opcional
+    End Enum
+
+    ''' <summary>
+    ''' Whether the database allows entering in god mode. Nothing in the code says which conditions these are, so
+    ''' it always refuses: god mode stays reachable only through the start arguments (InputArgs).
+    ''' </summary>
+    Public Function VerificaCondicoesGodMode(conexao As String) As Boolean
+        Return False
+    End Function
+
+#End Region
+
 End Module

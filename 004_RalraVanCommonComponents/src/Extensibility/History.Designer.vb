@@ -45,7 +45,7 @@ Partial Class History
         Me.txtOkCancelOperation.ConfirmOnCancel = True
         Me.txtOkCancelOperation.HasCalcelButton = True
         Me.txtOkCancelOperation.HasSaveButton = False
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Modo_Visualizacao
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveText = "OK"
         '

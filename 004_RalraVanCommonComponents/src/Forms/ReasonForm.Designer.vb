@@ -25,7 +25,7 @@ Partial Class ReasonForm
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ReasonForm))
         Me.txtReason = New DevExpress.XtraEditors.MemoEdit()
-        Me.txtOkCancelOperation = New Lanletia.QuavaTia.Controls.OkCancelOperation()
+        Me.txtOkCancelOperation = New Global.RalraVan.CommonComponents.OkCancelOperation()
         CType(Me.txtReason.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -59,6 +59,6 @@ Partial Class ReasonForm
 
     End Sub
     Friend WithEvents txtReason As DevExpress.XtraEditors.MemoEdit
-    Friend WithEvents txtOkCancelOperation As Lanletia.QuavaTia.Controls.OkCancelOperation
+    Friend WithEvents txtOkCancelOperation As Global.RalraVan.CommonComponents.OkCancelOperation
 End Class
 End Namespace
