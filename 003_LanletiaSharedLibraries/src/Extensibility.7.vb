@@ -27,6 +27,17 @@ Partial Public Class Extensibility
             ImageGallery = 12
             DataTable = 13
             Listagem = 14
+            ''' <summary>
+            ''' Kinds the attribute panels name that have no storage code in AMS_Atributos (GetTipoAtributo gives
+            ''' Nothing, Type never reads them): formula results and the quality-inspection kinds.
+            ''' </summary>
+            Formula = 15
+            CalculoAutomatico = 16
+            Valor = 17
+            Defeito = 18
+            Quantidade = 19
+            Nconforme = 20
+            TotalLote = 21
 
         End Enum
 

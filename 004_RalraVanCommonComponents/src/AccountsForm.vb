@@ -54,7 +54,7 @@ Public Class AccountsForm
         If Not be.HasErrors() Then
             DialogResult = DialogResult.OK
         Else
-            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Error), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Validate), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
@@ -121,7 +121,7 @@ Public Class AccountsForm
         If Not be.HasErrors() Then
             DialogResult = DialogResult.OK
         Else
-            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Error), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Validate), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
@@ -133,7 +133,7 @@ Public Class AccountsForm
         If Not be.HasErrors() Then
             XtraMessageBox.Show("Configurações Ok.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
-            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Error), Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(be.GetErrorsAsString(BError.enumErrorType.Validate), Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
     End Sub

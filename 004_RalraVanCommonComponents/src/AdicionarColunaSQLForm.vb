@@ -111,7 +111,7 @@ Public Class AdicionarColunaSQLForm
                 ' parameter typed by hand that is not in Campos stops validation before the query
                 ' runs.
                 If (Not Me.Campos.Select(Function(c) $"@{c.Identifier}").Contains(w.Value)) Then
-                    err.SetError("Um dos parâmetros inseridos na query não pertence à lista de campos. Por favor utilize a grelha para selecionar parâmetros.", BError.enumErrorType.Any)
+                    err.SetError("Um dos parâmetros inseridos na query não pertence à lista de campos. Por favor utilize a grelha para selecionar parâmetros.", BError.enumErrorType.Validate)
                     Return err
                 End If
             Next
@@ -125,12 +125,12 @@ Public Class AdicionarColunaSQLForm
             ' Zero rows still passes, because only more than one row or more than one column
             ' fails. For example, one column with three rows fails.
             If (ds.Tables("TabelaTeste").Rows.Count > 1 OrElse ds.Tables("TabelaTeste").Columns.Count > 1) Then
-                err.SetError("A query só pode devolver 1 coluna com 1 linha. Por favor verifique a query", BError.enumErrorType.Any)
+                err.SetError("A query só pode devolver 1 coluna com 1 linha. Por favor verifique a query", BError.enumErrorType.Validate)
             End If
         Catch ex As Exception
             ' Any exception here, including a database error or a regex timeout, is returned as a
             ' validation error instead of propagating.
-            err.SetError(ex.Message, BError.enumErrorType.Any)
+            err.SetError(ex.Message, BError.enumErrorType.Validate)
             BError.LogSystemError(ex)
         End Try
 

@@ -318,7 +318,7 @@ Partial Public Class AdicionarDestinatarioForm
 
         Catch ex As SqlException
             Dim Err As New BError
-            Err.SetError("LocalLibErrFiltroColab", BError.enumErrorType.Critical)
+            Err.SetError("LocalLibErrFiltroColab", BError.enumErrorType.SQLException)
             MessageController.Instance.ShowMessage(Err)
 
             DsColab.Clear()

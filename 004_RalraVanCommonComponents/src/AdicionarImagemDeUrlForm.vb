@@ -37,8 +37,8 @@ Public Class AdicionarImagemDeUrlForm
                         ' whose image never loaded.
                         PictureEdit1.Image = Nothing
                         Dim errorService As BError = New BError()
-                        Dim errorIndex As Integer = errorService.SetError("O tipo de imagem não é suportado. Utilize JPEG, PNG, BMP, GIF ou TIFF. Tipo recebido: {0}", BError.enumErrorType.Error)
-                        errorService.SetArgs(errorIndex, contentType, BError.enumArgType.Text)
+                        Dim errorIndex As Integer = errorService.SetError("O tipo de imagem não é suportado. Utilize JPEG, PNG, BMP, GIF ou TIFF. Tipo recebido: {0}", BError.enumErrorType.Validate)
+                        errorService.SetArgs(errorIndex, contentType, BError.enumArgType.Value)
                         MessageController.Instance.ShowMessage(errorService)
                         Return
                     End If
@@ -49,7 +49,7 @@ Public Class AdicionarImagemDeUrlForm
             Catch ex As Exception
                 PictureEdit1.Image = Nothing
                 Dim errorService As BError = New BError("Não foi possível carregar a imagem na hiperligação especificada. Tente outra imagem por favor.")
-                errorService.SetError(ex.Message, BError.enumErrorType.Error)
+                errorService.SetError(ex.Message, BError.enumErrorType.Validate)
                 MessageController.Instance.ShowMessage(errorService)
             End Try
         Else

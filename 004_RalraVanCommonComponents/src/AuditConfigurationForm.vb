@@ -13,9 +13,9 @@ Public Class AuditConfigurationForm
     Public ReadOnly Property Types As Dictionary(Of Integer, String)
         Get
             Return New Dictionary(Of Integer, String) From {
-                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.Mandatory, DictionaryController.Instance.GetDictionaryValue("Pede motivo obrigatório")},
-                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.NotMandatory, DictionaryController.Instance.GetDictionaryValue("Pede motivo não obrigatório")},
-                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.None, DictionaryController.Instance.GetDictionaryValue("Não pede motivo")}
+                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.AskMandatory, DictionaryController.Instance.GetDictionaryValue("Pede motivo obrigatório")},
+                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.AskNotMandatory, DictionaryController.Instance.GetDictionaryValue("Pede motivo não obrigatório")},
+                {Lanletia.Shared.Libraries.AuditLog.Configuration.enumReasonInput.NotAsk, DictionaryController.Instance.GetDictionaryValue("Não pede motivo")}
             }
         End Get
     End Property

@@ -26,7 +26,7 @@ Public Class AuditReasonForm
     ''' </summary>
     Private ReadOnly Property AllowClose As Boolean
         Get
-            Return Not (Configuration.ReasonInput = AuditLog.Configuration.enumReasonInput.Obligatory And String.IsNullOrEmpty(txtReason.EditValue))
+            Return Not (Configuration.ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory And String.IsNullOrEmpty(txtReason.EditValue))
         End Get
     End Property
 
@@ -54,7 +54,7 @@ Public Class AuditReasonForm
         End Get
         Set(value As AuditLog.Configuration)
             _Configuration = value
-            Me.btnSave.Enabled = Not (Configuration.ReasonInput = AuditLog.Configuration.enumReasonInput.Obligatory And String.IsNullOrEmpty(txtReason.EditValue))
+            Me.btnSave.Enabled = Not (Configuration.ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory And String.IsNullOrEmpty(txtReason.EditValue))
         End Set
     End Property
     Private _Audit As AuditLog.Audit

@@ -196,7 +196,7 @@ Public Class AzureServices
         End Try
 
         ' Inicia a trancrição caso esteja parametrizado por voz
-        _tipoTranscricao = ACInt(Configurations.GetValorChave(ConnectionString, "Azure", "TipoTranscricao"))
+        _tipoTranscricao = BUtils.ACInt(Configurations.GetValorChave(ConnectionString, "Azure", "TipoTranscricao"))
         If TipoTranscricao = EnumTipoTranscricao.AtivarPorVoz Then
             ' Unlike Add, indexer assignment replaces an existing entry.
             Comandos(EnumComando.ParaAtivar) = {DictionaryController.Instance.GetDictionaryValue(ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaAtivar")))}.ToList
@@ -301,14 +301,14 @@ Public Class AzureServices
                     ' number.
                     Dim param(3) As Object
                     Dim ultimoNumero = textoRecebido.Trim.Split(" "c).LastOrDefault()
-                    param(0) = ACInt(ultimoNumero)
+                    param(0) = BUtils.ACInt(ultimoNumero)
                     RaiseEvent AbreModulo("ams_amostras.frmamostras", 2, param)
                     executouComando = True
                     Return
 
                 ElseIf textoRecebido.ToLower().StartsWith(Comandos(EnumComando.ParaConsultarBoletim)?.FirstOrDefault()?.ToLower()) AndAlso textoRecebido.Trim.Split(" "c).Count >= 3 Then
                     Dim param(3) As Object
-                    param(0) = ACInt(textoRecebido.ToLower().Replace(Comandos(EnumComando.ParaConsultarBoletim)?.FirstOrDefault()?.ToLower(), ""))
+                    param(0) = BUtils.ACInt(textoRecebido.ToLower().Replace(Comandos(EnumComando.ParaConsultarBoletim)?.FirstOrDefault()?.ToLower(), ""))
                     RaiseEvent AbreModulo("ams_amostras.frmboletins", 1, param)
                     executouComando = True
                     Return
@@ -386,7 +386,7 @@ Public Class AzureServices
             Select Case number
                 Case number
                     If IsNumeric(number) Then
-                        param(0) = ACInt(number)
+                        param(0) = BUtils.ACInt(number)
                         RaiseEvent AbreModulo("Lanletia.QuavaTia.QMS.Modulo.GestorIssuesFormulario", 2, param)
                         Return True
                     End If
@@ -407,11 +407,11 @@ Public Class AzureServices
 
             If match.Success Then
                 ' A time value or issue number of zero, or one that does not parse, returns False.
-                If ACInt(match.Groups("timeValue").Value) > 0 AndAlso ACInt(match.Groups("issueNumber").Value) > 0 Then
+                If BUtils.ACInt(match.Groups("timeValue").Value) > 0 AndAlso BUtils.ACInt(match.Groups("issueNumber").Value) > 0 Then
                     ' Dim param(10) gives eleven slots, 0 to 10. Only 0, 1, 7, 8 and 9 are filled;
                     ' the rest stay Nothing.
                     Dim param(10) As Object
-                    param(0) = ACInt(match.Groups("issueNumber").Value) ' numero
+                    param(0) = BUtils.ACInt(match.Groups("issueNumber").Value) ' numero
                     ' The value is "t" when the task word appears anywhere in the text, otherwise
                     ' "i".
                     If textoDetetado.ToLower.Contains(DictionaryController.Instance.GetDictionaryValue("Tarefa").ToLower()) Then
@@ -420,10 +420,10 @@ Public Class AzureServices
                         param(1) = "i"
                     End If
                     If ACStr(match.Groups("timeUnit").Value) = "h" Then
-                        param(8) = ACInt(match.Groups("timeValue").Value)
+                        param(8) = BUtils.ACInt(match.Groups("timeValue").Value)
                         param(9) = "h"
                     Else
-                        param(8) = ACInt(match.Groups("timeValue").Value)
+                        param(8) = BUtils.ACInt(match.Groups("timeValue").Value)
                         param(9) = "m"
                     End If
 

@@ -50,7 +50,7 @@ Public Class DefinicoesScannerForm
         Dim oError As BError = Servico.SetDefinicoesScanner(Conexao, DefinicoesScanner)
         ' On failure DialogResult stays unset, so the dialog remains open for correction.
         If oError.HasErrors() Then
-            MessageController.Instance.ShowMessage(oError.GetErrorsAsString(BError.enumErrorType.[Error]), MessageController.enumIcon.Information)
+            MessageController.Instance.ShowMessage(oError.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Information)
             Exit Sub
         End If
         MessageController.Instance.ShowMessage("Definições guardadas com sucesso", MessageController.enumIcon.Success)

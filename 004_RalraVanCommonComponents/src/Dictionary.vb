@@ -361,7 +361,7 @@ Public Class Dictionary
                 ' Other screens get the new translations only after a save with no errors.
                 DictionaryController.Instance.ReloadDictionariesToTranslate()
             Else
-                MessageController.Instance.ShowMessage(auxBerror.GetErrorsAsString(Lanletia.GalveTor.Shared.Libraries.BError.enumErrorType.Error),
+                MessageController.Instance.ShowMessage(auxBerror.GetErrorsAsString(Lanletia.GalveTor.Shared.Libraries.BError.enumErrorType.Validate),
                                                            MessageController.enumIcon.Error)
             End If
             If auxBerror.HasNoErrors Then

@@ -112,7 +112,7 @@ Public Class ExtensibilitySQL
                         DBHelper.FillDataSet(Me.connectionString, select_text, parametrosSql, ds, "Table")
                     End If
                 Catch ex As Exception
-                    _BError.SetError(ex.Message, BError.enumErrorType.Critical)
+                    _BError.SetError(ex.Message, BError.enumErrorType.SQLException)
                 End Try
             End If
             If _BError.HasErrors Then
@@ -150,7 +150,7 @@ Public Class ExtensibilitySQL
 
     Public Property ConnStrID() As Integer?
         Get
-            Return ACIntNullable(txtConnStr.Value)
+            Return BUtils.ACIntNullable(txtConnStr.Value)
         End Get
         Set(value As Integer?)
             Me.txtConnStr.Value = value
@@ -214,7 +214,7 @@ Public Class ExtensibilitySQL
 
     Public Property SQLLimitaLista() As String
         Get
-            If Not ACBool(chkLimitaLista.EditValue) Then
+            If Not BUtils.ACBool(chkLimitaLista.EditValue) Then
                 Return "N"
             Else
                 Return "S"

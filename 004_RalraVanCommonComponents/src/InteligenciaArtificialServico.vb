@@ -28,7 +28,7 @@ Public Class InteligenciaArtificialServico
     Private Shared ReadOnly Property AutoresConfiguracao As String
         Get
             If _AutoresConfiguracao Is Nothing Then
-                _AutoresConfiguracao = ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_AutoresReescrita"))
+                _AutoresConfiguracao = BUtils.ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_AutoresReescrita"))
             End If
 
             Return _AutoresConfiguracao
@@ -46,7 +46,7 @@ Public Class InteligenciaArtificialServico
             If _LinguasDisponiveis Is Nothing Then
                 Dim tabelaResul = Lanletia.GalveTor.Shared.Libraries.DBHelper.ExecuteDataSet(ConfigurationController.ConnectionString, "select DISTINCT Code from WLanguages")
 
-                _LinguasDisponiveis = tabelaResul.Tables(0).AsEnumerable().Select(Function(linha) ACStr(linha("Code"))).ToList()
+                _LinguasDisponiveis = tabelaResul.Tables(0).AsEnumerable().Select(Function(linha) BUtils.ACStr(linha("Code"))).ToList()
 
             End If
 
@@ -81,7 +81,7 @@ Public Class InteligenciaArtificialServico
     Public Shared Sub Inicia()
         ' Any value that does not convert, or a missing key, leaves this as Nothing, which turns
         ' the service off.
-        Dim configTipoChatIA = ACIntNullable(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM"))
+        Dim configTipoChatIA = BUtils.ACIntNullable(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM"))
 
         If configTipoChatIA IsNot Nothing Then
             ' Registered before GetChatClient so the provider assemblies it loads can be found by
@@ -173,9 +173,9 @@ Public Class InteligenciaArtificialServico
     ''' </summary>
     Private Shared Function GetChatClient(configTipoChatIA As Integer) As IChatClient
         Try
-            Dim endpoint As String = ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Url"))
-            Dim apiKey As String = ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Chave"))
-            Dim model As String = ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Modelo"))
+            Dim endpoint As String = BUtils.ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Url"))
+            Dim apiKey As String = BUtils.ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Chave"))
+            Dim model As String = BUtils.ACStr(Lanletia.Shared.Libraries.Configurations.GetValorChave(ConfigurationController.ConnectionString, "Global", "ServicoLLM_Modelo"))
             Dim chatClient As IChatClient = Nothing
 
             Select Case configTipoChatIA

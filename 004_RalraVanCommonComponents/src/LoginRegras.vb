@@ -90,7 +90,7 @@ Public Class LoginRegras
             RaiseEvent PleaseWaitScreenEvent(False, Nothing)
             autenticacao = False
 
-            MessageController.Instance.ShowMessage(erro.GetErrorsAsString(BError.enumErrorType.Normal), MessageController.enumIcon.Error)
+            MessageController.Instance.ShowMessage(erro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
 
             'Se exceder o número de tentativas definidas para a Base de Dados Selecionada, a aplicação FECHA
             If (Me.TentativasLogin = baseDeDadosSelecionada.NrTentativas) Then
@@ -314,7 +314,7 @@ Public Class LoginRegras
 
             'Validar Parametros com valores em branco e preencher o erro
             If (parametrosAutenticacaoOkta.Any(Function(c) String.IsNullOrEmpty(c.Valor))) Then
-                entradaErro.SetError("Existem configurações de autenticação Okta por preencher.", BError.enumErrorType.Normal)
+                entradaErro.SetError("Existem configurações de autenticação Okta por preencher.", BError.enumErrorType.Validate)
             End If
 
             If entradaErro.HasNoErrors Then
@@ -328,7 +328,7 @@ Public Class LoginRegras
                     Dim userEmail As String = entradaErro.GetID()
                     Dim erro As BError = Me.Profile.SetLogin(userEmail, Lanletia.Shared.Libraries.Authentication.Profile.SpecialPass)
                     If erro.HasErrors() Then
-                        MessageController.Instance.ShowMessage(erro.GetErrorsAsString(BError.enumErrorType.Normal), MessageController.enumIcon.Error)
+                        MessageController.Instance.ShowMessage(erro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
                     End If
 
                     If (Me.Profile.IsAuthenticated) Then
@@ -339,7 +339,7 @@ Public Class LoginRegras
             End If
 
             If entradaErro.HasErrors() Then
-                MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Normal), MessageController.enumIcon.Error)
+                MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
             End If
 
         Catch ex As Exception
@@ -362,7 +362,7 @@ Public Class LoginRegras
 
             'Validar Parametros com valores em branco e preencher o erro
             If (parametrosAutenticacaoAzureAD.Any(Function(c) String.IsNullOrEmpty(c.Valor))) Then
-                entradaErro.SetError("Existem configurações da autenticação Azure AD por preencher.", BError.enumErrorType.Normal)
+                entradaErro.SetError("Existem configurações da autenticação Azure AD por preencher.", BError.enumErrorType.Validate)
             End If
 
             If entradaErro.HasNoErrors Then
@@ -386,8 +386,8 @@ Public Class LoginRegras
                     End If
 
                     If Not String.IsNullOrEmpty(utilizadorLogado) AndAlso Not utilizadorLogado.Equals(userCodigo) Then
-                        entradaErro.SetError("O utilizador que introduziu não é o da sessão iniciada.", BError.enumErrorType.Normal)
-                        MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Normal), MessageController.enumIcon.Error)
+                        entradaErro.SetError("O utilizador que introduziu não é o da sessão iniciada.", BError.enumErrorType.Validate)
+                        MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
                         Return False
                     End If
 
@@ -397,16 +397,16 @@ Public Class LoginRegras
                             RaiseEvent PleaseWaitScreenEvent(False, Nothing)
                             Return True
                         Else
-                            entradaErro.SetError("Utilizador não encontrado.", BError.enumErrorType.Normal)
+                            entradaErro.SetError("Utilizador não encontrado.", BError.enumErrorType.Validate)
                         End If
                     Else
-                        entradaErro.SetError("Erro ao carregar informação da conta do utilizador.", BError.enumErrorType.Normal)
+                        entradaErro.SetError("Erro ao carregar informação da conta do utilizador.", BError.enumErrorType.Validate)
                     End If
                 End If
             End If
 
             If entradaErro.HasErrors() Then
-                MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Normal), MessageController.enumIcon.Error)
+                MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
             End If
 
         Catch ex As Exception

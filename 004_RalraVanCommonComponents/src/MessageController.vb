@@ -180,29 +180,29 @@ Public Class MessageController
             ShowMessage(title, String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.Warning)), enumIcon.Exclamation, messageMode, False)
         End If
 
-        If errors.HasErrors(BError.enumErrorType.UnhandledException) Then
+        If errors.HasErrors(BError.enumErrorType.System) Then
             ' Passing Nothing makes the icon, buttons and mode all 0, which matches no enum
             ' member. Routing is then decided by ParentForm and the unexpected-failure flag
             ' rather than by the instance's mode. Translate is False because these texts are
             ' already translated here.
             ShowMessage(DictionaryController.Instance.GetDictionaryValue("Lamentamos, mas ocorreu uma situação inesperada"),
                         DictionaryController.Instance.GetDictionaryValue("Na Lanletia, estamos prontos para lidar com qualquer situação imprevista como esta! Pode registar uma situação na área de comentários ou entrar em contacto connosco para o podermos ajudar!"),
-                        String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.UnhandledException)),
+                        String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.System)),
                         Nothing, Nothing, Nothing, False, False, Nothing, Nothing, True)
         End If
 
-        If errors.HasErrors(BError.enumErrorType.DatabaseException) Then
+        If errors.HasErrors(BError.enumErrorType.SQLException) Then
             ShowMessage(DictionaryController.Instance.GetDictionaryValue("Ocorreu um problema com o servidor de Base de Dados"),
                         DictionaryController.Instance.GetDictionaryValue("Ocorreu uma situação imprevista com o servidor de bases de dados, esta situação pode ocorrer por problemas de rede ou com o próprio servidor! Uma situação imprevista como esta deve ser em primeiro lugar analisada junto da equipa de TI, ou pode registar uma situação na área de comentários ou entrar em contacto connosco para o podermos ajudar!"),
-                        String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.DatabaseException)),
+                        String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.SQLException)),
                         Nothing, Nothing, Nothing, False, False, Nothing, Nothing, True)
         End If
 
         If errors.HasErrors(BError.enumErrorType.Question) Then
             Return ShowMessage(title, String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.Question)), enumIcon.Question, enumMessageMode.MessageBox, False)
         Else
-            If errors.HasErrors(BError.enumErrorType.[Error]) Then
-                ShowMessage(title, String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.[Error])), enumIcon.Warning, messageMode, False)
+            If errors.HasErrors(BError.enumErrorType.Validate) Then
+                ShowMessage(title, String.Join(vbNewLine, GetErrormessage(errors, BError.enumErrorType.Validate)), enumIcon.Warning, messageMode, False)
             End If
             ' Success texts are shown only when the parameterless HasErrors() is false.
             If errors.HasErrors(BError.enumErrorType.Success) AndAlso Not errors.HasErrors() Then
@@ -230,7 +230,7 @@ Public Class MessageController
         'Apresenta erros de validação
         Return (From err In errorsMesss Select String.Format(
                                             DictionaryController.Instance.GetDictionaryValue(err.Message),
-                                            (From x In err.Arguments Select If(x.ArgumentType = BError.enumArgType.DictionaryString, DictionaryController.Instance.GetDictionaryValue(x.Argument.ToString), x.Argument)).ToArray()))
+                                            (From x In err.Arguments Select If(x.ArgumentType = BError.enumArgType.Translatable, DictionaryController.Instance.GetDictionaryValue(x.Argument.ToString), x.Argument)).ToArray()))
     End Function
 
     Public Function ShowMessage(message As String, icon As enumIcon) As DialogResult

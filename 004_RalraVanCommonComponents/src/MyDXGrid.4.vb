@@ -204,9 +204,9 @@ Partial Public Class MyDXGrid
         _MenuLayoutManager = True
         If Me.DataSource IsNot Nothing AndAlso TypeOf (Me.DataSource) Is DataSet AndAlso Not String.IsNullOrEmpty(Me.DataMember) Then
             If CType(Me.DataSource, DataSet).Tables.Contains(Me.DataMember) Then
-                AddHandler CType(Me.DataSource, DataSet).Tables(Me.DataMember).ColumnChanged, AddressOf DataSet_ColumnChanged
+                AddHandler CType(Me.DataSource, DataSet).Tables.Item(Me.DataMember).ColumnChanged, AddressOf DataSet_ColumnChanged
             Else
-                AddHandler CType(Me.DataSource, DataSet).Tables(0).ColumnChanged, AddressOf DataSet_ColumnChanged
+                AddHandler CType(Me.DataSource, DataSet).Tables.Item(0).ColumnChanged, AddressOf DataSet_ColumnChanged
             End If
         End If
 

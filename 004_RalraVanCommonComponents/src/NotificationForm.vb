@@ -213,7 +213,7 @@ Public Class NotificationForm
                 ' The returned ID replaces NotificationId, and DialogResult OK is set only after a
                 ' successful save.
                 Me.NotificationId = Notifications.SetNotification(Me.ConnectionString, Me.Notification)
-                _err.SetSuccess(BError.enumOperSuccess.cccSucess, Me.NotificationId)
+                _err.SetSuccess(BError.enumOperSuccess.CreatedRecord, Me.NotificationId)
                 MessageController.Instance.ShowMessage(_err)
                 Me.DialogResult = DialogResult.OK
             Catch ex As Exception
@@ -251,7 +251,7 @@ Public Class NotificationForm
             ' Assigning a notification overwrites every editor with its values, so value must not
             ' be Nothing.
             Me.txtAccountID.EditValue = Me._Notification.Account
-            Me.txtTo.EditValue = String.Join("; ", Me._Notification.Destinataries.Where(Function(d) d.Type = Notifications.Notification.Destinatary.enumType._to).Select(Function(d) d.Email))
+            Me.txtTo.EditValue = String.Join("; ", Me._Notification.Destinataries.Where(Function(d) d.Type = Notifications.Notification.Destinatary.enumType.[TO]).Select(Function(d) d.Email))
             Me.txtCC.EditValue = String.Join("; ", Me._Notification.Destinataries.Where(Function(d) d.Type = Notifications.Notification.Destinatary.enumType.cc).Select(Function(d) d.Email))
             Me.txtBCC.EditValue = String.Join("; ", Me._Notification.Destinataries.Where(Function(d) d.Type = Notifications.Notification.Destinatary.enumType.bcc).Select(Function(d) d.Email))
 
@@ -415,7 +415,7 @@ Public Class NotificationForm
         ' them. Entries keep any spaces around ";": "a@x; b@y" yields "a@x" and " b@y". CStr of an
         ' empty editor is "", which yields no recipients.
         Me._Notification.Destinataries.Clear()
-        Me._Notification.Destinataries.AddRange(CStr(Me.txtTo.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType._to}))
+        Me._Notification.Destinataries.AddRange(CStr(Me.txtTo.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.[TO]}))
         Me._Notification.Destinataries.AddRange(CStr(Me.txtCC.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.cc}))
         Me._Notification.Destinataries.AddRange(CStr(Me.txtBCC.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.bcc}))
 

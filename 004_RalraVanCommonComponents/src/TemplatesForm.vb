@@ -68,7 +68,7 @@ Public Class TemplatesForm
         If err.HasErrors() = False Then
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Else
-            DevExpress.XtraEditors.XtraMessageBox.Show(err.GetErrorsAsString(BError.enumErrorType.Error), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            DevExpress.XtraEditors.XtraMessageBox.Show(err.GetErrorsAsString(BError.enumErrorType.Validate), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
     End Sub
 
@@ -142,7 +142,7 @@ Public Class TemplatesForm
         If err.HasErrors() = False Then
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Else
-            DevExpress.XtraEditors.XtraMessageBox.Show(err.GetErrorsAsString(BError.enumErrorType.Error), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            DevExpress.XtraEditors.XtraMessageBox.Show(err.GetErrorsAsString(BError.enumErrorType.Validate), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
 
     End Sub

@@ -22,7 +22,7 @@ Public Class TranslateSingleFieldForm
         ' On errors the dialog stays open; only a successful save sets DialogResult to OK.
         retErr = Save()
         If retErr.HasErrors Then
-            MessageController.Instance.ShowMessage(retErr.GetErrorsAsString(BError.enumErrorType.Error), MessageController.enumIcon.Error)
+            MessageController.Instance.ShowMessage(retErr.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
             Return
         Else
             Me.DialogResult = DialogResult.OK

@@ -35,6 +35,8 @@ Public Class BError
         Question = 6
         Audit = 7
         SQLException = 8
+        ''' <summary>Information for the user, neither an error nor a success (shown with the information icon).</summary>
+        Information = 9
     End Enum
 
     ''' <summary>

@@ -85,14 +85,14 @@ Public Class MyLookUpEdit
         ' SearchItem switch back to Default.
         Me.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.Simple
         Select Case Status
-            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.Obligatorio
+            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.Mandatory
                 Me.Properties.Appearance.BorderColor = BorderFundoMatriz
-            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.Exists
+            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.MandatoryOK
                 Me.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.Default
                 Me.Properties.Appearance.BorderColor = BorderFundoSearch
-            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.Obrigatorio_and_SearchItem
+            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.HasError
                 Me.Properties.Appearance.BorderColor = BorderObrigatorio
-            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.SearchItem
+            Case Lanletia.GalveTor.Shared.Libraries.BError.enumFieldWarning.NoErrors
                 Me.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.Default
                 Me.Properties.Appearance.BorderColor = BorderFundoSearch
         End Select

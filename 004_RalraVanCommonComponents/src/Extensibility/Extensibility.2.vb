@@ -458,7 +458,7 @@ Partial Public Class Extensibility
 
         If e.Column.FieldName = "Valor" Then
             Select Case atributo.Type
-                Case Attribute.enumType.Date, Attribute.enumType.DateTime
+                Case Attribute.enumType.Date, Attribute.enumType.[Date]
                     Dim b As Date? = New Date
                     Try
                         ' An unparsable value leaves b at the minimum Date, so the cell shows that
@@ -467,7 +467,7 @@ Partial Public Class Extensibility
                     Catch ex As Exception
                     End Try
                     e.CellValue = b
-                Case Attribute.enumType.UserControl
+                Case Attribute.enumType.HTML
                     If IsNothing(e.CellValue) AndAlso String.IsNullOrEmpty(e.CellValue) Then
                         e.DisplayText = String.Empty
                     Else
@@ -507,7 +507,7 @@ Partial Public Class Extensibility
         If attribute.Type = Attribute.enumType.Number Then
             'Se o atributo for de números remove as casas decimais
             DrawCellTextNumber(attribute, e)
-        ElseIf attribute.Type = Attribute.enumType.DropDownList Then
+        ElseIf attribute.Type = Attribute.enumType.List Then
             ' Multi-select lists show all chosen values joined with ", ".
             If attribute.Multiple Then
                 Dim item As AttributeValue = attribute
@@ -518,7 +518,7 @@ Partial Public Class Extensibility
                     e.DisplayText = CStr(e.Value)
                 End If
             End If
-        ElseIf attribute.Type = Attribute.enumType.UserControl Then
+        ElseIf attribute.Type = Attribute.enumType.HTML Then
             ' User-control fields show "..." when they hold a value and stay blank otherwise.
             If e.DisplayText = String.Empty AndAlso e.Value <> String.Empty Then
                 e.DisplayText = "..."

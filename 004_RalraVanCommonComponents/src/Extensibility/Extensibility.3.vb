@@ -108,7 +108,7 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.CalculoAutomatico
                     Exit Sub
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Booleano
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Boolean]
                     ' The checked and unchecked values are the strings "True" and "False", not
                     ' Booleans. A null value draws as unchecked. The grayed third state stores
                     ' Nothing.
@@ -119,10 +119,10 @@ Namespace Extensibility
                                                                            .AllowGrayed = True}
                     e.RepositoryItem.ReadOnly = [readOnly]
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Data
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Date]
                     TrataAtributoTipoData(attribute, e, [readOnly])
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Lista
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     attribute.PodeSugerir = Not [readOnly]
 
                     If attribute.Items(parametrosSql) IsNot Nothing Then
@@ -154,7 +154,7 @@ Namespace Extensibility
                     ' False set on the error editor.
                     e.RepositoryItem.ReadOnly = [readOnly]
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Numero
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Number
                     TrataAtributoTipoNumero(attribute, e, [readOnly], sender, formulasHelper, atributosValores)
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Formula
@@ -167,7 +167,7 @@ Namespace Extensibility
                     r = edit
                     e.RepositoryItem = r
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Texto_Formatado
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
                     Dim r As Object
                     If allowHtmlEdit AndAlso Not [readOnly] Then
                         Dim edit As New RepositoryItemButtonEdit
@@ -197,7 +197,7 @@ Namespace Extensibility
                     r.ReadOnly = True
                     e.RepositoryItem = r
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Texto_Formula
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Text
                     Dim r As Object
                     If allowHtmlEdit AndAlso Not [readOnly] Then
                         Dim edit As New RepositoryItemButtonEdit
@@ -238,17 +238,17 @@ Namespace Extensibility
                     r.ReadOnly = [readOnly]
                     e.RepositoryItem = r
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tempo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Time
                     TrataAtributoTipoTempo(attribute, e, [readOnly])
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                     Dim repositoryItemButtonEdit As RepositoryItemButtonEdit = CriaBotoesAtributoTipoFicheiro(attribute, [readOnly])
                     e.RepositoryItem = repositoryItemButtonEdit
                     AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf repositoryItemButtonEditAttachment_DoubleClick
                     AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditAttachment_ButtonClick
                     AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf repositoryItemButtonEditAttachment_CustomDisplayText
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Imagem
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
                     Dim repositoryItemButtonEdit As New RepositoryItemButtonEdit
                     repositoryItemButtonEdit.TextEditStyle = TextEditStyles.HideTextEditor
 
@@ -263,14 +263,14 @@ Namespace Extensibility
 
                     AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditImage_ButtonClick
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
                     Dim repositoryItemButtonEdit As RepositoryItemButtonEdit = CriaBotoesAtributoTipoInquerito(attribute, [readOnly])
                     e.RepositoryItem = repositoryItemButtonEdit
                     AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf repositoryItemButtonEditInquiry_DoubleClick
                     AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditInquiry_ButtonClick
                     AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf repositoryItemButtonEditInquiry_CustomDisplayText
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tabela_de_Dados
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.DataTable
 
                     Dim repositoryItemButtonEditOpen As New RepositoryItemButtonEdit
                     repositoryItemButtonEditOpen.TextEditStyle = TextEditStyles.HideTextEditor

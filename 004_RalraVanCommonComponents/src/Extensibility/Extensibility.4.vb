@@ -390,7 +390,7 @@ Namespace Extensibility
             Dim hit As AttributeValue = DirectCast(Me.grdViewExtensibility.GetRow(e.RowHandle), AttributeValue)
 
             If hit IsNot Nothing Then
-                If hit.Type = Attribute.enumType.Fixo Then
+                If hit.Type = Attribute.enumType.Separator Then
                     e.Appearance.BackColor = Drawing.ColorTranslator.FromHtml("#E2EAFD")
 
                     If e.Column.FieldName = "Descricao" Then

@@ -17,7 +17,6 @@ Namespace Extensibility
 Partial Public Class Extensibility
     Inherits System.Windows.Forms.UserControl
 
-    Private InqueritoHelper As Lanletia.Shared.Libraries.Interfaces.IInqueritoHelper
 
     Public Class InformacaoColuna
         Public Property MensagemErro As String
@@ -65,7 +64,7 @@ Partial Public Class Extensibility
         Dim Attribute As Lanletia.Shared.Libraries.Extensibility.AttributeValue = ev.GetRow(ev.FocusedRowHandle)
 
         If Not Attribute Is Nothing Then
-            If Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Document OrElse Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.MultiDocument Then
+            If Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc OrElse Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc Then
                 If Not String.IsNullOrEmpty(Attribute.Valor) Then
                     ' A numeric value is treated as a document id for DocumentHelper. Any other
                     ' value, or a missing helper, goes to the storage service instead.
@@ -75,12 +74,12 @@ Partial Public Class Extensibility
                         AbreDocumentoStorageService(sender, Attribute.Valor)
                     End If
                 End If
-            ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito Then
+            ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey Then
                 If Not InqueritoHelper Is Nothing AndAlso Not String.IsNullOrEmpty(Attribute.Valor) Then
                     ' The survey opens with the grid's form as its owner.
                     InqueritoHelper.AbrirInquerito(Attribute.Valor, CType(ev.GridControl, Control).FindForm)
                 End If
-            ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Multimedia Then
+            ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery Then
                 Dim galeria As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) = Attribute.ValorObj
                 ' A missing gallery counts as empty, so no gallery opens.
                 If galeria Is Nothing Then galeria = New List(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia)
@@ -101,9 +100,9 @@ Partial Public Class Extensibility
         ' In read-only mode every type except Multimedia, Inquerito and UserMultiDocument is
         ' cancelled here. Those three fall through, so their own IsReadOnly flag still decides.
         If Me._ReadOnly Then
-            If attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Multimedia AndAlso
-                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito AndAlso
-                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.UserMultiDocument Then
+            If attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery AndAlso
+                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey AndAlso
+                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc Then
                 e.Cancel = True
                 Exit Sub
             End If

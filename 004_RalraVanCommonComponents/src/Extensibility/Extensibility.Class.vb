@@ -80,14 +80,14 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Quantidade
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Nconforme
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TotalLote
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Sim_Nao
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Boolean]
                     ' Values are stored as the strings "True" and "False". The grayed third state
                     ' maps to Nothing, so a null value appears as an inactive indeterminate box.
                     e.RepositoryItem = New RepositoryItemCheckEdit With {.ValueChecked = "True", .ValueUnchecked = "False", .NullStyle = StyleIndeterminate.Inactive, .ValueGrayed = Nothing, .AllowGrayed = True}
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Data
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Date]
                     TrataAtributoTipoData(attribute, e, [readOnly])
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Numero
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Number
                     Dim repBut = New RepositoryItemButtonEdit
                     ' With no buttons, the button edit acts as a plain masked text box.
                     repBut.Buttons.Clear()
@@ -105,15 +105,15 @@ Namespace Extensibility
                     End If
                     e.RepositoryItem = repBut
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Imagem
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Titulo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Separator
                     Dim repBut = New RepositoryItemHypertextLabel
                     ' Title cells are always read-only and ignore [readOnly].
                     repBut.ReadOnly = True
                     repBut.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
                     repBut.UseReadOnlyAppearance = True
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoRtf
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
                     ' Declared as Object so both branches can share the same late-bound property
                     ' assignments. This relies on Option Strict Off.
                     Dim repBut As Object
@@ -146,7 +146,7 @@ Namespace Extensibility
                     ' editor.
                     repBut.ReadOnly = True
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoWord
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc
                     Dim repBut As Object
                     If allowHtmlEdit Then
                         Dim repButWord As New RepositoryItemButtonEdit
@@ -173,16 +173,16 @@ Namespace Extensibility
                     End If
                     repBut.ReadOnly = [readOnly]
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tempo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Time
                     TrataAtributoTipoTempo(attribute, e, [readOnly])
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                     Dim repBut As RepositoryItemButtonEdit = CriaBotoesAtributoTipoFicheiro(attribute, [readOnly])
                     e.RepositoryItem = repBut
                     AddHandler repBut.DoubleClick, AddressOf RepositoryItemButtonEditFicheiro_DoubleClick
                     AddHandler repBut.ButtonClick, AddressOf RepositoryItemButtonEditFicheiro_ButtonClick
                     AddHandler repBut.CustomDisplayText, AddressOf RepositoryItemButtonEditFicheiro_CustomDisplayText
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Lista
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     ' If Items returns Nothing, the editor is not replaced. Only the ReadOnly
                     ' setting below is then applied to the current one.
                     If attribute.Items(parametrosSql) IsNot Nothing Then
@@ -202,8 +202,8 @@ Namespace Extensibility
                         End If
                     End If
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tabela
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.DataTable
                     Dim repBut As New RepositoryItemButtonEdit
                     repBut.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
                     Dim botDataTable As New DevExpress.XtraEditors.Controls.EditorButton With {.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph}
@@ -290,13 +290,13 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Quantidade
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Nconforme
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TotalLote
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Numero
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Number
                     DrawCellTextNumber(attribute, e)
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Titulo
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Imagem
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Data
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Lista
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Separator
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Date]
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     If attribute.Multiple Then
                         ' The array holds a single string, so no ", " separator is ever inserted.
                         ' A multiple list shows the attribute's default values as one string, not
@@ -309,14 +309,14 @@ Namespace Extensibility
                     ' late-bound comparison a Nothing value equals an empty string, so null values
                     ' leave the text empty.
                     If e.DisplayText = String.Empty AndAlso e.Value <> String.Empty Then e.DisplayText = CStr(e.Value)
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tempo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Time
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Sim_Nao
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Boolean]
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoRtf
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoWord
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc
                 Case Else
             End Select
         End Sub

@@ -163,16 +163,6 @@ Namespace Extensibility
         Public Property AllowHtmlEdit As Boolean = True
 
         Dim RichEditControl As New DevExpress.XtraRichEdit.RichEditDocumentServer
-        <System.ComponentModel.Browsable(False)>
-        <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)>
-        Private Property Controller As ExtensibilityController
-            Get
-                Return _Controller
-            End Get
-            Set(ByVal value As ExtensibilityController)
-                _Controller = value
-            End Set
-        End Property
         Private _InformacoesColunas As List(Of InformacaoColuna) = Nothing
         Private Property InformacoesColunas As List(Of InformacaoColuna)
             Get

@@ -141,7 +141,7 @@ Public Class History
                 If row Is Nothing Then Exit Sub
                 ' For other types, or an empty RTF value, the grid's default menu is left as it
                 ' is.
-                If Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.rich AndAlso Not String.IsNullOrEmpty(row.ValueRtf) Then
+                If Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML AndAlso Not String.IsNullOrEmpty(row.ValueRtf) Then
                     With DirectCast(e.Menu, DXSubMenuItem)
                         ' Replaces the grid's own row menu, so only the RTF entry is offered on
                         ' rich values.
@@ -164,7 +164,7 @@ Public Class History
                 If row Is Nothing Then Exit Sub
                 ' For file types the path to open is carried in ValueRtf; empty values raise
                 ' nothing.
-                If (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro) OrElse (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.FicheiroCMS) Then
+                If (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File) OrElse (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File) Then
                     If Not String.IsNullOrEmpty(row.ValueRtf) Then
                         RaiseEvent FicheiroAAbrir(row.ValueRtf)
                     End If

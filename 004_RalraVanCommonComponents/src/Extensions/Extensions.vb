@@ -969,7 +969,7 @@ Namespace Extensions
         Public Sub SetCustomValidation(edit As BaseEdit, errorType As ErrorType, f As Func(Of Object, BError))
             Dim er As New DevExpress.XtraEditors.DXErrorProvider.DXErrorProvider
             ' A Warning type shows only warnings from the BError; any other type shows its errors.
-            Dim bErrorType As BError.enumErrorType = BError.enumErrorType.Error
+            Dim bErrorType As BError.enumErrorType = BError.enumErrorType.Validate
             If errorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Warning Then bErrorType = BError.enumErrorType.Warning
 
             Dim b As BError = f.Invoke(edit.EditValue)

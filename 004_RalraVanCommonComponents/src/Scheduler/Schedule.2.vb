@@ -105,7 +105,7 @@ Partial Public Class Schedule
             ' touched; rows of other types with the same Id are skipped.
             If grdEmployeesView.GetRowCellValue(i, "Id").ToString() = CStr(userId) Then
                 Dim resource As Models.ResourceView = CType(grdEmployeesView.GetRow(i), Models.ResourceView)
-                If resource IsNot Nothing AndAlso resource.Type = Lanletia.Shared.Libraries.Scheduler.ResourceType.User Then
+                If resource IsNot Nothing AndAlso resource.Type = Lanletia.Shared.Libraries.Scheduler.ResourceType.Employee Then
                     grdEmployeesView.SetRowCellValue(i, "DataGridChecked", True)
                     grdEmployeesView.SetRowCellValue(i, "DataGridChecked", False)
                     grdEmployeesView.SetRowCellValue(i, "DataGridChecked", True)
@@ -197,12 +197,8 @@ Partial Public Class Schedule
         End If
     End Sub
 
-    Private Property IsInDuplicateMode As Boolean = False
 
     Private lastFetchedInterval As New TimeInterval()
-    Private Property IsInitialized As Boolean = False
-    Private Property IsFilterChanged As Boolean = False
-    Private Property AInicializarFiltros As Boolean = False
 
 End Class
 End Namespace

@@ -305,11 +305,11 @@ Partial Public Class Schedule
                     Dim changedBy As String = CStr(appt.UtAlt)
                     ' Creator and last editor ids are shown as resource names when known;
                     ' otherwise the raw UtCriacao and UtAlt values stay.
-                    If Resources.Any(Function(r) r.Id = appt.HumUtiCriacao) Then
-                        createdBy = Resources.Where(Function(r) r.Id = appt.HumUtiCriacao).FirstOrDefault().Name
+                    If Resources.Any(Function(r) r.Id = appt.UtCriacao) Then
+                        createdBy = Resources.Where(Function(r) r.Id = appt.UtCriacao).FirstOrDefault().Name
                     End If
-                    If Resources.Any(Function(r) r.Id = appt.HumUtiAlt) Then
-                        changedBy = Resources.Where(Function(r) r.Id = appt.HumUtiAlt).FirstOrDefault().Name
+                    If Resources.Any(Function(r) r.Id = appt.UtAlt) Then
+                        changedBy = Resources.Where(Function(r) r.Id = appt.UtAlt).FirstOrDefault().Name
                     End If
                     e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), AddressOf DetailsItem_Click) With {.BeginGroup = True})
 

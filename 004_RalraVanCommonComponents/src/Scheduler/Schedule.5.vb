@@ -187,9 +187,9 @@ Namespace Scheduler
             ' Any setting other than NuncaNotificar or Perguntar notifies participants without
             ' asking.
             Select Case ConfigurationController.Configuration.Configuration_TaskManager.AppointmentNotify
-                Case Configuration.TaskManager.enumNotify.NuncaNotificar
+                Case Configuration.TaskManager.enumNotify.No
                     Return False
-                Case Configuration.TaskManager.enumNotify.Perguntar
+                Case Configuration.TaskManager.enumNotify.Question
                     Return MessageController.Instance.ShowMessage("Deseja notificar os intervenientes?", MessageController.enumIcon.Question) = DialogResult.Yes
                 Case Else
                     Return True

@@ -45,15 +45,10 @@ Namespace Scheduler
 
         Public Delegate Sub ScheduleInitNewAppointmentEventEventHandler()
 
-        Private Property Resources As BindingList(Of ResourceView)
 
-        Private Property Filter As Filter
 
-        Private Property Timer As System.Windows.Forms.Timer
 
-        Private Property IsInDuplicateMode As Boolean
 
-        Private Property IsFilterChanged As Boolean
 
         Private Sub PrintWeekView()
             ' Auto-refresh is paused so no timed reload runs while Filter.Resources holds the

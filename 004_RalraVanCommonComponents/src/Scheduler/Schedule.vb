@@ -63,11 +63,6 @@ Partial Public Class Schedule
 
 #End Region
 
-    ''' <summary>
-    ''' This is fully qualified because DevExpress.XtraScheduler, also imported, declares its own
-    ''' Appointment type. The short name would be ambiguous between the two namespaces.
-    ''' </summary>
-    Private _Appointments As List(Of Lanletia.Shared.Libraries.Scheduler.Appointment)
 
     Private extensibilityController As ExtensibilityController
 
@@ -77,11 +72,6 @@ Partial Public Class Schedule
     ''' </summary>
     Private _Date As Date
 
-    ''' <summary>
-    ''' This is Private WithEvents, so handlers in this class follow the instance held here.
-    ''' Replacing the filter object rewires them, and clearing it stops them firing.
-    ''' </summary>
-    Private WithEvents _SearchFilter As SearchFilter
 
     Private _LayoutController As LayoutController(Of SearchFilter)
 
