@@ -41,6 +41,11 @@ Public Class LayoutManager
             End Get
         End Property
 
+        ''' <summary>Sets the Id; Nothing gives 0, so the next save writes the layout as a new row.</summary>
+        Public Sub SetID(id As Integer?)
+            _Id = id.GetValueOrDefault()
+        End Sub
+
         Friend _AllowUpdate As Boolean
         Public ReadOnly Property AllowUpdate As Boolean
             Get

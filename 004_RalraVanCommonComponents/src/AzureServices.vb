@@ -66,6 +66,8 @@ Public Class AzureServices
     Enum EnumTipoTranscricao
         AtivarPorClick
         AtivarPorVoz
+        ''' <summary>Dictation started and stopped with the keyboard shortcut (APopUpForm, Ctrl+Alt+Y).</summary>
+        IniciarComAF9
     End Enum
 
 

@@ -15,6 +15,27 @@ Public Class DefinicoesScannerForm
     Private Property Servico As IScannerDefinicoesServico
     Private Property DefinicoesScanner As IScannerDefinicoes
 
+    ''' <summary>
+    ''' Settings of one scanner for a user, machine and module, saved through the service; the current settings, if any,
+    ''' fill the fields and are the record that Save changes.
+    ''' </summary>
+    Public Sub New(conexao As String, utilizadorId As Integer, maquinaId As String, moduloId As Integer, scannerNome As String,
+                   servico As IScannerDefinicoesServico, Optional definicoesScanner As IScannerDefinicoes = Nothing)
+        InitializeComponent()
+        Me.Conexao = conexao
+        Me.UtilizadorId = utilizadorId
+        Me.MaquinaId = maquinaId
+        Me.ModuloId = moduloId
+        Me.ScannerNome = scannerNome
+        Me.Servico = servico
+        Me.DefinicoesScanner = definicoesScanner
+        If definicoesScanner IsNot Nothing Then
+            cmbCor.EditValue = definicoesScanner.Cor
+            cmbDPI.EditValue = definicoesScanner.DPI
+            editZoom.EditValue = definicoesScanner.Zoom
+        End If
+    End Sub
+
     Private Sub txtOkCancel_SaveEvent(ByVal sender As System.Object, ByVal e As OkCancelOperation.OperationEventArgs) Handles txtOkCancel.SaveEvent
         ' Only the first empty field is reported per save attempt, checked in the order Cor, DPI,
         ' Zoom.

@@ -92,7 +92,7 @@ Public Class EditLayout
             ' For a supervisor the default switch follows the sharing switch, which is why it is
             ' read-only.
             editPredefinido.EditValue = editPartilharComTodos.EditValue
-        ElseIf Not GravarComoSupervisor AndAlso BUtils.ACBool(editPartilharComTodos.EditValue) Then
+        ElseIf Not GravarComoSupervisor AndAlso Lanletia.GalveTor.Shared.Libraries.BUtils.ACBool(editPartilharComTodos.EditValue) Then
             If MessageController.Instance.ShowMessage("Não tem permissões de Supervisor. Quer adicionar todos os utilizadores na grelha abaixo?", MessageController.enumIcon.Question, MessageController.enumButtons.YesNo) = DialogResult.Yes Then
                 WaitFormController.Instance.ShowWaitForm()
                 RaiseEvent PedidoUtilizadoresVisivelParaTodos()

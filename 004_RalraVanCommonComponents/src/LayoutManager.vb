@@ -14,7 +14,7 @@ Imports DevExpress.XtraTreeList
 ''' Stores per-user layouts in b_MultiSelectDropDownStates, one row per menu entry, user and
 ''' control name, and supplies the confirmation texts shown after a save or reset.
 ''' </summary>
-Public Class LayoutManager
+Public Class DropDownLayoutManager
 
 #Region "Enumerados"
 

@@ -142,11 +142,11 @@ Public Class LoginController
                 If Profile IsNot Nothing Then
                     authType = Profile.AuthenticationType
                     Select Case authType
-                        Case IProfile.enumAuthenticationType.AuthenticationType_ActiveDirectory, IProfile.enumAuthenticationType.AuthenticationType_AzureAD, IProfile.enumAuthenticationType.AuthenticationType_Okta
+                        Case IProfile.enumAuthenticationType.PedeLogin, IProfile.enumAuthenticationType.AutenticacaoAzureAD, IProfile.enumAuthenticationType.AutenticacaoOkta
                             username = inputArgs.UserName
                             password = inputArgs.Password
 
-                        Case IProfile.enumAuthenticationType.AuthenticationType_Database, IProfile.enumAuthenticationType.AuthenticationType_NoLogin, IProfile.enumAuthenticationType.AuthenticationType_Google, IProfile.enumAuthenticationType.AuthenticationType_Windows
+                        Case IProfile.enumAuthenticationType.Database, IProfile.enumAuthenticationType.InfereLogin, IProfile.enumAuthenticationType.Database, IProfile.enumAuthenticationType.InfereLogin
                             username = Profile.UserName
                             If Not String.IsNullOrEmpty(inputArgs.UserName) Then
                                 username = inputArgs.UserName
@@ -158,7 +158,7 @@ Public Class LoginController
                     txtPassword.Text = password
                     cmbDatabases.EditValue = SelectedDatabase.Descricao
                     If (inputArgs IsNot Nothing AndAlso inputArgs.GodMode) OrElse
-                        Not (authType = IProfile.enumAuthenticationType.AuthenticationType_Database OrElse authType = IProfile.enumAuthenticationType.AuthenticationType_Google) Then
+                        Not (authType = IProfile.enumAuthenticationType.Database OrElse authType = IProfile.enumAuthenticationType.Database) Then
                         loginAuto = Not String.IsNullOrEmpty(txtUsername.Text)
                     End If
                 End If
@@ -295,7 +295,7 @@ Public Class LoginController
             If btn IsNot Nothing Then btn.Text = NativeTermsDictionary("btnAutenticacaoExternaAAD")
         End If
 
-        DictionaryController.Initialize(SelectedDatabase.ConnectionString, 0, 0, , SelectedLanguage, NativeTermsList)
+        DictionaryController.Initialize(SelectedDatabase.ConnectionString, 0, 0, Nothing, SelectedLanguage, NativeTermsList)
         DictionaryController.Instance.TranslateControl(lblPlaceholderUtilizador)
         DictionaryController.Instance.TranslateControl(lblPlaceholderPassword)
         DictionaryController.Instance.TranslateControl(lblAssemblyVersion)
@@ -314,7 +314,7 @@ Public Class LoginController
     End Sub
 
     Public Shared Sub ExecutaLogout()
-        System.Diagnostics.Process.Start(Application.ExecutablePath)
+        System.Diagnostics.Process.Start(System.Windows.Forms.Application.ExecutablePath)
         System.Diagnostics.Process.GetCurrentProcess().Kill()
     End Sub
 
@@ -380,7 +380,7 @@ Public Class LoginController
         form.SuspendLayout()
 
         If form.Name = "frmLogin" Then
-            If Profile.AuthenticationType = IProfile.enumAuthenticationType.AuthenticationType_AzureAD Then
+            If Profile.AuthenticationType = IProfile.enumAuthenticationType.AutenticacaoAzureAD Then
                 Dim btnLoginExterno As New DevExpress.XtraEditors.SimpleButton With {
                     .Text = NativeTermsDictionary("btnAutenticacaoExterna")
                 }
@@ -409,12 +409,12 @@ Public Class LoginController
             txtUsername.Visible = False
             txtPassword.Visible = False
             btnLogin.Visible = False
-            If SelectedDatabase.ApplicationType <> IProfile.enumApplicationType.IVAPPR_APP AndAlso form.Name = "frmLogin" Then form.BackgroundImage = My.Resources.Login_SemCampos
+            If SelectedDatabase.ApplicationType <> IProfile.enumApplicationType.EvreDex AndAlso form.Name = "frmLogin" Then form.BackgroundImage = My.Resources.Login_SemCampos
         Else
             txtUsername.Visible = True
             txtPassword.Visible = True
             btnLogin.Visible = True
-            If SelectedDatabase.ApplicationType <> IProfile.enumApplicationType.IVAPPR_APP AndAlso form.Name = "frmLogin" Then form.BackgroundImage = My.Resources.Login_ComCampos
+            If SelectedDatabase.ApplicationType <> IProfile.enumApplicationType.EvreDex AndAlso form.Name = "frmLogin" Then form.BackgroundImage = My.Resources.Login_ComCampos
         End If
 
         form.ResumeLayout()

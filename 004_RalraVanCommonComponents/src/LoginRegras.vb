@@ -276,11 +276,11 @@ Public Class LoginRegras
         Return _ipNaGama
     End Function
 
-    Private Shared Function VerificaIP(ipAddress As String, cidrMask As String) As Boolean
+    Private Shared Function VerificaIP(enderecoIp As String, cidrMask As String) As Boolean
         Dim splitCidr = cidrMask.Split("/"c)
         Dim cidr As Integer = Integer.Parse(splitCidr(1))
         Dim network As Integer = BitConverter.ToInt32(IPAddress.Parse(splitCidr(0)).GetAddressBytes(), 0)
-        Dim ipAddress32 As Integer = BitConverter.ToInt32(IPAddress.Parse(ipAddress).GetAddressBytes(), 0)
+        Dim ipAddress32 As Integer = BitConverter.ToInt32(IPAddress.Parse(enderecoIp).GetAddressBytes(), 0)
         Dim netmask As Integer = IPAddress.HostToNetworkOrder(-1 << (32 - cidr))
         Return ((ipAddress32 And netmask) = (network And netmask))
     End Function

@@ -92,7 +92,8 @@ Partial Public Class MyDXGrid
         If e.IsGetData AndAlso e.Column.FieldName.StartsWith("AmbSql") AndAlso ValoresColunasSQL IsNot Nothing Then
             ' Values are looked up by list source row index, so sorting or filtering the view
             ' does not move them between rows. A missing key shows as an empty string.
-            e.Value = ValoresColunasSQL.GetValueOrDefault((e.ListSourceRowIndex, e.Column.FieldName), String.Empty)
+            Dim valor As String = Nothing
+            e.Value = If(ValoresColunasSQL.TryGetValue((e.ListSourceRowIndex, e.Column.FieldName), valor), valor, String.Empty)
         End If
     End Sub
 

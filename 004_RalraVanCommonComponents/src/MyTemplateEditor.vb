@@ -56,7 +56,7 @@ Public Class MyTemplateEditor
         ' The lookup runs on a worker thread so the form stays responsive. TemplateName and
         ' TemplateObject are read when the task runs, not when Inicia is called. Without a
         ' TemplateObject, the specific lookup is used.
-        Dim t = New Task(Of Dictionary(Of String, KeyValuePair(Of String, Boolean)))(Function() If(TemplateObject Is Nothing, GetNotificationAttributesEspecifico(TemplateName, assemblyNotificacao), GetNotificationAttributes(TemplateName, TemplateObject, assemblyNotificacao)))
+        Dim t = New Task(Of Dictionary(Of String, KeyValuePair(Of String, Boolean)))(Function() If(TemplateObject Is Nothing, GetNotificationAttributesEspecifico(TemplateName, assemblyNotificacao), Lanletia.GalveTor.Shared.Libraries.Notifications.GetNotificationAttributes(TemplateName, TemplateObject, assemblyNotificacao)))
         t.ContinueWith(Sub(t1)
                            ' The continuation runs off the UI thread, so the tree is filled
                            ' through Invoke.

@@ -207,7 +207,7 @@ Public Class NotificationForm
                 ' collapse to one. So "<p>a  b</p>\r\n" and "<p>a b</p>" count as equal. The
                 ' notification is flagged as modified only when the wording or markup really
                 ' differs.
-                If String.Join(" ", Me.MensagemOriginal.Replace(vbCr, "").Replace(vbLf, "").Split(" ", StringSplitOptions.RemoveEmptyEntries)).Equals(String.Join(" ", Me.txtMessage.Document.HtmlText.Replace(vbCr, "").Replace(vbLf, "").Split(" ", StringSplitOptions.RemoveEmptyEntries))) = False Then
+                If String.Join(" ", Me.MensagemOriginal.Replace(vbCr, "").Replace(vbLf, "").Split({" "}, StringSplitOptions.RemoveEmptyEntries)).Equals(String.Join(" ", Me.txtMessage.Document.HtmlText.Replace(vbCr, "").Replace(vbLf, "").Split({" "}, StringSplitOptions.RemoveEmptyEntries))) = False Then
                     Me.Notification.MensagemNotificacaoModificada()
                 End If
                 ' The returned ID replaces NotificationId, and DialogResult OK is set only after a
@@ -415,9 +415,9 @@ Public Class NotificationForm
         ' them. Entries keep any spaces around ";": "a@x; b@y" yields "a@x" and " b@y". CStr of an
         ' empty editor is "", which yields no recipients.
         Me._Notification.Destinataries.Clear()
-        Me._Notification.Destinataries.AddRange(CStr(Me.txtTo.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.[TO]}))
-        Me._Notification.Destinataries.AddRange(CStr(Me.txtCC.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.cc}))
-        Me._Notification.Destinataries.AddRange(CStr(Me.txtBCC.EditValue).Split(";", StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.bcc}))
+        Me._Notification.Destinataries.AddRange(CStr(Me.txtTo.EditValue).Split({";"}, StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.[TO]}))
+        Me._Notification.Destinataries.AddRange(CStr(Me.txtCC.EditValue).Split({";"}, StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.cc}))
+        Me._Notification.Destinataries.AddRange(CStr(Me.txtBCC.EditValue).Split({";"}, StringSplitOptions.RemoveEmptyEntries).ToList.Select(Function(email) New Notifications.Notification.Destinatary() With {.Email = email, .EmployeeId = 0, .Type = Notifications.Notification.Destinatary.enumType.bcc}))
 
         Me.Notification.Subject = CStr(Me.txtSubject.EditValue)
         Me.Notification.Message = Me.txtMessage.Document.HtmlText

@@ -41,7 +41,7 @@ Public Class PedeLogin
         MyBase.OnLoad(e)
         ' The user name is prefilled for Windows, LDAP and AuthId profiles and in password-only
         ' mode. Set apenasPassword before the panel loads.
-        If profile?.AuthenticationType = IProfile.enumAuthenticationType.Windows OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.LDAP OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.AuthId OrElse apenasPassword Then
+        If profile?.AuthenticationType = IProfile.enumAuthenticationType.InfereLogin OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.PedeLogin OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.PedeLoginComPath OrElse apenasPassword Then
             Me.editUtilizador.EditValue = profile.UserName
         End If
         If apenasPassword Then

@@ -23,13 +23,13 @@ Public Class frmAcerca
         ' keeps the image the designer set.
         Select Case _prof.Database.ApplicationType
 
-            Case IProfile.enumApplicationType.MES
+            Case IProfile.enumApplicationType.LabWayLIMS
                 imgLogo = GetImageFromResources("logo_labway_lims.png")
 
-            Case IProfile.enumApplicationType.LIMS
+            Case IProfile.enumApplicationType.LabWayLIMS
                 imgLogo = GetImageFromResources("logo_labway_lims.png")
 
-            Case IProfile.enumApplicationType.Aquacultura
+            Case IProfile.enumApplicationType.LabWayAqua
                 imgLogo = GetImageFromResources("logo_labway_aqua.png")
 
             Case IProfile.enumApplicationType.GalveTor

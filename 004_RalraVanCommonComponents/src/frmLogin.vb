@@ -374,13 +374,13 @@ Public Class frmLogin
         Dim img As Image = Nothing
 
         Select Case Me.LoginController.SelectedDatabase.ApplicationType
-            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.LIMS_ENSAIOS
+            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.LabWayLIMS
                 img = GetImageFromResources("logo_labway_lims.png")
-            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.LIMS_STOCK
+            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.LabWayLIMS
                 img = GetImageFromResources("logo_labway_lims.png")
-            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.AQUA_ENSAIOS
+            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.LabWayAqua
                 img = GetImageFromResources("logo_labway_aqua.png")
-            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.ACCESS_COMUNICACAO
+            Case Lanletia.Shared.Libraries.Authentication.IProfile.enumApplicationType.GalveTor
                 img = GetImageFromResources("logo_innovwa.png")
         End Select
 

@@ -315,7 +315,7 @@ Namespace ComponentesVisuais
                 ' Saved layouts are keyed by connection, entry id, user id and the control's Name,
                 ' so renaming the control leaves its saved layouts unused. A Nothing result leaves
                 ' stream1 as it was.
-                Dim result As Byte() = LayoutManager.GetXMLGrid(StConnection, EntradaId, UtilizadorId, Me.Name)
+                Dim result As Byte() = DropDownLayoutManager.GetXMLGrid(StConnection, EntradaId, UtilizadorId, Me.Name)
                 If result IsNot Nothing Then
                     stream1 = New MemoryStream(result)
                 End If
@@ -338,7 +338,7 @@ Namespace ComponentesVisuais
                 ' stream1 with it.
                 stream1 = New MemoryStream()
                 Me.Properties.View.SaveLayoutToStream(stream1)
-                LayoutManager.Gravar_Layout(StConnection, EntradaId, UtilizadorId, Me.Name, stream1.ToArray(), "")
+                DropDownLayoutManager.Gravar_Layout(StConnection, EntradaId, UtilizadorId, Me.Name, stream1.ToArray(), "")
                 ' The success message appears only after the layout has been written.
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
             Catch ex As Exception
@@ -352,7 +352,7 @@ Namespace ComponentesVisuais
                 If String.IsNullOrEmpty(StConnection) Then Exit Sub
                 ' Only the stored copy is removed. stream1 is left as it is, so the current layout
                 ' still applies to later popups in this session.
-                LayoutManager.Limpar_Layout(StConnection, UtilizadorId, EntradaId, Me.Name)
+                DropDownLayoutManager.Limpar_Layout(StConnection, UtilizadorId, EntradaId, Me.Name)
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgClearLayout, MessageController.enumIcon.Success)
             Catch ex As Exception
                 Dim _BError As New BError(ex)

@@ -306,7 +306,7 @@ Partial Public Class Extensibility
             If String.IsNullOrEmpty(Controller.ConnectionString) Then Return
             ' Item throws when no layout is cached for this key. The exception is caught below and
             ' shown as an error message.
-            SetLayout(Controller.ConnectionString, Controller.UserId, Layouts.Item(layoutKey))
+            LayoutManager.SetLayout(Controller.ConnectionString, Controller.UserId, Layouts.Item(layoutKey))
             MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
         Catch ex As Exception
             Dim b As New BError(ex)
@@ -479,7 +479,7 @@ Partial Public Class Extensibility
             ' Matches column info to the row by comparing FieldName with CodAtributo. A match
             ' places that entry's message and icon on the value cell.
             If InformacoesColunas IsNot Nothing AndAlso InformacoesColunas.Any Then
-                Dim informacaoColuna = InformacoesColunas.FirstOrDefault(Function(i) i.FieldName = atributo.CodAtributo)
+                Dim informacaoColuna = InformacoesColunas.FirstOrDefault(Function(i) i.IDAtributo = atributo.CodAtributo)
                 Dim bView = DirectCast(e.Cell, GridCellInfo)
                 If informacaoColuna IsNot Nothing AndAlso bView IsNot Nothing Then
                     bView.ViewInfo.ErrorIconText = informacaoColuna.MensagemErro

@@ -133,7 +133,7 @@ Namespace Extensibility
                         Else
                             Dim edit As New RepositoryItemSearchLookUpEdit()
                             edit.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember,
-                                                      (From col As DataColumn In attribute.Items.Columns Select New Column With {.FieldName = col.ColumnName, .Name = col.ColumnName, .Caption = col.Caption}).ToList(),
+                                                      (From col As DataColumn In attribute.Items.Columns Select New Column With {.FieldName = col.ColumnName, .Caption = col.Caption}).ToList(),
                                                       String.Empty, False, True, True)
                             edit.ReadOnly = [readOnly]
                             AddHandler edit.EditValueChanged, AddressOf docsSearchLookUpEdit_EditValueChanged

@@ -193,7 +193,7 @@ Namespace Extensibility
                             e = CriaSearchLookUpEdit(attribute, sender, e, [readOnly], parametrosSql)
                         Else
                             Dim repBut As New RepositoryItemSearchLookUpEdit
-                            repBut.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember, attribute.Items.Columns.Cast(Of DataColumn).Select(Function(column) New RalraVan.CommonComponents.Extensions.Extensions.Column With {.Header = column.ColumnName}).ToList, String.Empty, False, True, True)
+                            repBut.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember, attribute.Items.Columns.Cast(Of DataColumn).Select(Function(column) New RalraVan.CommonComponents.Extensions.Extensions.Column With {.FieldName = column.ColumnName}).ToList, String.Empty, False, True, True)
                             repBut.ReadOnly = [readOnly]
                             AddHandler repBut.EditValueChanged, AddressOf RepositoryItemSearchLookupEdit_EditValueChanged
                             AddHandler repBut.Popup, AddressOf RepositoryItemSearchLookupEdit_Popup

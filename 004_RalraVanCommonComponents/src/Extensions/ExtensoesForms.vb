@@ -15,6 +15,7 @@ Namespace Extensions
         ''' <param name="formulario"></param>
         ''' <param name="sizeToDecrease">quantidade de pixels que serão subitraidos da largura e altura da tela para formatar o novo tamanho</param>
         ''' <param name="posicao">posição que o formulario ficará alocado na tela - deve ser definida, pois definir o tamanho, não define a posição inicial do form</param>
+        <System.Runtime.CompilerServices.Extension>
         Public Sub AjustarTamanhoPopup(formulario As Form, sizeToDecrease As Integer, posicao As FormStartPosition)
             Dim TargetParent As Control = formulario
             ' Only an owner inside an MDI parent changes the target; otherwise the form's own

@@ -226,6 +226,7 @@ Public Module GridView
         view.RefreshData()
     End Sub
 
+    <System.Runtime.CompilerServices.Extension>
     Public Sub AtivarDragAndDrop(ByVal view As DevExpress.XtraGrid.Views.Grid.GridView, ByVal grid As GridControl, manager As BehaviorManager)
         Dim dragDropBehavior As DragDropBehavior = manager.GetBehavior(Of DragDropBehavior)(view)
         Dim continueAsTab = False
@@ -284,6 +285,7 @@ Public Module GridView
                                    End Sub
     End Sub
 
+    <System.Runtime.CompilerServices.Extension>
     Public Sub ValidaRemocao(ByVal view As DevExpress.XtraGrid.Views.Grid.GridView)
         AddHandler view.KeyUp, AddressOf View_KeyUp
     End Sub
