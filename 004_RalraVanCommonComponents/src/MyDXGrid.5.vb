@@ -725,7 +725,7 @@ Partial Public Class MyDXGrid
         End With
 
         frmGE.Layout = layout
-        AddHandler frmGE.PedidoUtilizadoresVisivelParaTodos, AddressOf Me.EditLayout_PedidoUtilizadoresVisivelParaTodos
+        AddHandler frmGE.PedidoUtilizadoresVisivelParaTodos, Sub() frmGE.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Me.StConnection))
 
         ' The layout is saved only when the dialog returns OK and still holds a layout.
         If frmGE.ShowDialog() = DialogResult.OK AndAlso frmGE.Layout IsNot Nothing Then

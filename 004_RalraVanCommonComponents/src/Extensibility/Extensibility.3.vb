@@ -99,6 +99,8 @@ Namespace Extensibility
                                    connectionString As String, userId As Integer, nomeModulo As String, parametrosSql As List(Of Lanletia.Shared.Libraries.Extensibility.ItemFilter),
                                    formulasHelper As IFormulaHelper, atributosValores As List(Of Lanletia.Shared.Libraries.Extensibility.AttributeValue))
             If attribute Is Nothing Then Exit Sub
+            Dim escopo As New ci With {.ye = attribute, .yf = sender, .yl = documentHelper, .SoLeitura = [readOnly], .Conexao = connectionString, .UtilizadorId = userId,
+                                       .NomeModulo = nomeModulo, .Inquerito = inqueritoHelper, .Formulas = formulasHelper, .Atributos = atributosValores}
 
             ' This runs before the type switch, so the list items below are read with these
             ' parameters. It also runs for CalculoAutomatico.
@@ -136,9 +138,9 @@ Namespace Extensibility
                                                       (From col As DataColumn In attribute.Items.Columns Select New Column With {.FieldName = col.ColumnName, .Caption = col.Caption}).ToList(),
                                                       String.Empty, False, True, True)
                             edit.ReadOnly = [readOnly]
-                            AddHandler edit.EditValueChanged, AddressOf docsSearchLookUpEdit_EditValueChanged
-                            AddHandler edit.Popup, AddressOf docsSearchLookUpEdit_Popup
-                            AddHandler edit.CloseUp, AddressOf docsSearchLookUpEdit_CloseUp
+                            AddHandler edit.EditValueChanged, AddressOf escopo.docsSearchLookUpEdit_EditValueChanged
+                            AddHandler edit.Popup, AddressOf escopo.docsSearchLookUpEdit_Popup
+                            AddHandler edit.CloseUp, AddressOf escopo.docsSearchLookUpEdit_CloseUp
                             e.RepositoryItem = edit
                         End If
                     Else
@@ -177,7 +179,7 @@ Namespace Extensibility
                             .ForeColor = Color.DarkGreen
                             .Font = New Font(.Font.Name, .Font.Size, FontStyle.Bold Or FontStyle.Italic)
                         End With
-                        AddHandler edit.ButtonClick, AddressOf documentEdit_ButtonClick
+                        AddHandler edit.ButtonClick, AddressOf escopo.documentEdit_ButtonClick
                         ' Any non-empty content shows as "..." rather than the raw markup.
                         AddHandler edit.CustomDisplayText, Sub(s2, e2)
                                                                If String.IsNullOrEmpty(e2.Value) Then
@@ -226,7 +228,7 @@ Namespace Extensibility
                             edit.Mask.MaskType = CType(7, MaskType)
                         End If
 
-                        AddHandler edit.ButtonClick, AddressOf wordFieldEdit_ButtonClick
+                        AddHandler edit.ButtonClick, AddressOf escopo.wordFieldEdit_ButtonClick
                         r = edit
                         If [readOnly] Then
                             r.TextEditStyle = TextEditStyles.HideTextEditor
@@ -244,9 +246,9 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                     Dim repositoryItemButtonEdit As RepositoryItemButtonEdit = CriaBotoesAtributoTipoFicheiro(attribute, [readOnly])
                     e.RepositoryItem = repositoryItemButtonEdit
-                    AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf repositoryItemButtonEditAttachment_DoubleClick
-                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditAttachment_ButtonClick
-                    AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf repositoryItemButtonEditAttachment_CustomDisplayText
+                    AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf escopo.repositoryItemButtonEditAttachment_DoubleClick
+                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf escopo.repositoryItemButtonEditAttachment_ButtonClick
+                    AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf escopo.repositoryItemButtonEditAttachment_CustomDisplayText
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
                     Dim repositoryItemButtonEdit As New RepositoryItemButtonEdit
@@ -261,14 +263,14 @@ Namespace Extensibility
                     repositoryItemButtonEdit.Buttons.Add(button)
                     e.RepositoryItem = repositoryItemButtonEdit
 
-                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditImage_ButtonClick
+                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf escopo.repositoryItemButtonEditImage_ButtonClick
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
                     Dim repositoryItemButtonEdit As RepositoryItemButtonEdit = CriaBotoesAtributoTipoInquerito(attribute, [readOnly])
                     e.RepositoryItem = repositoryItemButtonEdit
-                    AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf repositoryItemButtonEditInquiry_DoubleClick
-                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf repositoryItemButtonEditInquiry_ButtonClick
-                    AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf repositoryItemButtonEditInquiry_CustomDisplayText
+                    AddHandler repositoryItemButtonEdit.DoubleClick, AddressOf escopo.repositoryItemButtonEditInquiry_DoubleClick
+                    AddHandler repositoryItemButtonEdit.ButtonClick, AddressOf escopo.repositoryItemButtonEditInquiry_ButtonClick
+                    AddHandler repositoryItemButtonEdit.CustomDisplayText, AddressOf escopo.repositoryItemButtonEditInquiry_CustomDisplayText
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.DataTable
 
@@ -280,7 +282,7 @@ Namespace Extensibility
                     btnOpen.ToolTip = DictionaryController.Instance.GetDictionaryValue("Abrir Tabela de Dados")
                     ' This handler is attached to the button's own Click event, not to the
                     ' editor's ButtonClick.
-                    AddHandler btnOpen.Click, AddressOf btnOpen_Keydown
+                    AddHandler btnOpen.Click, AddressOf escopo.btnOpen_Keydown
                     AddHandler repositoryItemButtonEditOpen.CustomDisplayText, Sub(s2, e2)
                                                                                    ' The stored value is never shown. Any non-empty
                                                                                    ' value displays the fixed "Tabela de Dados" label.

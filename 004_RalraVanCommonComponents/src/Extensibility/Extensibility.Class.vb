@@ -66,6 +66,8 @@ Namespace Extensibility
         ''' </summary>
         Public Shared Sub DrawCellValorDefeito(ByVal attribute As Lanletia.Shared.Libraries.Extensibility.Attribute, ByVal sender As GridView, ByVal e As CustomRowCellEditEventArgs, ByVal [readOnly] As Boolean, ByVal allowHtmlEdit As Boolean, ByVal documentHelper As RalraVan.CommonComponents.Interfaces.IDocumentHelper, ByVal connectionString As String, ByVal userId As Integer, ByVal nomeModulo As String, ByVal nomeColunaRtf As String, ByVal parametrosSql As List(Of ItemFilter))
             If attribute Is Nothing Then Exit Sub
+            Dim escopo As New cr With {.obj_ClosingMemoria = [readOnly], .obj_Interacao = attribute, .CellView = sender, .e = e, .ColunaTexto = nomeColunaRtf,
+                                       .Documentos = documentHelper, .ViewID = connectionString, .ID_Aplica = userId, .LayoutName = nomeModulo}
 
             ' Runs before the Select so that list items are queried with the form's module, entry
             ' parameter and registry keys.
@@ -125,7 +127,7 @@ Namespace Extensibility
                             .ForeColor = Color.DarkGreen
                             .Font = New Font(.Font.Name, .Font.Size, FontStyle.Bold Or FontStyle.Italic)
                         End With
-                        AddHandler repButHtml.ButtonClick, AddressOf RepositoryItemButtonEditTextoFormatadoHTML_ButtonClick
+                        AddHandler repButHtml.ButtonClick, AddressOf escopo.EditHtmlText
                         ' Non-empty content is shown as "..." instead of the stored text. Empty
                         ' content shows nothing.
                         AddHandler repButHtml.CustomDisplayText, Sub(s2 As Object, e2 As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
@@ -146,7 +148,7 @@ Namespace Extensibility
                     ' editor.
                     repBut.ReadOnly = True
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Text
                     Dim repBut As Object
                     If allowHtmlEdit Then
                         Dim repButWord As New RepositoryItemButtonEdit
@@ -160,7 +162,7 @@ Namespace Extensibility
                             repButWord.Mask.EditMask = attribute.FormatoResultado
                             repButWord.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Custom
                         End If
-                        AddHandler repButWord.ButtonClick, AddressOf RepositoryItemButtonEditTextoFormatadoWord_ButtonClick
+                        AddHandler repButWord.ButtonClick, AddressOf escopo.EditRtfText
                         repBut = repButWord
                         ' The text is hidden only in read-only mode. Otherwise the value stays
                         ' visible and editable under the FormatoResultado mask, when one is set.
@@ -178,9 +180,9 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                     Dim repBut As RepositoryItemButtonEdit = CriaBotoesAtributoTipoFicheiro(attribute, [readOnly])
                     e.RepositoryItem = repBut
-                    AddHandler repBut.DoubleClick, AddressOf RepositoryItemButtonEditFicheiro_DoubleClick
-                    AddHandler repBut.ButtonClick, AddressOf RepositoryItemButtonEditFicheiro_ButtonClick
-                    AddHandler repBut.CustomDisplayText, AddressOf RepositoryItemButtonEditFicheiro_CustomDisplayText
+                    AddHandler repBut.DoubleClick, AddressOf escopo.OpenDocumentValue
+                    AddHandler repBut.ButtonClick, AddressOf escopo.DocumentButtonClick
+                    AddHandler repBut.CustomDisplayText, AddressOf escopo.DocumentCustomDisplayText
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     ' If Items returns Nothing, the editor is not replaced. Only the ReadOnly
@@ -195,9 +197,9 @@ Namespace Extensibility
                             Dim repBut As New RepositoryItemSearchLookUpEdit
                             repBut.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember, attribute.Items.Columns.Cast(Of DataColumn).Select(Function(column) New RalraVan.CommonComponents.Extensions.Extensions.Column With {.FieldName = column.ColumnName}).ToList, String.Empty, False, True, True)
                             repBut.ReadOnly = [readOnly]
-                            AddHandler repBut.EditValueChanged, AddressOf RepositoryItemSearchLookupEdit_EditValueChanged
-                            AddHandler repBut.Popup, AddressOf RepositoryItemSearchLookupEdit_Popup
-                            AddHandler repBut.CloseUp, AddressOf RepositoryItemSearchLookupEdit_CloseUp
+                            AddHandler repBut.EditValueChanged, AddressOf escopo.PostEditor
+                            AddHandler repBut.Popup, AddressOf escopo.LookUpPopup
+                            AddHandler repBut.CloseUp, AddressOf escopo.LookUpCloseUp
                             e.RepositoryItem = repBut
                         End If
                     End If
@@ -209,7 +211,7 @@ Namespace Extensibility
                     Dim botDataTable As New DevExpress.XtraEditors.Controls.EditorButton With {.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph}
                     botDataTable.ImageOptions.Image = Lanletia.QuavaTia.Imagens.UtilidadesImagem.GetDevExpressIcone("actions_table", CType(5, DevExpress.Utils.Design.ImageType))
                     botDataTable.ToolTip = DictionaryController.Instance.GetDictionaryValue("Abrir Tabela de Dados")
-                    AddHandler botDataTable.Click, AddressOf RepositoryItemButtonEditLookupEditTabela_Click
+                    AddHandler botDataTable.Click, AddressOf escopo.OpenDataTable
                     AddHandler repBut.CustomDisplayText, Sub(s2 As Object, e2 As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
                                                              ' Only a non-null empty string shows blank. Nothing
                                                              ' and any other value show the translated "Tabela de
@@ -316,7 +318,7 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Text
                 Case Else
             End Select
         End Sub

@@ -311,10 +311,10 @@ Partial Public Class Schedule
                     If Resources.Any(Function(r) r.Id = appt.UtAlt) Then
                         changedBy = Resources.Where(Function(r) r.Id = appt.UtAlt).FirstOrDefault().Name
                     End If
-                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), AddressOf DetailsItem_Click) With {.BeginGroup = True})
+                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), Sub(s, a) DetailsItem_Click(createdBy, changedBy, appt)) With {.BeginGroup = True})
 
                     ' Adicione um outro item de menu
-                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), AddressOf DetailsItem_Click_2) With {.BeginGroup = True})
+                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), Sub(s, a) DetailsItem_Click_2(appt)) With {.BeginGroup = True})
                 End If
             End If
             ' Equals is an exact, case-sensitive match, so Notify appears only for that exact
