@@ -11,7 +11,7 @@ Public Class AdditionalFieldsForm
 
 #Region "Private Variables"
     Dim CurrentAppointmentId As String
-    Dim Controller As ExtensibilityController
+    Dim Controller As Lanletia.Shared.Libraries.ExtensibilityController
 
 #End Region
 
@@ -25,7 +25,7 @@ Public Class AdditionalFieldsForm
     ''' <summary>
     ''' The appointment must not be Nothing, because its Subject and Id are read.
     ''' </summary>
-    Public Sub Initialize(ByVal controller As ExtensibilityController, ByVal appointment As Lanletia.Shared.Libraries.Scheduler.Appointment)
+    Public Sub Initialize(ByVal controller As Lanletia.Shared.Libraries.ExtensibilityController, ByVal appointment As Lanletia.Shared.Libraries.Scheduler.Appointment)
 
         Me.Text = String.Format("{0} - {1}", DictionaryController.Instance.GetDictionaryValue("Mais informação"), appointment.Subject)
         Me.Controller = controller

@@ -76,7 +76,7 @@ Partial Public Class Extensibility
 
         ''' <summary>Button 1 edits the text as formatted text (RTF kept beside it); button 2 calculates the formula.</summary>
         Friend Sub wordFieldEdit_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
-            If BUtils.ACInt(e.Button.Tag) = 2 Then
+            If Lanletia.GalveTor.Shared.Libraries.BUtils.ACInt(e.Button.Tag) = 2 Then
                 Dim calculo As New cy With {.calculation = Formulas, .interAttr = ye, .interAttrValue = Atributos, .view = yf}
                 calculo.CalculateFormula(sender, e)
                 Exit Sub
@@ -102,7 +102,7 @@ Partial Public Class Extensibility
         ''' <summary>Buttons: 1 new document, 2 attach one, 3 remove the link (after confirmation), 4 edit it in Office.</summary>
         Friend Sub repositoryItemButtonEditAttachment_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
             If yl Is Nothing Then Exit Sub
-            Select Case BUtils.ACInt(e.Button.Tag)
+            Select Case Lanletia.GalveTor.Shared.Libraries.BUtils.ACInt(e.Button.Tag)
                 Case 1
                     Dim id = yl.NewDocument()
                     MudaValor(If(id.HasValue, CStr(id), Nothing))
@@ -112,7 +112,7 @@ Partial Public Class Extensibility
                 Case 3
                     If MessageController.Instance.ShowMessage(My.Resources.Errors.DesejaApagarODocumento, MessageController.enumIcon.Question) = DialogResult.Yes Then MudaValor(Nothing)
                 Case 4
-                    Dim documento As New cn With {.parentScope = Me, .filePath = yl.SaveDocumentTemp(BUtils.ACInt(Valor.Valor))}
+                    Dim documento As New cn With {.parentScope = Me, .filePath = yl.SaveDocumentTemp(Lanletia.GalveTor.Shared.Libraries.BUtils.ACInt(Valor.Valor))}
                     If String.IsNullOrEmpty(documento.filePath) Then
                         MessageController.Instance.ShowMessage("Ocorreu um erro ao tentar abrir o ficheiro.", MessageController.enumIcon.Error)
                         Exit Sub
@@ -144,8 +144,8 @@ Partial Public Class Extensibility
         ''' <summary>Buttons: 1 open the survey, 2 copy its address, 3 delete the answers (after confirmation), 4 send it.</summary>
         Friend Sub repositoryItemButtonEditInquiry_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
             If Inquerito Is Nothing Then Exit Sub
-            Dim token = BUtils.ACStr(Valor.Valor)
-            Select Case BUtils.ACInt(e.Button.Tag)
+            Dim token = Lanletia.GalveTor.Shared.Libraries.BUtils.ACStr(Valor.Valor)
+            Select Case Lanletia.GalveTor.Shared.Libraries.BUtils.ACInt(e.Button.Tag)
                 Case 1
                     AbrirInquerito(ye, Inquerito, yf.GridControl.FindForm())
                 Case 2
@@ -155,12 +155,12 @@ Partial Public Class Extensibility
                         MessageController.Instance.ShowMessage(Inquerito.ApagaRespostasParticipante(token))
                     End If
                 Case 4
-                    If token <> String.Empty Then MessageController.Instance.ShowMessage(Inquerito.NotificaInquerito(BUtils.ACInt(ye.SurveyID), token))
+                    If token <> String.Empty Then MessageController.Instance.ShowMessage(Inquerito.NotificaInquerito(Lanletia.GalveTor.Shared.Libraries.BUtils.ACInt(ye.SurveyID), token))
             End Select
         End Sub
 
         Friend Sub repositoryItemButtonEditInquiry_CustomDisplayText(sender As Object, e As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
-            If Inquerito IsNot Nothing AndAlso Not String.IsNullOrEmpty(BUtils.ACStr(e.Value)) AndAlso ye.SurveyID.HasValue Then e.DisplayText = Inquerito.CarregaNomeInquerito(ye.SurveyID.Value)
+            If Inquerito IsNot Nothing AndAlso Not String.IsNullOrEmpty(Lanletia.GalveTor.Shared.Libraries.BUtils.ACStr(e.Value)) AndAlso ye.SurveyID.HasValue Then e.DisplayText = Inquerito.CarregaNomeInquerito(ye.SurveyID.Value)
         End Sub
 
         ''' <summary>The data table of the attribute, edited in its dialog; its XML becomes the value.</summary>

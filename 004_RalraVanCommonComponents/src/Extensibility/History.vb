@@ -17,7 +17,7 @@ Public Class History
     ''' <summary>
     ''' Set only by Initialize; every handler exits while it is Nothing.
     ''' </summary>
-    Private Property Controller As ExtensibilityController
+    Private Property Controller As Lanletia.Shared.Libraries.ExtensibilityController
     Public Property HistoryList As List(Of AttributeChange)
 
     Protected Overrides Sub OnLoad(e As System.EventArgs)
@@ -48,7 +48,7 @@ Public Class History
         End Select
     End Sub
 
-    Public Sub Initialize(Controller As ExtensibilityController)
+    Public Sub Initialize(Controller As Lanletia.Shared.Libraries.ExtensibilityController)
         Me.Controller = Controller
         ' Base configuration first, so the settings below override it and are not reset by it.
         Me.grdExtensibility.SetBaseConfiguration()

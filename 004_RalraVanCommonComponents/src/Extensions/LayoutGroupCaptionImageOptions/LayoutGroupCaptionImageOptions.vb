@@ -9,13 +9,13 @@ Namespace Extensions.LayoutGroupCaptionImageOptions
                                 modoAtual As enumModo)
             ' Query and any mode not listed here both get the "find" icon, so a new enumModo value
             ' shows as Query until it gets its own branch.
-            If modoAtual.Equals(enumModo.Query) Then
+            If modoAtual.Equals(enumModo.Consultar) Then
                 grupoIdentificacaoOpcoesImagem.Image = UtilidadesImagem.GetDevExpressIcone("find")
 
-            ElseIf modoAtual.Equals(enumModo.Edit) Then
+            ElseIf modoAtual.Equals(enumModo.Alterar) Then
                 grupoIdentificacaoOpcoesImagem.Image = UtilidadesImagem.GetDevExpressIcone("edit")
 
-            ElseIf modoAtual.Equals(enumModo.Insert) Then
+            ElseIf modoAtual.Equals(enumModo.Novo) Then
                 grupoIdentificacaoOpcoesImagem.Image = UtilidadesImagem.GetDevExpressIcone("new")
 
             Else
