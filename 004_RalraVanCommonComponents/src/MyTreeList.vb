@@ -14,7 +14,7 @@ Imports Lanletia.Shared.Libraries
 
 Public Class MyTreeList
     Inherits TreeList
-    Implements RalraVan.IAControl
+    Implements RalraVan.CommonComponents.IAControl
 
 #Region "Variáveis Layout"
     Private Property Layouts As List(Of Layout)

@@ -27,7 +27,7 @@ Partial Class Schedule
     Friend WithEvents txtAutoRefresh As DevExpress.XtraEditors.CheckEdit
     Friend WithEvents txtStatus_Id As DevExpress.XtraEditors.LookUpEdit
     Friend WithEvents txtRefresh As DevExpress.XtraEditors.SpinEdit
-    Friend WithEvents grdEmployees As Scheduler.MyDXGrid
+    Friend WithEvents grdEmployees As RalraVan.CommonComponents.MyDXGrid
     Friend WithEvents grdEmployeesView As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents cmbUsers As DevExpress.XtraEditors.Repository.RepositoryItemSearchLookUpEdit
     Friend WithEvents cmbUsersView As DevExpress.XtraGrid.Views.Grid.GridView
