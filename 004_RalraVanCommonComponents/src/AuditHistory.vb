@@ -161,10 +161,10 @@ Public Class AuditHistory
             .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Segregate", Audit.enumOperation.Segregate, 10))
             .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Invalidate", Audit.enumOperation.Invalidate, 14)) '14
             .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Open", Audit.enumOperation.Open, 13))
-            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Export", Audit.enumOperation.Export, 15))
-            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Accept", Audit.enumOperation.Accept, 16))
-            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Forget", Audit.enumOperation.Forget, 17))
-            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Ask", Audit.enumOperation.Ask, 18))
+            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Export", Audit.enumOperation.RGPDExport, 15))
+            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Accept", Audit.enumOperation.RGPDAccept, 16))
+            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Forget", Audit.enumOperation.RGPDForget, 17))
+            .Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem("Ask", Audit.enumOperation.RGPDAsk, 18))
         End With
 
         operationImageCombo.GlyphAlignment = DevExpress.Utils.HorzAlignment.Center

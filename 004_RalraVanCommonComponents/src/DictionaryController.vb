@@ -316,6 +316,26 @@ Public Class DictionaryController
         TranslateControl(control, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Translates the control's text and those of the controls inside it. A control is translated once per module
+    ''' (the form it belongs to; FechaModulo forgets the module), so texts already translated are not looked up again.
+    ''' Without a module, a main or pop-up form is its own module.
+    ''' </summary>
+    Public Sub TranslateControl(ByRef control As Control, modulo As Control)
+        If control Is Nothing Then Exit Sub
+        If modulo Is Nothing AndAlso (IsMainForm(control) OrElse IsPopUpForm(control)) Then modulo = control
+        If modulo IsNot Nothing Then
+            If Not Me.treatedControls.ContainsKey(modulo) Then Me.treatedControls.Add(modulo, New List(Of Control))
+            If Me.treatedControls(modulo).Contains(control) Then Exit Sub
+            Me.treatedControls(modulo).Add(control)
+        End If
+        Translate(control)
+        For Each filho As Control In control.Controls
+            Dim controloFilho = filho
+            TranslateControl(controloFilho, modulo)
+        Next
+    End Sub
+
     Private Sub Translate(ByRef control As Control)
 
         Dim translatedControl = GetDictionaryValue(control.Text)

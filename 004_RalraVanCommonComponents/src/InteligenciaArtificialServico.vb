@@ -204,7 +204,7 @@ Public Class InteligenciaArtificialServico
                 ' No API key is needed; only the endpoint and model are used.
                 Case TipoChatIA.Ollama
                     If Not String.IsNullOrEmpty(endpoint) AndAlso Not String.IsNullOrEmpty(model) Then
-                        chatClient = New OllamaChatClient(New Uri(endpoint), model, Nothing)
+                        chatClient = New OllamaSharp.OllamaApiClient(New Uri(endpoint), model)
                     End If
                     Exit Select
             End Select

@@ -204,7 +204,7 @@ Partial Public Class MyDXGrid
     Private Function ObterTabelaGrelha(view As GridView, colunasSqlTags As List(Of TagColunaSQL)) As DataTable
         Dim tabelaGrelha As New DataTable("TabelaColunaSQL")
         tabelaGrelha.Columns.Add("RowHandle", GetType(Integer))
-        For Each tag In colunasSqlTags
+        For Each tag As TagColunaSQL In colunasSqlTags
             ' A parameter only becomes a table column when a view column's FieldName equals it
             ' exactly.
             For Each param As Match In New Regex("@([\w.$#]+)", RegexOptions.None, TimeSpan.FromSeconds(5)).Matches(tag.Query)

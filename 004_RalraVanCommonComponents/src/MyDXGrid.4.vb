@@ -312,7 +312,7 @@ Partial Public Class MyDXGrid
 
             If LayoutComClasse.Any Then
                 LayoutComClasse.ForEach(Sub(g)
-                                            Dim objPrimaryView As GridView = Me.ViewCollection.OfType(Of GridView).FirstOrDefault(Function(x) x Is Nothing OrElse x.Name = g.ViewName)
+                                            Dim objPrimaryView As GridView = Me.ViewCollection.OfType(Of GridView).FirstOrDefault(Function(x) x Is Nothing OrElse x.Name = g.key)
 
                                             If objPrimaryView IsNot Nothing Then
                                                 Dim ColumnsFieldDic As New Dictionary(Of String, String)

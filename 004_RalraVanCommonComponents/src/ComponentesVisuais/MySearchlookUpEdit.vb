@@ -157,7 +157,7 @@ Namespace ComponentesVisuais
             Me.Properties.PopupFilterMode = DevExpress.XtraEditors.PopupFilterMode.Default
             ' The popup width follows the control's width at the time of this call. Later resizes
             ' do not change it. The height is fixed at 275.
-            Me.Properties.PopupFormSize = New Drawing.Size(Me.Width, 275)
+            Me.Properties.PopupFormSize = New System.Drawing.Size(Me.Width, 275)
             Me.Properties.View.OptionsFind.ShowFindButton = False
             Me.Properties.View.OptionsFind.ShowClearButton = False
             Me.Properties.View.OptionsFind.ShowFindButton = False

@@ -248,7 +248,7 @@ Namespace Extensibility
             AddHandler repBut.ProcessNewValue, Sub(sender2, e2)
                                                    ' When the attribute has predefined values, typed
                                                    ' new values are not processed at all.
-                                                   If atributo.Valores IsNot Nothing AndAlso atributo.Valores.Keys.Count <> 0 Then Exit Sub
+                                                   If atributo.ValoresDefeito IsNot Nothing AndAlso atributo.ValoresDefeito.Count <> 0 Then Exit Sub
                                                    Dim dt = TryCast(repBut.DataSource, DataTable)
                                                    If dt IsNot Nothing Then
                                                        ' Single quotes are doubled for the DataTable filter

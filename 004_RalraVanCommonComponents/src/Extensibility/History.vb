@@ -130,7 +130,7 @@ Public Class History
         Return Itm
     End Function
 
-    Private Sub grdViewExtensibility_PopupMenuShowing(sender As Object, e As PopupMenuShowingEventArgs) Handles grdViewExtensibility.PopupMenuShowing
+    Private Sub grdViewExtensibility_PopupMenuShowing(sender As Object, e As DevExpress.XtraGrid.Views.Grid.PopupMenuShowingEventArgs) Handles grdViewExtensibility.PopupMenuShowing
         If Controller Is Nothing Then Exit Sub
         With DirectCast(sender, GridView)
             Dim RowHi As GridHitInfo = .CalcHitInfo(e.Point)

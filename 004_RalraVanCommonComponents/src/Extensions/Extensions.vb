@@ -22,7 +22,7 @@ Namespace Extensions
         Public Property ConfigurationList As Lanletia.Shared.Libraries.Configurations.Configuration = Nothing
 
         <System.Runtime.CompilerServices.Extension()>
-        Public Sub SetAdvancedFilters(gridView As GridView)
+        Public Sub SetAdvancedFilters(gridView As DevExpress.XtraGrid.Views.Grid.GridView)
             ' Applies to every column already in the view with no explicit popup type, so unbound
             ' DateTime columns get the date popup.
             Dim col As GridColumn
@@ -182,12 +182,12 @@ Namespace Extensions
         End Sub
 
         <System.Runtime.CompilerServices.Extension()>
-        Public Sub AddColumn(gridView As GridView, column As Column)
+        Public Sub AddColumn(gridView As DevExpress.XtraGrid.Views.Grid.GridView, column As Column)
             Call Global.RalraVan.CommonComponents.Extensions._AddColumn(gridView, column)
         End Sub
 
         <System.Runtime.CompilerServices.Extension()>
-        Public Sub SetBaseConfiguration(searchLookUpEdit As SearchLookUpEdit)
+        Public Sub SetBaseConfiguration(searchLookUpEdit As DevExpress.XtraEditors.SearchLookUpEdit)
             With searchLookUpEdit
                 .Properties.PopupFilterMode = PopupFilterMode.Default
 
@@ -223,7 +223,7 @@ Namespace Extensions
         End Sub
 
         <System.Runtime.CompilerServices.Extension()>
-        Public Sub SetBaseConfiguration(gridView As GridView)
+        Public Sub SetBaseConfiguration(gridView As DevExpress.XtraGrid.Views.Grid.GridView)
             gridView.OptionsBehavior.Editable = False
             gridView.OptionsSelection.EnableAppearanceFocusedCell = False
             gridView.OptionsView.ShowIndicator = False
@@ -355,7 +355,7 @@ Namespace Extensions
         End Sub
 
         Friend Sub SearchLookUpEdit_BeforePopup(ss As Object, e As EventArgs)
-            With DirectCast(ss, SearchLookUpEdit).Properties
+            With DirectCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties
                 'Ajuste do tamanho do popup para se adaptar ao conteudo
                 Dim h As Integer = .View.RowCount * .View.RowHeight + 220
                 If (h > 500) Then
@@ -366,10 +366,10 @@ Namespace Extensions
                 ' The minimum width is 1.2 times the editor width when that still fits the primary
                 ' screen's width; otherwise it is the editor width. For example, a 500 px editor
                 ' gets a 600 px minimum.
-                If DirectCast(ss, SearchLookUpEdit).Width * 1.2 <= Screen.PrimaryScreen.Bounds.Width Then
-                    .PopupFormMinSize = New Size(CInt(DirectCast(ss, SearchLookUpEdit).Width * 1.2), 0)
+                If DirectCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Width * 1.2 <= Screen.PrimaryScreen.Bounds.Width Then
+                    .PopupFormMinSize = New Size(CInt(DirectCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Width * 1.2), 0)
                 Else
-                    .PopupFormMinSize = New Size(DirectCast(ss, SearchLookUpEdit).Width, 0)
+                    .PopupFormMinSize = New Size(DirectCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Width, 0)
                 End If
 
             End With
@@ -395,7 +395,7 @@ Namespace Extensions
 
 
         <System.Runtime.CompilerServices.Extension()>
-        Public Sub AddColumn(searchLookUpEdit As SearchLookUpEdit, column As Column)
+        Public Sub AddColumn(searchLookUpEdit As DevExpress.XtraEditors.SearchLookUpEdit, column As Column)
             ' Turned off before adding, so the view does not fill in columns from the data source.
             searchLookUpEdit.Properties.View.OptionsBehavior.AutoPopulateColumns = False
             Call Global.RalraVan.CommonComponents.Extensions._AddColumn(searchLookUpEdit.Properties.View, column)
@@ -407,7 +407,7 @@ Namespace Extensions
             Call Global.RalraVan.CommonComponents.Extensions._AddColumn(searchLookUpEdit.Properties.View, column)
         End Sub
 
-        Private Sub _AddColumn(gridView As GridView, column As Column)
+        Private Sub _AddColumn(gridView As DevExpress.XtraGrid.Views.Grid.GridView, column As Column)
 
             With gridView
 
@@ -645,7 +645,7 @@ Namespace Extensions
         End Sub
 
         Private Sub SearchLookUpEdit_Popup(s As Object, e As EventArgs)
-            Dim textInputfield As TextEdit = FindTextInputField(TryCast(CType(s, IPopupControl).PopupWindow, DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm))
+            Dim textInputfield As DevExpress.XtraEditors.TextEdit = FindTextInputField(TryCast(CType(s, IPopupControl).PopupWindow, DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm))
 
             If textInputfield IsNot Nothing Then
                 AddHandler textInputfield.KeyDown, Sub(ss As Object, ee As KeyEventArgs)
@@ -695,7 +695,7 @@ Namespace Extensions
             End If
         End Sub
 
-        Private Function FindTextInputField(popupForm As DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm) As TextEdit
+        Private Function FindTextInputField(popupForm As DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm) As DevExpress.XtraEditors.TextEdit
             If popupForm Is Nothing Then Return Nothing
 
             ' "teFind" is the name of the find text box inside the popup form; without it no Enter
@@ -703,7 +703,7 @@ Namespace Extensions
             Dim controls() As Control = popupForm.Controls.Find("teFind", True)
             If controls.Length = 0 Then Return Nothing
 
-            Return DirectCast(controls(0), TextEdit)
+            Return DirectCast(controls(0), DevExpress.XtraEditors.TextEdit)
         End Function
 
         ''' <summary>
@@ -810,7 +810,7 @@ Namespace Extensions
         End Sub
 
         Private Sub SearchLookupEdit_RowClick(sender As Object, e As RowClickEventArgs)
-            Dim activeView As GridView = CType(sender, GridView)
+            Dim activeView As DevExpress.XtraGrid.Views.Grid.GridView = CType(sender, DevExpress.XtraGrid.Views.Grid.GridView)
             ' Clicking any cell other than the checkbox toggles the row. The checkbox column is
             ' left to the grid so a click there is not applied twice.
             If activeView.FocusedColumn.FieldName <> activeView.OptionsSelection.CheckBoxSelectorField Then

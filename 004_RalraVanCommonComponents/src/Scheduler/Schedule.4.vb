@@ -297,7 +297,7 @@ Partial Public Class Schedule
             If schedulerControl.SelectedAppointments.Count = 1 AndAlso Appointments.Any(Function(f) f.Id = CStr(schedulerControl.SelectedAppointments(0).Id) AndAlso f.Editable = True) Then
                 e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Duplicar"), AddressOf DuplicateAppointmendBtn_Click) With {.BeginGroup = True})
                 ' The booking is read from the database each time the menu opens.
-                Dim appt = GetAppointment(StConnection, EmployeeId, UserId, BUtils.ACStr(schedulerControl.SelectedAppointments(0).Id))
+                Dim appt = Lanletia.Shared.Libraries.Scheduler.GetAppointment(StConnection, EmployeeId, UserId, BUtils.ACStr(schedulerControl.SelectedAppointments(0).Id))
                 If appt IsNot Nothing Then
 
                     ' Adicione um item de menu

@@ -39,7 +39,7 @@ Public Module RepositoryItemButtonEdit
 
         ' O sender e EventArgs
         AddHandler botao.ButtonClick, Sub(se, ev)
-                                          Dim view As GridView = grelha.FocusedView
+                                          Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
                                           ' The row object must implement
                                           ' IDescricaoRtfColunaGrelha, or the implicit conversion
                                           ' fails. GetRow gives Nothing when no data row is
@@ -64,7 +64,7 @@ Public Module RepositoryItemButtonEdit
     ''' If no RTF is stored yet, the editor opens on the plain text of the text column. Otherwise it
     ''' opens on the stored RTF. Read-only is always taken from the text column.
     ''' </summary>
-    Private Sub CliqueBotaoRtf(objeto As IDescricaoRtfColunaGrelha, nomeCampoTxt As String, nomeCampoRtf As String, view As GridView)
+    Private Sub CliqueBotaoRtf(objeto As IDescricaoRtfColunaGrelha, nomeCampoTxt As String, nomeCampoRtf As String, view As DevExpress.XtraGrid.Views.Grid.GridView)
         Dim descricao As String = objeto.GetCampoRtf(nomeCampoRtf)
         Dim editor As EditorTexto
         Dim sz As New Size(1200, 500)
@@ -109,7 +109,7 @@ Public Module RepositoryItemButtonEdit
             ' button opens the HTML editor.
             AddHandler .Click,
             Sub(se, ev)
-                Dim view As GridView = grelha.FocusedView
+                Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
                 Dim currentObject As IDescricaoHtmlColunaGrelha = view.GetRow(view.FocusedRowHandle)
 
                 If currentObject Is Nothing Then
@@ -130,7 +130,7 @@ Public Module RepositoryItemButtonEdit
     ''' <summary>
     ''' Same flow as the RTF variant, using the HTML column and HTML input.
     ''' </summary>
-    Private Sub CliqueBotaoHtml(objeto As IDescricaoHtmlColunaGrelha, nomeCampoTxt As String, nomeCampoHtml As String, view As GridView)
+    Private Sub CliqueBotaoHtml(objeto As IDescricaoHtmlColunaGrelha, nomeCampoTxt As String, nomeCampoHtml As String, view As DevExpress.XtraGrid.Views.Grid.GridView)
         Dim descricao As String = objeto.GetCampoHtml(nomeCampoHtml)
         Dim editor As EditorTexto
         Dim sz As New Size(1200, 500)
@@ -213,7 +213,7 @@ Public Module RepositoryItemButtonEdit
 
         AddHandler grelha.FocusedView.GotFocus,
         Sub()
-            Dim view As GridView = grelha.FocusedView
+            Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
 
             ' On each focus of the view, all buttons are shown or hidden together from the
             ' column's ReadOnly flag.
@@ -225,7 +225,7 @@ Public Module RepositoryItemButtonEdit
         Sub()
             If documentManager IsNot Nothing Then
                 ' The cell holds a document id. Values that are empty or not numeric are ignored.
-                Dim vlCampo As String = CStr(CType(grelha.FocusedView, GridView).GetFocusedRowCellValue(nomeCampo))
+                Dim vlCampo As String = CStr(CType(grelha.FocusedView, DevExpress.XtraGrid.Views.Grid.GridView).GetFocusedRowCellValue(nomeCampo))
                 If Not String.IsNullOrEmpty(vlCampo) Then
                     If IsNumeric(vlCampo) Then
                         documentManager.OpenDocument(BUtils.ACInt(vlCampo))
@@ -236,7 +236,7 @@ Public Module RepositoryItemButtonEdit
 
         AddHandler botao.ButtonClick,
         Sub(se, ev)
-            Dim view As GridView = grelha.FocusedView
+            Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
 
 
             Select Case ev.Button.Tag
@@ -269,7 +269,7 @@ Public Module RepositoryItemButtonEdit
             ' returns, so the helper is queried whenever the cell text is drawn.
             ev.DisplayText = CStr(ev.Value)
             If documentManager IsNot Nothing Then
-                Dim view As GridView = grelha.FocusedView
+                Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
 
                 If Not String.IsNullOrEmpty(CStr(ev.Value)) Then
                     If IsNumeric(ev.Value) Then
@@ -291,7 +291,7 @@ Public Module RepositoryItemButtonEdit
             .ImageOptions.Image = UtilidadesImagem.GetDevExpressIcone("edit")
             AddHandler .Click,
             Sub(se, ev)
-                Dim view As GridView = grelha.FocusedView
+                Dim view As DevExpress.XtraGrid.Views.Grid.GridView = grelha.FocusedView
                 Dim currentObject As IDescricaoColunaGrelha = view.GetRow(view.FocusedRowHandle)
 
                 If currentObject Is Nothing Then
@@ -313,7 +313,7 @@ Public Module RepositoryItemButtonEdit
     ''' <summary>
     ''' Only the plain-text column is read and written; no formatted copy is kept.
     ''' </summary>
-    Private Sub CliqueBotaoTexto(nomeCampoTxt As String, view As GridView)
+    Private Sub CliqueBotaoTexto(nomeCampoTxt As String, view As DevExpress.XtraGrid.Views.Grid.GridView)
         Dim sz As New Size(1200, 500)
 
         view.CloseEditor()
