@@ -473,9 +473,9 @@ Namespace Extensions
                     ' the from and to range editors.
                     AddHandler gridView.FilterPopupExcelCustomizeTemplate, Sub(sender As Object, e As FilterPopupExcelCustomizeTemplateEventArgs)
                                                                                If GetType(Integer) Is e.Column.ColumnType AndAlso DevExpress.XtraGrid.Columns.FilterPopupMode.Excel = e.Column.OptionsFilter.FilterPopupMode Then
-                                                                                   Dim fromEditor = TryCast(e.GetFromValueEditor(), TextEdit)
+                                                                                   Dim fromEditor = TryCast(e.GetFromValueEditor(), DevExpress.XtraEditors.TextEdit)
                                                                                    If fromEditor IsNot Nothing Then fromEditor.Properties.EnableNonMaskedInput()
-                                                                                   Dim toEditor = TryCast(e.GetToValueEditor(), TextEdit)
+                                                                                   Dim toEditor = TryCast(e.GetToValueEditor(), DevExpress.XtraEditors.TextEdit)
                                                                                    If toEditor IsNot Nothing Then toEditor.Properties.EnableNonMaskedInput()
                                                                                End If
                                                                            End Sub
@@ -652,11 +652,11 @@ Namespace Extensions
                                                        If ee.KeyCode = Keys.Enter Then
                                                            Try
 
-                                                               Dim popupForm As DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm = TryCast(DirectCast(ss, TextEdit).FindForm(), DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm)
+                                                               Dim popupForm As DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm = TryCast(DirectCast(ss, DevExpress.XtraEditors.TextEdit).FindForm(), DevExpress.XtraEditors.Popup.PopupSearchLookUpEditForm)
                                                                Dim grid As GridControl = FindGridControl(popupForm)
                                                                If grid Is Nothing Then Exit Sub
 
-                                                               Dim currentView As GridView = TryCast(grid.MainView, GridView)
+                                                               Dim currentView As DevExpress.XtraGrid.Views.Grid.GridView = TryCast(grid.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
 
                                                                ' If the find text already leaves exactly one row,
                                                                ' that row is focused and the popup closes, so
