@@ -204,9 +204,9 @@ Partial Public Class MyDXGrid
         _MenuLayoutManager = True
         If Me.DataSource IsNot Nothing AndAlso TypeOf (Me.DataSource) Is DataSet AndAlso Not String.IsNullOrEmpty(Me.DataMember) Then
             If CType(Me.DataSource, DataSet).Tables.Contains(Me.DataMember) Then
-                AddHandler CType(Me.DataSource, DataSet).Tables(Me.DataMember).ColumnChanged, AddressOf DataSet_ColumnChanged
+                AddHandler CType(Me.DataSource, DataSet).Tables.Item(Me.DataMember).ColumnChanged, AddressOf DataSet_ColumnChanged
             Else
-                AddHandler CType(Me.DataSource, DataSet).Tables(0).ColumnChanged, AddressOf DataSet_ColumnChanged
+                AddHandler CType(Me.DataSource, DataSet).Tables.Item(0).ColumnChanged, AddressOf DataSet_ColumnChanged
             End If
         End If
 
@@ -312,7 +312,7 @@ Partial Public Class MyDXGrid
 
             If LayoutComClasse.Any Then
                 LayoutComClasse.ForEach(Sub(g)
-                                            Dim objPrimaryView As GridView = Me.ViewCollection.OfType(Of GridView).FirstOrDefault(Function(x) x Is Nothing OrElse x.Name = g.ViewName)
+                                            Dim objPrimaryView As GridView = Me.ViewCollection.OfType(Of GridView).FirstOrDefault(Function(x) x Is Nothing OrElse x.Name = g.key)
 
                                             If objPrimaryView IsNot Nothing Then
                                                 Dim ColumnsFieldDic As New Dictionary(Of String, String)

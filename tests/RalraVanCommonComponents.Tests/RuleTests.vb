@@ -39,19 +39,19 @@ Public Class RuleTests
 
     <Fact>
     Public Sub GridLayout_SavedOverwrittenReadAndCleared()
-        LayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
-        Assert.Null(LayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha"))
+        DropDownLayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
+        Assert.Null(DropDownLayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha"))
 
-        LayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {1, 2}, "<a/>")
-        LayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {3})
-        Dim linha = LayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha")
+        DropDownLayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {1, 2}, "<a/>")
+        DropDownLayoutManager.Gravar_Layout(Conexao, "T13Menu", 1301, "grelha", New Byte() {3})
+        Dim linha = DropDownLayoutManager.GetXML(Conexao, "T13Menu", 1301, "grelha")
         Assert.Equal("", linha("XML"))
-        Assert.Equal(New Byte() {3}, LayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
-        Assert.Null(LayoutManager.GetXML(Conexao, "T13Menu", 1302, "grelha"))
+        Assert.Equal(New Byte() {3}, DropDownLayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
+        Assert.Null(DropDownLayoutManager.GetXML(Conexao, "T13Menu", 1302, "grelha"))
 
-        LayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
-        Assert.Null(LayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
-        Assert.NotEmpty(LayoutManager.GetResourceMsg(LayoutManager.enumMsgType.SaveLayout))
+        DropDownLayoutManager.Limpar_Layout(Conexao, 1301, "T13Menu", "grelha")
+        Assert.Null(DropDownLayoutManager.GetXMLGrid(Conexao, "T13Menu", 1301, "grelha"))
+        Assert.NotEmpty(DropDownLayoutManager.GetResourceMsg(DropDownLayoutManager.enumMsgType.SaveLayout))
     End Sub
 
 End Class

@@ -306,7 +306,7 @@ Partial Public Class Extensibility
             If String.IsNullOrEmpty(Controller.ConnectionString) Then Return
             ' Item throws when no layout is cached for this key. The exception is caught below and
             ' shown as an error message.
-            SetLayout(Controller.ConnectionString, Controller.UserId, Layouts.Item(layoutKey))
+            LayoutManager.SetLayout(Controller.ConnectionString, Controller.UserId, Layouts.Item(layoutKey))
             MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
         Catch ex As Exception
             Dim b As New BError(ex)
@@ -458,7 +458,7 @@ Partial Public Class Extensibility
 
         If e.Column.FieldName = "Valor" Then
             Select Case atributo.Type
-                Case Attribute.enumType.Date, Attribute.enumType.DateTime
+                Case Attribute.enumType.Date, Attribute.enumType.[Date]
                     Dim b As Date? = New Date
                     Try
                         ' An unparsable value leaves b at the minimum Date, so the cell shows that
@@ -467,7 +467,7 @@ Partial Public Class Extensibility
                     Catch ex As Exception
                     End Try
                     e.CellValue = b
-                Case Attribute.enumType.UserControl
+                Case Attribute.enumType.HTML
                     If IsNothing(e.CellValue) AndAlso String.IsNullOrEmpty(e.CellValue) Then
                         e.DisplayText = String.Empty
                     Else
@@ -479,7 +479,7 @@ Partial Public Class Extensibility
             ' Matches column info to the row by comparing FieldName with CodAtributo. A match
             ' places that entry's message and icon on the value cell.
             If InformacoesColunas IsNot Nothing AndAlso InformacoesColunas.Any Then
-                Dim informacaoColuna = InformacoesColunas.FirstOrDefault(Function(i) i.FieldName = atributo.CodAtributo)
+                Dim informacaoColuna = InformacoesColunas.FirstOrDefault(Function(i) i.IDAtributo = atributo.CodAtributo)
                 Dim bView = DirectCast(e.Cell, GridCellInfo)
                 If informacaoColuna IsNot Nothing AndAlso bView IsNot Nothing Then
                     bView.ViewInfo.ErrorIconText = informacaoColuna.MensagemErro
@@ -507,7 +507,7 @@ Partial Public Class Extensibility
         If attribute.Type = Attribute.enumType.Number Then
             'Se o atributo for de números remove as casas decimais
             DrawCellTextNumber(attribute, e)
-        ElseIf attribute.Type = Attribute.enumType.DropDownList Then
+        ElseIf attribute.Type = Attribute.enumType.List Then
             ' Multi-select lists show all chosen values joined with ", ".
             If attribute.Multiple Then
                 Dim item As AttributeValue = attribute
@@ -518,7 +518,7 @@ Partial Public Class Extensibility
                     e.DisplayText = CStr(e.Value)
                 End If
             End If
-        ElseIf attribute.Type = Attribute.enumType.UserControl Then
+        ElseIf attribute.Type = Attribute.enumType.HTML Then
             ' User-control fields show "..." when they hold a value and stay blank otherwise.
             If e.DisplayText = String.Empty AndAlso e.Value <> String.Empty Then
                 e.DisplayText = "..."

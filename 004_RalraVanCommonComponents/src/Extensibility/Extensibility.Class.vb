@@ -66,6 +66,8 @@ Namespace Extensibility
         ''' </summary>
         Public Shared Sub DrawCellValorDefeito(ByVal attribute As Lanletia.Shared.Libraries.Extensibility.Attribute, ByVal sender As GridView, ByVal e As CustomRowCellEditEventArgs, ByVal [readOnly] As Boolean, ByVal allowHtmlEdit As Boolean, ByVal documentHelper As RalraVan.CommonComponents.Interfaces.IDocumentHelper, ByVal connectionString As String, ByVal userId As Integer, ByVal nomeModulo As String, ByVal nomeColunaRtf As String, ByVal parametrosSql As List(Of ItemFilter))
             If attribute Is Nothing Then Exit Sub
+            Dim escopo As New cr With {.obj_ClosingMemoria = [readOnly], .obj_Interacao = attribute, .CellView = sender, .e = e, .ColunaTexto = nomeColunaRtf,
+                                       .Documentos = documentHelper, .ViewID = connectionString, .ID_Aplica = userId, .LayoutName = nomeModulo}
 
             ' Runs before the Select so that list items are queried with the form's module, entry
             ' parameter and registry keys.
@@ -80,14 +82,14 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Quantidade
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Nconforme
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TotalLote
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Sim_Nao
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Boolean]
                     ' Values are stored as the strings "True" and "False". The grayed third state
                     ' maps to Nothing, so a null value appears as an inactive indeterminate box.
                     e.RepositoryItem = New RepositoryItemCheckEdit With {.ValueChecked = "True", .ValueUnchecked = "False", .NullStyle = StyleIndeterminate.Inactive, .ValueGrayed = Nothing, .AllowGrayed = True}
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Data
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Date]
                     TrataAtributoTipoData(attribute, e, [readOnly])
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Numero
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Number
                     Dim repBut = New RepositoryItemButtonEdit
                     ' With no buttons, the button edit acts as a plain masked text box.
                     repBut.Buttons.Clear()
@@ -105,15 +107,15 @@ Namespace Extensibility
                     End If
                     e.RepositoryItem = repBut
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Imagem
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Titulo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Separator
                     Dim repBut = New RepositoryItemHypertextLabel
                     ' Title cells are always read-only and ignore [readOnly].
                     repBut.ReadOnly = True
                     repBut.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
                     repBut.UseReadOnlyAppearance = True
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoRtf
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
                     ' Declared as Object so both branches can share the same late-bound property
                     ' assignments. This relies on Option Strict Off.
                     Dim repBut As Object
@@ -125,7 +127,7 @@ Namespace Extensibility
                             .ForeColor = Color.DarkGreen
                             .Font = New Font(.Font.Name, .Font.Size, FontStyle.Bold Or FontStyle.Italic)
                         End With
-                        AddHandler repButHtml.ButtonClick, AddressOf RepositoryItemButtonEditTextoFormatadoHTML_ButtonClick
+                        AddHandler repButHtml.ButtonClick, AddressOf escopo.EditHtmlText
                         ' Non-empty content is shown as "..." instead of the stored text. Empty
                         ' content shows nothing.
                         AddHandler repButHtml.CustomDisplayText, Sub(s2 As Object, e2 As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
@@ -146,7 +148,7 @@ Namespace Extensibility
                     ' editor.
                     repBut.ReadOnly = True
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoWord
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Text
                     Dim repBut As Object
                     If allowHtmlEdit Then
                         Dim repButWord As New RepositoryItemButtonEdit
@@ -160,7 +162,7 @@ Namespace Extensibility
                             repButWord.Mask.EditMask = attribute.FormatoResultado
                             repButWord.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Custom
                         End If
-                        AddHandler repButWord.ButtonClick, AddressOf RepositoryItemButtonEditTextoFormatadoWord_ButtonClick
+                        AddHandler repButWord.ButtonClick, AddressOf escopo.EditRtfText
                         repBut = repButWord
                         ' The text is hidden only in read-only mode. Otherwise the value stays
                         ' visible and editable under the FormatoResultado mask, when one is set.
@@ -173,16 +175,16 @@ Namespace Extensibility
                     End If
                     repBut.ReadOnly = [readOnly]
                     e.RepositoryItem = repBut
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tempo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Time
                     TrataAtributoTipoTempo(attribute, e, [readOnly])
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
                     Dim repBut As RepositoryItemButtonEdit = CriaBotoesAtributoTipoFicheiro(attribute, [readOnly])
                     e.RepositoryItem = repBut
-                    AddHandler repBut.DoubleClick, AddressOf RepositoryItemButtonEditFicheiro_DoubleClick
-                    AddHandler repBut.ButtonClick, AddressOf RepositoryItemButtonEditFicheiro_ButtonClick
-                    AddHandler repBut.CustomDisplayText, AddressOf RepositoryItemButtonEditFicheiro_CustomDisplayText
+                    AddHandler repBut.DoubleClick, AddressOf escopo.OpenDocumentValue
+                    AddHandler repBut.ButtonClick, AddressOf escopo.DocumentButtonClick
+                    AddHandler repBut.CustomDisplayText, AddressOf escopo.DocumentCustomDisplayText
 
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Lista
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     ' If Items returns Nothing, the editor is not replaced. Only the ReadOnly
                     ' setting below is then applied to the current one.
                     If attribute.Items(parametrosSql) IsNot Nothing Then
@@ -193,23 +195,23 @@ Namespace Extensibility
                             e = CriaSearchLookUpEdit(attribute, sender, e, [readOnly], parametrosSql)
                         Else
                             Dim repBut As New RepositoryItemSearchLookUpEdit
-                            repBut.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember, attribute.Items.Columns.Cast(Of DataColumn).Select(Function(column) New RalraVan.CommonComponents.Extensions.Extensions.Column With {.Header = column.ColumnName}).ToList, String.Empty, False, True, True)
+                            repBut.SetBaseConfiguration(attribute.Items(parametrosSql), attribute.SQLValueMember, attribute.SQLDisplayMember, attribute.Items.Columns.Cast(Of DataColumn).Select(Function(column) New RalraVan.CommonComponents.Extensions.Extensions.Column With {.FieldName = column.ColumnName}).ToList, String.Empty, False, True, True)
                             repBut.ReadOnly = [readOnly]
-                            AddHandler repBut.EditValueChanged, AddressOf RepositoryItemSearchLookupEdit_EditValueChanged
-                            AddHandler repBut.Popup, AddressOf RepositoryItemSearchLookupEdit_Popup
-                            AddHandler repBut.CloseUp, AddressOf RepositoryItemSearchLookupEdit_CloseUp
+                            AddHandler repBut.EditValueChanged, AddressOf escopo.PostEditor
+                            AddHandler repBut.Popup, AddressOf escopo.LookUpPopup
+                            AddHandler repBut.CloseUp, AddressOf escopo.LookUpCloseUp
                             e.RepositoryItem = repBut
                         End If
                     End If
                     e.RepositoryItem.ReadOnly = [readOnly]
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tabela
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.DataTable
                     Dim repBut As New RepositoryItemButtonEdit
                     repBut.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
                     Dim botDataTable As New DevExpress.XtraEditors.Controls.EditorButton With {.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph}
                     botDataTable.ImageOptions.Image = Lanletia.QuavaTia.Imagens.UtilidadesImagem.GetDevExpressIcone("actions_table", CType(5, DevExpress.Utils.Design.ImageType))
                     botDataTable.ToolTip = DictionaryController.Instance.GetDictionaryValue("Abrir Tabela de Dados")
-                    AddHandler botDataTable.Click, AddressOf RepositoryItemButtonEditLookupEditTabela_Click
+                    AddHandler botDataTable.Click, AddressOf escopo.OpenDataTable
                     AddHandler repBut.CustomDisplayText, Sub(s2 As Object, e2 As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
                                                              ' Only a non-null empty string shows blank. Nothing
                                                              ' and any other value show the translated "Tabela de
@@ -246,7 +248,7 @@ Namespace Extensibility
             AddHandler repBut.ProcessNewValue, Sub(sender2, e2)
                                                    ' When the attribute has predefined values, typed
                                                    ' new values are not processed at all.
-                                                   If atributo.Valores IsNot Nothing AndAlso atributo.Valores.Keys.Count <> 0 Then Exit Sub
+                                                   If atributo.ValoresDefeito IsNot Nothing AndAlso atributo.ValoresDefeito.Count <> 0 Then Exit Sub
                                                    Dim dt = TryCast(repBut.DataSource, DataTable)
                                                    If dt IsNot Nothing Then
                                                        ' Single quotes are doubled for the DataTable filter
@@ -290,13 +292,13 @@ Namespace Extensibility
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Quantidade
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Nconforme
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TotalLote
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Numero
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Number
                     DrawCellTextNumber(attribute, e)
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Titulo
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Imagem
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Data
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Lista
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Separator
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Date]
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.List
                     If attribute.Multiple Then
                         ' The array holds a single string, so no ", " separator is ever inserted.
                         ' A multiple list shows the attribute's default values as one string, not
@@ -309,14 +311,14 @@ Namespace Extensibility
                     ' late-bound comparison a Nothing value equals an empty string, so null values
                     ' leave the text empty.
                     If e.DisplayText = String.Empty AndAlso e.Value <> String.Empty Then e.DisplayText = CStr(e.Value)
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Tempo
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Time
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Sim_Nao
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.[Boolean]
                     Exit Sub
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Inquerito
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoRtf
-                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.TextoFormatadoWord
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
+                Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Text
                 Case Else
             End Select
         End Sub

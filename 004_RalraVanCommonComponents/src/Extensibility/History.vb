@@ -17,7 +17,7 @@ Public Class History
     ''' <summary>
     ''' Set only by Initialize; every handler exits while it is Nothing.
     ''' </summary>
-    Private Property Controller As ExtensibilityController
+    Private Property Controller As Lanletia.Shared.Libraries.ExtensibilityController
     Public Property HistoryList As List(Of AttributeChange)
 
     Protected Overrides Sub OnLoad(e As System.EventArgs)
@@ -48,7 +48,7 @@ Public Class History
         End Select
     End Sub
 
-    Public Sub Initialize(Controller As ExtensibilityController)
+    Public Sub Initialize(Controller As Lanletia.Shared.Libraries.ExtensibilityController)
         Me.Controller = Controller
         ' Base configuration first, so the settings below override it and are not reset by it.
         Me.grdExtensibility.SetBaseConfiguration()
@@ -130,7 +130,7 @@ Public Class History
         Return Itm
     End Function
 
-    Private Sub grdViewExtensibility_PopupMenuShowing(sender As Object, e As PopupMenuShowingEventArgs) Handles grdViewExtensibility.PopupMenuShowing
+    Private Sub grdViewExtensibility_PopupMenuShowing(sender As Object, e As DevExpress.XtraGrid.Views.Grid.PopupMenuShowingEventArgs) Handles grdViewExtensibility.PopupMenuShowing
         If Controller Is Nothing Then Exit Sub
         With DirectCast(sender, GridView)
             Dim RowHi As GridHitInfo = .CalcHitInfo(e.Point)
@@ -141,7 +141,7 @@ Public Class History
                 If row Is Nothing Then Exit Sub
                 ' For other types, or an empty RTF value, the grid's default menu is left as it
                 ' is.
-                If Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.rich AndAlso Not String.IsNullOrEmpty(row.ValueRtf) Then
+                If Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML AndAlso Not String.IsNullOrEmpty(row.ValueRtf) Then
                     With DirectCast(e.Menu, DXSubMenuItem)
                         ' Replaces the grid's own row menu, so only the RTF entry is offered on
                         ' rich values.
@@ -164,7 +164,7 @@ Public Class History
                 If row Is Nothing Then Exit Sub
                 ' For file types the path to open is carried in ValueRtf; empty values raise
                 ' nothing.
-                If (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Ficheiro) OrElse (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.FicheiroCMS) Then
+                If (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File) OrElse (Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.File) Then
                     If Not String.IsNullOrEmpty(row.ValueRtf) Then
                         RaiseEvent FicheiroAAbrir(row.ValueRtf)
                     End If

@@ -297,7 +297,7 @@ Partial Public Class Schedule
             If schedulerControl.SelectedAppointments.Count = 1 AndAlso Appointments.Any(Function(f) f.Id = CStr(schedulerControl.SelectedAppointments(0).Id) AndAlso f.Editable = True) Then
                 e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Duplicar"), AddressOf DuplicateAppointmendBtn_Click) With {.BeginGroup = True})
                 ' The booking is read from the database each time the menu opens.
-                Dim appt = GetAppointment(StConnection, EmployeeId, UserId, BUtils.ACStr(schedulerControl.SelectedAppointments(0).Id))
+                Dim appt = Lanletia.Shared.Libraries.Scheduler.GetAppointment(StConnection, EmployeeId, UserId, BUtils.ACStr(schedulerControl.SelectedAppointments(0).Id))
                 If appt IsNot Nothing Then
 
                     ' Adicione um item de menu
@@ -305,16 +305,16 @@ Partial Public Class Schedule
                     Dim changedBy As String = CStr(appt.UtAlt)
                     ' Creator and last editor ids are shown as resource names when known;
                     ' otherwise the raw UtCriacao and UtAlt values stay.
-                    If Resources.Any(Function(r) r.Id = appt.HumUtiCriacao) Then
-                        createdBy = Resources.Where(Function(r) r.Id = appt.HumUtiCriacao).FirstOrDefault().Name
+                    If Resources.Any(Function(r) r.Id = appt.UtCriacao) Then
+                        createdBy = Resources.Where(Function(r) r.Id = appt.UtCriacao).FirstOrDefault().Name
                     End If
-                    If Resources.Any(Function(r) r.Id = appt.HumUtiAlt) Then
-                        changedBy = Resources.Where(Function(r) r.Id = appt.HumUtiAlt).FirstOrDefault().Name
+                    If Resources.Any(Function(r) r.Id = appt.UtAlt) Then
+                        changedBy = Resources.Where(Function(r) r.Id = appt.UtAlt).FirstOrDefault().Name
                     End If
-                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), AddressOf DetailsItem_Click) With {.BeginGroup = True})
+                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), Sub(s, a) DetailsItem_Click(createdBy, changedBy, appt)) With {.BeginGroup = True})
 
                     ' Adicione um outro item de menu
-                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), AddressOf DetailsItem_Click_2) With {.BeginGroup = True})
+                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), Sub(s, a) DetailsItem_Click_2(appt)) With {.BeginGroup = True})
                 End If
             End If
             ' Equals is an exact, case-sensitive match, so Notify appears only for that exact
