@@ -1,0 +1,480 @@
+// Stand-in for DevExpress XtraGrid GridView (WinForms): the tabular view - options, row/cell styles, context menus, row clicks,
+// summaries and the event argument types of DevExpress.XtraGrid.Views.Grid.
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using DevExpress.Data;
+using DevExpress.Utils;
+using DevExpress.XtraGrid.Columns;
+using DevExpress.XtraGrid.Menu;
+using DevExpress.XtraGrid.Views.Base;
+using DevExpress.XtraGrid.Views.Grid.ViewInfo;
+
+namespace DevExpress.XtraGrid.Views.Grid
+{
+    public enum DetailExpandButtonMode { Default, AlwaysEnabled, CheckDefaultDetail, CheckAllDetails }
+    public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
+    public enum GridFindPanelLocation { Default, Top, Bottom, Panel, GroupPanel }
+    public enum GridMenuType { User, Summary, Column, Group, Row, AutoFilter }
+    public enum GridMultiSelectMode { RowSelect, CellSelect, CheckBoxRowSelect }
+    public enum GroupDrawMode { Default, Standard, Office }
+    public enum GroupFooterShowMode { Hidden, VisibleIfExpanded, VisibleAlways }
+    public enum NewItemRowPosition { None, Top, Bottom }
+
+    /// <summary>Stand-in: the grid's tabular view.</summary>
+    public partial class GridView : ColumnView
+    {
+        public GridView() { }
+        public GridView(GridControl ownerGrid) { GridControl = ownerGrid; }
+
+        public GridOptionsBehavior OptionsBehavior { get; } = new GridOptionsBehavior();
+        public GridOptionsView OptionsView { get; } = new GridOptionsView();
+        public GridOptionsSelection OptionsSelection { get; } = new GridOptionsSelection();
+        public GridOptionsDetail OptionsDetail { get; } = new GridOptionsDetail();
+        public GridOptionsFind OptionsFind { get; } = new GridOptionsFind();
+        public GridOptionsLayout OptionsLayout { get; } = new GridOptionsLayout();
+        public GridOptionsMenu OptionsMenu { get; } = new GridOptionsMenu();
+        public GridOptionsNavigation OptionsNavigation { get; } = new GridOptionsNavigation();
+        public GridOptionsScrollAnnotations OptionsScrollAnnotations { get; } = new GridOptionsScrollAnnotations();
+        public GridOptionsCustomization OptionsCustomization { get; } = new GridOptionsCustomization();
+        public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
+        public GridOptionsFilter OptionsFilter { get; } = new GridOptionsFilter();
+        public GridOptionsClipboard OptionsClipboard { get; } = new GridOptionsClipboard();
+        public GridOptionsHint OptionsHint { get; } = new GridOptionsHint();
+        public GridOptionsEditForm OptionsEditForm { get; } = new GridOptionsEditForm();
+        public GridViewAppearances Appearance { get; } = new GridViewAppearances();
+        public GridViewAppearances AppearancePrint { get; } = new GridViewAppearances();
+        public DrawFocusRectStyle FocusRectStyle { get; set; }
+        public ScrollVisibility HorzScrollVisibility { get; set; }
+        public ScrollVisibility VertScrollVisibility { get; set; }
+        public int RowHeight { get; set; } = -1;
+        public int IndicatorWidth { get; set; } = -1;
+        public int ColumnPanelRowHeight { get; set; } = -1;
+        public int FixedLineWidth { get; set; } = 2;
+        public string GroupFormat { get; set; } = "";
+        public string ViewCaption { get; set; } = "";
+        public DetailExpandButtonMode DetailExpandButtonMode { get; set; }
+        public object DetailTabHeaderLocation { get; set; }
+        public object PaintStyleName { get; set; }
+        public object Images { get; set; }
+        public bool IsMasterTabEnabled => OptionsDetail.EnableMasterViewMode;
+        public IList<object> FormatRules { get; } = new List<object>();
+
+        internal override bool OptionsBehaviorEditable => OptionsBehavior.Editable && !OptionsBehavior.ReadOnly;
+        internal override bool MultiSelect => OptionsSelection.MultiSelect;
+        internal override bool AutoPopulate => OptionsBehavior.AutoPopulateColumns;
+        internal override bool AllowsNewRows => OptionsBehavior.AllowAddRows != DefaultBoolean.False && OptionsView.NewItemRowPosition != NewItemRowPosition.None && OptionsBehavior.Editable;
+
+        public event RowCellStyleEventHandler RowCellStyle;
+        public event RowStyleEventHandler RowStyle;
+        public event PopupMenuShowingEventHandler PopupMenuShowing;
+        public event RowClickEventHandler RowClick;
+        public event CustomRowCellEditEventHandler CustomRowCellEdit;
+        public event CustomRowCellEditEventHandler CustomRowCellEditForEditing;
+        public event RowCellCustomDrawEventHandler CustomDrawCell;
+        public event CustomSummaryEventHandler CustomSummaryCalculate;
+        public event EventHandler MasterRowExpanded;
+
+        public void BestFitColumns() { foreach (var c in VisibleColumns) c.Width = Math.Max(c.MinWidth, TextRenderer.MeasureText(c.GetCaption(), SystemFonts.DefaultFont).Width + 24); }
+        public void BestFitColumns(bool fitOnlyVisibleRows) => BestFitColumns();
+        public void CollapseAllDetails() { }
+        public void ExpandAllDetails() { }
+        public bool GetMasterRowExpanded(int rowHandle) => false;
+        public void SetMasterRowExpanded(int rowHandle, bool expand) { }
+        public void SetMasterRowExpanded(int rowHandle, int relationIndex, bool expand) { }
+        public void SetMasterRowExpandedEx(int rowHandle, int relationIndex, bool expand) { }
+        public void ColumnsCustomization() { }
+        public void ShowCustomization() { }
+        public void HideCustomization() { }
+        public void ShowLoadingPanel() { }
+        public void HideLoadingPanel() { }
+        public void ShowFindPanel() { }
+        public void HideFindPanel() { }
+        public void ShowUnboundExpressionEditor(GridColumn column) { }
+        public void ShowFilterEditor(GridColumn defaultColumn) { }
+        public void InvalidateRow(int rowHandle) => GridControl?.Table.InvalidateRow(rowHandle);
+        public void InvalidateRowCell(int rowHandle, GridColumn column) => InvalidateRow(rowHandle);
+        public void LayoutChanged() => SyncTable();
+        public void UpdateTotalSummary() { }
+        public void UpdateSummary() { }
+        public void CopyToClipboard()
+        {
+            var s = Snapshot();
+            var sel = GetSelectedRows();
+            Clipboard.SetText(string.Join(Environment.NewLine, sel.Where(h => h < s.texts.Count).Select(h => string.Join("\t", s.texts[h]))));
+        }
+
+        /// <summary>Computes a column summary over the rows shown.</summary>
+        internal object CalcSummary(GridColumnSummaryItem item)
+        {
+            string field = string.IsNullOrEmpty(item.FieldName) ? item.Column?.FieldName : item.FieldName;
+            var vals = Enumerable.Range(0, RowCount).Select(h => GetRowCellValue(h, field)).Where(v => v != null && !(v is DBNull)).ToList();
+            decimal Num(object v) { try { return Convert.ToDecimal(v); } catch (Exception) { return 0m; } }
+            switch (item.SummaryType)
+            {
+                case SummaryItemType.Count: return RowCount;
+                case SummaryItemType.Sum: return vals.Sum(Num);
+                case SummaryItemType.Average: return vals.Count == 0 ? (object)null : vals.Average(Num);
+                case SummaryItemType.Min: return vals.Count == 0 ? null : vals.OrderBy(v => v, Comparer<object>.Create(FilterCriteria.Cmp)).First();
+                case SummaryItemType.Max: return vals.Count == 0 ? null : vals.OrderBy(v => v, Comparer<object>.Create(FilterCriteria.Cmp)).Last();
+                case SummaryItemType.Custom:
+                    var e = new CustomSummaryEventArgs { Item = item, SummaryProcess = CustomSummaryProcess.Start };
+                    CustomSummaryCalculate?.Invoke(this, e);
+                    for (int h = 0; h < RowCount; h++) { e.SummaryProcess = CustomSummaryProcess.Calculate; e.RowHandle = h; e.FieldValue = GetRowCellValue(h, field); CustomSummaryCalculate?.Invoke(this, e); }
+                    e.SummaryProcess = CustomSummaryProcess.Finalize;
+                    CustomSummaryCalculate?.Invoke(this, e);
+                    return e.TotalValue;
+            }
+            return null;
+        }
+
+        internal DevExpress.XtraEditors.Repository.RepositoryItem EditorFor(int rowHandle, GridColumn column)
+        {
+            var e = new CustomRowCellEditEventArgs(rowHandle, column, column.ColumnEdit);
+            CustomRowCellEdit?.Invoke(this, e);
+            CustomRowCellEditForEditing?.Invoke(this, e);
+            return e.RepositoryItem;
+        }
+
+        internal void StyleCell(DataGridViewCellFormattingEventArgs cell, GridColumn column)
+        {
+            if (column == null || !IsValidRowHandle(cell.RowIndex)) return;
+            var row = new RowStyleEventArgs(cell.RowIndex);
+            RowStyle?.Invoke(this, row);
+            var e = new RowCellStyleEventArgs(cell.RowIndex, column, GetRowCellValue(cell.RowIndex, column));
+            CopyLook(row.Appearance, e.Appearance);
+            RowCellStyle?.Invoke(this, e);
+            var draw = new RowCellCustomDrawEventArgs(cell.RowIndex, column, e.CellValue, Convert.ToString(cell.Value));
+            CustomDrawCell?.Invoke(this, draw);
+            if (draw.DisplayText != Convert.ToString(cell.Value)) { cell.Value = draw.DisplayText; cell.FormattingApplied = true; }
+            if (!e.Appearance.BackColor.IsEmpty) cell.CellStyle.BackColor = e.Appearance.BackColor;
+            if (!e.Appearance.ForeColor.IsEmpty) cell.CellStyle.ForeColor = e.Appearance.ForeColor;
+            if (e.Appearance.Font != null) cell.CellStyle.Font = e.Appearance.Font;
+        }
+
+        private static void CopyLook(AppearanceObject from, AppearanceObject to)
+        {
+            to.BackColor = from.BackColor; to.ForeColor = from.ForeColor; to.Font = from.Font;
+        }
+
+        internal void RaiseRowClick(DataGridViewCellMouseEventArgs e)
+        {
+            var hi = new GridHitInfo { RowHandle = e.RowIndex, HitTest = GridHitTest.RowCell };
+            RowClick?.Invoke(this, new RowClickEventArgs(new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta), e.RowIndex) { HitInfo = hi });
+        }
+
+        /// <summary>Raises PopupMenuShowing for the point clicked and shows the menu the handlers leave.</summary>
+        internal void ShowPopupMenu(Point pt)
+        {
+            var hi = CalcHitInfo(pt);
+            GridViewMenu menu = null;
+            var type = GridMenuType.User;
+            if (hi.InColumnPanel) { type = GridMenuType.Column; menu = new GridViewColumnMenu(this) { Column = hi.Column }; }
+            else if (hi.InRow) { type = GridMenuType.Row; if (hi.RowHandle != FocusedRowHandle) FocusedRowHandle = hi.RowHandle; }
+            var e = new PopupMenuShowingEventArgs(menu, hi, type, pt);
+            PopupMenuShowing?.Invoke(this, e);
+            if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0 && GridControl != null)
+                DevExpress.Utils.Menu.MenuManagerHelper.StandardEx?.ShowPopupMenu(e.Menu, GridControl, pt);
+        }
+
+        internal override XElement ViewOptionsXml() => new XElement("Options",
+            new XAttribute("ColumnAutoWidth", OptionsView.ColumnAutoWidth), new XAttribute("ShowFooter", OptionsView.ShowFooter),
+            new XAttribute("ShowGroupPanel", OptionsView.ShowGroupPanel), new XAttribute("ShowAutoFilterRow", OptionsView.ShowAutoFilterRow));
+
+        internal override void ApplyViewOptionsXml(XElement e)
+        {
+            if (e == null) return;
+            OptionsView.ColumnAutoWidth = (bool?)e.Attribute("ColumnAutoWidth") ?? OptionsView.ColumnAutoWidth;
+            OptionsView.ShowFooter = (bool?)e.Attribute("ShowFooter") ?? OptionsView.ShowFooter;
+            OptionsView.ShowGroupPanel = (bool?)e.Attribute("ShowGroupPanel") ?? OptionsView.ShowGroupPanel;
+            OptionsView.ShowAutoFilterRow = (bool?)e.Attribute("ShowAutoFilterRow") ?? OptionsView.ShowAutoFilterRow;
+        }
+    }
+
+    // ---- options (cosmetic except Editable, ReadOnly, MultiSelect, AllowAddRows, NewItemRowPosition, AutoPopulateColumns) ----
+    public partial class GridOptionsBehavior
+    {
+        public bool Editable { get; set; } = true;
+        public bool ReadOnly { get; set; }
+        public DefaultBoolean AllowAddRows { get; set; } = DefaultBoolean.Default;
+        public DefaultBoolean AllowDeleteRows { get; set; } = DefaultBoolean.Default;
+        public bool AutoPopulateColumns { get; set; } = true;
+        public bool AllowIncrementalSearch { get; set; }
+        public bool AutoExpandAllGroups { get; set; }
+        public bool AlignGroupSummaryInGroupRow { get; set; }
+        public bool KeepFocusedRowOnUpdate { get; set; } = true;
+        public bool SmartVertScrollBar { get; set; } = true;
+        public object EditorShowMode { get; set; }
+        public DevExpress.Data.ExpressionEditorMode UnboundColumnExpressionEditorMode { get; set; }
+    }
+    public partial class GridOptionsView
+    {
+        public bool ColumnAutoWidth { get; set; } = true;
+        public bool RowAutoHeight { get; set; }
+        public bool ShowAutoFilterRow { get; set; }
+        public bool ShowColumnHeaders { get; set; } = true;
+        public bool ShowFooter { get; set; }
+        public bool ShowGroupPanel { get; set; } = true;
+        public bool ShowIndicator { get; set; } = true;
+        public bool ShowVerticalLines { get; set; } = true;
+        public bool ShowHorizontalLines { get; set; } = true;
+        public bool ShowDetailButtons { get; set; } = true;
+        public bool ShowGroupedColumns { get; set; }
+        public bool EnableAppearanceEvenRow { get; set; }
+        public bool EnableAppearanceOddRow { get; set; }
+        public bool AllowHtmlDrawHeaders { get; set; }
+        public bool AllowHtmlDrawGroups { get; set; }
+        public bool ColumnHeaderAutoHeight { get; set; }
+        public bool ShowPreview { get; set; }
+        public DefaultBoolean AllowCellMerge { get; set; }
+        public GroupDrawMode GroupDrawMode { get; set; }
+        public GroupFooterShowMode GroupFooterShowMode { get; set; }
+        public NewItemRowPosition NewItemRowPosition { get; set; }
+        public ShowFilterPanelMode ShowFilterPanelMode { get; set; }
+        public object ShowButtonMode { get; set; }
+        public object HeaderFilterButtonShowMode { get; set; }
+        public object WaitAnimationOptions { get; set; }
+    }
+    public partial class GridOptionsSelection
+    {
+        public bool MultiSelect { get; set; }
+        public GridMultiSelectMode MultiSelectMode { get; set; }
+        public int CheckBoxSelectorColumnWidth { get; set; }
+        public string CheckBoxSelectorField { get; set; } = "";
+        public bool EnableAppearanceFocusedCell { get; set; } = true;
+        public bool EnableAppearanceFocusedRow { get; set; } = true;
+        public bool EnableAppearanceHotTrackedRow { get; set; }
+        public bool EnableAppearanceHideSelection { get; set; } = true;
+        public bool InvertSelection { get; set; }
+        public bool UseIndicatorForSelection { get; set; } = true;
+        public DefaultBoolean ShowCheckBoxSelectorInColumnHeader { get; set; }
+    }
+    public partial class GridOptionsDetail
+    {
+        public bool EnableMasterViewMode { get; set; } = true;
+        public bool ShowDetailTabs { get; set; } = true;
+        public bool AllowExpandEmptyDetails { get; set; }
+        public bool AllowOnlyOneMasterRowExpanded { get; set; }
+        public bool SmartDetailExpand { get; set; } = true;
+        public DefaultBoolean SmartDetailHeight { get; set; }
+    }
+    public partial class GridOptionsFind
+    {
+        public bool AllowFindPanel { get; set; } = true;
+        public bool AlwaysVisible { get; set; }
+        public object Behavior { get; set; }
+        public GridFindPanelLocation FindPanelLocation { get; set; }
+        public bool ShowClearButton { get; set; } = true;
+        public bool ShowFindButton { get; set; } = true;
+        public bool ShowCloseButton { get; set; } = true;
+        public string FindNullPrompt { get; set; } = "";
+        public int FindDelay { get; set; } = 1000;
+        public object FindMode { get; set; }
+        public object Condition { get; set; }
+    }
+    public partial class GridOptionsLayout
+    {
+        public OptionsLayoutGridColumns Columns { get; } = new OptionsLayoutGridColumns();
+        public bool StoreAllOptions { get; set; }
+        public bool StoreAppearance { get; set; }
+        public bool StoreDataSettings { get; set; } = true;
+        public bool StoreVisualOptions { get; set; } = true;
+        public bool StoreFormatRules { get; set; }
+    }
+    public partial class OptionsLayoutGridColumns
+    {
+        public bool AddNewColumns { get; set; } = true;
+        public bool RemoveOldColumns { get; set; } = true;
+        public bool StoreAllOptions { get; set; }
+        public bool StoreAppearance { get; set; }
+        public bool StoreLayout { get; set; } = true;
+    }
+    public partial class GridOptionsMenu
+    {
+        public bool EnableColumnMenu { get; set; } = true;
+        public bool EnableFooterMenu { get; set; } = true;
+        public bool EnableGroupPanelMenu { get; set; } = true;
+        public bool ShowConditionalFormattingItem { get; set; }
+        public bool ShowGroupSummaryEditorItem { get; set; }
+        public bool ShowAutoFilterRowItem { get; set; } = true;
+        public bool ShowAddNewSummaryItem { get; set; }
+        public object ShowSummaryItemMode { get; set; }
+        public object ShowSplitItem { get; set; }
+    }
+    public partial class GridOptionsNavigation
+    {
+        public bool EnterMoveNextColumn { get; set; }
+        public bool AutoFocusNewRow { get; set; }
+        public bool AutoMoveRowFocus { get; set; } = true;
+        public bool UseTabKey { get; set; } = true;
+    }
+    public partial class GridOptionsScrollAnnotations
+    {
+        public DefaultBoolean ShowErrors { get; set; }
+        public DefaultBoolean ShowFocusedRow { get; set; }
+        public DefaultBoolean ShowSelectedRows { get; set; }
+        public DefaultBoolean ShowCustomAnnotations { get; set; }
+    }
+    public partial class GridOptionsCustomization
+    {
+        public bool AllowSort { get; set; } = true;
+        public bool AllowFilter { get; set; } = true;
+        public bool AllowGroup { get; set; } = true;
+        public bool AllowColumnMoving { get; set; } = true;
+        public bool AllowColumnResizing { get; set; } = true;
+        public bool AllowQuickHideColumns { get; set; } = true;
+        public bool AllowRowSizing { get; set; }
+        public bool AllowQuickHideColumnsAdd { get; set; }
+        public DefaultBoolean AllowSortAnimation { get; set; }
+    }
+    public partial class GridOptionsPrint
+    {
+        public bool AutoWidth { get; set; } = true;
+        public bool PrintDetails { get; set; }
+        public bool ExpandAllDetails { get; set; }
+        public bool PrintHeader { get; set; } = true;
+        public bool PrintFooter { get; set; } = true;
+        public bool PrintGroupFooter { get; set; } = true;
+        public bool PrintHorzLines { get; set; } = true;
+        public bool PrintVertLines { get; set; } = true;
+        public bool UsePrintStyles { get; set; } = true;
+        public bool EnableAppearanceEvenRow { get; set; }
+        public bool EnableAppearanceOddRow { get; set; }
+    }
+    public partial class GridOptionsFilter
+    {
+        public bool AllowFilterEditor { get; set; } = true;
+        public bool AllowMRUFilterList { get; set; } = true;
+        public bool AllowColumnMRUFilterList { get; set; } = true;
+        public bool ShowAllTableValuesInFilterPopup { get; set; }
+        public bool UseNewCustomFilterDialog { get; set; }
+        public object DefaultFilterEditorView { get; set; }
+        public object FilterEditorAggregateEditing { get; set; }
+        public object ColumnFilterPopupMode { get; set; }
+    }
+    public partial class GridOptionsClipboard
+    {
+        public DefaultBoolean AllowCopy { get; set; }
+        public DefaultBoolean CopyColumnHeaders { get; set; }
+        public object PasteMode { get; set; }
+        public object ClipboardMode { get; set; }
+    }
+    public partial class GridOptionsHint
+    {
+        public bool ShowCellHints { get; set; } = true;
+        public bool ShowColumnHeaderHints { get; set; } = true;
+        public bool ShowFooterHints { get; set; } = true;
+    }
+    public partial class GridOptionsEditForm
+    {
+        public object ActionOnModifiedRowChange { get; set; }
+        public int EditFormColumnCount { get; set; } = 3;
+        public string FormCaptionFormat { get; set; } = "";
+    }
+
+    /// <summary>Stand-in: a GridView's appearances (cosmetic).</summary>
+    public partial class GridViewAppearances
+    {
+        public AppearanceObject Row { get; } = new AppearanceObject();
+        public AppearanceObject SelectedRow { get; } = new AppearanceObject();
+        public AppearanceObject FocusedRow { get; } = new AppearanceObject();
+        public AppearanceObject FocusedCell { get; } = new AppearanceObject();
+        public AppearanceObject HideSelectionRow { get; } = new AppearanceObject();
+        public AppearanceObject HeaderPanel { get; } = new AppearanceObject();
+        public AppearanceObject FooterPanel { get; } = new AppearanceObject();
+        public AppearanceObject GroupPanel { get; } = new AppearanceObject();
+        public AppearanceObject GroupRow { get; } = new AppearanceObject();
+        public AppearanceObject EvenRow { get; } = new AppearanceObject();
+        public AppearanceObject OddRow { get; } = new AppearanceObject();
+        public AppearanceObject Empty { get; } = new AppearanceObject();
+        public AppearanceObject ViewCaption { get; } = new AppearanceObject();
+        public AppearanceObject Preview { get; } = new AppearanceObject();
+        public AppearanceObject TopNewRow { get; } = new AppearanceObject();
+        public AppearanceObject FilterPanel { get; } = new AppearanceObject();
+        public AppearanceObject HorzLine { get; } = new AppearanceObject();
+        public AppearanceObject VertLine { get; } = new AppearanceObject();
+    }
+
+    // ---- event arguments ----
+    public partial class RowCellStyleEventArgs : EventArgs
+    {
+        public RowCellStyleEventArgs(int rowHandle, GridColumn column, object cellValue) { RowHandle = rowHandle; Column = column; CellValue = cellValue; }
+        public int RowHandle { get; }
+        public GridColumn Column { get; }
+        public object CellValue { get; }
+        public AppearanceObject Appearance { get; } = new AppearanceObject();
+    }
+    public delegate void RowCellStyleEventHandler(object sender, RowCellStyleEventArgs e);
+
+    public partial class RowStyleEventArgs : EventArgs
+    {
+        public RowStyleEventArgs(int rowHandle) { RowHandle = rowHandle; }
+        public int RowHandle { get; }
+        public AppearanceObject Appearance { get; } = new AppearanceObject();
+        public bool HighPriority { get; set; }
+    }
+    public delegate void RowStyleEventHandler(object sender, RowStyleEventArgs e);
+
+    public partial class PopupMenuShowingEventArgs : EventArgs
+    {
+        public PopupMenuShowingEventArgs(GridViewMenu menu, GridHitInfo hitInfo, GridMenuType menuType, Point point) { Menu = menu; HitInfo = hitInfo; MenuType = menuType; Point = point; }
+        public GridViewMenu Menu { get; set; }
+        public GridHitInfo HitInfo { get; }
+        public GridMenuType MenuType { get; }
+        public Point Point { get; }
+        public bool Allow { get; set; } = true;
+    }
+    public delegate void PopupMenuShowingEventHandler(object sender, PopupMenuShowingEventArgs e);
+
+    public partial class RowClickEventArgs : MouseEventArgs
+    {
+        public RowClickEventArgs(MouseEventArgs me, int rowHandle) : base(me.Button, me.Clicks, me.X, me.Y, me.Delta) { RowHandle = rowHandle; }
+        public int RowHandle { get; }
+        public GridHitInfo HitInfo { get; internal set; }
+        public bool Handled { get; set; }
+        public Point Location => new Point(X, Y);
+    }
+    public delegate void RowClickEventHandler(object sender, RowClickEventArgs e);
+
+    public partial class CustomRowCellEditEventArgs : EventArgs
+    {
+        public CustomRowCellEditEventArgs(int rowHandle, GridColumn column, DevExpress.XtraEditors.Repository.RepositoryItem repositoryItem) { RowHandle = rowHandle; Column = column; RepositoryItem = repositoryItem; }
+        public int RowHandle { get; }
+        public GridColumn Column { get; }
+        public DevExpress.XtraEditors.Repository.RepositoryItem RepositoryItem { get; set; }
+        public object CellValue { get; internal set; }
+    }
+    public delegate void CustomRowCellEditEventHandler(object sender, CustomRowCellEditEventArgs e);
+
+    public partial class InitNewRowEventArgs : EventArgs
+    {
+        public InitNewRowEventArgs(int rowHandle) { RowHandle = rowHandle; }
+        public int RowHandle { get; }
+    }
+    public delegate void InitNewRowEventHandler(object sender, InitNewRowEventArgs e);
+
+    public enum InsertType { None, Before, After, AsChild }
+
+    /// <summary>Stand-in: drag-over information for a grid (drag and drop between rows).</summary>
+    public partial class DragOverGridEventArgs : EventArgs
+    {
+        public DragDropEffects Action { get; set; }
+        public Cursor Cursor { get; set; } = Cursors.Default;
+        public bool Handled { get; set; }
+        public InsertType InsertType { get; set; }
+        public object InsertIndicatorLocation { get; set; }
+        public static DragOverGridEventArgs GetDragOverGridEventArgs(object dragOverEventArgs) => new DragOverGridEventArgs();
+    }
+
+    /// <summary>Stand-in: the Excel-style filter popup's template customization (the popup is not shown by the stand-in).</summary>
+    public partial class FilterPopupExcelCustomizeTemplateEventArgs : EventArgs
+    {
+        public GridColumn Column { get; internal set; }
+        public Control GetFromValueEditor() => null;
+        public Control GetToValueEditor() => null;
+    }
+}
