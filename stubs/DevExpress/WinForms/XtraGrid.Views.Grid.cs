@@ -78,6 +78,12 @@ namespace DevExpress.XtraGrid.Views.Grid
         public event RowCellCustomDrawEventHandler CustomDrawCell;
         public event CustomSummaryEventHandler CustomSummaryCalculate;
         public event EventHandler MasterRowExpanded;
+        public event FilterPopupExcelCustomizeTemplateEventHandler FilterPopupExcelCustomizeTemplate;
+        public GridGroupSummaryItemCollection GroupSummary { get; } = new GridGroupSummaryItemCollection();
+
+        /// <summary>The selected cells: every visible cell of the selected rows.</summary>
+        public GridCell[] GetSelectedCells() => GetSelectedRows().SelectMany(h => VisibleColumns.Select(c => new GridCell(h, c))).ToArray();
+        public GridCell[] GetSelectedCells(int rowHandle) => VisibleColumns.Select(c => new GridCell(rowHandle, c)).ToArray();
 
         public void BestFitColumns() { foreach (var c in VisibleColumns) c.Width = Math.Max(c.MinWidth, TextRenderer.MeasureText(c.GetCaption(), SystemFonts.DefaultFont).Width + 24); }
         public void BestFitColumns(bool fitOnlyVisibleRows) => BestFitColumns();
@@ -204,6 +210,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public DefaultBoolean AllowDeleteRows { get; set; } = DefaultBoolean.Default;
         public bool AutoPopulateColumns { get; set; } = true;
         public bool AllowIncrementalSearch { get; set; }
+        public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
         public bool AutoExpandAllGroups { get; set; }
         public bool AlignGroupSummaryInGroupRow { get; set; }
         public bool KeepFocusedRowOnUpdate { get; set; } = true;
@@ -220,8 +227,8 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool ShowFooter { get; set; }
         public bool ShowGroupPanel { get; set; } = true;
         public bool ShowIndicator { get; set; } = true;
-        public bool ShowVerticalLines { get; set; } = true;
-        public bool ShowHorizontalLines { get; set; } = true;
+        public DefaultBoolean ShowVerticalLines { get; set; } = DefaultBoolean.Default;
+        public DefaultBoolean ShowHorizontalLines { get; set; } = DefaultBoolean.Default;
         public bool ShowDetailButtons { get; set; } = true;
         public bool ShowGroupedColumns { get; set; }
         public bool EnableAppearanceEvenRow { get; set; }
@@ -247,7 +254,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public string CheckBoxSelectorField { get; set; } = "";
         public bool EnableAppearanceFocusedCell { get; set; } = true;
         public bool EnableAppearanceFocusedRow { get; set; } = true;
-        public bool EnableAppearanceHotTrackedRow { get; set; }
+        public DefaultBoolean EnableAppearanceHotTrackedRow { get; set; } = DefaultBoolean.Default;
         public bool EnableAppearanceHideSelection { get; set; } = true;
         public bool InvertSelection { get; set; }
         public bool UseIndicatorForSelection { get; set; } = true;
@@ -261,10 +268,12 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool AllowOnlyOneMasterRowExpanded { get; set; }
         public bool SmartDetailExpand { get; set; } = true;
         public DefaultBoolean SmartDetailHeight { get; set; }
+        public DetailExpandButtonMode SmartDetailExpandButtonMode { get; set; }
     }
     public partial class GridOptionsFind
     {
         public bool AllowFindPanel { get; set; } = true;
+        public DefaultBoolean AllowFindInExpandedDetails { get; set; } = DefaultBoolean.Default;
         public bool AlwaysVisible { get; set; }
         public object Behavior { get; set; }
         public GridFindPanelLocation FindPanelLocation { get; set; }
@@ -471,6 +480,16 @@ namespace DevExpress.XtraGrid.Views.Grid
     }
 
     /// <summary>Stand-in: the Excel-style filter popup's template customization (the popup is not shown by the stand-in).</summary>
+    public delegate void FilterPopupExcelCustomizeTemplateEventHandler(object sender, FilterPopupExcelCustomizeTemplateEventArgs e);
+
+    /// <summary>Stand-in: the group summary items of a view.</summary>
+    public partial class GridGroupSummaryItemCollection : System.Collections.ObjectModel.Collection<GridGroupSummaryItem>
+    {
+        public GridGroupSummaryItem Add(SummaryItemType summaryType, string fieldName) { var i = new GridGroupSummaryItem { SummaryType = summaryType, FieldName = fieldName ?? "" }; Add(i); return i; }
+        public GridGroupSummaryItem Add(SummaryItemType summaryType, string fieldName, GridColumn showInColumn) => Add(summaryType, fieldName);
+    }
+    public partial class GridGroupSummaryItem : GridColumnSummaryItem { }
+
     public partial class FilterPopupExcelCustomizeTemplateEventArgs : EventArgs
     {
         public GridColumn Column { get; internal set; }

@@ -31,6 +31,7 @@ namespace DevExpress.XtraGrid.Views.Base
     {
         private GridControl grid;
         public GridControl GridControl { get => grid; set { if (grid == value) return; grid = value; grid?.EnsureRegistered(this); } }
+        internal void SetGrid(GridControl g) => grid = g;
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public string LevelName { get; set; } = "";
@@ -82,6 +83,7 @@ namespace DevExpress.XtraGrid.Views.Base
         private string activeFilter = "";
         private int updateLock;
         private bool syncing, rowModified, addingRow;
+        private int dirtyRow = -1;
         private string tableShape;
 
         public ColumnView()
@@ -336,6 +338,8 @@ namespace DevExpress.XtraGrid.Views.Base
         }
         public void SetFocusedRowCellValue(string fieldName, object value) => SetRowCellValue(focused, fieldName, value);
         public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(focused, column, value);
+        public void RefreshRow(int rowHandle) { if (IsShown && IsValidRowHandle(rowHandle)) GridControl.Table.InvalidateRow(rowHandle); }
+        public void RefreshRowCell(int rowHandle, GridColumn column) => RefreshRow(rowHandle);
         public void SetFocusedValue(object value) { if (FocusedColumn != null) SetRowCellValue(focused, FocusedColumn, value); }
 
         private static object ConvertTo(object value, Type t)
@@ -534,6 +538,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 if (v == null || c == null || !v.IsValidRowHandle(e.RowIndex)) return;
                 v.CellValueChanging?.Invoke(v, new CellValueChangedEventArgs(e.RowIndex, c, e.Value));
                 v.SetRowCellValue(e.RowIndex, c, e.Value);
+                v.dirtyRow = e.RowIndex;
             };
             t.CellBeginEdit += (s, e) =>
             {
@@ -568,11 +573,11 @@ namespace DevExpress.XtraGrid.Views.Base
             t.RowValidating += (s, e) =>
             {
                 var v = V();
-                if (v == null || !t.IsCurrentRowDirty || !v.IsValidRowHandle(e.RowIndex)) return;
+                if (v == null || v.dirtyRow != e.RowIndex || !v.IsValidRowHandle(e.RowIndex)) return;
                 var ve = new ValidateRowEventArgs(e.RowIndex, v.GetRow(e.RowIndex));
                 v.ValidateRow?.Invoke(v, ve);
                 if (!ve.Valid) { e.Cancel = true; t.Rows[e.RowIndex].ErrorText = ve.ErrorText; }
-                else { t.Rows[e.RowIndex].ErrorText = ""; (v.GetRow(e.RowIndex) as IEditableObject)?.EndEdit(); }
+                else { v.dirtyRow = -1; t.Rows[e.RowIndex].ErrorText = ""; (v.GetRow(e.RowIndex) as IEditableObject)?.EndEdit(); }
             };
             t.CellFormatting += (s, e) => { if (V() is GridView gv && e.RowIndex >= 0) gv.StyleCell(e, Col(e.ColumnIndex)); };
             t.ColumnHeaderMouseClick += (s, e) =>
@@ -733,6 +738,14 @@ namespace DevExpress.XtraGrid.Views.Base
         public void ShowPrintPreview() { var s = Snapshot(); TableExport.Preview(s.head, s.texts, null); }
         public void ShowRibbonPrintPreview() => ShowPrintPreview();
         public void Print() => ShowPrintPreview();
+    }
+
+    /// <summary>Stand-in: a cell of a view (row handle and column).</summary>
+    public partial class GridCell
+    {
+        public GridCell(int rowHandle, GridColumn column) { RowHandle = rowHandle; Column = column; }
+        public int RowHandle { get; }
+        public GridColumn Column { get; }
     }
 
     // ---- event arguments ----

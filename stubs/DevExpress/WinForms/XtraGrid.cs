@@ -119,7 +119,7 @@ namespace DevExpress.XtraGrid
         internal void EnsureRegistered(BaseView view)
         {
             if (view == null || Views.Contains(view)) return;
-            view.GridControl = this;
+            view.SetGrid(this);
             RegisterView(view);
         }
 
@@ -443,6 +443,12 @@ namespace DevExpress.XtraGrid.Menu
     {
         public GridViewFooterMenu(DevExpress.XtraGrid.Views.Grid.GridView view) : base(view) { }
     }
+}
+
+namespace DevExpress.XtraGrid.Extensions
+{
+    /// <summary>Stand-in: the drag-and-drop source type named for grid views (row moves are handled by the code's DragOver/DragDrop handlers).</summary>
+    public partial class ColumnViewDragDropSource { }
 }
 
 namespace DevExpress.XtraGrid.Editors
