@@ -167,4 +167,32 @@ namespace DevExpress.XtraGrid
 
         private static bool IsNumber(object v) => v is int || v is long || v is short || v is byte || v is decimal || v is double || v is float || v is uint || v is ulong || v is ushort || v is sbyte;
     }
+
+    /// <summary>Reads a data source as a list and its fields (Mono lacks ListBindingHelper.GetListItemProperties).</summary>
+    internal static partial class BindingData
+    {
+        public static System.Collections.IList GetList(object dataSource, string dataMember)
+        {
+            if (dataSource is System.Data.DataSet ds)
+            {
+                var t = !string.IsNullOrEmpty(dataMember) && ds.Tables.Contains(dataMember) ? ds.Tables[dataMember] : ds.Tables.Count > 0 ? ds.Tables[0] : null;
+                return t?.DefaultView;
+            }
+            if (dataSource is System.ComponentModel.IListSource ls) return ls.GetList();
+            if (dataSource is System.Collections.IList l) return l;
+            if (dataSource is System.Collections.IEnumerable e) return e.Cast<object>().ToList();
+            return dataSource == null ? null : new System.Collections.ArrayList { dataSource };
+        }
+
+        public static System.ComponentModel.PropertyDescriptorCollection GetProperties(System.Collections.IList list)
+        {
+            if (list == null) return null;
+            if (list is System.ComponentModel.ITypedList tl) return tl.GetItemProperties(null);
+            var itemType = list.GetType().GetInterfaces().Concat(new[] { list.GetType() })
+                .Where(i => i.IsGenericType && (i.GetGenericTypeDefinition() == typeof(IList<>) || i.GetGenericTypeDefinition() == typeof(IEnumerable<>)))
+                .Select(i => i.GetGenericArguments()[0]).FirstOrDefault(t => t != typeof(object));
+            if (itemType == null && list.Count > 0 && list[0] != null) itemType = list[0].GetType();
+            return itemType == null ? new System.ComponentModel.PropertyDescriptorCollection(new System.ComponentModel.PropertyDescriptor[0]) : System.ComponentModel.TypeDescriptor.GetProperties(itemType);
+        }
+    }
 }

@@ -125,8 +125,8 @@ namespace DevExpress.XtraGrid.Views.Base
             GridControl = g;
             if (g.DataSource != null)
             {
-                list = ListBindingHelper.GetList(g.DataSource, g.DataMember) as IList;
-                props = ListBindingHelper.GetListItemProperties(g.DataSource, g.DataMember, null);
+                list = BindingData.GetList(g.DataSource, g.DataMember);
+                props = BindingData.GetProperties(list);
                 if (list is IBindingList bl) bl.ListChanged += OnListChanged;
             }
             if (list != null && Columns.Count == 0 && AutoPopulate) PopulateColumns();
@@ -148,7 +148,7 @@ namespace DevExpress.XtraGrid.Views.Base
         private void OnListChanged(object sender, ListChangedEventArgs e)
         {
             if (e.ListChangedType == ListChangedType.PropertyDescriptorAdded || e.ListChangedType == ListChangedType.PropertyDescriptorDeleted || e.ListChangedType == ListChangedType.PropertyDescriptorChanged)
-                props = ListBindingHelper.GetListItemProperties(list);
+                props = BindingData.GetProperties(list);
             if (e.ListChangedType == ListChangedType.ItemChanged && !rowModified) { GridControl?.Table.Invalidate(); return; }
             RefreshData();
         }
@@ -425,7 +425,7 @@ namespace DevExpress.XtraGrid.Views.Base
                     int col = t.CurrentCell?.ColumnIndex ?? 0;
                     if (t.ColumnCount > 0 && handle < t.RowCount) t.CurrentCell = t.Rows[handle].Cells[Math.Max(0, Math.Min(col, t.ColumnCount - 1))];
                 }
-                catch (InvalidOperationException) { }
+                catch (Exception) { } // the hosted table only mirrors the view
                 finally { syncing = false; }
             }
             FocusedRowChanged?.Invoke(this, new FocusedRowChangedEventArgs(prev, handle));
@@ -459,6 +459,7 @@ namespace DevExpress.XtraGrid.Views.Base
             {
                 syncing = true;
                 try { var t = GridControl.Table; for (int h = 0; h < t.RowCount && h < rows.Count; h++) t.Rows[h].Selected = selected.Contains(rows[h]); }
+                catch (Exception) { }
                 finally { syncing = false; }
             }
             SelectionChanged?.Invoke(this, new SelectionChangedEventArgs(action, handle));
@@ -520,7 +521,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 for (int h = 0; h < t.RowCount && h < rows.Count; h++) t.Rows[h].Selected = MultiSelect ? selected.Contains(rows[h]) : h == focused;
                 t.Invalidate();
             }
-            catch (InvalidOperationException) { }
+            catch (Exception) { } // the hosted table only mirrors the view
             finally { syncing = false; }
         }
 

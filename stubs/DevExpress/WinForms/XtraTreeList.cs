@@ -82,8 +82,8 @@ namespace DevExpress.XtraTreeList
         public void RefreshDataSource()
         {
             Nodes.ClearItems();
-            var list = dataSource == null ? null : ListBindingHelper.GetList(dataSource, DataMember) as IList;
-            var props = dataSource == null ? null : ListBindingHelper.GetListItemProperties(dataSource, DataMember, null);
+            var list = BindingData.GetList(dataSource, DataMember);
+            var props = BindingData.GetProperties(list);
             if (list != null && props != null)
             {
                 if (Columns.Count == 0) foreach (PropertyDescriptor p in props) if (p.Name != KeyFieldName && p.Name != ParentFieldName) Columns.AddVisible(p.Name);
