@@ -185,7 +185,7 @@ namespace DevExpress.XtraGrid.Views.Base
         {
             if (updateLock > 0) return;
             int oldCount = rows.Count;
-            object focusedObj = IsValidRowHandle(focused) && list != null ? list[rows[focused]] : null;
+            object focusedObj = IsValidRowHandle(focused) && list != null && rows[focused] < list.Count ? list[rows[focused]] : null;
             var idx = new List<int>();
             if (list != null)
                 for (int i = 0; i < list.Count; i++)
