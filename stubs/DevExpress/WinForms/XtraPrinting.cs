@@ -92,7 +92,25 @@ namespace DevExpress.XtraPrinting
         public Margins PageMargins { get; } = new Margins(100, 100, 100, 100);
         public Rectangle PageBounds { get; set; } = new Rectangle(0, 0, 827, 1169);
         public bool Landscape { get => PageSettings.Landscape; set => PageSettings.Landscape = value; }
-        internal PrintDocument Document { get; set; }
+        /// <summary>Draws one page into the margin bounds; returns whether more pages follow.</summary>
+        internal Func<Graphics, Rectangle, int, bool> Painter { get; set; }
+
+        /// <summary>The pages as images (100 dpi, the paper size and margins of PageSettings).</summary>
+        internal List<Image> RenderPages()
+        {
+            var pages = new List<Image>();
+            if (Painter == null) return pages;
+            var size = PageSettings.Landscape ? new Size(1169, 827) : new Size(827, 1169);
+            var bounds = Rectangle.FromLTRB(PageSettings.LeftMargin, PageSettings.TopMargin, size.Width - PageSettings.RightMargin, size.Height - PageSettings.BottomMargin);
+            bool more = true;
+            for (int i = 0; more && i < 500; i++)
+            {
+                var bmp = new Bitmap(size.Width, size.Height);
+                using (var g = Graphics.FromImage(bmp)) { g.Clear(Color.White); more = Painter(g, bounds, i); }
+                pages.Add(bmp);
+            }
+            return pages;
+        }
         public void ExportToPdf(string filePath) { var t = Links.OfType<Link>().Select(l => l.Table()).FirstOrDefault(); using (var f = File.Create(filePath)) TableExport.Pdf(f, t.head ?? new string[0], t.rows ?? new List<string[]>(), Landscape); }
     }
 
@@ -160,30 +178,24 @@ namespace DevExpress.XtraPrinting
         public Link(PrintingSystemBase ps) : base(ps) { }
         internal virtual (string[] head, List<string[]> rows) Table() => (new string[0], new List<string[]>());
 
-        /// <summary>Builds the printable document: header, the rows as a table, footer and watermark, page by page.</summary>
+        /// <summary>Builds the printable document: header, the rows as a table, footer and watermark, page by page (drawn when shown or printed).</summary>
         public override void CreateDocument()
         {
             var (head, rows) = Table();
             var ps = PrintingSystem;
             var hf = PageHeaderFooter as PageHeaderFooter ?? new PageHeaderFooter();
-            var doc = new PrintDocument();
-            doc.DefaultPageSettings.Landscape = ps.PageSettings.Landscape;
-            doc.DefaultPageSettings.Margins = new Margins(ps.PageSettings.LeftMargin, ps.PageSettings.RightMargin, ps.PageSettings.TopMargin, ps.PageSettings.BottomMargin);
-            int next = 0, page = 0;
-            doc.BeginPrint += (s, e) => { next = 0; page = 0; };
-            doc.PrintPage += (s, e) =>
+            ps.Painter = (g, b, page) =>
             {
-                page++;
-                var g = e.Graphics; var b = e.MarginBounds;
                 using (var font = new Font(FontFamily.GenericSansSerif, 8f))
                 using (var bold = new Font(font, FontStyle.Bold))
                 {
                     float line = font.GetHeight(g) + 2, y = b.Top;
+                    int perPage = Math.Max(1, (int)((b.Height - line) / line));
                     void Area(PageHeaderArea a, float at)
                     {
                         for (int i = 0; i < a.Content.Count && i < 3; i++)
                         {
-                            string text = (a.Content[i] ?? "").Replace("[Page #]", page.ToString()).Replace("[Page # of Pages #]", page.ToString()).Replace("[Date Printed]", DateTime.Today.ToShortDateString());
+                            string text = (a.Content[i] ?? "").Replace("[Page #]", (page + 1).ToString()).Replace("[Date Printed]", DateTime.Today.ToShortDateString());
                             var fmt = new StringFormat { Alignment = i == 0 ? StringAlignment.Near : i == 1 ? StringAlignment.Center : StringAlignment.Far };
                             g.DrawString(text, font, Brushes.Black, new RectangleF(b.Left, at, b.Width, line), fmt);
                         }
@@ -193,21 +205,17 @@ namespace DevExpress.XtraPrinting
                     for (int c = 0; c < head.Length; c++) g.DrawString(head[c], bold, Brushes.Black, new RectangleF(b.Left + c * colW, y, colW, line));
                     y += line;
                     g.DrawLine(Pens.Gray, b.Left, y, b.Right, y);
-                    while (next < rows.Count && y + line <= b.Bottom)
-                    {
-                        for (int c = 0; c < head.Length && c < rows[next].Length; c++) g.DrawString(rows[next][c], font, Brushes.Black, new RectangleF(b.Left + c * colW, y, colW, line));
-                        y += line; next++;
-                    }
+                    for (int r = page * perPage; r < rows.Count && r < (page + 1) * perPage; r++, y += line)
+                        for (int c = 0; c < head.Length && c < rows[r].Length; c++) g.DrawString(rows[r][c], font, Brushes.Black, new RectangleF(b.Left + c * colW, y, colW, line));
                     Area(hf.Footer, b.Bottom + 4);
                     var wm = ps.Watermark;
                     if (!string.IsNullOrEmpty(wm.Text))
                         using (var wf = new Font(FontFamily.GenericSansSerif, 48f))
-                        using (var wb = new SolidBrush(Color.FromArgb(Math.Max(0, 255 - wm.TextTransparency), wm.ForeColor)))
+                        using (var wb = new SolidBrush(Color.FromArgb(Math.Max(0, Math.Min(255, 255 - wm.TextTransparency)), wm.ForeColor)))
                             g.DrawString(wm.Text, wf, wb, new RectangleF(b.Left, b.Top, b.Width, b.Height), new StringFormat { Alignment = StringAlignment.Center, LineAlignment = StringAlignment.Center });
+                    return (page + 1) * perPage < rows.Count;
                 }
-                e.HasMorePages = next < rows.Count;
             };
-            ps.Document = doc;
         }
     }
 
@@ -419,15 +427,31 @@ namespace DevExpress.XtraPrinting.Drawing
 
 namespace DevExpress.XtraPrinting.Preview
 {
-    /// <summary>Stand-in: the preview area of a print preview form.</summary>
-    public partial class PrintControl : PrintPreviewControl
+    /// <summary>Stand-in: the preview area of a print preview form (the pages as images, scaled by Zoom).</summary>
+    public partial class PrintControl : Panel
     {
-        public new float Zoom { get => (float)base.Zoom; set => base.Zoom = value <= 0 ? 1.0 : value; }
+        private float zoom = 1f;
+        private List<Image> pages = new List<Image>();
+        public PrintControl() { AutoScroll = true; BackColor = SystemColors.AppWorkspace; }
+        public float Zoom { get => zoom; set { zoom = value <= 0 ? 1f : value; Layout(); } }
+        internal void SetPages(List<Image> images) { pages = images ?? new List<Image>(); Layout(); }
+        private new void Layout()
+        {
+            Controls.Clear();
+            int y = 10;
+            foreach (var p in pages)
+            {
+                var box = new PictureBox { Image = p, SizeMode = PictureBoxSizeMode.Zoom, Size = new Size((int)(p.Width * zoom), (int)(p.Height * zoom)), Location = new Point(10, y), BorderStyle = BorderStyle.FixedSingle };
+                Controls.Add(box);
+                y += box.Height + 10;
+            }
+        }
     }
 
-    /// <summary>Stand-in: the print preview window (a form with a WinForms preview of the printing system's document and a Print button).</summary>
+    /// <summary>Stand-in: the print preview window (a form showing the printing system's pages, with a Print button).</summary>
     public partial class PrintPreviewFormEx : Form
     {
+        private List<Image> pages = new List<Image>();
         public PrintPreviewFormEx()
         {
             Text = "Print Preview";
@@ -435,7 +459,7 @@ namespace DevExpress.XtraPrinting.Preview
             StartPosition = FormStartPosition.CenterParent;
             PrintControl = new PrintControl { Dock = DockStyle.Fill };
             var bar = new ToolStrip();
-            bar.Items.Add("Print", null, (s, e) => { var d = PrintingSystem?.Document; if (d == null) return; using (var pd = new PrintDialog { Document = d }) if (pd.ShowDialog(this) == DialogResult.OK) d.Print(); });
+            bar.Items.Add("Print", null, (s, e) => PrintPages());
             Controls.Add(PrintControl);
             Controls.Add(bar);
         }
@@ -443,9 +467,20 @@ namespace DevExpress.XtraPrinting.Preview
         public PrintingSystemBase PrintingSystem { get; set; }
         protected override void OnShown(EventArgs e)
         {
-            if (PrintingSystem != null && PrintingSystem.Document == null) PrintingSystem.Links.OfType<LinkBase>().FirstOrDefault()?.CreateDocument();
-            PrintControl.Document = PrintingSystem?.Document;
+            if (PrintingSystem != null && PrintingSystem.Painter == null) PrintingSystem.Links.OfType<LinkBase>().FirstOrDefault()?.CreateDocument();
+            pages = PrintingSystem?.RenderPages() ?? new List<Image>();
+            PrintControl.SetPages(pages);
             base.OnShown(e);
+        }
+
+        private void PrintPages()
+        {
+            int i = 0;
+            var doc = new PrintDocument();
+            doc.DefaultPageSettings.Landscape = PrintingSystem?.PageSettings.Landscape ?? false;
+            doc.PrintPage += (s, e) => { if (i < pages.Count) e.Graphics.DrawImage(pages[i], e.PageBounds); i++; e.HasMorePages = i < pages.Count; };
+            try { using (var pd = new PrintDialog { Document = doc }) if (pd.ShowDialog(this) == DialogResult.OK) doc.Print(); }
+            catch (InvalidPrinterException ex) { MessageBox.Show(this, ex.Message, Text); }
         }
     }
 }
