@@ -596,8 +596,8 @@ namespace DevExpress.XtraGrid.Views.Base
             t.MouseUp += (s, e) => { if (V() is GridView gv && e.Button == MouseButtons.Right) gv.ShowPopupMenu(e.Location); };
             t.GotFocus += (s, e) => V()?.RaiseGotFocus();
             t.LostFocus += (s, e) => V()?.RaiseLostFocus();
-            t.Click += (s, e) => V()?.RaiseClick(e);
-            t.DoubleClick += (s, e) => V()?.RaiseDoubleClick(e);
+            t.MouseClick += (s, e) => V()?.RaiseClick(new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
+            t.MouseDoubleClick += (s, e) => V()?.RaiseDoubleClick(new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
             t.KeyDown += (s, e) => V()?.RaiseKeyDown(e);
             t.KeyUp += (s, e) => V()?.RaiseKeyUp(e);
             t.KeyPress += (s, e) => V()?.RaiseKeyPress(e);

@@ -17,6 +17,10 @@ namespace DevExpress.Utils
         public Color ForeColor { get; set; }
         public Font Font { get; set; }
     }
+    public partial class DXMouseEventArgs : MouseEventArgs
+    {
+        public DXMouseEventArgs(MouseButtons buttons, int clicks, int x, int y, int delta) : base(buttons, clicks, x, y, delta) { }
+    }
     public partial class FormatInfo
     {
         public FormatType FormatType { get; set; }
