@@ -130,7 +130,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                 case SummaryItemType.Custom:
                     var e = new CustomSummaryEventArgs { Item = item, SummaryProcess = CustomSummaryProcess.Start };
                     CustomSummaryCalculate?.Invoke(this, e);
-                    for (int h = 0; h < RowCount; h++) { e.SummaryProcess = CustomSummaryProcess.Calculate; e.RowHandle = h; e.FieldValue = GetRowCellValue(h, field); CustomSummaryCalculate?.Invoke(this, e); }
+                    for (int h = 0; h < RowCount; h++) { e.SummaryProcess = CustomSummaryProcess.Calculate; CustomSummaryCalculate?.Invoke(this, e); }
                     e.SummaryProcess = CustomSummaryProcess.Finalize;
                     CustomSummaryCalculate?.Invoke(this, e);
                     return e.TotalValue;

@@ -374,11 +374,12 @@ namespace DevExpress.XtraGrid.Views.Base
             addingRow = true;
             object item;
             try { item = bl.AddNew(); } finally { addingRow = false; }
-            if (item is IEditableObject eo) eo.EndEdit();
             RefreshData();
             int h = rows.FindIndex(s => ReferenceEquals(list[s], item));
             if (h < 0 && item is DataRowView drv) h = rows.FindIndex(s => list[s] is DataRowView o && o.Row == drv.Row);
             if (h >= 0) { SetFocus(h); InitNewRow?.Invoke(this, new InitNewRowEventArgs(h)); }
+            (item as IEditableObject)?.EndEdit(); // the new row is committed after InitNewRow has filled it
+            RefreshData();
         }
 
         public void DeleteRow(int rowHandle)
@@ -609,11 +610,11 @@ namespace DevExpress.XtraGrid.Views.Base
         private void AddNewRowInTable(IBindingList bl)
         {
             object item = bl.AddNew();
-            if (item is IEditableObject eo) eo.EndEdit();
             var idx = new List<int>(rows) { list.IndexOf(item) >= 0 ? list.IndexOf(item) : list.Count - 1 };
             rows = idx;
             focused = rows.Count - 1;
             InitNewRow?.Invoke(this, new InitNewRowEventArgs(focused));
+            (item as IEditableObject)?.EndEdit();
         }
 
         // ---- hit test ----

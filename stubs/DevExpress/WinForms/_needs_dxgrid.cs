@@ -9,7 +9,6 @@ namespace DevExpress.Utils
 {
     public enum DefaultBoolean { True, False, Default }
     public enum FormatType { None, Numeric, DateTime, Custom }
-    public enum HorzAlignment { Default, Near, Center, Far }
     public partial class AppearanceObject
     {
         public Color BackColor { get; set; }
@@ -35,11 +34,7 @@ namespace DevExpress.Utils
 
 namespace DevExpress.Utils.Menu
 {
-    public partial class DXMenuItem
-    {
-        public string Caption { get; set; }
-        public object Tag { get; set; }
-    }
+    public partial class DXMenuItem { }
     public partial class DXMenuItemCollection : System.Collections.ObjectModel.Collection<DXMenuItem> { }
     public partial class DXSubMenuItem : DXMenuItem
     {
@@ -65,8 +60,6 @@ namespace DevExpress.Data
         public object Item { get; set; }
         public CustomSummaryProcess SummaryProcess { get; set; }
         public object TotalValue { get; set; }
-        public object FieldValue { get; set; }
-        public int RowHandle { get; set; }
     }
     public delegate void CustomSummaryEventHandler(object sender, CustomSummaryEventArgs e);
     public partial class RowDeletedEventArgs : EventArgs
@@ -80,10 +73,7 @@ namespace DevExpress.Data
 namespace DevExpress.Drawing
 {
     public enum DXGraphicsUnit { World, Display, Pixel, Point, Inch, Document, Millimeter }
-    public partial class DXFont
-    {
-        public DXFont(string familyName, float size) { }
-    }
+    public partial class DXFont { }
 }
 
 namespace DevExpress.XtraEditors.Repository
