@@ -216,7 +216,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool KeepFocusedRowOnUpdate { get; set; } = true;
         public bool SmartVertScrollBar { get; set; } = true;
         public object EditorShowMode { get; set; }
-        public DevExpress.Data.ExpressionEditorMode UnboundColumnExpressionEditorMode { get; set; }
+        public object UnboundColumnExpressionEditorMode { get; set; }
     }
     public partial class GridOptionsView
     {

@@ -43,6 +43,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public BaseView ParentView => null;
         public int SourceRowHandle => GridControl.InvalidRowHandle;
         public bool PostEditor() { GridControl?.Table.EndEdit(); return true; }
+        public bool Focus() => GridControl != null && GridControl.Table.Focus();
         public void CloseEditor() => GridControl?.Table.EndEdit();
         public void HideEditor() => GridControl?.Table.CancelEdit();
         public void ShowEditor() => GridControl?.Table.BeginEdit(true);

@@ -278,6 +278,14 @@ namespace DevExpress.XtraGrid.Columns
         public ColumnSortMode SortMode { get; set; }
         public int GroupIndex { get; set; } = -1;
         public UnboundColumnType UnboundType { get; set; } = UnboundColumnType.Bound;
+        /// <summary>The unbound column's value type (sets UnboundType to the matching kind).</summary>
+        public Type UnboundDataType
+        {
+            get => UnboundType == UnboundColumnType.Bound ? null : ColumnType;
+            set => UnboundType = value == null ? UnboundColumnType.Bound : value == typeof(string) ? UnboundColumnType.String : value == typeof(DateTime) ? UnboundColumnType.DateTime
+                : value == typeof(bool) ? UnboundColumnType.Boolean : value == typeof(int) || value == typeof(long) || value == typeof(short) ? UnboundColumnType.Integer
+                : value == typeof(decimal) || value == typeof(double) || value == typeof(float) ? UnboundColumnType.Decimal : UnboundColumnType.Object;
+        }
         public string UnboundExpression { get; set; } = "";
         public bool ShowUnboundExpressionMenu { get; set; }
         public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }

@@ -114,13 +114,6 @@ namespace DevExpress.XtraPrinting
         public void ExportToPdf(string filePath) { var t = Links.OfType<Link>().Select(l => l.Table()).FirstOrDefault(); using (var f = File.Create(filePath)) TableExport.Pdf(f, t.head ?? new string[0], t.rows ?? new List<string[]>(), Landscape); }
     }
 
-    /// <summary>Stand-in: shrinks page bounds by a padding (left, top, right, bottom).</summary>
-    public static partial class PageBoundsExtensions
-    {
-        public static Rectangle ApplyPadding(this Rectangle bounds, Padding padding) =>
-            Rectangle.FromLTRB(bounds.Left + padding.Left, bounds.Top + padding.Top, bounds.Right - padding.Right, bounds.Bottom - padding.Bottom);
-    }
-
     public partial class PrintingSystem : PrintingSystemBase
     {
         public PrintingSystem() { }

@@ -54,7 +54,6 @@ namespace DevExpress.Data
     public enum ColumnSortOrder { None, Ascending, Descending }
     public enum SummaryItemType { Sum, Min, Max, Count, Average, Custom, None }
     public enum CustomSummaryProcess { Start, Calculate, Finalize }
-    public enum ExpressionEditorMode { Default, Visual, Text, VisualAndText }
     public partial class CustomSummaryEventArgs : EventArgs
     {
         public object Item { get; set; }
