@@ -44,25 +44,14 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
         public GridOptionsFilter OptionsFilter { get; } = new GridOptionsFilter();
         public GridOptionsClipboard OptionsClipboard { get; } = new GridOptionsClipboard();
-        public GridOptionsHint OptionsHint { get; } = new GridOptionsHint();
-        public GridOptionsEditForm OptionsEditForm { get; } = new GridOptionsEditForm();
         public GridViewAppearances Appearance { get; } = new GridViewAppearances();
-        public GridViewAppearances AppearancePrint { get; } = new GridViewAppearances();
         public DrawFocusRectStyle FocusRectStyle { get; set; }
         public ScrollVisibility HorzScrollVisibility { get; set; }
-        public ScrollVisibility VertScrollVisibility { get; set; }
         public int RowHeight { get; set; } = -1;
-        public int IndicatorWidth { get; set; } = -1;
         public int ColumnPanelRowHeight { get; set; } = -1;
-        public int FixedLineWidth { get; set; } = 2;
-        public string GroupFormat { get; set; } = "";
-        public string ViewCaption { get; set; } = "";
         public DetailExpandButtonMode DetailExpandButtonMode { get; set; }
-        public object DetailTabHeaderLocation { get; set; }
-        public object PaintStyleName { get; set; }
         public object Images { get; set; }
         public bool IsMasterTabEnabled => OptionsDetail.EnableMasterViewMode;
-        public IList<object> FormatRules { get; } = new List<object>();
 
         internal override bool OptionsBehaviorEditable => OptionsBehavior.Editable && !OptionsBehavior.ReadOnly;
         internal override bool MultiSelect => OptionsSelection.MultiSelect;
@@ -88,31 +77,18 @@ namespace DevExpress.XtraGrid.Views.Grid
         public void BestFitColumns() { foreach (var c in VisibleColumns) c.Width = Math.Max(c.MinWidth, TextRenderer.MeasureText(c.GetCaption(), SystemFonts.DefaultFont).Width + 24); }
         public void BestFitColumns(bool fitOnlyVisibleRows) => BestFitColumns();
         public void CollapseAllDetails() { }
-        public void ExpandAllDetails() { }
         public bool GetMasterRowExpanded(int rowHandle) => false;
         public void SetMasterRowExpanded(int rowHandle, bool expand) { }
         public void SetMasterRowExpanded(int rowHandle, int relationIndex, bool expand) { }
         public void SetMasterRowExpandedEx(int rowHandle, int relationIndex, bool expand) { }
         public void ColumnsCustomization() { }
         public void ShowCustomization() { }
-        public void HideCustomization() { }
         public void ShowLoadingPanel() { }
         public void HideLoadingPanel() { }
         public void ShowFindPanel() { }
-        public void HideFindPanel() { }
         public void ShowUnboundExpressionEditor(GridColumn column) { }
-        public void ShowFilterEditor(GridColumn defaultColumn) { }
         public void InvalidateRow(int rowHandle) => GridControl?.Table.InvalidateRow(rowHandle);
-        public void InvalidateRowCell(int rowHandle, GridColumn column) => InvalidateRow(rowHandle);
-        public void LayoutChanged() => SyncTable();
         public void UpdateTotalSummary() { }
-        public void UpdateSummary() { }
-        public void CopyToClipboard()
-        {
-            var s = Snapshot();
-            var sel = GetSelectedRows();
-            Clipboard.SetText(string.Join(Environment.NewLine, sel.Where(h => h < s.texts.Count).Select(h => string.Join("\t", s.texts[h]))));
-        }
 
         /// <summary>Computes a column summary over the rows shown.</summary>
         internal object CalcSummary(GridColumnSummaryItem item)
@@ -209,13 +185,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public DefaultBoolean AllowAddRows { get; set; } = DefaultBoolean.Default;
         public DefaultBoolean AllowDeleteRows { get; set; } = DefaultBoolean.Default;
         public bool AutoPopulateColumns { get; set; } = true;
-        public bool AllowIncrementalSearch { get; set; }
         public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
-        public bool AutoExpandAllGroups { get; set; }
-        public bool AlignGroupSummaryInGroupRow { get; set; }
-        public bool KeepFocusedRowOnUpdate { get; set; } = true;
-        public bool SmartVertScrollBar { get; set; } = true;
-        public object EditorShowMode { get; set; }
         public object UnboundColumnExpressionEditorMode { get; set; }
     }
     public partial class GridOptionsView
@@ -228,23 +198,12 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool ShowGroupPanel { get; set; } = true;
         public bool ShowIndicator { get; set; } = true;
         public DefaultBoolean ShowVerticalLines { get; set; } = DefaultBoolean.Default;
-        public DefaultBoolean ShowHorizontalLines { get; set; } = DefaultBoolean.Default;
-        public bool ShowDetailButtons { get; set; } = true;
-        public bool ShowGroupedColumns { get; set; }
         public bool EnableAppearanceEvenRow { get; set; }
-        public bool EnableAppearanceOddRow { get; set; }
-        public bool AllowHtmlDrawHeaders { get; set; }
-        public bool AllowHtmlDrawGroups { get; set; }
-        public bool ColumnHeaderAutoHeight { get; set; }
-        public bool ShowPreview { get; set; }
         public DefaultBoolean AllowCellMerge { get; set; }
         public GroupDrawMode GroupDrawMode { get; set; }
         public GroupFooterShowMode GroupFooterShowMode { get; set; }
         public NewItemRowPosition NewItemRowPosition { get; set; }
         public ShowFilterPanelMode ShowFilterPanelMode { get; set; }
-        public object ShowButtonMode { get; set; }
-        public object HeaderFilterButtonShowMode { get; set; }
-        public object WaitAnimationOptions { get; set; }
     }
     public partial class GridOptionsSelection
     {
@@ -255,19 +214,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableAppearanceFocusedCell { get; set; } = true;
         public bool EnableAppearanceFocusedRow { get; set; } = true;
         public DefaultBoolean EnableAppearanceHotTrackedRow { get; set; } = DefaultBoolean.Default;
-        public bool EnableAppearanceHideSelection { get; set; } = true;
-        public bool InvertSelection { get; set; }
-        public bool UseIndicatorForSelection { get; set; } = true;
-        public DefaultBoolean ShowCheckBoxSelectorInColumnHeader { get; set; }
     }
     public partial class GridOptionsDetail
     {
         public bool EnableMasterViewMode { get; set; } = true;
-        public bool ShowDetailTabs { get; set; } = true;
-        public bool AllowExpandEmptyDetails { get; set; }
-        public bool AllowOnlyOneMasterRowExpanded { get; set; }
-        public bool SmartDetailExpand { get; set; } = true;
-        public DefaultBoolean SmartDetailHeight { get; set; }
         public DetailExpandButtonMode SmartDetailExpandButtonMode { get; set; }
     }
     public partial class GridOptionsFind
@@ -279,133 +229,55 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridFindPanelLocation FindPanelLocation { get; set; }
         public bool ShowClearButton { get; set; } = true;
         public bool ShowFindButton { get; set; } = true;
-        public bool ShowCloseButton { get; set; } = true;
-        public string FindNullPrompt { get; set; } = "";
-        public int FindDelay { get; set; } = 1000;
-        public object FindMode { get; set; }
-        public object Condition { get; set; }
     }
     public partial class GridOptionsLayout
     {
         public OptionsLayoutGridColumns Columns { get; } = new OptionsLayoutGridColumns();
-        public bool StoreAllOptions { get; set; }
-        public bool StoreAppearance { get; set; }
-        public bool StoreDataSettings { get; set; } = true;
-        public bool StoreVisualOptions { get; set; } = true;
-        public bool StoreFormatRules { get; set; }
     }
     public partial class OptionsLayoutGridColumns
     {
         public bool AddNewColumns { get; set; } = true;
         public bool RemoveOldColumns { get; set; } = true;
         public bool StoreAllOptions { get; set; }
-        public bool StoreAppearance { get; set; }
-        public bool StoreLayout { get; set; } = true;
     }
     public partial class GridOptionsMenu
     {
-        public bool EnableColumnMenu { get; set; } = true;
-        public bool EnableFooterMenu { get; set; } = true;
-        public bool EnableGroupPanelMenu { get; set; } = true;
         public bool ShowConditionalFormattingItem { get; set; }
         public bool ShowGroupSummaryEditorItem { get; set; }
-        public bool ShowAutoFilterRowItem { get; set; } = true;
-        public bool ShowAddNewSummaryItem { get; set; }
         public object ShowSummaryItemMode { get; set; }
-        public object ShowSplitItem { get; set; }
     }
     public partial class GridOptionsNavigation
     {
         public bool EnterMoveNextColumn { get; set; }
-        public bool AutoFocusNewRow { get; set; }
-        public bool AutoMoveRowFocus { get; set; } = true;
-        public bool UseTabKey { get; set; } = true;
     }
     public partial class GridOptionsScrollAnnotations
     {
         public DefaultBoolean ShowErrors { get; set; }
         public DefaultBoolean ShowFocusedRow { get; set; }
         public DefaultBoolean ShowSelectedRows { get; set; }
-        public DefaultBoolean ShowCustomAnnotations { get; set; }
     }
     public partial class GridOptionsCustomization
     {
         public bool AllowSort { get; set; } = true;
-        public bool AllowFilter { get; set; } = true;
-        public bool AllowGroup { get; set; } = true;
-        public bool AllowColumnMoving { get; set; } = true;
-        public bool AllowColumnResizing { get; set; } = true;
-        public bool AllowQuickHideColumns { get; set; } = true;
-        public bool AllowRowSizing { get; set; }
-        public bool AllowQuickHideColumnsAdd { get; set; }
-        public DefaultBoolean AllowSortAnimation { get; set; }
     }
     public partial class GridOptionsPrint
     {
         public bool AutoWidth { get; set; } = true;
         public bool PrintDetails { get; set; }
-        public bool ExpandAllDetails { get; set; }
-        public bool PrintHeader { get; set; } = true;
-        public bool PrintFooter { get; set; } = true;
-        public bool PrintGroupFooter { get; set; } = true;
-        public bool PrintHorzLines { get; set; } = true;
-        public bool PrintVertLines { get; set; } = true;
-        public bool UsePrintStyles { get; set; } = true;
-        public bool EnableAppearanceEvenRow { get; set; }
-        public bool EnableAppearanceOddRow { get; set; }
     }
     public partial class GridOptionsFilter
     {
-        public bool AllowFilterEditor { get; set; } = true;
-        public bool AllowMRUFilterList { get; set; } = true;
-        public bool AllowColumnMRUFilterList { get; set; } = true;
-        public bool ShowAllTableValuesInFilterPopup { get; set; }
-        public bool UseNewCustomFilterDialog { get; set; }
-        public object DefaultFilterEditorView { get; set; }
-        public object FilterEditorAggregateEditing { get; set; }
-        public object ColumnFilterPopupMode { get; set; }
     }
     public partial class GridOptionsClipboard
     {
         public DefaultBoolean AllowCopy { get; set; }
         public DefaultBoolean CopyColumnHeaders { get; set; }
-        public object PasteMode { get; set; }
-        public object ClipboardMode { get; set; }
-    }
-    public partial class GridOptionsHint
-    {
-        public bool ShowCellHints { get; set; } = true;
-        public bool ShowColumnHeaderHints { get; set; } = true;
-        public bool ShowFooterHints { get; set; } = true;
-    }
-    public partial class GridOptionsEditForm
-    {
-        public object ActionOnModifiedRowChange { get; set; }
-        public int EditFormColumnCount { get; set; } = 3;
-        public string FormCaptionFormat { get; set; } = "";
     }
 
     /// <summary>Stand-in: a GridView's appearances (cosmetic).</summary>
     public partial class GridViewAppearances
     {
-        public AppearanceObject Row { get; } = new AppearanceObject();
         public AppearanceObject SelectedRow { get; } = new AppearanceObject();
-        public AppearanceObject FocusedRow { get; } = new AppearanceObject();
-        public AppearanceObject FocusedCell { get; } = new AppearanceObject();
-        public AppearanceObject HideSelectionRow { get; } = new AppearanceObject();
-        public AppearanceObject HeaderPanel { get; } = new AppearanceObject();
-        public AppearanceObject FooterPanel { get; } = new AppearanceObject();
-        public AppearanceObject GroupPanel { get; } = new AppearanceObject();
-        public AppearanceObject GroupRow { get; } = new AppearanceObject();
-        public AppearanceObject EvenRow { get; } = new AppearanceObject();
-        public AppearanceObject OddRow { get; } = new AppearanceObject();
-        public AppearanceObject Empty { get; } = new AppearanceObject();
-        public AppearanceObject ViewCaption { get; } = new AppearanceObject();
-        public AppearanceObject Preview { get; } = new AppearanceObject();
-        public AppearanceObject TopNewRow { get; } = new AppearanceObject();
-        public AppearanceObject FilterPanel { get; } = new AppearanceObject();
-        public AppearanceObject HorzLine { get; } = new AppearanceObject();
-        public AppearanceObject VertLine { get; } = new AppearanceObject();
     }
 
     // ---- event arguments ----
@@ -424,7 +296,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public RowStyleEventArgs(int rowHandle) { RowHandle = rowHandle; }
         public int RowHandle { get; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public bool HighPriority { get; set; }
     }
     public delegate void RowStyleEventHandler(object sender, RowStyleEventArgs e);
 

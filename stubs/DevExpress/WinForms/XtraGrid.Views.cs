@@ -34,19 +34,14 @@ namespace DevExpress.XtraGrid.Views.Base
         internal void SetGrid(GridControl g) => grid = g;
         public string Name { get; set; } = "";
         public object Tag { get; set; }
-        public string LevelName { get; set; } = "";
         public virtual bool Editable => true;
         public bool IsEditing => GridControl != null && GridControl.Table.IsCurrentCellInEditMode;
         public DevExpress.XtraEditors.BaseEdit ActiveEditor => null;
         public object EditingValue { get => GridControl?.Table.EditingControl?.Text; set { if (GridControl?.Table.EditingControl != null) GridControl.Table.EditingControl.Text = Convert.ToString(value); } }
-        public bool IsDetailView => false;
-        public BaseView ParentView => null;
         public int SourceRowHandle => GridControl.InvalidRowHandle;
         public bool PostEditor() { GridControl?.Table.EndEdit(); return true; }
         public bool Focus() => GridControl != null && GridControl.Table.Focus();
         public void CloseEditor() => GridControl?.Table.EndEdit();
-        public void HideEditor() => GridControl?.Table.CancelEdit();
-        public void ShowEditor() => GridControl?.Table.BeginEdit(true);
         public virtual void BeginInit() { }
         public virtual void EndInit() { }
         public event EventHandler GotFocus;
@@ -173,10 +168,6 @@ namespace DevExpress.XtraGrid.Views.Base
 
         public void BeginUpdate() => updateLock++;
         public void EndUpdate() { if (updateLock > 0) updateLock--; if (updateLock == 0) RefreshData(); }
-        public void BeginDataUpdate() => BeginUpdate();
-        public void EndDataUpdate() => EndUpdate();
-        public void BeginSort() => BeginUpdate();
-        public void EndSort() => EndUpdate();
         public override void BeginInit() => BeginUpdate();
         public override void EndInit() => EndUpdate();
         internal void ColumnsChanged() { if (updateLock == 0) { tableShape = null; SyncTable(); } }
@@ -250,19 +241,16 @@ namespace DevExpress.XtraGrid.Views.Base
         public int DataRowCount => rows.Count;
         public bool IsValidRowHandle(int rowHandle) => rowHandle >= 0 && rowHandle < rows.Count;
         public bool IsDataRow(int rowHandle) => IsValidRowHandle(rowHandle);
-        public bool IsGroupRow(int rowHandle) => false;
         public bool IsNewItemRow(int rowHandle) => rowHandle == GridControl.NewItemRowHandle;
         public int GetDataSourceRowIndex(int rowHandle) => IsValidRowHandle(rowHandle) ? rows[rowHandle] : -1;
         public int GetRowHandle(int dataSourceIndex) { int i = rows.IndexOf(dataSourceIndex); return i >= 0 ? i : GridControl.InvalidRowHandle; }
         public int GetVisibleIndex(int rowHandle) => IsValidRowHandle(rowHandle) ? rowHandle : -1;
-        public int GetVisibleRowHandle(int visibleIndex) => IsValidRowHandle(visibleIndex) ? visibleIndex : GridControl.InvalidRowHandle;
         public int GetRowLevel(int rowHandle) => 0;
         public int GetParentRowHandle(int rowHandle) => GridControl.InvalidRowHandle;
         public int GetDataRowHandleByGroupRowHandle(int groupRowHandle) => groupRowHandle;
         public bool GetRowExpanded(int rowHandle) => false;
         public void SetRowExpanded(int rowHandle, bool expanded) { }
         public void SetRowExpanded(int rowHandle, bool expanded, bool recursive) { }
-        public void ExpandAllGroups() { }
         public void CollapseAllGroups() { }
 
         public object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) && list != null ? list[rows[rowHandle]] : null;
@@ -289,7 +277,6 @@ namespace DevExpress.XtraGrid.Views.Base
             return e.DisplayText;
         }
         public string GetRowCellDisplayText(int rowHandle, string fieldName) => GetRowCellDisplayText(rowHandle, Columns[fieldName] ?? new GridColumn { FieldName = fieldName });
-        public string GetFocusedDisplayText() => GetRowCellDisplayText(focused, FocusedColumn);
 
         internal static string FormatValue(object v, FormatInfo f)
         {
@@ -341,7 +328,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(focused, column, value);
         public void RefreshRow(int rowHandle) { if (IsShown && IsValidRowHandle(rowHandle)) GridControl.Table.InvalidateRow(rowHandle); }
         public void RefreshRowCell(int rowHandle, GridColumn column) => RefreshRow(rowHandle);
-        public void SetFocusedValue(object value) { if (FocusedColumn != null) SetRowCellValue(focused, FocusedColumn, value); }
 
         private static object ConvertTo(object value, Type t)
         {
@@ -360,11 +346,6 @@ namespace DevExpress.XtraGrid.Views.Base
                 var v = GetRowCellValue(h, fieldName);
                 if (Equals(v, value) || (v != null && value != null && !(v is DBNull) && FilterCriteria.Cmp(v, value) == 0)) return h;
             }
-            return GridControl.InvalidRowHandle;
-        }
-        public int LocateByDisplayText(int startRowHandle, GridColumn column, string text)
-        {
-            for (int h = Math.Max(0, startRowHandle); h < rows.Count; h++) if (GetRowCellDisplayText(h, column) == text) return h;
             return GridControl.InvalidRowHandle;
         }
 
@@ -397,16 +378,12 @@ namespace DevExpress.XtraGrid.Views.Base
             selected.Clear();
         }
         public bool UpdateCurrentRow() { GridControl?.Table.EndEdit(); (GetRow(focused) as IEditableObject)?.EndEdit(); return true; }
-        public void CancelUpdateCurrentRow() => (GetRow(focused) as IEditableObject)?.CancelEdit();
 
         // ---- focus ----
         public GridColumn FocusedColumn { get; set; }
         public int FocusedRowHandle { get => focused; set => SetFocus(IsValidRowHandle(value) ? value : (rows.Count == 0 ? GridControl.InvalidRowHandle : focused)); }
         public int TopRowIndex { get; set; }
-        public void MoveFirst() => SetFocus(rows.Count > 0 ? 0 : GridControl.InvalidRowHandle);
-        public void MoveLast() => SetFocus(rows.Count - 1);
         public void MoveNext() { if (focused + 1 < rows.Count) SetFocus(focused + 1); }
-        public void MovePrev() { if (focused > 0) SetFocus(focused - 1); }
         public void MakeRowVisible(int rowHandle) { if (IsShown && IsValidRowHandle(rowHandle)) GridControl.Table.FirstDisplayedScrollingRowIndex = rowHandle; }
         public void MakeRowVisible(int rowHandle, bool invalidate) => MakeRowVisible(rowHandle);
 
@@ -445,11 +422,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool IsRowSelected(int rowHandle) => MultiSelect ? IsValidRowHandle(rowHandle) && selected.Contains(rows[rowHandle]) : rowHandle == focused;
         public void SelectRow(int rowHandle) { if (IsValidRowHandle(rowHandle) && selected.Add(rows[rowHandle])) SelectionDone(CollectionChangeAction.Add, rowHandle); }
         public void UnselectRow(int rowHandle) { if (IsValidRowHandle(rowHandle) && selected.Remove(rows[rowHandle])) SelectionDone(CollectionChangeAction.Remove, rowHandle); }
-        public void SelectRange(int startRowHandle, int endRowHandle) { for (int h = Math.Min(startRowHandle, endRowHandle); h <= Math.Max(startRowHandle, endRowHandle); h++) if (IsValidRowHandle(h)) selected.Add(rows[h]); SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
-        public void SelectRows(int startRowHandle, int endRowHandle) => SelectRange(startRowHandle, endRowHandle);
         public void SelectAll() { foreach (var s in rows) selected.Add(s); SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
         public void ClearSelection() { selected.Clear(); SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
-        public void InvertRowSelection(int rowHandle) { if (IsRowSelected(rowHandle)) UnselectRow(rowHandle); else SelectRow(rowHandle); }
         private int selLock;
         public void BeginSelection() => selLock++;
         public void EndSelection() { if (selLock > 0) selLock--; if (selLock == 0) SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
@@ -480,17 +454,12 @@ namespace DevExpress.XtraGrid.Views.Base
                 ColumnFilterChanged?.Invoke(this, EventArgs.Empty);
             }
         }
-        public bool ActiveFilterEnabled { get; set; } = true;
         public void ClearColumnsFilter() => ActiveFilterString = "";
         public string FindFilterText { get; set; } = "";
-        public void ApplyFindFilter(string text) => FindFilterText = text ?? "";
 
         public GridColumnReadOnlyCollection SortedColumns => new GridColumnReadOnlyCollection(Columns.Where(c => c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex).ToList());
         public GridColumnReadOnlyCollection GroupedColumns => new GridColumnReadOnlyCollection(new List<GridColumn>());
         public GridColumnReadOnlyCollection VisibleColumns => new GridColumnReadOnlyCollection(Columns.Where(c => c.Visible).OrderBy(c => c.VisibleIndex).ToList());
-        public int GroupCount => 0;
-        public void ClearSorting() { BeginUpdate(); foreach (var c in Columns) c.SortOrder = ColumnSortOrder.None; EndUpdate(); }
-        public void ClearGrouping() { }
 
         // ---- the hosted table ----
         internal void SyncTable()
@@ -785,7 +754,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public int ListSourceRowIndex { get; }
         public object Value { get; set; }
         public bool IsGetData { get; }
-        public bool IsSetData => !IsGetData;
         public object Row { get; internal set; }
     }
     public delegate void CustomColumnDataEventHandler(object sender, CustomColumnDataEventArgs e);
@@ -797,7 +765,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public int ListSourceRowIndex { get; }
         public object Value { get; }
         public string DisplayText { get; set; }
-        public bool IsForGroupRow => false;
     }
     public delegate void CustomColumnDisplayTextEventHandler(object sender, CustomColumnDisplayTextEventArgs e);
 
@@ -837,16 +804,12 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public GridHitTest HitTest { get; internal set; }
         public int RowHandle { get; internal set; } = GridControl.InvalidRowHandle;
         public GridColumn Column { get; internal set; }
-        public bool IsValid => HitTest != GridHitTest.None;
         public bool InRow => HitTest == GridHitTest.RowCell || HitTest == GridHitTest.RowIndicator || HitTest == GridHitTest.Row;
         public bool InRowCell => HitTest == GridHitTest.RowCell;
         public bool InDataRow => InRow && RowHandle >= 0;
-        public bool InGroupRow => false;
         public bool InColumn => HitTest == GridHitTest.Column;
         public bool InColumnPanel => HitTest == GridHitTest.Column || HitTest == GridHitTest.ColumnPanel;
         public bool InFilterPanel => HitTest == GridHitTest.FilterPanel;
-        public bool InFooter => HitTest == GridHitTest.Footer;
-        public bool InGroupPanel => HitTest == GridHitTest.GroupPanel;
     }
 
     /// <summary>Stand-in: a drawn cell's information (error icon settings are cosmetic).</summary>

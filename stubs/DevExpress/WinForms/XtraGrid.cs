@@ -85,10 +85,6 @@ namespace DevExpress.XtraGrid
         public ViewRepositoryCollection ViewCollection { get; }
         public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; }
         public GridControlNavigator EmbeddedNavigator { get; }
-        public bool UseEmbeddedNavigator { get; set; }
-        public bool ShowOnlyPredefinedDetails { get; set; }
-        public object MenuManager { get; set; }
-        public object LookAndFeel { get; } = new object();
 
         [AttributeProvider(typeof(IListSource)), DefaultValue(null)]
         public object DataSource
@@ -173,7 +169,6 @@ namespace DevExpress.XtraGrid
         public ImeMode ImeMode { get; set; }
         public object TextLocation { get; set; }
         public object ToolTipIconType { get; set; }
-        public object Buttons { get; } = new object();
     }
 
     /// <summary>Stand-in: the views in use by a grid.</summary>
@@ -202,7 +197,6 @@ namespace DevExpress.XtraGrid
         public string FieldName { get; set; } = "";
         public string DisplayFormat { get; set; } = "";
         public object Tag { get; set; }
-        public object SummaryValue => (Column?.View as GridView)?.CalcSummary(this);
         public void SetSummary(SummaryItemType summaryType, string displayFormat) { SummaryType = summaryType; DisplayFormat = displayFormat ?? ""; }
     }
 }
@@ -236,7 +230,6 @@ namespace DevExpress.XtraGrid.Columns
         public string Name { get; set; } = "";
         public string Caption { get => caption; set { caption = value ?? ""; Changed(); } }
         public string FieldName { get => fieldName; set { fieldName = value ?? ""; Changed(); } }
-        public string CustomizationCaption { get; set; } = "";
         public string ToolTip { get; set; } = "";
         public object Tag { get; set; }
 
@@ -267,11 +260,9 @@ namespace DevExpress.XtraGrid.Columns
             }
         }
 
-        public int AbsoluteIndex => Owner?.IndexOf(this) ?? -1;
         public int Width { get => width; set { width = value; Changed(); } }
         public int MinWidth { get; set; } = 20;
         public int MaxWidth { get; set; }
-        public int VisibleWidth => width;
         public FixedStyle Fixed { get; set; }
         public ColumnSortOrder SortOrder { get => sortOrder; set { sortOrder = value; if (value == ColumnSortOrder.None) SortIndex = -1; else if (SortIndex < 0) SortIndex = Owner?.Count(c => c != this && c.SortIndex >= 0) ?? 0; View?.RefreshData(); } }
         public int SortIndex { get; set; } = -1;
@@ -297,8 +288,6 @@ namespace DevExpress.XtraGrid.Columns
         public DevExpress.XtraGrid.Views.Base.ShowButtonModeEnum ShowButtonMode { get; set; }
         public GridColumnSummaryItem SummaryItem { get; }
         public GridSummaryItemCollection Summary { get; } = new GridSummaryItemCollection();
-        public AppearanceObject AppearanceCell { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceHeader { get; } = new AppearanceObject();
         public Image Image { get; set; }
         public int ImageIndex { get; set; } = -1;
 
@@ -306,7 +295,6 @@ namespace DevExpress.XtraGrid.Columns
         public Type ColumnType => View?.ColumnTypeOf(this) ?? typeof(object);
 
         public string GetCaption() => string.IsNullOrEmpty(caption) ? SplitName(fieldName) : caption;
-        public string GetTextCaption() => GetCaption();
         public void BestFit() { }
 
         private static string SplitName(string s)
@@ -340,23 +328,14 @@ namespace DevExpress.XtraGrid.Columns
         public bool AllowFocus { get; set; } = true;
         public bool ReadOnly { get; set; }
         public bool AllowSort { get; set; } = true;
-        public bool AllowMove { get; set; } = true;
-        public bool AllowSize { get; set; } = true;
-        public bool AllowGroup { get; set; } = true;
-        public bool FixedWidth { get; set; }
         public bool ShowInCustomizationForm { get; set; } = true;
         public bool ShowInExpressionEditor { get; set; } = true;
-        public bool ShowCaption { get; set; } = true;
-        public bool TabStop { get; set; } = true;
     }
 
     public partial class OptionsColumnFilter
     {
         public AutoFilterCondition AutoFilterCondition { get; set; }
         public FilterPopupMode FilterPopupMode { get; set; }
-        public bool AllowFilter { get; set; } = true;
-        public bool AllowAutoFilter { get; set; } = true;
-        public bool ImmediateUpdateAutoFilter { get; set; } = true;
     }
 
     /// <summary>Stand-in: a column's own filter (its criteria string and value).</summary>
@@ -380,7 +359,6 @@ namespace DevExpress.XtraGrid.Columns
             ?? this.FirstOrDefault(c => string.Equals(c.Name, fieldName, StringComparison.OrdinalIgnoreCase));
 
         public GridColumn ColumnByFieldName(string fieldName) => this.FirstOrDefault(c => string.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase));
-        public GridColumn ColumnByName(string name) => this.FirstOrDefault(c => string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase));
 
         public GridColumn AddField(string fieldName) { var c = new GridColumn { FieldName = fieldName, Name = "col" + fieldName }; Add(c); return c; }
         public GridColumn AddVisible(string fieldName) { var c = AddField(fieldName); c.Visible = true; return c; }

@@ -29,7 +29,6 @@ namespace DevExpress.XtraPrinting
         public string Separator { get; set; } = System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator;
         public Encoding Encoding { get; set; } = Encoding.UTF8;
         public TextExportMode TextExportMode { get; set; }
-        public bool QuoteStringsWithSeparators { get; set; } = true;
     }
     public partial class XlsExportOptions
     {
@@ -155,14 +154,11 @@ namespace DevExpress.XtraPrinting
         public Margins Margins { get; set; } = new Margins(100, 100, 100, 100);
         public virtual void CreateDocument() { }
         public void CreateDocument(PrintingSystemBase ps) { PrintingSystem = ps; CreateDocument(); }
-        public void ShowPreview() => ShowPreviewDialog();
         public void ShowPreviewDialog()
         {
             CreateDocument();
             using (var f = new Preview.PrintPreviewFormEx { PrintingSystem = PrintingSystem }) f.ShowDialog();
         }
-        public void ShowRibbonPreview() => ShowPreviewDialog();
-        public void ShowRibbonPreviewDialog() => ShowPreviewDialog();
     }
 
     public partial class Link : LinkBase

@@ -51,18 +51,8 @@ namespace DevExpress.XtraTreeList
         public TreeListNodes Nodes { get; }
         public TreeListNodesIterator NodesIterator { get; }
         public TreeListOptionsView OptionsView { get; } = new TreeListOptionsView();
-        public TreeListOptionsBehavior OptionsBehavior { get; } = new TreeListOptionsBehavior();
-        public TreeListOptionsSelection OptionsSelection { get; } = new TreeListOptionsSelection();
-        public TreeListOptionsFind OptionsFind { get; } = new TreeListOptionsFind();
-        public TreeListOptionsFilter OptionsFilter { get; } = new TreeListOptionsFilter();
-        public TreeListOptionsMenu OptionsMenu { get; } = new TreeListOptionsMenu();
-        public TreeListOptionsCustomization OptionsCustomization { get; } = new TreeListOptionsCustomization();
-        public object Appearance { get; } = new object();
-        public object LookAndFeel { get; } = new object();
-        public object MenuManager { get; set; }
         public string KeyFieldName { get; set; } = "ID";
         public string ParentFieldName { get; set; } = "ParentID";
-        public object RootValue { get; set; } = 0;
         public string DataMember { get; set; } = "";
 
         public event EventHandler ColumnFilterChanged;
@@ -75,7 +65,6 @@ namespace DevExpress.XtraTreeList
         private TreeListNode focused;
         public TreeListNode FocusedNode { get => focused; set { focused = value; if (value?.ViewNode != null) View.SelectedNode = value.ViewNode; } }
         public IEnumerable<TreeListNode> AllNodes => Flatten(Nodes);
-        public int AllNodesCount => AllNodes.Count();
         private static IEnumerable<TreeListNode> Flatten(IEnumerable<TreeListNode> nodes) { foreach (var n in nodes) { yield return n; foreach (var c in Flatten(n.Nodes)) yield return c; } }
 
         /// <summary>Rebuilds the nodes from the data source (KeyFieldName/ParentFieldName).</summary>
@@ -106,16 +95,7 @@ namespace DevExpress.XtraTreeList
             ApplyFilter();
         }
 
-        public TreeListNode AppendNode(object nodeData, TreeListNode parentNode)
-        {
-            var node = new TreeListNode(this, nodeData, null) { Id = AllNodesCount };
-            (parentNode?.Nodes ?? Nodes).AddNode(node);
-            Redraw();
-            return node;
-        }
 
-        public TreeListNode FindNodeByKeyID(object keyId) => AllNodes.FirstOrDefault(n => Equals(n.GetValue(KeyFieldName), keyId) || FilterCriteria.Cmp(n.GetValue(KeyFieldName), keyId) == 0);
-        public TreeListNode FindNodeByFieldValue(string fieldName, object value) => AllNodes.FirstOrDefault(n => FilterCriteria.Cmp(n.GetValue(fieldName), value) == 0);
 
         public void ExpandAll() { foreach (var n in AllNodes) n.expanded = true; Redraw(); }
         public void CollapseAll() { foreach (var n in AllNodes) n.expanded = false; Redraw(); }
@@ -128,7 +108,6 @@ namespace DevExpress.XtraTreeList
         public void ShowCustomization() { }
         public void BestFitColumns() { }
         public void PostEditor() { }
-        public void RefreshNode(TreeListNode node) => Redraw();
 
         /// <summary>The filter as a criteria string; nodes that fit, and their parents, stay visible.</summary>
         public string ActiveFilterString { get => filterText; set { filterText = value ?? ""; ApplyFilter(); ColumnFilterChanged?.Invoke(this, EventArgs.Empty); } }
@@ -286,50 +265,11 @@ namespace DevExpress.XtraTreeList
     public partial class TreeListOptionsView
     {
         public DefaultBoolean ColumnHeaderAutoHeight { get; set; }
-        public bool ShowAutoFilterRow { get; set; }
         public bool ShowHorzLines { get; set; } = true;
         public bool ShowVertLines { get; set; } = true;
-        public bool ShowIndicator { get; set; } = true;
         public bool ShowSummaryFooter { get; set; }
-        public bool ShowColumns { get; set; } = true;
-        public bool AutoWidth { get; set; } = true;
-        public bool ShowCheckBoxes { get; set; }
-        public object ShowTreeLines { get; set; }
-    }
-    public partial class TreeListOptionsBehavior
-    {
-        public bool Editable { get; set; } = true;
-        public bool ReadOnly { get; set; }
-        public bool EnableFiltering { get; set; } = true;
-        public bool PopulateServiceColumns { get; set; }
-        public bool AllowRecursiveNodeChecking { get; set; }
-    }
-    public partial class TreeListOptionsSelection
-    {
-        public bool MultiSelect { get; set; }
-        public bool EnableAppearanceFocusedCell { get; set; } = true;
-        public bool EnableAppearanceFocusedRow { get; set; } = true;
-    }
-    public partial class TreeListOptionsFind
-    {
-        public bool AllowFindPanel { get; set; } = true;
-        public bool AlwaysVisible { get; set; }
-    }
-    public partial class TreeListOptionsFilter
-    {
-        public bool AllowFilterEditor { get; set; } = true;
-        public object FilterMode { get; set; }
-    }
-    public partial class TreeListOptionsMenu
-    {
-        public bool EnableColumnMenu { get; set; } = true;
-        public bool EnableFooterMenu { get; set; } = true;
-    }
-    public partial class TreeListOptionsCustomization
-    {
-        public bool AllowFilter { get; set; } = true;
-        public bool AllowSort { get; set; } = true;
-        public bool AllowColumnMoving { get; set; } = true;
+        public bool ShowAutoFilterRow { get; set; }
+        public bool ShowIndicator { get; set; } = true;
     }
 }
 
@@ -346,7 +286,6 @@ namespace DevExpress.XtraTreeList.Columns
         public string Caption { get; set; } = "";
         public string Name { get; set; } = "";
         public int Width { get; set; } = 75;
-        public int MinWidth { get; set; } = 20;
         public bool Visible { get => visibleIndex >= 0; set { if (value && visibleIndex < 0) visibleIndex = Owner?.Count(c => c.visibleIndex >= 0) ?? 0; else if (!value) visibleIndex = -1; Owner?.Changed(); } }
         public int VisibleIndex { get => visibleIndex; set { visibleIndex = value < 0 ? -1 : value; Owner?.Changed(); } }
         public DevExpress.Data.ColumnSortOrder SortOrder { get; set; }
@@ -355,24 +294,12 @@ namespace DevExpress.XtraTreeList.Columns
         public ColumnFilterMode FilterMode { get; set; }
         public FormatInfo Format { get; } = new FormatInfo();
         public TreeListOptionsColumnFilter OptionsFilter { get; } = new TreeListOptionsColumnFilter();
-        public TreeListOptionsColumn OptionsColumn { get; } = new TreeListOptionsColumn();
-        public AppearanceObject AppearanceCell { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceHeader { get; } = new AppearanceObject();
-        public int AbsoluteIndex => Owner?.IndexOf(this) ?? -1;
         public string GetCaption() => string.IsNullOrEmpty(Caption) ? FieldName : Caption;
         public override string ToString() => GetCaption();
     }
     public partial class TreeListOptionsColumnFilter
     {
         public AutoFilterCondition AutoFilterCondition { get; set; }
-        public bool AllowFilter { get; set; } = true;
-    }
-    public partial class TreeListOptionsColumn
-    {
-        public bool AllowEdit { get; set; } = true;
-        public bool ReadOnly { get; set; }
-        public bool AllowSort { get; set; } = true;
-        public bool ShowInCustomizationForm { get; set; } = true;
     }
 
     public partial class TreeListColumnCollection : Collection<TreeListColumn>
@@ -422,10 +349,8 @@ namespace DevExpress.XtraTreeList.Nodes
         public bool Visible { get => visible; set { visible = value; tree?.Redraw(); } }
         public bool Expanded { get => expanded; set { expanded = value; tree?.Redraw(); } }
         public bool Selected => tree?.FocusedNode == this;
-        public bool Focused => tree?.FocusedNode == this;
         public void Expand() => Expanded = true;
         public void Expand(bool recursive) { expanded = true; if (recursive) foreach (var n in Nodes) n.Expand(true); tree?.Redraw(); }
-        public void Collapse() => Expanded = false;
         public void ExpandAll() => Expand(true);
 
         public object GetValue(string fieldName)
@@ -460,8 +385,6 @@ namespace DevExpress.XtraTreeList.Nodes
         public TreeListNode ParentNode { get; }
         public int Count => items.Count;
         public TreeListNode this[int index] => items[index];
-        public TreeListNode FirstNode => items.FirstOrDefault();
-        public TreeListNode LastNode => items.LastOrDefault();
         internal void AddNode(TreeListNode n) { n.ParentNode = ParentNode; items.Add(n); }
         internal void ClearItems() => items.Clear();
         public void Remove(TreeListNode node) { items.Remove(node); tree?.Redraw(); }
@@ -487,7 +410,6 @@ namespace DevExpress.XtraTreeList.Nodes
             operation.FinalizeOperation();
             tree.Redraw();
         }
-        public void DoLocalOperation(TreeListOperation operation, TreeListNodes nodes) => DoOperation(nodes, operation);
     }
 }
 
@@ -521,8 +443,6 @@ namespace DevExpress.XtraGantt
     public partial class GanttControl : DevExpress.XtraTreeList.TreeList
     {
         public GanttControlOptionsSplitter OptionsSplitter { get; } = new GanttControlOptionsSplitter();
-        public object ChartMappings { get; } = new object();
-        public object TreeListMappings { get; } = new object();
         public event GanttTaskPopupMenuShowingEventHandler TaskPopupMenuShowing;
         public event DevExpress.XtraTreeList.PopupMenuShowingEventHandler TreeListPopupMenuShowing;
         internal override void OnPopupMenuShowing(DevExpress.XtraTreeList.PopupMenuShowingEventArgs e)
@@ -540,7 +460,6 @@ namespace DevExpress.XtraGantt
     public partial class GanttControlOptionsSplitter
     {
         public GanttPanelVisibility PanelVisibility { get; set; } = GanttPanelVisibility.Both;
-        public int SplitterPosition { get; set; }
     }
 
     public partial class GanttTaskPopupMenuShowingEventArgs : EventArgs
