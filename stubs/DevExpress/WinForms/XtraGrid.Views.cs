@@ -181,7 +181,7 @@ namespace DevExpress.XtraGrid.Views.Base
             var idx = new List<int>();
             if (list != null)
                 for (int i = 0; i < list.Count; i++)
-                    if (filter == null || filter.Fit(f => ValueAt(i, f))) idx.Add(i);
+                    if ((filter == null || filter.Fit(f => ValueAt(i, f))) && FindFits(i)) idx.Add(i);
             var sorts = Columns.Where(c => c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex < 0 ? int.MaxValue : c.SortIndex).ToList();
             if (sorts.Count > 0)
                 idx = idx.Select((s, n) => (s, n)).OrderBy(t => t, Comparer<(int s, int n)>.Create((a, b) =>
@@ -200,6 +200,12 @@ namespace DevExpress.XtraGrid.Views.Base
             SyncTable();
             if (newFocus != focused) SetFocus(newFocus);
             if (oldCount != rows.Count) RowCountChanged?.Invoke(this, EventArgs.Empty);
+        }
+
+        private bool FindFits(int source)
+        {
+            if (string.IsNullOrWhiteSpace(FindFilterText)) return true;
+            return Columns.Where(c => c.Visible).Any(c => FormatValue(ValueAt(source, c.FieldName), c.DisplayFormat).IndexOf(FindFilterText.Trim(), StringComparison.CurrentCultureIgnoreCase) >= 0);
         }
 
         private object ValueAt(int source, string field)
@@ -455,7 +461,9 @@ namespace DevExpress.XtraGrid.Views.Base
             }
         }
         public void ClearColumnsFilter() => ActiveFilterString = "";
-        public string FindFilterText { get; set; } = "";
+        /// <summary>The find panel's text: rows whose visible cells' text contains it (case-insensitive) stay shown.</summary>
+        public string FindFilterText { get; private set; } = "";
+        public void ApplyFindFilter(string text) { FindFilterText = text ?? ""; RefreshData(); }
 
         public GridColumnReadOnlyCollection SortedColumns => new GridColumnReadOnlyCollection(Columns.Where(c => c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex).ToList());
         public GridColumnReadOnlyCollection GroupedColumns => new GridColumnReadOnlyCollection(new List<GridColumn>());
