@@ -177,7 +177,7 @@ Public Class TranslationBLL
                         ' Rows are matched to the log only by language code. Stored languages that
                         ' are absent from CurrentLog are dropped.
                         If Not CurrentLog.Translations.Any(Function(t) t.LanguageCode = currentTranslation("CodLingua")) Then
-                            ds_translations.Tables(NomeDsTranslations).Rows.Remove(currentTranslation)
+                            currentTranslation.Delete()
                         End If
                     End If
                 Next

@@ -172,8 +172,91 @@ namespace DevExpress.Spreadsheet
             }
         }
 
+        /// <summary>The range from the first to the last used cell.</summary>
+        public CellRange GetUsedRange()
+        {
+            int top = NSheet.FirstRowNum, bottom = Math.Max(top, NSheet.LastRowNum), right = 0;
+            for (int r = top; r <= bottom; r++) if (NSheet.GetRow(r) is IRow row) right = Math.Max(right, row.LastCellNum - 1);
+            return new CellRange(this, top, 0, bottom, Math.Max(0, right));
+        }
+
+        /// <summary>The sheet's tables (Excel tables of the .xlsx family).</summary>
+        public TableCollection Tables => new TableCollection(this);
+
         private static bool RefersToSheet(string formula, string sheet)
             => formula != null && (formula.StartsWith(sheet + "!", StringComparison.OrdinalIgnoreCase) || formula.StartsWith("'" + sheet.Replace("'", "''") + "'!", StringComparison.OrdinalIgnoreCase));
+    }
+
+    public enum BuiltInTableStyleId { TableStyleMedium8 }
+
+    public class TableStyle
+    {
+        internal TableStyle(string name) { Name = name; }
+        public string Name { get; }
+    }
+
+    public class TableStyleCollection
+    {
+        public TableStyle this[BuiltInTableStyleId id] => new TableStyle(id.ToString());
+    }
+
+    /// <summary>An Excel table over a range; its name and style are written into the workbook.</summary>
+    public class Table
+    {
+        private readonly NPOI.XSSF.UserModel.XSSFTable table;
+        private TableStyle style;
+        internal Table(NPOI.XSSF.UserModel.XSSFTable table) { this.table = table; }
+        public string Name
+        {
+            get => table?.Name;
+            set { if (table != null) { table.Name = value; table.DisplayName = value; } }
+        }
+        public TableStyle Style
+        {
+            get => style;
+            set
+            {
+                style = value;
+                if (table != null && value != null)
+                    table.GetCTTable().tableStyleInfo = new NPOI.OpenXmlFormats.Spreadsheet.CT_TableStyleInfo { name = value.Name, showRowStripes = true, showRowStripesSpecified = true };
+            }
+        }
+    }
+
+    public class TableCollection
+    {
+        private readonly Worksheet sheet;
+        internal TableCollection(Worksheet sheet) { this.sheet = sheet; }
+
+        /// <summary>Makes the range a table (its first row the header when asked); a binary .xls sheet has no tables, so only the range stays.</summary>
+        public Table Add(CellRange range, bool hasHeaders)
+        {
+            if (!(sheet.NSheet is XSSFSheet x)) return new Table(null);
+            var area = new AreaReference(new CellReference(range.TopRowIndex, range.LeftColumnIndex), new CellReference(range.BottomRowIndex, range.RightColumnIndex), SpreadsheetVersion.EXCEL2007);
+            var table = x.CreateTable();
+            table.SetCellReferences(area);
+            table.GetCTTable().headerRowCount = hasHeaders ? 1u : 0u;
+            table.UpdateHeaders();
+            return new Table(table);
+        }
+    }
+
+    /// <summary>The sheets of a workbook by position.</summary>
+    public class SheetCollection : ICollection
+    {
+        private readonly Workbook owner;
+        internal SheetCollection(Workbook owner) { this.owner = owner; }
+        public Sheet this[int index] => new Worksheet(owner.Book.GetSheetAt(index));
+        public int Count => owner.Book.NumberOfSheets;
+        public bool IsSynchronized => false;
+        public object SyncRoot => this;
+        public void CopyTo(Array array, int index) { for (int i = 0; i < Count; i++) array.SetValue(this[i], index + i); }
+        public IEnumerator GetEnumerator() { for (int i = 0; i < Count; i++) yield return this[i]; }
+    }
+
+    public static class WorksheetExtensions
+    {
+        public static void Import(Worksheet sheet, DataTable table, bool addHeader, int firstRowIndex, int firstColumnIndex) => sheet.Import(table, addHeader, firstRowIndex, firstColumnIndex);
     }
 
     public class WorksheetCollection : IEnumerable<Worksheet>
@@ -213,6 +296,8 @@ namespace DevExpress.Spreadsheet
         internal static SpreadsheetVersion Version(IWorkbook wb) => wb is HSSFWorkbook ? SpreadsheetVersion.EXCEL97 : SpreadsheetVersion.EXCEL2007;
 
         public WorksheetCollection Worksheets => new WorksheetCollection(this);
+        public SheetCollection Sheets => new SheetCollection(this);
+        public TableStyleCollection TableStyles { get; } = new TableStyleCollection();
         public DocumentProperties DocumentProperties { get; private set; } = new DocumentProperties();
         public bool HasMacros => Book is XSSFWorkbook x ? x.IsMacroEnabled() : vbaInBinary;
 

@@ -11,10 +11,10 @@ Public Class RuleTests
 
     <Fact>
     Public Sub GetParametrosSql_NamesEachUndeclaredVariableOnce()
-        Dim sql = "declare @total int; select @total = count(*) from Colab where ID = @Id or Nome like @cliente.nome or ID = @id"
-        Dim parametros = ExtensibilitySQL.GetParametrosSql(sql, False).Cast(Of SqlParameter)().ToList()
-        Assert.Equal({"@Id", "@cliente_nome"}, parametros.Select(Function(p) p.ParameterName))
-        Assert.All(parametros, Sub(p) Assert.Equal("", p.Value))
+        Dim sql = "declare @total as int" & Environment.NewLine & "select @total = count(*) from Colab where ID = @Id or Nome like @cliente.nome or ID = @id"
+        ' The parameters come as (name, type, value) triplets.
+        Dim parametros = ExtensibilitySQL.GetParametrosSql(sql, False)
+        Assert.Equal(New Object() {"@Id", SqlDbType.VarChar, "", "@cliente_nome", SqlDbType.VarChar, ""}, parametros)
     End Sub
 
     <Fact>

@@ -11,7 +11,6 @@ namespace DevExpress.Data
     public enum SummaryItemType { Sum, Min, Max, Count, Average, Custom, None }
     public enum CustomSummaryProcess { Start, Calculate, Finalize }
     public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
-    public enum ExpressionEditorMode { Default, Standard, AdvancedAutoComplete, VisualAndText }
 
     public delegate void CustomSummaryEventHandler(object sender, CustomSummaryEventArgs e);
     public delegate void RowDeletedEventHandler(object sender, RowDeletedEventArgs e);

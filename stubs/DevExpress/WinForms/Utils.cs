@@ -264,6 +264,12 @@ namespace DevExpress.Utils.Win
 
 namespace DevExpress.Utils.Extensions
 {
+    public static partial class CollectionExtensions
+    {
+        /// <summary>Runs the action on each item of the sequence.</summary>
+        public static void ForEach<T>(this System.Collections.Generic.IEnumerable<T> items, Action<T> action) { foreach (var item in items) action(item); }
+    }
+
     public static partial class RectangleExtensions
     {
         /// <summary>The rectangle shrunk by the padding (left, top, right, bottom).</summary>

@@ -169,7 +169,8 @@ namespace DevExpress.XtraEditors.Repository
         public AdvancedModeOptions AdvancedModeOptions { get; } = new AdvancedModeOptions();
         public MaskProperties Mask { get; } = new MaskProperties();
         public MaskSettings MaskSettings { get; } = new MaskSettings();
-        public bool EnableNonMaskedInput { get; set; }
+        /// <summary>Lets the user type text that the mask does not describe.</summary>
+        public void EnableNonMaskedInput() => Mask.MaskType = MaskType.None;
         public EditValueChangedFiringMode EditValueChangedFiringMode { get; set; }
 
         protected override string FormatValue(object value)
@@ -514,6 +515,18 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItemCollection : System.Collections.ObjectModel.Collection<RepositoryItem>
     {
         public void AddRange(RepositoryItem[] items) { foreach (var i in items) Add(i); }
+
+        /// <summary>Creates, adds and returns the repository item of an editor named as the editors are ("ImageComboBoxEdit", "TextEdit", ...).</summary>
+        public RepositoryItem Add(string editorName)
+        {
+            var ns = typeof(RepositoryItem).Namespace + ".RepositoryItem";
+            var asm = typeof(RepositoryItem).Assembly;
+            var type = asm.GetType(ns + editorName) ?? (editorName.EndsWith("Edit") ? asm.GetType(ns + editorName.Substring(0, editorName.Length - 4)) : null)
+                ?? throw new ArgumentException("Unknown editor " + editorName, nameof(editorName));
+            var item = (RepositoryItem)Activator.CreateInstance(type);
+            Add(item);
+            return item;
+        }
     }
 
     /// <summary>Reads rows and fields of any data source the code binds (DataTable, DataView, DataSet, IList, BindingSource, IEnumerable).</summary>
