@@ -1,0 +1,209 @@
+Imports Lanletia.Shared.Libraries.Authentication
+Imports RalraVan.CommonComponents.ComponentesVisuais
+
+''' <summary>
+''' The example's one window after sign-in: part 004's dialogs and controls by name. A double-click (or Enter) opens the chosen
+''' one as a caller does, with the connection string and the signed-in user; a control is shown in a plain form.
+''' </summary>
+Public Class Lista
+    Inherits Form
+
+    Private ReadOnly Conexao As String
+    Private ReadOnly Perfil As IProfile
+    Private ReadOnly Lingua As String
+    Private ReadOnly Entradas As New SortedDictionary(Of String, Action)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly lstEntradas As New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False}
+
+    Public Sub New(conexao As String, perfil As IProfile, lingua As String)
+        Me.Conexao = conexao
+        Me.Perfil = perfil
+        Me.Lingua = lingua
+        Text = $"{perfil.Name} - {perfil.Database.Descricao}"
+        ClientSize = New Size(360, 560)
+
+        ' Sign-in and session
+        Entradas.Add("AdministrationCheck", Sub() Call New AdministrationCheck(Me).CheckPermission())
+        Entradas.Add("PedeLogin", Sub() Call New PedeLogin(Me, Perfil).ShowDialog())
+        Entradas.Add("frmAcerca", Sub() Mostra(New frmAcerca(Perfil)))
+        Entradas.Add("frmAcercaEvreDex", Sub() Mostra(New frmAcercaEvreDex(Perfil)))
+        Entradas.Add("LoginController.ExecutaLogout", Sub() LoginController.ExecutaLogout())
+        Entradas.Add("MessageController (informação)", Sub() MessageController.Instance.ShowMessage("Mensagem de exemplo.", MessageController.enumIcon.Information))
+        Entradas.Add("MessageController (pergunta)", Sub()
+                                                          Dim resposta = MessageController.Instance.ShowMessage("Continuar?", MessageController.enumIcon.Question, MessageController.enumButtons.YesNo)
+                                                          MessageController.Instance.ShowMessage(resposta.ToString(), MessageController.enumIcon.Information)
+                                                      End Sub)
+        Entradas.Add("MessageController (erro)", Sub() MessageController.Instance.ShowMessage(Text, "Erro de exemplo.", Environment.StackTrace, MessageController.enumIcon.Error))
+        Entradas.Add("MessageController (situação inesperada)", Sub()
+                                                                       Dim erro As New BError
+                                                                       erro.SetError("Erro de exemplo.", BError.enumErrorType.System)
+                                                                       MessageController.Instance.ShowMessage(erro)
+                                                                   End Sub)
+        Entradas.Add("MessageController (alerta)", Sub() MessageController.Instance.ShowMessage("Alerta de exemplo.", MessageController.enumIcon.Information, MessageController.enumMessageMode.Desktop))
+        Entradas.Add("OverlayFormController", Sub()
+                                                   RalraVan.CommonComponents.Overlay.OverlayFormController.Instance.ShowOverlay(Me, "Overlay")
+                                                   MessageController.Instance.ShowMessage("Overlay", MessageController.enumIcon.Information)
+                                                   RalraVan.CommonComponents.Overlay.OverlayFormController.Instance.CloseOverlay()
+                                               End Sub)
+        Entradas.Add("WaitFormController", Sub()
+                                                WaitFormController.Instance.ShowWaitForm(Text, "WaitForm")
+                                                MessageController.Instance.ShowMessage("WaitForm", MessageController.enumIcon.Information)
+                                                WaitFormController.Instance.CloseWaitForm()
+                                            End Sub)
+        Entradas.Add("Dictionary", Sub()
+                                       Dim dicionario As New RalraVan.CommonComponents.Dictionary()
+                                       dicionario.Inicialize(Conexao, Perfil.UserId, Perfil.UnitId, Perfil.EntID, Lingua)
+                                       Aloja(dicionario, "Dictionary")
+                                   End Sub)
+        Entradas.Add("TranslateSingleFieldForm", Sub()
+                                                     Dim traducao As New TranslateSingleFieldForm()
+                                                     traducao.Inicia(Conexao, CStr(Perfil.EmployeeId), "Colab", "Nome")
+                                                     Mostra(traducao)
+                                                 End Sub)
+
+        ' Grids, layouts, field editors and small controls
+        Entradas.Add("MyDXGrid", Sub()
+                                     Dim grelha As New MyDXGrid With {.DataSource = Colaboradores()}
+                                     grelha.AtivaConfiguracaoLayouts(Conexao, "MyDXGrid", "", Perfil.UserId)
+                                     Aloja(grelha, "MyDXGrid")
+                                 End Sub)
+        Entradas.Add("MyTreeList", Sub()
+                                       Dim arvore As New MyTreeList With {.KeyFieldName = "ID", .DataSource = Colaboradores()}
+                                       arvore.AtivaConfiguracaoLayouts(Conexao, "MyTreeList", "", Perfil.UserId)
+                                       Aloja(arvore, "MyTreeList")
+                                   End Sub)
+        Entradas.Add("MyGanttControl", Sub()
+                                           Dim gantt As New MyGanttControl()
+                                           gantt.AtivaConfiguracaoLayouts(Conexao, "MyGanttControl", "", Perfil.UserId)
+                                           Aloja(gantt, "MyGanttControl")
+                                       End Sub)
+        Entradas.Add("Totalizador", Sub()
+                                        Dim total As New Totalizador()
+                                        total.Initialize("Colab", CType(Nothing, Image), Colaboradores().Rows.Count, Color.SteelBlue)
+                                        Aloja(total, "Totalizador")
+                                    End Sub)
+        Entradas.Add("OkCancelOperation", Sub() Aloja(New OkCancelOperation(), "OkCancelOperation"))
+        Entradas.Add("MyTextEdit", Sub() Aloja(New MyTextEdit(), "MyTextEdit"))
+        Entradas.Add("MyMemoEdit", Sub() Aloja(New MyMemoEdit(), "MyMemoEdit"))
+        Entradas.Add("MyCheckEdit", Sub() Aloja(New MyCheckEdit(), "MyCheckEdit"))
+        Entradas.Add("MyDateEdit", Sub() Aloja(New MyDateEdit(), "MyDateEdit"))
+        Entradas.Add("MyTimeEdit", Sub() Aloja(New MyTimeEdit(), "MyTimeEdit"))
+        Entradas.Add("MyLookUpEdit", Sub()
+                                         Dim lookup As New MyLookUpEdit()
+                                         lookup.Inicia(Colaboradores(), "ID", "Nome")
+                                         Aloja(lookup, "MyLookUpEdit")
+                                     End Sub)
+        Entradas.Add("MySearchlookUpEdit", Sub()
+                                               Dim pesquisa As New MySearchlookUpEdit()
+                                               pesquisa.Inicia(Colaboradores(), "ID", "Nome", "ID", "Nome", Conexao, "MySearchlookUpEdit", Perfil.UserId)
+                                               Aloja(pesquisa, "MySearchlookUpEdit")
+                                           End Sub)
+        Entradas.Add("MyCheckedComboBoxEdit", Sub()
+                                                  Dim combo As New MyCheckedComboBoxEdit()
+                                                  combo.Inicia(Colaboradores(), ",", "ID", "Nome")
+                                                  Aloja(combo, "MyCheckedComboBoxEdit")
+                                              End Sub)
+        Entradas.Add("MyTileLayout", Sub() Aloja(New MyTileLayout(), "MyTileLayout"))
+        Entradas.Add("ColabGrid", Sub()
+                                      Dim colab As New ColabGrid With {.StConnection = Conexao}
+                                      colab.Inicia()
+                                      colab.ShowAllColabs()
+                                      Aloja(colab, "ColabGrid")
+                                  End Sub)
+        Entradas.Add("myIGGrid", Sub() Aloja(New myIGGrid With {.DataSource = Colaboradores()}, "myIGGrid"))
+        Entradas.Add("MyUltraGrid", Sub() Aloja(New MyUltraGrid With {.DataSource = Colaboradores()}, "MyUltraGrid"))
+        Entradas.Add("UserControl1", Sub() Aloja(New UserControl1 With {.DataSource = Colaboradores()}, "UserControl1"))
+        Entradas.Add("myIGCombobox", Sub() Aloja(New myIGCombobox With {.DataSource = Colaboradores()}, "myIGCombobox"))
+        Entradas.Add("myIGTextbox", Sub() Aloja(New myIGTextbox(), "myIGTextbox"))
+        Entradas.Add("picSignature", Sub() Mostra(New picSignature()))
+        Entradas.Add("MyRating", Sub() Aloja(New MyRating(), "MyRating"))
+        Entradas.Add("uclFoto", Sub() Aloja(New uclFoto(), "uclFoto"))
+        Entradas.Add("FormularioQuadrado", Sub() Mostra(New FormularioQuadrado()))
+        Entradas.Add("MyRichTextEditor", Sub() Aloja(New MyRichTextEditor(), "MyRichTextEditor"))
+        Entradas.Add("EditorTexto", Sub() Mostra(New EditorTexto(String.Empty, EditorTexto.TipoInput.Rtf)))
+        Entradas.Add("MyTemplateEditor", Sub()
+                                             Dim modelo As New MyTemplateEditor()
+                                             modelo.Inicia()
+                                             Aloja(modelo, "MyTemplateEditor")
+                                         End Sub)
+
+        ' Audit, notifications, scheduler, PDF
+        Entradas.Add("AuditHistory", Sub() Aloja(New AuditHistory With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}, "AuditHistory"))
+        Entradas.Add("AuditHistoryForm", Sub() Mostra(New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}))
+        Entradas.Add("AuditConfigurationForm", Sub()
+                                                   Dim configuracao As New AuditConfigurationForm With {
+                                                       .Configuration = If(Lanletia.Shared.Libraries.AuditLog.GetConfigurations(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Configuration.Filter).FirstOrDefault(), New Lanletia.Shared.Libraries.AuditLog.Configuration)}
+                                                   AddHandler configuracao.SaveEvent, Sub(s, e) e.Cancel = Lanletia.Shared.Libraries.AuditLog.SetConfiguration(Conexao, Perfil.UserId, configuracao.Configuration).HasErrors
+                                                   Mostra(configuracao)
+                                               End Sub)
+        Entradas.Add("AuditReasonForm", Sub() Mostra(New AuditReasonForm()))
+        Entradas.Add("ReasonForm", Sub() Mostra(New RalraVan.CommonComponents.Forms.ReasonForm()))
+        Entradas.Add("NotificationForm", Sub() Mostra(New NotificationForm With {.ConnectionString = Conexao, .LanguageCode = Lingua}))
+        Entradas.Add("TemplatesForm", Sub() Mostra(New TemplatesForm With {.ConnectionString = Conexao}))
+        Entradas.Add("AccountsForm", Sub() Mostra(New AccountsForm With {.ConnectionString = Conexao}))
+        Entradas.Add("AddContactsForm", Sub() Mostra(New AddContactsForm(Conexao)))
+        Entradas.Add("AdicionarDestinatarioForm", Sub() Mostra(New AdicionarDestinatarioForm With {.ConString = Conexao}))
+        Entradas.Add("Schedule", Sub()
+                                     Dim agenda As New RalraVan.CommonComponents.Scheduler.Schedule With {.StConnection = Conexao, .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId}
+                                     agenda.Initialize()
+                                     Aloja(agenda, "Schedule")
+                                 End Sub)
+        Entradas.Add("PDFViewer", Sub()
+                                      Using escolha As New OpenFileDialog With {.Filter = "PDF|*.pdf"}
+                                          If escolha.ShowDialog(Me) = DialogResult.OK Then Mostra(New PDFViewer With {.FileName = escolha.FileName, .AllowSave = True, .AllowPrint = True})
+                                      End Using
+                                  End Sub)
+
+        ' Additional attributes
+        Entradas.Add("Extensibility", Sub()
+                                          Dim atributos As New RalraVan.CommonComponents.Extensibility.Extensibility()
+                                          atributos.Initialize(New ExtensibilityController With {.ConnectionString = Conexao, .ModuleName = "Colab", .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId})
+                                          Aloja(atributos, "Extensibility")
+                                      End Sub)
+        Entradas.Add("ExtensibilitySQL", Sub()
+                                             Dim sql As New ExtensibilitySQL()
+                                             sql.Initialize(Conexao)
+                                             Aloja(sql, "ExtensibilitySQL")
+                                         End Sub)
+        Entradas.Add("AdicionarColunaSQLForm", Sub() Mostra(New AdicionarColunaSQLForm(Conexao, New List(Of Lanletia.Shared.Libraries.Helpers.StringHelper))))
+        Entradas.Add("ConfiguraNovaColunaForm", Sub() Mostra(New ConfiguraNovaColunaForm()))
+        Entradas.Add("ListagemVariablesEditForm", Sub() Mostra(New ListagemVariablesEditForm()))
+        Entradas.Add("MaskHelperForm", Sub() Mostra(New MaskHelperForm()))
+        Entradas.Add("AdicionarImagemDeUrlForm", Sub() Mostra(New AdicionarImagemDeUrlForm()))
+
+        lstEntradas.Items.AddRange(Entradas.Keys.ToArray())
+        Controls.Add(lstEntradas)
+        AddHandler lstEntradas.DoubleClick, Sub() Abre(CStr(lstEntradas.SelectedItem))
+        AddHandler lstEntradas.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter Then Abre(CStr(lstEntradas.SelectedItem))
+    End Sub
+
+    ''' <summary>Opens the entry of that name; an error on the way is shown as the part shows errors.</summary>
+    Public Sub Abre(nome As String)
+        Dim abrir As Action = Nothing
+        If nome Is Nothing OrElse Not Entradas.TryGetValue(nome, abrir) Then Return
+        Try
+            abrir()
+        Catch ex As Exception
+            BError.LogSystemError(ex)
+            MessageController.Instance.ShowMessage(nome, ex.Message, ex.ToString(), MessageController.enumIcon.Error)
+        End Try
+    End Sub
+
+    Private Function Colaboradores() As DataTable
+        Return DBHelper.ExecuteDataSet(Conexao, "select ID, Nome, Email from Colab").Tables(0)
+    End Function
+
+    Private Sub Mostra(formulario As Form)
+        Using formulario
+            formulario.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub Aloja(controlo As Control, nome As String)
+        controlo.Dock = DockStyle.Fill
+        Using formulario As New Form With {.Text = nome, .ClientSize = New Size(900, 600)}
+            formulario.Controls.Add(controlo)
+            formulario.ShowDialog(Me)
+        End Using
+    End Sub
+
+End Class
