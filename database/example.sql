@@ -13,7 +13,7 @@ INSERT INTO AMS_Linguas (CodLingua, Descricao, Iniciais) VALUES ('pt-PT', 'Portu
 INSERT INTO ModConfig (ModuloID, NomeModulo, Descr) VALUES (1, 'Colab', 'Colaboradores')
 INSERT INTO EntradasMenu (EntradaID, ModuloID) VALUES (1, 1)
 INSERT INTO Listagem (ID, Descr) VALUES (1, 'Lista de colaboradores')
-INSERT INTO ScheduleLabels (Id, Descr, Color) VALUES (1, 'Reunião', -16776961)
+INSERT INTO ScheduleLabels (Id, Label, Color) VALUES (1, 'Reunião', '#4F81BD')
 
 -------------------------------------------------------------------------------- collaborators, sectors, responsibilities
 INSERT INTO Colab (ID, Nome, NomeAbrev, Email, Activo, externo, IDLingua) VALUES

@@ -111,7 +111,6 @@ Public Class Lista
                                   End Sub)
         Entradas.Add("myIGGrid", Sub() Aloja(New myIGGrid With {.DataSource = Colaboradores()}, "myIGGrid"))
         Entradas.Add("MyUltraGrid", Sub() Aloja(New MyUltraGrid With {.DataSource = Colaboradores()}, "MyUltraGrid"))
-        Entradas.Add("UserControl1", Sub() Aloja(New UserControl1 With {.DataSource = Colaboradores()}, "UserControl1"))
         Entradas.Add("myIGCombobox", Sub() Aloja(New myIGCombobox With {.DataSource = Colaboradores()}, "myIGCombobox"))
         Entradas.Add("myIGTextbox", Sub() Aloja(New myIGTextbox(), "myIGTextbox"))
         Entradas.Add("picSignature", Sub() Mostra(New picSignature()))
