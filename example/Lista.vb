@@ -1,6 +1,3 @@
-Imports Lanletia.Shared.Libraries.Authentication
-Imports RalraVan.CommonComponents.ComponentesVisuais
-
 ''' <summary>
 ''' The example's one window after sign-in: part 004's dialogs and controls by name. A double-click (or Enter) opens the chosen
 ''' one as a caller does, with the connection string and the signed-in user; a control is shown in a plain form.

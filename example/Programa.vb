@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Xml.Linq
-Imports Lanletia.Shared.Libraries.Authentication
-
 ''' <summary>
 ''' The host's part, in its order: the databases of db.config, sign-in through frmLogin with the command line (-u:, -p:, -d:),
 ''' the initialisations that follow a sign-in, then the list of part 004's dialogs and controls. "--open &lt;name&gt;" opens one
