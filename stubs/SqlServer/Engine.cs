@@ -1,5 +1,6 @@
 // Stand-in for SQL Server used for running and testing this code base: runs T-SQL on SQLite. ScriptDom parses each
-// batch; statements are executed one by one (DECLARE/SET/IF/BEGIN..END/RAISERROR/RETURN/EXEC sp_executesql,
+// batch; statements are executed one by one (DECLARE incl. table variables/SET/SELECT @v = .. FROM (row by row)/IF/BEGIN..END/
+// RAISERROR/RETURN/EXEC sp_executesql, XML @x.nodes('path') AS T(c) with c.value('xpath', 'type'),
 // transactions) and each query is rewritten to SQLite by small text
 // edits (Tx): TOP -> LIMIT, ISNULL -> COALESCE, + -> tsql_add (string or number at run time), CAST/CONVERT ->
 // tsql_convert (styles 0/1/2/23/101-114/120/121/126), LEFT, GETDATE, DATEADD, N'..',
@@ -199,6 +200,13 @@ class Tx : TSqlFragmentVisitor
     {
         var name = n.FunctionName.Value.ToUpperInvariant();
         if (name is "SCOPE_IDENTITY" or "IDENT_CURRENT") { Ed(n, n.StartOffset, n.FragmentLength, "@__identity"); return; }
+        if (name is "VALUE" && n.CallTarget is MultiPartIdentifierCallTarget xt && n.Parameters.Count == 2)
+        {   // xml column .value('xpath', 'type') of a .nodes() row
+            string Lit(ScalarExpression p) => p is StringLiteral sl ? "'" + sl.Value.Replace("'", "''") + "'" : Text(p);
+            var target = string.Join(".", xt.MultiPartIdentifier.Identifiers.Select(i => "[" + i.Value + "]"));
+            Ed(n, n.StartOffset, n.FragmentLength, $"tsql_xml_value({target}, {Lit(n.Parameters[0])}, {Lit(n.Parameters[1])})");
+            return;
+        }
         if (n.CallTarget != null) Ed(n, n.StartOffset, n.FunctionName.StartOffset - n.StartOffset, "");
         string rn = name switch { "ISNULL" => "COALESCE", "SUBSTRING" => "substr", _ => null };
         if (rn != null) Ed(n, n.FunctionName.StartOffset, n.FunctionName.FragmentLength, rn);
@@ -279,6 +287,22 @@ class Tx : TSqlFragmentVisitor
         }
     }
     public readonly List<(int pos, int end, IList<ScalarExpression> args, int id)> Describes = new();
+    /// <summary>@xml.nodes('xpath') AS T(c): materialised before the statement runs, one row per node (its XML) in temp.__nodesN.</summary>
+    public readonly List<(int pos, int end, string var, ScalarExpression path, string col, int id)> Nodes = new();
+    static int nodesCount;
+    public override void ExplicitVisit(VariableMethodCallTableReference n)
+    {
+        base.ExplicitVisit(n);
+        int id = Interlocked.Increment(ref nodesCount);
+        var col = n.Columns.Count > 0 ? n.Columns[0].Value : "c";
+        Nodes.Add((n.StartOffset, End(n), n.Variable.Name, n.Parameters[0], col, id));
+        Ed(n, n.StartOffset, n.FragmentLength, $"temp.__nodes{id} AS [{n.Alias?.Value ?? "T"}]");
+    }
+    public override void ExplicitVisit(VariableTableReference n)
+    {
+        base.ExplicitVisit(n);
+        Ed(n, n.Variable.StartOffset, n.Variable.FragmentLength, $"temp.[__tv_{n.Variable.Name.TrimStart('@')}]");
+    }
     public override void ExplicitVisit(SchemaObjectFunctionTableReference n)
     {
         base.ExplicitVisit(n);
@@ -473,14 +497,19 @@ class Engine
     {
         var s = c.S;
         if (c.Tx != null) foreach (var d in c.Tx.Describes) if (d.pos >= st.StartOffset && d.end <= st.StartOffset + st.FragmentLength) Describe(c, d.args, d.id);
+        if (c.Tx != null) foreach (var d in c.Tx.Nodes) if (d.pos >= st.StartOffset && d.end <= st.StartOffset + st.FragmentLength) XmlNodes(c, d.var, d.path, d.col, d.id);
         switch (st)
         {
             case SelectStatement sel when sel.QueryExpression is QuerySpecification qs && qs.SelectElements.Any(e => e is SelectSetVariable):
                 {
                     var rows = Query(c, c.Tx.Render(sel), out _);
                     var targets = qs.SelectElements.OfType<SelectSetVariable>().ToList();
-                    if (rows.Count > 0)
-                        for (int i = 0; i < targets.Count; i++) SetVar(c, targets[i].Variable.Name, rows[^1][i], targets[i].AssignmentKind);
+                    // SQL Server assigns row by row: each row sees the values the previous rows gave (SELECT @s = @s + x FROM t)
+                    for (int k = qs.FromClause == null ? Math.Max(0, rows.Count - 1) : 0; k < rows.Count; k++)
+                    {
+                        if (k > 0 && qs.FromClause != null) rows = Query(c, c.Tx.Render(sel), out _);
+                        for (int i = 0; i < targets.Count; i++) SetVar(c, targets[i].Variable.Name, rows[k][i], targets[i].AssignmentKind);
+                    }
                     s.RowCount = rows.Count;
                     break;
                 }
@@ -498,6 +527,14 @@ class Engine
                     c.Vars[el.VariableName.Value] = new Var { Type = t, Value = el.Value == null ? null : Coerce(Eval(c, el.Value), t) };
                 }
                 break;
+            case DeclareTableVariableStatement dt:
+                {
+                    var tn = "__tv_" + dt.Body.VariableName.Value.TrimStart('@');
+                    Exec($"DROP TABLE IF EXISTS temp.[{tn}]");
+                    Exec($"CREATE TEMP TABLE [{tn}] (" + string.Join(", ", dt.Body.Definition.ColumnDefinitions.Select(cd =>
+                        $"[{cd.ColumnIdentifier.Value}] " + (cd.DataType != null && SqlType.Parse(c.Tx.Text(cd.DataType)).IsString ? "TEXT COLLATE NOCASE" : ""))) + ")");
+                    break;
+                }
             case SetVariableStatement sv:
                 SetVar(c, sv.Variable.Name, Eval(c, sv.Expression), sv.AssignmentKind);
                 break;
@@ -539,6 +576,31 @@ class Engine
                 ResultSet(c, null, c.Tx.Render(st));
                 break;
         }
+    }
+
+    void XmlNodes(Ctx c, string var, ScalarExpression path, string col, int id)
+    {
+        Exec($"DROP TABLE IF EXISTS temp.__nodes{id}");
+        Exec($"CREATE TEMP TABLE __nodes{id} ([{col}] TEXT)");
+        var xml = c.Vars.TryGetValue(var, out var v) ? Conv.ToStr(v.Value) : null;
+        if (string.IsNullOrEmpty(xml)) return;
+        var doc = new System.Xml.XmlDocument(); doc.LoadXml(xml);
+        using var ins = Db.CreateCommand();
+        ins.CommandText = $"INSERT INTO temp.__nodes{id} VALUES ($x)";
+        foreach (System.Xml.XmlNode node in doc.SelectNodes(Conv.ToStr(Eval(c, path))))
+        {
+            ins.Parameters.Clear(); ins.Parameters.AddWithValue("$x", node.OuterXml); ins.ExecuteNonQuery();
+        }
+    }
+
+    /// <summary>xml.value('xpath', 'type') on one node: the XPath (1.0) result from that node, converted to the type.</summary>
+    object XmlValue(object xml, string xpath, string type)
+    {
+        if (Conv.IsNull(xml)) return null;
+        var doc = new System.Xml.XmlDocument(); doc.LoadXml(Conv.ToStr(xml));
+        var r = doc.DocumentElement.CreateNavigator().Evaluate(xpath);
+        object v = r is System.Xml.XPath.XPathNodeIterator it ? (it.MoveNext() ? it.Current.Value : null) : r is double d ? d : r is bool b ? (b ? 1L : 0L) : r;
+        return v == null ? null : Convert_(SqlType.Parse(type), v, null);
     }
 
     /// <summary>sys.dm_exec_describe_first_result_set(@sql, @params, 0): the first SELECT's columns, into a temp table.</summary>
@@ -1049,6 +1111,7 @@ class Engine
         }
         Fn("like", a => a[0] == null || a[1] == null ? null : Like(Conv.ToStr(a[0]), a.Length > 2 ? Conv.ToStr(a[2]) : null).IsMatch(Conv.ToStr(a[1])) ? 1L : 0L);
         Fn("tsql_convert", a => Convert_(SqlType.Parse(Conv.ToStr(a[0])), a[1], a.Length > 2 && a[2] != null ? Conv.ToLong(a[2]) : null));
+        Fn("tsql_xml_value", a => XmlValue(a[0], Conv.ToStr(a[1]), Conv.ToStr(a[2])));
         Fn("tsql_left", a => a[0] == null || a[1] == null ? null : Conv.ToStr(a[0]) is var s && s.Length > (int)Conv.ToLong(a[1]) ? s[..(int)Math.Max(0, Conv.ToLong(a[1]))] : Conv.ToStr(a[0]));
         Fn("len", a => a[0] == null ? null : (long)Conv.ToStr(a[0]).TrimEnd(' ').Length);
         Fn("upper", a => Conv.ToStr(a[0])?.ToUpperInvariant());

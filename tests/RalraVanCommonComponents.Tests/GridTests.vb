@@ -1,0 +1,85 @@
+Imports DevExpress.XtraGrid.Views.Grid
+
+''' <summary>MyDXGrid's jobs: rows shown, exports written as files, SQL-defined columns, totals, find and replace.</summary>
+Public Class GridTests
+
+    Private Shared Function Tabela() As DataTable
+        Dim t As New DataTable("Pessoas")
+        t.Columns.Add("ID", GetType(Integer))
+        t.Columns.Add("Nome", GetType(String))
+        t.Columns.Add("Valor", GetType(Decimal))
+        t.Rows.Add(1, "Ana", 10.5D)
+        t.Rows.Add(2, "Bruno", 20D)
+        t.Rows.Add(3, "Carla", 4D)
+        Return t
+    End Function
+
+    Private Shared Function Grelha(form As Form, dados As Object) As MyDXGrid
+        Dim g As New MyDXGrid With {.Dock = DockStyle.Fill, .StConnection = Conexao}
+        form.Controls.Add(g)
+        g.DataSource = dados
+        form.Show()
+        Return g
+    End Function
+
+    <Fact>
+    Public Sub Grid_ShowsRows_AndExportsEachFormatToAFile()
+        Using f As New Form
+            Dim g = Grelha(f, Tabela())
+            Dim v = DirectCast(g.MainView, GridView)
+            Assert.Equal(3, v.DataRowCount)
+            Assert.Equal({"ID", "Nome", "Valor"}, v.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Select(Function(c) c.FieldName))
+            v.FocusedRowHandle = 1
+            Assert.Equal("Bruno", v.GetFocusedRowCellValue("Nome"))
+            v.ActiveFilterString = "[Valor] > 5"
+            Assert.Equal(2, v.DataRowCount)
+
+            Dim pasta = Path.Combine(Path.GetTempPath(), "i15grid")
+            Directory.CreateDirectory(pasta)
+            For Each ext In {".csv", ".html", ".txt", ".rtf"}
+                Dim ficheiro = Path.Combine(pasta, "grelha" & ext)
+                File.Delete(ficheiro)
+                g.Export(ficheiro)
+                Dim texto = File.ReadAllText(ficheiro)
+                Assert.Contains("Bruno", texto)
+                Assert.DoesNotContain("Carla", texto)
+            Next
+            For Each ext In {".xlsx", ".xls", ".pdf", ".mht"}
+                Dim ficheiro = Path.Combine(pasta, "grelha" & ext)
+                File.Delete(ficheiro)
+                g.Export(ficheiro)
+                Assert.True(New FileInfo(ficheiro).Length > 100, ext)
+            Next
+            Using zip = IO.Compression.ZipFile.OpenRead(Path.Combine(pasta, "grelha.xlsx"))
+                Dim partilhadas = zip.Entries.Where(Function(e) e.FullName.StartsWith("xl/")).Select(Function(e) New StreamReader(e.Open()).ReadToEnd())
+                Assert.Contains(partilhadas, Function(x) x.Contains("Bruno"))
+            End Using
+            ' An unknown extension writes nothing.
+            g.Export(Path.Combine(pasta, "grelha.zzz"))
+            Assert.False(File.Exists(Path.Combine(pasta, "grelha.zzz")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SqlColumn_FilledForEveryRowByOneBatch()
+        Executa("delete from Colab where ID in (9151, 9152)")
+        Executa("insert into Colab (ID, Nome, Activo) values (9151, 'Sra. Uma', 1), (9152, 'Sr. Dois', 1)")
+        Dim t As New DataTable
+        t.Columns.Add("ID", GetType(Integer))
+        t.Columns.Add("Ref", GetType(String))
+        t.Rows.Add(9152, "b")
+        t.Rows.Add(9151, "a")
+        t.Rows.Add(1, "c")
+        Using f As New Form
+            Dim g = Grelha(f, t)
+            Dim v = DirectCast(g.MainView, GridView)
+            Dim c = v.Columns.AddField("AmbSql_nome")
+            c.UnboundType = DevExpress.Data.UnboundColumnType.String
+            c.Visible = True
+            c.Tag = "{""Query"":""select Nome from Colab where ID = @ID and 'x' <> 'y'"",""RecarregarDadosAutomatico"":true}"
+            g.RecarregarColunasSQLAutomaticas(v)
+            Assert.Equal({"Sr. Dois", "Sra. Uma", ""}, Enumerable.Range(0, 3).Select(Function(i) CStr(v.GetRowCellValue(i, "AmbSql_nome"))))
+        End Using
+    End Sub
+
+End Class
