@@ -65,7 +65,7 @@ Partial Class EditLayout
         Me.txtOkCancelOperation.HasCalcelButton = True
         Me.txtOkCancelOperation.HasSaveAndNew = False
         Me.txtOkCancelOperation.HasSaveButton = True
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Normal
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveAndNewIcon = CType(resources.GetObject("txtOkCancelOperation.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveAndNewText = "Guardar e Novo"

@@ -50,7 +50,7 @@ Partial Class PicSignature
         Me.txtOkCancelOperation.HasCalcelButton = True
         Me.txtOkCancelOperation.HasSaveButton = True
         Me.txtOkCancelOperation.Location = New System.Drawing.Point(331, 217)
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Normal
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveIcon = CType(resources.GetObject("txtOkCancelOperation.SaveIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveText = "Ok"
