@@ -120,9 +120,9 @@ Partial Public Class Extensibility
                                        Return Extensibility.AttributeValue.CreateValue(attribute)
                                    End Try
                                Case Else
-                                   ' Other types take the stored value as text. A DBNull here is not
-                                   ' caught locally and surfaces as a BErrorException.
-                                   Return Extensibility.AttributeValue.CreateValue(attribute, CStr(r.Item(valueField)))
+                                   ' Other types take the stored value as text; an empty one (NULL, as a
+                                   ' title or an empty field is saved) stays Nothing.
+                                   Return Extensibility.AttributeValue.CreateValue(attribute, BUtils.ACStrNullable(r.Item(valueField)))
                            End Select
                        End Function).
                        ToList

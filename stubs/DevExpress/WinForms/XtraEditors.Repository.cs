@@ -366,7 +366,7 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItemGridLookUpEditBase : RepositoryItemLookUpEditBase
     {
         DevExpress.XtraGrid.Views.Grid.GridView view;
-        public RepositoryItemGridLookUpEditBase() { view = new DevExpress.XtraGrid.Views.Grid.GridView(); }
+        public RepositoryItemGridLookUpEditBase() { view = new DevExpress.XtraGrid.Views.Grid.GridView(); new DevExpress.XtraGrid.GridControl().MainView = view; } // the view belongs to the item's own grid until the popup shows it
         /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView).</summary>
         public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set => view = value; }
         public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => view = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }

@@ -328,7 +328,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 }
             }
             GridControl?.Table.InvalidateRow(rowHandle);
-            CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(rowHandle, col, value) { OldValue = old });
+            if (col != null) CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(rowHandle, col, value) { OldValue = old }); // a field without a column is only written
         }
         public void SetFocusedRowCellValue(string fieldName, object value) => SetRowCellValue(focused, fieldName, value);
         public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(focused, column, value);
