@@ -9,10 +9,10 @@ Imports Painel17 = RalraVan.CommonComponents.Extensibility.Extensibility
 Public Class AtributosTests
 
     ''' <summary>An attribute of the type (its one-letter code), fixed in the module so LoadFixed shows it.</summary>
-    Private Shared Function Atributo(id As Integer, tipo As String, descricao As String, modulo As String, Optional obrigatorio As String = "N", Optional sql As String = Nothing, Optional grupo As Integer? = Nothing, Optional ordem As Integer = 1) As Attribute
+    Private Shared Function Atributo(id As Integer, tipo As String, descricao As String, modulo As String, Optional obrigatorio As String = "N", Optional sql As String = Nothing, Optional grupo As Integer? = Nothing, Optional ordem As Integer = 1, Optional fixo As Boolean = True) As Attribute
         Executa("delete from DL_Extensibility_Fields where AttributeId=@p0; delete from DL_Extensibility_FieldsHistory where AttributeId=@p0; delete from AMS_AtributosModulo where CodAtributo=@p0; delete from AMS_Atributos where CodAtributo=@p0", id)
-        Executa("insert into AMS_Atributos (CodAtributo, Descricao, TipoAtributo, Obrigatorio, [SQL], SQLValueMember, SQLDisplayMember, GrupoAtributosId) values (@p0, @p1, @p2, @p3, @p4, 'Modulo', 'Description', @p6); insert into AMS_AtributosModulo (CodAtributo, CodModulo, Fixo, Ordem, Ln) values (@p0, @p5, 1, @p7, 1)",
-                id, descricao, tipo, obrigatorio, sql, modulo, grupo, ordem)
+        Executa("insert into AMS_Atributos (CodAtributo, Descricao, TipoAtributo, Obrigatorio, [SQL], SQLValueMember, SQLDisplayMember, GrupoAtributosId) values (@p0, @p1, @p2, @p3, @p4, 'Modulo', 'Description', @p6); insert into AMS_AtributosModulo (CodAtributo, CodModulo, Fixo, Ordem, Ln) values (@p0, @p5, @p8, @p7, 1)",
+                id, descricao, tipo, obrigatorio, sql, modulo, grupo, ordem, fixo)
         Return Dados.GetAttribute(Conexao, id)
     End Function
 
@@ -23,6 +23,16 @@ Public Class AtributosTests
         Chama17(painel, "grdViewExtensibility_CustomRowCellEdit", vista, e)
         Return e.RepositoryItem
     End Function
+
+    Private Shared Sub Limpa(modulo As String)
+        Executa("delete from AMS_AtributosModulo where CodModulo=@p0; delete from DL_Extensibility_Fields where Module=@p0; delete from DL_Extensibility_FieldsHistory where Module=@p0", modulo)
+    End Sub
+
+    ''' <summary>Runs the menu operation of the panel on the row (as its context menu does).</summary>
+    Private Shared Sub Menu(painel As Painel17, operacao As Painel17.ExtensibilityMenuColumnInfo.enumOperation, Optional linha As Integer = 0)
+        Dim atributo As Attribute = DirectCast(painel.Grelha.MainView, GridView).GetRow(linha)
+        painel.OnExtensibilityMenuItemClick(painel.CreateExtensibilityMenuItem("", atributo, Nothing, operacao, False), EventArgs.Empty)
+    End Sub
 
     ''' <summary>The panel for the module's record K1, in a shown form, with the fixed attributes added.</summary>
     Private Shared Function AbrePainel(janela As Form, modulo As String, Optional chave As String = "K1") As Painel17
@@ -94,6 +104,82 @@ Public Class AtributosTests
                 Assert.Equal(v.Value, If(v.Key = Attribute.enumType.Date, CDate(lido).ToString("yyyy-MM-dd"), lido))
             Next
             Assert.Contains("ola", lidos.Single(Function(a) a.Type = Attribute.enumType.HTML).Valor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Historico_ShowsEachSavedValueOfTheRow()
+        Limpa("T17H")
+        Dim cor = Atributo(171101, "T", "Cor", "T17H")
+        For Each valor In {"azul", "verde"}
+            SemErros(Dados.SetAttributesValues(Conexao, 1, "T17H", "K1", {New AttributeValue(cor) With {.Valor = valor}}.ToList()))
+        Next
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17H")
+            Dim vistos As New List(Of String)
+            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.History),
+                          Sub(f)
+                              Dim grelha = DirectCast(Membro17(f, "grdExtensibility"), MyDXGrid)
+                              vistos.AddRange(DirectCast(grelha.DataSource, IEnumerable(Of AttributeChange)).Select(Function(h) h.Value))
+                              f.Close()
+                          End Sub)
+            Assert.Equal({"azul", "verde"}, vistos)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AdicionarAtributosEGrupo_AddTheChosenRows_AndLoadFixedTheFixedOnes()
+        Limpa("T17G")
+        Executa("delete from AMS_AtributosGrupo where IDGrupo=17101; delete from AMS_GruposAtributos where IDGrupo=17101; insert into AMS_GruposAtributos (IDGrupo, Descricao, TipoGrupo) values (17101, 'Medidas', 'T17G'); insert into AMS_AtributosGrupo (IDGrupo, Ln, CodAtributo, Sequencia) values (17101, 1, 171203, 1)")
+        Atributo(171201, "T", "Fixo", "T17G")
+        Atributo(171202, "T", "Opcional", "T17G", fixo:=False)
+        Atributo(171203, "N", "Peso", "T17G", fixo:=False)
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17G")
+            Dim codigos = Function() Controlador(painel).Attributes.Select(Function(a) a.CodAtributo).OrderBy(Function(c) c).ToList()
+            Assert.Equal({171201}, codigos())
+
+            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddAttribute),
+                          Sub(f)
+                              DirectCast(Membro17(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = "171202"
+                              f.DialogResult = DialogResult.OK
+                          End Sub)
+            Assert.Equal({171201, 171202}, codigos())
+
+            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddGroup),
+                          Sub(f)
+                              DirectCast(Membro17(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = 17101
+                              f.DialogResult = DialogResult.OK
+                          End Sub)
+            Assert.Equal({171201, 171202, 171203}, codigos())
+            Assert.Equal(3, DirectCast(painel.Grelha.MainView, GridView).RowCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Apagar_AsksFirst_AndOnYesTheRowLeavesThePanelAndTheRecord()
+        Limpa("T17D")
+        Dim a = Atributo(171301, "T", "Um", "T17D")
+        Dim b = Atributo(171302, "T", "Dois", "T17D")
+        SemErros(Dados.SetAttributesValues(Conexao, 1, "T17D", "K1", {New AttributeValue(a) With {.Valor = "1"}, New AttributeValue(b) With {.Valor = "2"}}.ToList()))
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17D")
+            painel.AllowDelete = True
+            Dim vista = DirectCast(painel.Grelha.MainView, GridView)
+            vista.ClearSelection()
+            vista.FocusedRowHandle = 0
+            vista.SelectRow(0)
+            Dim tecla = Sub() Chama17(painel, "grdViewExtensibility_KeyUp", vista, New KeyEventArgs(Keys.Delete))
+
+            Dim perguntas = Respondendo17(tecla, Sub(f) f.DialogResult = DialogResult.No)
+            Assert.NotEmpty(perguntas.Single())
+            Assert.Equal(2, Controlador(painel).Attributes.Count)
+
+            Respondendo17(tecla, Sub(f) f.DialogResult = DialogResult.Yes)
+            Assert.Equal({"Dois"}, Controlador(painel).Attributes.Select(Function(x) x.Descricao))
+            Assert.Equal(1, vista.RowCount)
+            SemErros(Dados.SetAttributesValues(Conexao, 1, "T17D", "K1", Controlador(painel).Attributes))
+            Assert.Equal({"2"}, Dados.GetAttributesValues(Conexao, "T17D", "K1").Select(Function(x) x.Valor))
         End Using
     End Sub
 

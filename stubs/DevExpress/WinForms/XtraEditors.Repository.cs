@@ -366,10 +366,11 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItemGridLookUpEditBase : RepositoryItemLookUpEditBase
     {
         DevExpress.XtraGrid.Views.Grid.GridView view;
-        public RepositoryItemGridLookUpEditBase() { view = new DevExpress.XtraGrid.Views.Grid.GridView(); new DevExpress.XtraGrid.GridControl().MainView = view; } // the view belongs to the item's own grid until the popup shows it
+        readonly DevExpress.XtraGrid.GridControl grid = new DevExpress.XtraGrid.GridControl(); // the item's own grid: its view belongs to it until the popup shows it
+        public RepositoryItemGridLookUpEditBase() { View = new DevExpress.XtraGrid.Views.Grid.GridView(); }
         /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView).</summary>
-        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set => view = value; }
-        public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => view = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
+        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set { view = value; if (value != null && value.GridControl == null) grid.MainView = value; } }
+        public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => View = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
         public PopupFilterMode PopupFilterMode { get; set; }
         public bool ShowFooter { get; set; }
     }
