@@ -220,7 +220,8 @@ namespace DevExpress.AIIntegration.WinForms
         }
     }
 
-    /// <summary>One right-click menu per plain control (and its inner editors), filled by every AI source attached to it.</summary>
+    /// <summary>One right-click menu per plain control (and its inner editors), filled by every AI source attached to it, shown
+    /// by the editor's MenuManager (or the standard one).</summary>
     internal sealed class ControlMenus
     {
         private static readonly System.Runtime.CompilerServices.ConditionalWeakTable<Control, ControlMenus> menus = new System.Runtime.CompilerServices.ConditionalWeakTable<Control, ControlMenus>();
@@ -234,7 +235,7 @@ namespace DevExpress.AIIntegration.WinForms
                 if (e.Button != MouseButtons.Right) return;
                 var menu = new DXPopupMenu();
                 hook.Showing?.Invoke(menu);
-                if (menu.Items.Count > 0) menu.ShowPopup((Control)s, e.Location);
+                if (menu.Items.Count > 0) ((c as XtraEditors.BaseEdit)?.MenuManager as IDXMenuManager ?? MenuManagerHelper.Standard).ShowPopupMenu(menu, (Control)s, e.Location);
             };
             c.MouseUp += up;
             foreach (Control child in c.Controls) child.MouseUp += up;
@@ -315,8 +316,10 @@ namespace DevExpress.AIIntegration.WinForms
 
         private void OnCustomizeMenu(object sender, CustomizeMenuEventArgs e)
         {
-            if (e.Menu == null || BehaviorSource == null || !BehaviorSource.IsOperationAllowed) return;
-            e.Menu.Items.Add(CreateDXMenuItem());
+            // A grid view's source raises it without a menu: the items go to the menu the view is showing.
+            var menu = e.Menu ?? (sender as XtraGrid.Views.Grid.GridView)?.MenuShowing?.Menu;
+            if (menu == null || BehaviorSource == null || !BehaviorSource.IsOperationAllowed) return;
+            menu.Items.Add(CreateDXMenuItem());
         }
 
         protected virtual DXMenuItem CreateDXMenuItem() => new DXMenuItem(MenuCaption, async (s, e) => await ProcessMenuItem(s, e));

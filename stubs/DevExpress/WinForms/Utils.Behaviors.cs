@@ -27,6 +27,7 @@ namespace DevExpress.Utils.Behaviors
     public partial class BehaviorManager : Component, ISupportInitialize
     {
         static readonly List<Tuple<Type, Type, Func<object, object>>> sources = new List<Tuple<Type, Type, Func<object, object>>>();
+        static readonly Dictionary<Tuple<Type, Type>, Type> sourceTypes = new Dictionary<Tuple<Type, Type>, Type>();
         readonly List<Tuple<object, Behavior>> attached = new List<Tuple<object, Behavior>>();
 
         public BehaviorManager() { }
@@ -39,6 +40,7 @@ namespace DevExpress.Utils.Behaviors
             {
                 sources.RemoveAll(t => t.Item1 == typeof(TTarget) && t.Item2 == typeof(TBehavior));
                 sources.Add(Tuple.Create(typeof(TTarget), typeof(TBehavior), (Func<object, object>)(o => createSource((TTarget)o))));
+                lock (sourceTypes) sourceTypes[Tuple.Create(typeof(TTarget), typeof(TBehavior))] = typeof(TSource);
             }
         }
 
@@ -54,11 +56,19 @@ namespace DevExpress.Utils.Behaviors
             return hit?.Item3(target);
         }
 
+        static Type RegisteredSourceType(Type behaviorType, object target)
+        {
+            lock (sourceTypes)
+                return sourceTypes.Where(t => t.Key.Item2 == behaviorType && t.Key.Item1.IsInstanceOfType(target)).OrderByDescending(t => Depth(t.Key.Item1)).Select(t => t.Value).FirstOrDefault();
+        }
+
         static int Depth(Type t) { int d = 0; for (; t != null; t = t.BaseType) d++; return d; }
 
         public void Attach<TBehavior>(object target, Action<TBehavior> behaviorSettings = null) where TBehavior : Behavior
         {
-            var behavior = (TBehavior)Activator.CreateInstance(typeof(TBehavior), true);
+            // A behaviour without a parameterless constructor takes (source type, temperature): the source type registered for it.
+            var behavior = typeof(TBehavior).GetConstructor(Type.EmptyTypes) != null ? (TBehavior)Activator.CreateInstance(typeof(TBehavior), true)
+                : (TBehavior)Activator.CreateInstance(typeof(TBehavior), RegisteredSourceType(typeof(TBehavior), target), null);
             behaviorSettings?.Invoke(behavior);
             AttachBehavior(target, behavior);
         }

@@ -149,6 +149,9 @@ namespace DevExpress.XtraGrid.Views.Grid
             RowClick?.Invoke(this, new RowClickEventArgs(new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta), e.RowIndex) { HitInfo = hi });
         }
 
+        /// <summary>The arguments of the PopupMenuShowing being raised (the AI sources' CustomizeMenu fills its menu).</summary>
+        internal PopupMenuShowingEventArgs MenuShowing;
+
         /// <summary>Raises PopupMenuShowing for the point clicked and shows the menu the handlers leave.</summary>
         internal void ShowPopupMenu(Point pt)
         {
@@ -158,7 +161,8 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (hi.InColumnPanel) { type = GridMenuType.Column; menu = new GridViewColumnMenu(this) { Column = hi.Column }; }
             else if (hi.InRow) { type = GridMenuType.Row; if (hi.RowHandle != FocusedRowHandle) FocusedRowHandle = hi.RowHandle; }
             var e = new PopupMenuShowingEventArgs(menu, hi, type, pt);
-            PopupMenuShowing?.Invoke(this, e);
+            MenuShowing = e;
+            try { PopupMenuShowing?.Invoke(this, e); } finally { MenuShowing = null; }
             if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0 && GridControl != null)
                 DevExpress.Utils.Menu.MenuManagerHelper.StandardEx?.ShowPopupMenu(e.Menu, GridControl, pt);
         }
