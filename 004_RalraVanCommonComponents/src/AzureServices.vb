@@ -139,8 +139,8 @@ Public Class AzureServices
     ' Método que realiza a configuração da classe
     Public Function ConfigurarServicoAzure() As Boolean
         ' Variáveis de acesso
-        Dim serviceRegion As String = ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "RegiaoVozParaTexto"))
-        Dim subscriptionKey As String = ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "ChaveVozParaTexto"))
+        Dim serviceRegion As String = BUtils.ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "RegiaoVozParaTexto"))
+        Dim subscriptionKey As String = BUtils.ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "ChaveVozParaTexto"))
 
         ' Verificar se os valores estão preenchidos
         If String.IsNullOrEmpty(serviceRegion) OrElse String.IsNullOrEmpty(subscriptionKey) Then
@@ -201,8 +201,8 @@ Public Class AzureServices
         _tipoTranscricao = BUtils.ACInt(Configurations.GetValorChave(ConnectionString, "Azure", "TipoTranscricao"))
         If TipoTranscricao = EnumTipoTranscricao.AtivarPorVoz Then
             ' Unlike Add, indexer assignment replaces an existing entry.
-            Comandos(EnumComando.ParaAtivar) = {DictionaryController.Instance.GetDictionaryValue(ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaAtivar")))}.ToList
-            Comandos(EnumComando.ParaDesativar) = {DictionaryController.Instance.GetDictionaryValue(ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaDesativar")))}.ToList
+            Comandos(EnumComando.ParaAtivar) = {DictionaryController.Instance.GetDictionaryValue(BUtils.ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaAtivar")))}.ToList
+            Comandos(EnumComando.ParaDesativar) = {DictionaryController.Instance.GetDictionaryValue(BUtils.ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaDesativar")))}.ToList
             ' Listening starts with no target control. The task is not awaited, so this method
             ' returns before the recognizer is running.
             IniciarTranscricao(Nothing)
@@ -242,7 +242,7 @@ Public Class AzureServices
 
         ' Only RecognizedSpeech results reach this point; NoMatch and other reasons are ignored.
         ' This caller does not use the command flag.
-        Dim textoRecebido As String = ACStr(e.Result.Text)
+        Dim textoRecebido As String = BUtils.ACStr(e.Result.Text)
         Dim executouComando = False
 
         ' Trata o texto detetado (envia mensagem, marca no campo ativo, executa comando, ...)
@@ -421,7 +421,7 @@ Public Class AzureServices
                     Else
                         param(1) = "i"
                     End If
-                    If ACStr(match.Groups("timeUnit").Value) = "h" Then
+                    If BUtils.ACStr(match.Groups("timeUnit").Value) = "h" Then
                         param(8) = BUtils.ACInt(match.Groups("timeValue").Value)
                         param(9) = "h"
                     Else
@@ -431,7 +431,7 @@ Public Class AzureServices
 
                     ' The description comes from the lower-cased copy, so its original casing is
                     ' lost.
-                    param(7) = ACStr(match.Groups("description").Value)
+                    param(7) = BUtils.ACStr(match.Groups("description").Value)
                     RaiseEvent AbreModulo("Lanletia.QuavaTia.QMS.Modulo.GestorIssuesFormulario", 1, param)
                     Return True
                 End If
@@ -717,7 +717,7 @@ Public Class AzureServices
                                                  ' Lanletia.FrameWork.ComponentesVisuais.MyTextBox.
                                                  Case Else
                                                      ' Insere o texto no final
-                                                     controloAtual.Text = $"{ACStr(controloAtual.Text)} {textoDetetado}"
+                                                     controloAtual.Text = $"{BUtils.ACStr(controloAtual.Text)} {textoDetetado}"
 
                                                      ' Atualiza o foco no controlo
                                                      controloAtual.Select()
