@@ -81,17 +81,23 @@ Public Class AiTests
     End Function
 
     <Fact>
-    Public Sub AuthoredStyle_RewritesTheMemoTextInTheAuthorsStyle_ThroughOllama()
+    Public Sub AuthoredStyle_OnAPopUpFormMemo_RewritesTheTextInTheAuthorsStyle_ThroughOllama()
         IniciaServico("3")
-        Using form As New Form, manager As New DevExpress.Utils.Behaviors.BehaviorManager
-            Dim m = MemoComAjudas(form, manager, "o mar salgado")
-            CliqueDireito(m.memo)
-            Dim reescrever = CType(Item(m.menu.Menu, "Reescrever como..."), DevExpress.Utils.Menu.DXSubMenuItem)
+        ' As a host opens it: the form attaches the helpers to its fields when shown.
+        Using form As New APopUpForm
+            Dim memo As New RalraVan.CommonComponents.ComponentesVisuais.MyMemoEdit With {.Text = "o mar salgado"}
+            Dim guardado As New MenuGuardado
+            memo.MenuManager = guardado
+            form.Controls.Add(memo)
+            form.Show()
+            Application.DoEvents()
+            CliqueDireito(memo)
+            Dim reescrever = CType(Item(guardado.Menu, "Reescrever como..."), DevExpress.Utils.Menu.DXSubMenuItem)
             Assert.Equal({"Camões", "Pessoa"}, reescrever.Items.Select(Function(i) i.Caption))
 
             Item(reescrever, "Pessoa").GenerateClickEvent()
-            EsperaAte(Function() m.memo.Text <> "o mar salgado")
-            Assert.Equal("[Reescreve o texto apresentado, como se fosses o/um Pessoa] O MAR SALGADO", m.memo.Text)
+            EsperaAte(Function() memo.Text <> "o mar salgado")
+            Assert.Equal("[Reescreve o texto apresentado, como se fosses o/um Pessoa] O MAR SALGADO", memo.Text)
         End Using
     End Sub
 

@@ -238,7 +238,8 @@ namespace DevExpress.AIIntegration.WinForms
                 if (menu.Items.Count > 0) ((c as XtraEditors.BaseEdit)?.MenuManager as IDXMenuManager ?? MenuManagerHelper.Standard).ShowPopupMenu(menu, (Control)s, e.Location);
             };
             c.MouseUp += up;
-            foreach (Control child in c.Controls) child.MouseUp += up;
+            // A text edit raises its own MouseUp for its inner box.
+            if (!(c is XtraEditors.TextEdit)) foreach (Control child in c.Controls) child.MouseUp += up;
             return hook;
         });
     }

@@ -1,7 +1,7 @@
 // Stand-in for DevExpress XtraSpellChecker (WinForms): a SpellChecker component that checks words against the Hunspell dictionaries
 // and custom word lists it is given (WeCantSpell.Hunspell). Check(control) - also on the "Check Spelling" item of the controls given
 // SetShowSpellCheckMenu - walks the control's misspelled words in a plain dialog (Ignore / Add to dictionary / Cancel; adding
-// raises WordAdded); as-you-type underlining and the options form are not rebuilt.
+// raises WordAdded); in as-you-type mode the editors in ParentContainer get that item; underlining and the options form are not rebuilt.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -138,7 +138,19 @@ namespace DevExpress.XtraSpellChecker
 
         public SpellCheckMode SpellCheckMode { get; set; } = SpellCheckMode.OnDemand;
         public bool LoadOnDemand { get; set; }
-        public Control ParentContainer { get; set; }
+        private Control parentContainer;
+        /// <summary>With SpellCheckMode.AsYouType, the text editors in the container get the "Check Spelling" menu item (SetShowSpellCheckMenu).</summary>
+        public Control ParentContainer
+        {
+            get => parentContainer;
+            set { parentContainer = value; if (value != null && SpellCheckMode == SpellCheckMode.AsYouType) ShowMenuIn(value); }
+        }
+
+        private void ShowMenuIn(Control container)
+        {
+            foreach (Control c in container.Controls)
+                if (c is XtraEditors.TextEdit || c is XtraRichEdit.RichEditControl || c is TextBoxBase) SetShowSpellCheckMenu(c, true); else ShowMenuIn(c);
+        }
         public CheckAsYouTypeOptions CheckAsYouTypeOptions { get; } = new CheckAsYouTypeOptions();
 
         /// <summary>The options form is not rebuilt, so it never shows.</summary>
