@@ -183,6 +183,16 @@ Public Class AiTests
         End Using
     End Sub
 
+    ''' <summary>Smart search on a ribbon and smart paste on a layout, attached only while the service is on.</summary>
+    Private Shared Sub AtivaPesquisaEColar(manager As DevExpress.Utils.Behaviors.BehaviorManager, ligado As Boolean)
+        Using ribbon As New DevExpress.XtraBars.Ribbon.RibbonControl, layout As New DevExpress.XtraLayout.LayoutControl
+            InteligenciaArtificialServico.AtivaPesquisaIA(manager, ribbon)
+            InteligenciaArtificialServico.AtivaColarAvancado(manager, layout)
+            Assert.Equal(ligado, manager.GetBehavior(Of DevExpress.AIIntegration.WinForms.SmartSearchBehavior)(ribbon) IsNot Nothing)
+            Assert.Equal(ligado, manager.GetBehavior(Of DevExpress.AIIntegration.WinForms.SmartPasteBehavior)(layout) IsNot Nothing)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ServiceChoice_ByConfiguration()
         ' 0: OpenAI (its own endpoint; no call is made here), 1: Azure OpenAI, 3: Ollama - each at the configured model.
@@ -202,12 +212,14 @@ Public Class AiTests
                 Dim m = MemoComAjudas(form, manager, "texto")
                 Assert.Null(manager.GetBehavior(Of DevExpress.AIIntegration.WinForms.ProofreadBehavior)(m.memo))
                 Assert.Null(manager.GetBehavior(Of AuthoredStyleBehavior)(m.memo))
+                AtivaPesquisaEColar(manager, False)
             End Using
         Next
         IniciaServico("3")
         Using form As New Form, manager As New DevExpress.Utils.Behaviors.BehaviorManager
             Dim m = MemoComAjudas(form, manager, "texto")
             Assert.NotNull(manager.GetBehavior(Of AuthoredStyleBehavior)(m.memo))
+            AtivaPesquisaEColar(manager, True)
         End Using
     End Sub
 
