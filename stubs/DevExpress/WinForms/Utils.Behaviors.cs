@@ -26,8 +26,7 @@ namespace DevExpress.Utils.Behaviors
 
     public partial class BehaviorManager : Component, ISupportInitialize
     {
-        static readonly List<Tuple<Type, Type, Func<object, object>>> sources = new List<Tuple<Type, Type, Func<object, object>>>();
-        static readonly Dictionary<Tuple<Type, Type>, Type> sourceTypes = new Dictionary<Tuple<Type, Type>, Type>();
+        static readonly List<Tuple<Type, Type, Func<object, object>, Type>> sources = new List<Tuple<Type, Type, Func<object, object>, Type>>();
         readonly List<Tuple<object, Behavior>> attached = new List<Tuple<object, Behavior>>();
 
         public BehaviorManager() { }
@@ -39,8 +38,7 @@ namespace DevExpress.Utils.Behaviors
             lock (sources)
             {
                 sources.RemoveAll(t => t.Item1 == typeof(TTarget) && t.Item2 == typeof(TBehavior));
-                sources.Add(Tuple.Create(typeof(TTarget), typeof(TBehavior), (Func<object, object>)(o => createSource((TTarget)o))));
-                lock (sourceTypes) sourceTypes[Tuple.Create(typeof(TTarget), typeof(TBehavior))] = typeof(TSource);
+                sources.Add(Tuple.Create(typeof(TTarget), typeof(TBehavior), (Func<object, object>)(o => createSource((TTarget)o)), typeof(TSource)));
             }
         }
 
@@ -49,7 +47,7 @@ namespace DevExpress.Utils.Behaviors
         public static object GetRegisteredSource(Type behaviorType, object target)
         {
             if (target == null) return null;
-            Tuple<Type, Type, Func<object, object>> hit;
+            Tuple<Type, Type, Func<object, object>, Type> hit;
             lock (sources)
                 hit = sources.Where(t => t.Item2.IsAssignableFrom(behaviorType) && t.Item1.IsInstanceOfType(target))
                     .OrderByDescending(t => t.Item2 == behaviorType).ThenByDescending(t => Depth(t.Item1)).FirstOrDefault();
@@ -58,8 +56,8 @@ namespace DevExpress.Utils.Behaviors
 
         static Type RegisteredSourceType(Type behaviorType, object target)
         {
-            lock (sourceTypes)
-                return sourceTypes.Where(t => t.Key.Item2 == behaviorType && t.Key.Item1.IsInstanceOfType(target)).OrderByDescending(t => Depth(t.Key.Item1)).Select(t => t.Value).FirstOrDefault();
+            lock (sources)
+                return sources.Where(t => t.Item2 == behaviorType && t.Item1.IsInstanceOfType(target)).OrderByDescending(t => Depth(t.Item1)).Select(t => t.Item4).FirstOrDefault();
         }
 
         static int Depth(Type t) { int d = 0; for (; t != null; t = t.BaseType) d++; return d; }
