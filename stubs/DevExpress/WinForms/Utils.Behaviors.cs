@@ -26,7 +26,7 @@ namespace DevExpress.Utils.Behaviors
 
     public partial class BehaviorManager : Component, ISupportInitialize
     {
-        static readonly List<Tuple<Type, Type, Func<object, object>>> sources = new List<Tuple<Type, Type, Func<object, object>>>();
+        static readonly List<Tuple<Type, Type, Func<object, object>, Type>> sources = new List<Tuple<Type, Type, Func<object, object>, Type>>();
         readonly List<Tuple<object, Behavior>> attached = new List<Tuple<object, Behavior>>();
 
         public BehaviorManager() { }
@@ -38,7 +38,7 @@ namespace DevExpress.Utils.Behaviors
             lock (sources)
             {
                 sources.RemoveAll(t => t.Item1 == typeof(TTarget) && t.Item2 == typeof(TBehavior));
-                sources.Add(Tuple.Create(typeof(TTarget), typeof(TBehavior), (Func<object, object>)(o => createSource((TTarget)o))));
+                sources.Add(Tuple.Create(typeof(TTarget), typeof(TBehavior), (Func<object, object>)(o => createSource((TTarget)o)), typeof(TSource)));
             }
         }
 
@@ -47,18 +47,26 @@ namespace DevExpress.Utils.Behaviors
         public static object GetRegisteredSource(Type behaviorType, object target)
         {
             if (target == null) return null;
-            Tuple<Type, Type, Func<object, object>> hit;
+            Tuple<Type, Type, Func<object, object>, Type> hit;
             lock (sources)
                 hit = sources.Where(t => t.Item2.IsAssignableFrom(behaviorType) && t.Item1.IsInstanceOfType(target))
                     .OrderByDescending(t => t.Item2 == behaviorType).ThenByDescending(t => Depth(t.Item1)).FirstOrDefault();
             return hit?.Item3(target);
         }
 
+        static Type RegisteredSourceType(Type behaviorType, object target)
+        {
+            lock (sources)
+                return sources.Where(t => t.Item2 == behaviorType && t.Item1.IsInstanceOfType(target)).OrderByDescending(t => Depth(t.Item1)).Select(t => t.Item4).FirstOrDefault();
+        }
+
         static int Depth(Type t) { int d = 0; for (; t != null; t = t.BaseType) d++; return d; }
 
         public void Attach<TBehavior>(object target, Action<TBehavior> behaviorSettings = null) where TBehavior : Behavior
         {
-            var behavior = (TBehavior)Activator.CreateInstance(typeof(TBehavior), true);
+            // A behaviour without a parameterless constructor takes (source type, temperature): the source type registered for it.
+            var behavior = typeof(TBehavior).GetConstructor(Type.EmptyTypes) != null ? (TBehavior)Activator.CreateInstance(typeof(TBehavior), true)
+                : (TBehavior)Activator.CreateInstance(typeof(TBehavior), RegisteredSourceType(typeof(TBehavior), target), null);
             behaviorSettings?.Invoke(behavior);
             AttachBehavior(target, behavior);
         }
