@@ -48,8 +48,15 @@ INSERT INTO AMS_Configuracoes_Modulo (Modulo, Chave, Valor) VALUES
     ('AutenticacaoOkta', 'ClientSecret', 'exemplo'),
     ('AutenticacaoAzureAD', 'ClientId', 'exemplo'),
     ('AutenticacaoAzureAD', 'TenantId', 'exemplo.local'),
-    -- AI helpers: 2 is the value that leaves them off
-    ('Global', 'ServicoLLM', '2')
+    -- AI helpers through Ollama's chat calls, answered by stubs/LlmService on 127.0.0.1 (2 would leave them off)
+    ('Global', 'ServicoLLM', '3'),
+    ('Global', 'ServicoLLM_Url', 'http://127.0.0.1:14390/'),
+    ('Global', 'ServicoLLM_Modelo', 'exemplo'),
+    ('Global', 'ServicoLLM_AutoresReescrita', 'Camões;Pessoa'),
+    -- dictation and read-aloud (stubs/Speech: SPEECH_STANDIN_INPUT / SPEECH_STANDIN_OUTPUT); 2: Ctrl+Alt+Y starts dictation
+    ('Azure', 'RegiaoVozParaTexto', 'exemplo'),
+    ('Azure', 'ChaveVozParaTexto', 'exemplo'),
+    ('Azure', 'TipoTranscricao', '2')
 
 -------------------------------------------------------------------------------- e-mail: the account and the templates of the sign-in messages
 INSERT INTO WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, SMTPUserName, SMTPPassword, IsDefault) VALUES (1, 'Geral', 'exemplo@localhost', 'localhost', 25, 'exemplo', '', 1)

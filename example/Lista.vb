@@ -165,6 +165,16 @@ Public Class Lista
         Entradas.Add("ListagemVariablesEditForm", Sub() Mostra(New ListagemVariablesEditForm()))
         Entradas.Add("MaskHelperForm", Sub() Mostra(New MaskHelperForm()))
         Entradas.Add("AdicionarImagemDeUrlForm", Sub() Mostra(New AdicionarImagemDeUrlForm()))
+        ' A dialog of the part with a text field: right-click gives the AI helpers and spell check, Ctrl+Alt+Y dictates.
+        Entradas.Add("APopUpForm", Sub()
+                                       Dim formulario As New APopUpForm With {.Text = "APopUpForm"}
+                                       Dim texto As New MyMemoEdit With {.Dock = DockStyle.Fill, .Text = "Um texto para reescrever, verificar e ler."}
+                                       Dim ler As New Button With {.Dock = DockStyle.Bottom, .Text = "Ler em voz alta"}
+                                       AddHandler ler.Click, Async Sub() Await AzureServices.Instance.IniciarAudio(texto.Text)
+                                       formulario.Controls.Add(texto)
+                                       formulario.Controls.Add(ler)
+                                       Mostra(formulario)
+                                   End Sub)
 
         lstEntradas.Items.AddRange(Entradas.Keys.ToArray())
         Controls.Add(lstEntradas)

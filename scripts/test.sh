@@ -1,12 +1,13 @@
 #!/usr/bin/env bash
 # Builds every project of the solution and runs every test: the net48 test assemblies run under Mono, with a virtual
-# display, and with the SQL Server stand-in (stubs/SqlServer) listening on 127.0.0.1 while they run.
+# display, and with the SQL Server and LLM stand-ins (stubs/SqlServer, stubs/LlmService) listening on 127.0.0.1 while they run.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build Lanletia.sln -nologo -v q
 bash stubs/SqlServer/run.sh start
-trap 'bash stubs/SqlServer/run.sh stop' EXIT
+bash stubs/LlmService/run.sh start
+trap 'bash stubs/SqlServer/run.sh stop; bash stubs/LlmService/run.sh stop' EXIT
 log="$(mktemp)"
 set +e
 xvfb-run -a dotnet test Lanletia.sln --no-build -nologo -m:1 | tee "$log"
