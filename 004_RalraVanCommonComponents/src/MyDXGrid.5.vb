@@ -188,11 +188,8 @@ Partial Public Class MyDXGrid
                     ' ValorBinarioOpcoesImpressao keeps whatever value the layout already had.
                     If Me.opcoesImpressao IsNot Nothing Then
 
-                        Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-                        Using stream As New System.IO.MemoryStream
-                            formatter.Serialize(stream, Me.opcoesImpressao)
-                            layout.ValorBinarioOpcoesImpressao = stream.ToArray
-                        End Using
+                        ' Stored as JSON text, the form PrintPreview reads back.
+                        layout.ValorBinarioOpcoesImpressao = System.Text.Encoding.UTF8.GetBytes(Newtonsoft.Json.JsonConvert.SerializeObject(Me.opcoesImpressao))
 
                     End If
 

@@ -17,6 +17,7 @@ Friend Class ZipAntesDoSqlAttribute
 End Class
 
 ''' <summary>MyDXGrid's jobs: rows shown, exports written as files, SQL-defined columns, totals, find and replace.</summary>
+<Collection("i15 janelas")>
 Public Class GridTests
 
     Private Shared Function Tabela() As DataTable
@@ -95,6 +96,55 @@ Public Class GridTests
             c.Tag = "{""Query"":""select Nome from Colab where ID = @ID and 'x' <> 'y'"",""RecarregarDadosAutomatico"":true}"
             g.RecarregarColunasSQLAutomaticas(v)
             Assert.Equal({"Sr. Dois", "Sra. Uma", ""}, Enumerable.Range(0, 3).Select(Function(i) CStr(v.GetRowCellValue(i, "AmbSql_nome"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FindAndReplace_ReplacesInTheValueColumn()
+        Dim t As New DataTable
+        t.Columns.Add("Key", GetType(String))
+        t.Columns.Add("Value", GetType(String))
+        t.Rows.Add("a", "Casa azul")
+        t.Rows.Add("b", "AZUL")
+        t.Rows.Add("c", "verde")
+        Using f As New Form
+            Dim g = Grelha(f, t)
+            Using dlg As New FindAndReplaceForm(DirectCast(g.MainView, GridView))
+                dlg.Show()
+                dlg.Controls.Find("textLocalizar", True)(0).Text = "azul"
+                dlg.Controls.Find("textSubstituir", True)(0).Text = "roxo"
+                DirectCast(dlg.Controls.Find("buttonReplaceAll", True)(0), Button).PerformClick()
+            End Using
+            Assert.Equal({"Casa roxo", "roxo", "verde"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreview_WatermarkKeptWithTheLayout()
+        Executa("delete from DL_Layouts where ModuleName='T15Impressao'")
+        Dim utilizador = NovoUtilizador("t15impressao", "x")
+        Dim preview = Function(g As MyDXGrid) As String
+                          Dim marca As String = Nothing
+                          LayoutTests.Responde(Of DevExpress.XtraPrinting.Preview.PrintPreviewFormEx)(
+                              Sub(p)
+                                  marca = p.PrintingSystem.Watermark.Text
+                                  p.PrintingSystem.Watermark.Text = "CONFIDENCIAL"
+                                  p.Close()
+                              End Sub)
+                          Dim item As New DevExpress.Utils.Menu.DXMenuCheckItem With {.Tag = New MyDXGrid.MenuColumnInfo(MyDXGrid.MenuColumnInfo.enumOperation.PrintPreview, Nothing, Nothing)}
+                          g.OnIssueMenuItemClick(item, EventArgs.Empty)
+                          Return marca
+                      End Function
+        Using f = LayoutTests.Janela()
+            Dim g = Grelha(f, Tabela())
+            g.AtivaConfiguracaoLayouts(Conexao, "T15Impressao", "", utilizador)
+            Assert.Equal("", If(preview(g), ""))
+            g.SaveLayout()
+        End Using
+        Using f = LayoutTests.Janela()
+            Dim g = Grelha(f, Tabela())
+            g.AtivaConfiguracaoLayouts(Conexao, "T15Impressao", "", utilizador)
+            Assert.Equal("CONFIDENCIAL", preview(g))
         End Using
     End Sub
 
