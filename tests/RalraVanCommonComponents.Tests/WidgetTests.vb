@@ -14,4 +14,75 @@ Public Class WidgetTests
         End Using
     End Sub
 
+    ''' <summary>Raises a control's protected On&lt;evento&gt; as the user's mouse would.</summary>
+    Private Shared Sub Evento(c As Control, evento As String, args As EventArgs)
+        GetType(Control).GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {args})
+    End Sub
+
+    Private Shared Sub Traco(c As Control, de As Point, ate As Point)
+        Evento(c, "MouseDown", New MouseEventArgs(MouseButtons.Left, 1, de.X, de.Y, 0))
+        Evento(c, "MouseMove", New MouseEventArgs(MouseButtons.Left, 0, ate.X, ate.Y, 0))
+        Evento(c, "MouseUp", New MouseEventArgs(MouseButtons.Left, 1, ate.X, ate.Y, 0))
+    End Sub
+
+    <Fact>
+    Public Sub Signature_DrawnOnTheCanvas_ComesBackAsAnImage()
+        Dim assinatura As Image = Nothing
+        LayoutTests.Responde(Of PicSignature)(
+            Sub(dlg)
+                Dim tela = DirectCast(dlg.Controls.Find("PictureCanvas1", True)(0), PictureCanvas)
+                tela.Clear()
+                Traco(tela, New Point(5, 5), New Point(60, 30))
+                DirectCast(dlg.Controls.Find("txtOkCancelOperation", True)(0), OkCancelOperation).ButtonSave.PerformClick()
+            End Sub)
+        Using dlg As New PicSignature
+            Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+            assinatura = dlg.Assinatura
+        End Using
+        Using bmp As New Bitmap(assinatura)
+            Assert.True(bmp.GetPixel(33, 17).GetBrightness() < 0.3)
+            Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(50, 5).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Photo_LoadedShownAndCleared()
+        Using f As New Form, foto As New uclFoto
+            f.Controls.Add(foto)
+            f.Show()
+            Dim png As Byte()
+            Using bmp As New Bitmap(300, 200), ms As New MemoryStream
+                Using g = Graphics.FromImage(bmp)
+                    g.Clear(Color.Red)
+                End Using
+                bmp.Save(ms, Imaging.ImageFormat.Png)
+                png = ms.ToArray()
+            End Using
+            foto.FotoFullSize_Bytes = png
+            Assert.True(CBool(foto.HasImage))
+            Assert.Equal(New Size(300, 200), foto.FotoFullSize.Size)
+            Using ms As New MemoryStream(foto.FotoThumb_Bytes), thumb As New Bitmap(ms)
+                Assert.Equal(New Size(128, 128), thumb.Size)
+            End Using
+            foto.Limpar()
+            Assert.False(CBool(foto.HasImage))
+            Assert.Null(foto.FotoFullSize_Bytes)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Freehand_DrawsThePointsFollowed()
+        Dim mao As New Freehand With {.ForeColor = Color.Blue, .BorderWidth = 3, .Points = New List(Of Point)}
+        mao.StartDrawing(New Point(10, 10))
+        mao.Points.Add(New Point(40, 10))
+        mao.EndDrawing(New Point(70, 10))
+        Using bmp As New Bitmap(100, 30)
+            Using g = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                mao.Draw(g)
+            End Using
+            Assert.Equal(Color.Blue.ToArgb(), bmp.GetPixel(55, 10).ToArgb())
+        End Using
+    End Sub
+
 End Class
