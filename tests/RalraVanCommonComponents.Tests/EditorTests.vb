@@ -126,4 +126,33 @@ Public Class EditorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub RichText_TextRtfAndHtmlInAndOut()
+        Using f As New Form, r As New MyRichTextEditor
+            f.Controls.Add(r)
+            f.Show()
+            r.Text = "Olá mundo"
+            Assert.Equal("Olá mundo", r.Text.Trim())
+            Dim rtf = r.RtfText
+            Assert.StartsWith("{\rtf", rtf)
+            r.HtmlText = "<p>Linha <b>forte</b></p>"
+            Assert.Equal("Linha forte", r.Text.Trim())
+            Assert.Contains("forte", r.HtmlText)
+            r.RtfText = rtf
+            Assert.Equal("Olá mundo", r.Text.Trim())
+            r.ReadOnly = True
+            Assert.True(r.ReadOnly)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EditorTexto_GivesBackTheTextInEachForm()
+        Using dlg As New EditorTexto("<p>Nota <i>importante</i></p>", EditorTexto.TipoInput.Html, True, True)
+            dlg.Show()
+            Assert.Equal("Nota importante", dlg.Descricao.Trim())
+            Assert.StartsWith("{\rtf", dlg.DescricaoRtf)
+            Assert.Contains("importante", dlg.DescricaoHtml)
+        End Using
+    End Sub
+
 End Class
