@@ -1,4 +1,5 @@
 Imports DevExpress.Utils.Menu
+Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Grid
 
@@ -144,6 +145,45 @@ Public Class LayoutTests
 
             Item(Menu(c3), "Filtros", "Azuis", "Apagar").GenerateClickEvent()
             Assert.Equal(0, CInt(Executa("select count(*) from DL_Layouts where ModuleName='T15Filtro'")))
+        End Using
+    End Sub
+
+    Private Shared Function Ecra(f As Form) As DevExpress.XtraLayout.LayoutControl
+        Dim lc As New DevExpress.XtraLayout.LayoutControl With {.Name = "lcT15", .Dock = DockStyle.Fill}
+        For Each nome In {"Nome", "Email"}
+            Dim t As New TextEdit With {.Name = "txt" & nome}
+            lc.Controls.Add(t)
+            lc.Root.Items.Add(New DevExpress.XtraLayout.LayoutControlItem With {.Name = "item" & nome, .Text = nome, .Control = t})
+        Next
+        f.Controls.Add(lc)
+        Return lc
+    End Function
+
+    <Fact>
+    Public Sub FormLayout_SavedForTheUser_ComesBackOnTheForm()
+        Limpa("T15Ecra")
+        Dim utilizador = NovoUtilizador("t15ecra", "x")
+        Using f = Janela()
+            Dim lc = Ecra(f)
+            Dim servico As New LayoutFormularioServico(Conexao, utilizador, "T15Ecra", False)
+            servico.ConfiguraLayoutsEcra(lc)
+            lc.Root.Items.First(Function(i) i.Name = "itemEmail").Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Never
+            lc.Root.Items.First(Function(i) i.Name = "itemNome").Size = New Size(333, 40)
+            servico.ExecutaOperacoes_LayoutControl(servico.CreateMenuItem("Gravar", Nothing, Nothing, LayoutFormularioServico.MenuColumnInfo.enumOperation.SaveLayout, False, lc), EventArgs.Empty)
+        End Using
+        Using f = Janela()
+            Dim lc = Ecra(f)
+            Dim servico As New LayoutFormularioServico(Conexao, utilizador, "T15Ecra", False)
+            servico.ConfiguraLayoutsEcra(lc)
+            Assert.Equal(DevExpress.XtraLayout.Utils.LayoutVisibility.Never, lc.Root.Items.First(Function(i) i.Name = "itemEmail").Visibility)
+            Assert.Equal(333, lc.Root.Items.First(Function(i) i.Name = "itemNome").Size.Width)
+        End Using
+        ' Another user keeps the form as designed.
+        Using f = Janela()
+            Dim lc = Ecra(f)
+            Dim servico As New LayoutFormularioServico(Conexao, NovoUtilizador("t15ecra2", "x"), "T15Ecra", False)
+            servico.ConfiguraLayoutsEcra(lc)
+            Assert.NotEqual(DevExpress.XtraLayout.Utils.LayoutVisibility.Never, lc.Root.Items.First(Function(i) i.Name = "itemEmail").Visibility)
         End Using
     End Sub
 
