@@ -1,0 +1,48 @@
+Imports DevExpress.XtraTreeList.Nodes
+
+''' <summary>MyTreeList and MyGanttControl: nodes from a list, a column filter that keeps the matches' subtrees, layouts.</summary>
+<Collection("i15 janelas")>
+Public Class TreeTests
+
+    Private Shared Function Tarefas() As DataTable
+        Dim t As New DataTable
+        t.Columns.Add("ID", GetType(Integer))
+        t.Columns.Add("ParentID", GetType(Integer))
+        t.Columns.Add("Nome", GetType(String))
+        t.Rows.Add(2, DBNull.Value, "Fase A")
+        t.Rows.Add(3, 2, "Tarefa A1")
+        t.Rows.Add(6, 3, "Passo A1.1")
+        t.Rows.Add(4, DBNull.Value, "Fase B")
+        t.Rows.Add(5, 4, "Tarefa B1")
+        Return t
+    End Function
+
+    Private Shared Function Visiveis(nos As TreeListNodes) As IEnumerable(Of String)
+        Return nos.Cast(Of TreeListNode).Where(Function(n) n.Visible).SelectMany(Function(n) {CStr(n.GetValue("Nome"))}.Concat(Visiveis(n.Nodes)))
+    End Function
+
+    <Fact>
+    Public Sub TreeList_FilterKeepsTheMatchedNodesWithTheirSubtree_Expanded()
+        Using f As New Form, arvore As New MyTreeList
+            f.Controls.Add(arvore)
+            arvore.DataSource = Tarefas()
+            f.Show()
+            arvore.ActiveFilterString = "[Nome] = 'Fase A'"
+            Assert.Equal({"Fase A", "Tarefa A1", "Passo A1.1"}, Visiveis(arvore.Nodes))
+            Assert.True(arvore.Nodes(0).Nodes(0).Expanded)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Gantt_ShowsTheTasks_AndTheFilterKeepsSubtasks()
+        Using f As New Form, gantt As New MyGanttControl
+            f.Controls.Add(gantt)
+            gantt.DataSource = Tarefas()
+            f.Show()
+            Assert.Equal(5, Visiveis(gantt.Nodes).Count())
+            gantt.ActiveFilterString = "[Nome] = 'Fase B'"
+            Assert.Equal({"Fase B", "Tarefa B1"}, Visiveis(gantt.Nodes))
+        End Using
+    End Sub
+
+End Class
