@@ -45,4 +45,25 @@ Public Class InfragisticsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub IGFields_SearchAndConsultModes_TakeTheSharedColours()
+        AMS_MyBaseControls.CorPesquisa = Color.LightYellow
+        AMS_MyBaseControls.CorConsulta = Color.Gainsboro
+        AMS_MyBaseControls.CorNormal = Color.White
+        Using f As New Form, t As New myIGTextbox, c As New myIGCombobox
+            f.Controls.AddRange({t, c})
+            f.Show()
+            t.EmConsulta = True
+            Assert.True(t.ReadOnly)
+            Assert.Equal(Color.Gainsboro, t.BackColor)
+            t.EmPesquisa = True
+            Assert.False(t.ReadOnly)
+            Assert.Equal(Color.LightYellow, t.BackColor)
+            t.EmPesquisa = False
+            Assert.Equal(Color.White, t.BackColor)
+            c.EmPesquisa = True
+            Assert.Equal(Color.LightYellow, c.Appearance.BackColor)
+        End Using
+    End Sub
+
 End Class
