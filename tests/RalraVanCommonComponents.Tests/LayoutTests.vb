@@ -187,4 +187,40 @@ Public Class LayoutTests
         End Using
     End Sub
 
+    ''' <summary>Chooses an option of a search lookup's own right-click menu (its MenuHelper).</summary>
+    Private Shared Sub OpcaoMenu(s As ComponentesVisuais.MySearchlookUpEdit, opcao As ComponentesVisuais.MenuHelper.enumOperation)
+        Dim ajudante = DirectCast(GetType(ComponentesVisuais.MySearchlookUpEdit).GetField("_Helper", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(s), ComponentesVisuais.MenuHelper)
+        Dim m As New DXPopupMenu
+        ajudante.InitializeMenu(m)
+        m.Items.First(Function(i) opcao.Equals(i.Tag)).GenerateClickEvent()
+    End Sub
+
+    <Fact>
+    Public Sub SearchLookUpLayout_SavedInDropDownStates_ComesBackInThePopup()
+        Dim utilizador = NovoUtilizador("t15pesq", "x")
+        Dim cores As New DataTable
+        cores.Columns.Add("ID", GetType(Integer))
+        cores.Columns.Add("Descr", GetType(String))
+        cores.Rows.Add(1, "Azul")
+        Using f = Janela(), s As New ComponentesVisuais.MySearchlookUpEdit With {.Name = "cmbCor"}
+            f.Controls.Add(s)
+            s.Inicia(cores)
+            s.AtivaConfiguracaoLayouts(Conexao, "T15Pesq", "", utilizador)
+            s.Properties.View.Columns("Descr").Width = 222
+            OpcaoMenu(s, ComponentesVisuais.MenuHelper.enumOperation.SaveLayout)
+        End Using
+        Assert.NotNull(DropDownLayoutManager.GetXMLGrid(Conexao, "T15Pesq", utilizador, "cmbCor"))
+
+        Using f = Janela(), s As New ComponentesVisuais.MySearchlookUpEdit With {.Name = "cmbCor"}
+            f.Controls.Add(s)
+            s.Inicia(cores)
+            s.AtivaConfiguracaoLayouts(Conexao, "T15Pesq", "", utilizador)
+            s.ShowPopup()
+            Assert.Equal(222, s.Properties.View.Columns("Descr").Width)
+            s.ClosePopup()
+            OpcaoMenu(s, ComponentesVisuais.MenuHelper.enumOperation.ClearLayout)
+        End Using
+        Assert.Null(DropDownLayoutManager.GetXMLGrid(Conexao, "T15Pesq", utilizador, "cmbCor"))
+    End Sub
+
 End Class
