@@ -1,21 +1,5 @@
 Imports DevExpress.XtraGrid.Views.Grid
 
-' Under Mono only: once SqlClient has registered its Windows-only code-page provider, Encoding.GetEncoding(0) fails,
-' and so does the zip library under the xlsx writer, which asks for it. Before the first test (before any SQL) the zip
-' library is set once to a fixed code page (UTF-8), so it never asks again.
-<Assembly: ZipAntesDoSql>
-
-<AttributeUsage(AttributeTargets.Assembly)>
-Friend Class ZipAntesDoSqlAttribute
-    Inherits Xunit.Sdk.BeforeAfterTestAttribute
-    Private Shared feito As Boolean
-    Public Overrides Sub Before(metodo As Reflection.MethodInfo)
-        If feito Then Return
-        feito = True
-        Type.GetType("ICSharpCode.SharpZipLib.Zip.ZipStrings, ICSharpCode.SharpZipLib")?.GetProperty("CodePage").SetValue(Nothing, 65001)
-    End Sub
-End Class
-
 ''' <summary>MyDXGrid's jobs: rows shown, exports written as files, SQL-defined columns, totals, find and replace.</summary>
 <Collection("i15 janelas")>
 Public Class GridTests
