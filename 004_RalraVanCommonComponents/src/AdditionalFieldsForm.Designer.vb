@@ -48,7 +48,7 @@ Partial Class AdditionalFieldsForm
         Me.btnSaveCancel.HasCalcelButton = True
         Me.btnSaveCancel.HasSaveButton = True
         Me.btnSaveCancel.Location = New System.Drawing.Point(626, 420)
-        Me.btnSaveCancel.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.btnSaveCancel.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.btnSaveCancel.Name = "btnSaveCancel"
         Me.btnSaveCancel.SaveIcon = CType(resources.GetObject("btnSaveCancel.SaveIcon"), System.Drawing.Image)
         Me.btnSaveCancel.SaveText = "OK"

@@ -92,7 +92,7 @@ Partial Class AdicionarColunaSQLForm
         Me.OkCancelOperation1.HasSaveAndNew = False
         Me.OkCancelOperation1.HasSaveButton = True
         Me.OkCancelOperation1.Location = New System.Drawing.Point(12, 460)
-        Me.OkCancelOperation1.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.OkCancelOperation1.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.OkCancelOperation1.Name = "OkCancelOperation1"
         Me.OkCancelOperation1.SaveAndNewIcon = CType(resources.GetObject("OkCancelOperation1.SaveAndNewIcon"), System.Drawing.Image)
         Me.OkCancelOperation1.SaveAndNewText = "Guardar e Novo"

@@ -183,6 +183,201 @@ Public Class AtributosTests
         End Using
     End Sub
 
+    Private Shared Sub Grava(formulario As Form, nome As String)
+        DirectCast(Membro17(formulario, nome), OkCancelOperation).ButtonSave.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub CamposAdicionaisDoAgendamento_AMandatoryValueIsAskedForBeforeTheSave()
+        Limpa(AdditionalFieldsForm.ExtensibilityModuleName)
+        Dim lote = Atributo(171401, "T", "Lote", AdditionalFieldsForm.ExtensibilityModuleName, "S")
+        Using formulario As New AdditionalFieldsForm
+            formulario.Show()
+            formulario.Initialize(Controlador17(AdditionalFieldsForm.ExtensibilityModuleName), New Lanletia.Shared.Libraries.Scheduler.Appointment With {.Id = "A17", .Subject = "Visita"})
+            Dim painel = DirectCast(Membro17(formulario, "txtExtensibility"), Painel17)
+            Dim vista = DirectCast(painel.Grelha.MainView, GridView)
+            Assert.Equal({"Lote"}, Controlador(painel).Attributes.Select(Function(a) a.Descricao))
+
+            Dim mensagens = Respondendo17(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK)
+            Assert.Contains("O atributo Lote é obrigatório.", mensagens.Single())
+            Assert.Equal(0, CInt(Executa("select count(1) from DL_Extensibility_Fields where [Key]='A17'")))
+
+            vista.SetRowCellValue(0, "Valor", "L-9")
+            Assert.Empty(Respondendo17(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK))
+            Assert.Equal({"L-9"}, Dados.GetAttributesValues(Conexao, AdditionalFieldsForm.ExtensibilityModuleName, "A17").Select(Function(a) a.Valor))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TabelaDeDados_RowsAddedEditedAndDeletedInItsDialog_BecomeTheXmlValue()
+        Limpa("T17T")
+        Executa("delete from AMS_AtributosGrupo where IDGrupo=17201; delete from AMS_GruposAtributos where IDGrupo=17201; insert into AMS_GruposAtributos (IDGrupo, Descricao, TipoGrupo) values (17201, 'Leituras', 'T17T'); insert into AMS_AtributosGrupo (IDGrupo, Ln, CodAtributo, Sequencia) values (17201, 1, 171502, 1), (17201, 2, 171503, 2), (17201, 3, 171504, 3)")
+        Atributo(171501, "M", "Leituras", "T17T", grupo:=17201)
+        Executa("update AMS_Atributos set NumeroMaximoLinhasTabela=2 where CodAtributo=171501")
+        Atributo(171502, "D", "Dia", "T17X")
+        Atributo(171503, "H", "Hora", "T17X")
+        Atributo(171504, "T", "Nota", "T17X")
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17T")
+            Dim botao = DirectCast(Editor(painel, 0), RepositoryItemButtonEdit)
+            Dim mensagens As New List(Of String)
+            mensagens.AddRange(Respondendo17(Sub() DirectCast(botao.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(botao.Buttons(0)),
+                Sub(f)
+                    Dim linhas = DirectCast(DirectCast(Membro17(f, "grdTabelaDados"), MyDXGrid).MainView, GridView)
+                    Dim dia = linhas.Columns("CA_171502").ColumnEdit
+                    Assert.Equal(New Date(2026, 3, 1).ToString("d"), dia.GetDisplayText("2026-03-01"))
+                    Assert.Equal(New Date(2026, 1, 1, 14, 30, 0).ToString("t"), linhas.Columns("CA_171503").ColumnEdit.GetDisplayText("14:30"))
+                    For Each nota In {"a", "b", "c"}
+                        linhas.AddNewRow()
+                        linhas.SetRowCellValue(linhas.FocusedRowHandle, "CA_171504", nota)
+                    Next
+                    linhas.SetRowCellValue(0, "CA_171502", "2026-03-01")
+                    linhas.SetRowCellValue(1, "CA_171504", "B")
+                    mensagens.AddRange(Respondendo17(Sub() Grava(f, "txtOkCancelOperation"), Sub(m) m.DialogResult = DialogResult.OK))
+                    Assert.True(f.Visible)
+                    linhas.DeleteRow(2)
+                    Grava(f, "txtOkCancelOperation")
+                End Sub))
+            Assert.Equal("Excedeu o número máximo de linhas configurado no atributo", mensagens.Single())
+            Dim xml = Controlador(painel).Attributes.Single().Valor
+            Dim tabela As New DataSet
+            tabela.ReadXml(New IO.StringReader(xml))
+            Assert.Equal({"a:1:2026-03-01", "B:2:"}, tabela.Tables(0).AsEnumerable().Select(Function(r) $"{r("CA_171504")}:{r("Sequencia")}:{r("CA_171502")}"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Galeria_TheGalleryWindowTheHostSetsGivesTheImages_AndTheyAreSavedUnderTheAttributeKey()
+        Limpa("T17M")
+        Executa("delete from AMS_Multimedia where [Key]='171601-T17M-K1'")
+        Atributo(171601, "P", "Fotos", "T17M")
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17M")
+            Dim botao = DirectCast(Editor(painel, 0), RepositoryItemButtonEdit)
+            Dim abre = Sub() DirectCast(botao.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(botao.Buttons(0))
+            Dim fotos = Function() DirectCast(Controlador(painel).Attributes.Single().ValorObj, IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia))
+            ' With no gallery window the images stay as they were.
+            abre()
+            Assert.Empty(fotos())
+            Try
+                Lanletia.Shared.Libraries.Controladores.ControladorMultimedia.Galeria = New Galeria17
+                abre()
+            Finally
+                Lanletia.Shared.Libraries.Controladores.ControladorMultimedia.Galeria = Nothing
+            End Try
+            Assert.Equal({"171601-T17M-K1"}, fotos().Select(Function(m) m.Key))
+            SemErros(Dados.SetAttributesValues(Conexao, 1, "T17M", "K1", Controlador(painel).Attributes))
+            Assert.Equal({7, 8}, CType(Executa("select Photo from AMS_Multimedia where ModuloID=@p0 and [Key]='171601-T17M-K1'", CInt(ContextosMultimedia.Attributes)), Byte()).Select(Function(b) CInt(b)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImagemDeHiperligacao_AnImageIsTaken_AnotherContentOrAddressIsRefused()
+        Dim png As Byte()
+        Using imagem As New Bitmap(4, 3), memoria As New IO.MemoryStream
+            imagem.Save(memoria, Imaging.ImageFormat.Png)
+            png = memoria.ToArray()
+        End Using
+        ' The local HTTP server: a .png path gets the image, any other path a page.
+        Dim servidor As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        servidor.Start()
+        Dim porta = DirectCast(servidor.LocalEndpoint, Net.IPEndPoint).Port
+        Dim atende As New Threading.Thread(Sub()
+                                               Try
+                                                   Do
+                                                       Using cliente = servidor.AcceptTcpClient(), canal = cliente.GetStream(), leitor As New IO.StreamReader(canal)
+                                                           Dim caminho = leitor.ReadLine().Split(" "c)(1)
+                                                           Do While leitor.ReadLine() <> ""
+                                                           Loop
+                                                           Dim imagemPedida = caminho.EndsWith(".png")
+                                                           Dim corpo = If(imagemPedida, png, Text.Encoding.UTF8.GetBytes("<html></html>"))
+                                                           Dim cabecalho = Text.Encoding.ASCII.GetBytes($"HTTP/1.1 200 OK{vbCrLf}Content-Type: {If(imagemPedida, "image/png", "text/html")}{vbCrLf}Content-Length: {corpo.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
+                                                           canal.Write(cabecalho, 0, cabecalho.Length)
+                                                           canal.Write(corpo, 0, corpo.Length)
+                                                       End Using
+                                                   Loop
+                                               Catch ex As Exception
+                                               End Try
+                                           End Sub) With {.IsBackground = True}
+        atende.Start()
+        Try
+            Using formulario As New AdicionarImagemDeUrlForm
+                formulario.Show()
+                Dim endereco = DirectCast(Membro17(formulario, "editHiperligacao"), DevExpress.XtraEditors.TextEdit)
+                Dim figura = DirectCast(Membro17(formulario, "PictureEdit1"), DevExpress.XtraEditors.PictureEdit)
+                Dim escreve = Function(url As String) Respondendo17(Sub() endereco.EditValue = url, Sub(f) f.DialogResult = DialogResult.OK)
+
+                Assert.Contains("text/html", escreve($"http://127.0.0.1:{porta}/pagina").Single())
+                Assert.Null(figura.Image)
+                Assert.Single(escreve($"http://127.0.0.1:1/nada.png"))
+                Grava(formulario, "OkCancelOperation1")
+                Assert.Null(formulario.UrlImagem)
+
+                Assert.Empty(escreve($"http://127.0.0.1:{porta}/foto.png"))
+                Assert.Equal(New Size(4, 3), figura.Image.Size)
+                Grava(formulario, "OkCancelOperation1")
+                Assert.Equal($"http://127.0.0.1:{porta}/foto.png", formulario.UrlImagem)
+            End Using
+        Finally
+            servidor.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>The gallery window a host hands in: it adds one image to those it is given.</summary>
+    Private Class Galeria17
+        Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria
+        Property Multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.Multimedias
+        Function AbreGaleria(conexao As String, utilizadorId As Integer, moduloId As Integer, soLeitura As Boolean, chave As String, multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia), usaAtributos As Boolean, codGrupoAtributosGaleria As Integer?) As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.AbreGaleria
+            Return multimedias.Concat({New Foto17 With {.Nome = "frente", .Key = chave, .ModuloID = moduloId, .Photo = {7, 8}}}).ToList()
+        End Function
+        Function AbreOuAtulizaGaleriaNaoModal(conexao As String, utilizadorId As Integer, moduloId As Integer, chave As String, multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia), usaAtributos As Boolean, codGrupoAtributosGaleria As Integer?) As Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.AbreOuAtulizaGaleriaNaoModal
+            Return Me
+        End Function
+        Function GaleriaAberta() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.GaleriaAberta
+            Return False
+        End Function
+    End Class
+
+    Private Class Foto17
+        Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia
+        Property ID As Integer Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.ID
+        Property Key As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Key
+        Property ModuloID As Integer Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.ModuloID
+        Property Nome As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Nome
+        Property Notes_HTML As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_HTML
+        Property Notes_RTF As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_RTF
+        Property Notes_TXT As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_TXT
+        Property Photo As Byte() Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Photo
+        Property Thumbnail As Byte() Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Thumbnail
+        Property CamposAdicionais As IEnumerable(Of AttributeValue) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.CamposAdicionais
+        Property IdentificadorTemporario As Guid? Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.IdentificadorTemporario
+        ReadOnly Property AllowNew As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowNew
+        ReadOnly Property AllowRemove As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowRemove
+        ReadOnly Property AllowUpdate As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowUpdate
+        Sub AtualizaDetalhesParciaisCarregados(todos As Boolean) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AtualizaDetalhesParciaisCarregados
+        End Sub
+        Sub AtualizaFotoCarregada(carregada As Boolean) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AtualizaFotoCarregada
+        End Sub
+        Function Clone() As Object Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Clone
+            Return MemberwiseClone()
+        End Function
+        Function GetCodigoHash() As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.GetCodigoHash
+            Return Nome
+        End Function
+        Function GetCodigoHashInicial() As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.GetCodigoHashInicial
+            Return Nome
+        End Function
+        Function TodosOsCamposCarregados() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.TodosOsCamposCarregados
+            Return True
+        End Function
+        Function FotoCarregada() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.FotoCarregada
+            Return True
+        End Function
+        Function DetalhesParciaisCarregados() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.DetalhesParciaisCarregados
+            Return True
+        End Function
+    End Class
+
 End Class
 
 ''' <summary>Reaches the private handlers and designer controls of part 004's forms, and answers their modal windows.</summary>
@@ -220,18 +415,25 @@ Module Janelas17
     ''' </summary>
     Public Function Respondendo17(acao As Action, resposta As Action(Of Form)) As List(Of String)
         Dim textos As New List(Of String)
+        Dim falha As Exception = Nothing
         Dim abertas = Application.OpenForms.Cast(Of Form).ToList()
         Using relogio As New Timer With {.Interval = 50}
             AddHandler relogio.Tick, Sub()
                                          For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not abertas.Contains(x)).ToList()
                                              If TypeOf f Is DevExpress.XtraEditors.XtraMessageBoxForm Then textos.Add(String.Join(" ", f.Controls.OfType(Of Label).Select(Function(l) l.Text)))
                                              abertas.Add(f)
-                                             resposta(f)
+                                             Try
+                                                 resposta(f)
+                                             Catch ex As Exception
+                                                 If falha Is Nothing Then falha = ex
+                                                 f.DialogResult = DialogResult.Cancel
+                                             End Try
                                          Next
                                      End Sub
             relogio.Start()
             acao()
         End Using
+        If falha IsNot Nothing Then Throw New Exception(falha.Message, falha)
         Return textos
     End Function
 

@@ -39,7 +39,7 @@ Partial Class AddGroup
         Me.txtOkCancelOperation.ConfirmOnCancel = True
         Me.txtOkCancelOperation.HasCalcelButton = True
         Me.txtOkCancelOperation.HasSaveButton = True
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveText = "OK"
         '
