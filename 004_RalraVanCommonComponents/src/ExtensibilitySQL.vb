@@ -56,10 +56,10 @@ Public Class ExtensibilitySQL
             If txtConnStr.EditValue IsNot Nothing AndAlso txtConnStr.EditValue <> 0 Then
                 Dim connection = ConnectionStrings.FirstOrDefault(Function(c) c.Identifier = CInt(txtConnStr.EditValue))
                 If connection IsNot Nothing Then
-                    lstColunas = DBHelper.GetListaColunasDeQuery(connection.ConnectionString, ACStr(txtSQL.EditValue), parametrosSql, _BError)
+                    lstColunas = DBHelper.GetListaColunasDeQuery(connection.ConnectionString, BUtils.ACStr(txtSQL.EditValue), parametrosSql, _BError)
                 End If
             Else
-                lstColunas = DBHelper.GetListaColunasDeQuery(Me.connectionString, ACStr(txtSQL.EditValue), parametrosSql, _BError)
+                lstColunas = DBHelper.GetListaColunasDeQuery(Me.connectionString, BUtils.ACStr(txtSQL.EditValue), parametrosSql, _BError)
             End If
 
             If lstColunas IsNot Nothing Then
@@ -159,10 +159,10 @@ Public Class ExtensibilitySQL
 
     Public Property SQL() As String
         Get
-            Return ACStr(txtSQL.EditValue)
+            Return BUtils.ACStr(txtSQL.EditValue)
         End Get
         Set(value As String)
-            txtSQL.EditValue = ACStr(value)
+            txtSQL.EditValue = BUtils.ACStr(value)
             ' Passing False skips the value prompt, so the column list is read with every
             ' parameter left as an empty string. Set SQL before ColunaValor and ColunaDescricao:
             ' their setters check against the list this call fills, and a one-column result here
@@ -176,7 +176,7 @@ Public Class ExtensibilitySQL
 
     Public Property ColunaValor As String
         Get
-            Return ACStr(cmbValor.EditValue)
+            Return BUtils.ACStr(cmbValor.EditValue)
         End Get
         Set(value As String)
             ' With no column list yet, any name is accepted without an error; otherwise a name not
@@ -190,13 +190,13 @@ Public Class ExtensibilitySQL
             Else
                 Me.cmbValor.ErrorText = String.Empty
             End If
-            Me.cmbValor.EditValue = ACStr(value)
+            Me.cmbValor.EditValue = BUtils.ACStr(value)
         End Set
     End Property
 
     Public Property ColunaDescricao As String
         Get
-            Return ACStr(cmbDescricao.EditValue)
+            Return BUtils.ACStr(cmbDescricao.EditValue)
         End Get
         Set(value As String)
             If Me.cmbDescricao.Properties.DataSource IsNot Nothing Then
@@ -208,7 +208,7 @@ Public Class ExtensibilitySQL
             Else
                 Me.cmbDescricao.ErrorText = String.Empty
             End If
-            Me.cmbDescricao.EditValue = ACStr(value)
+            Me.cmbDescricao.EditValue = BUtils.ACStr(value)
         End Set
     End Property
 

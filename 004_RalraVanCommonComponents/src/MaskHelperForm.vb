@@ -447,7 +447,7 @@ Public Class MaskHelperForm
     ''' editEditMask.Text alone, so the item's own mask survives. The explicit call covers the
     ''' case where SelectedIndex did not change and raised no event.
     ''' </summary>
-    Private Sub EditMaskEditorForm_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub EditMaskEditorForm_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
         If Visible Then
             If RepositoryItem IsNot Nothing Then
                 Dim index As Integer = maskTypesArray.IndexOf(RepositoryItem.Mask.MaskType)

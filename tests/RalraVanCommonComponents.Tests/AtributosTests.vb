@@ -323,6 +323,98 @@ Public Class AtributosTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AtributoSql_TheQueryRunsWithTheTypedParameters_OnTheConnectionPicked()
+        Executa("delete from AMS_AtribTiposModulos where Modulo like 'T17%' or Modulo='X17'; insert into AMS_AtribTiposModulos (Modulo, Ativo, [Description]) values ('T17A', 1, 'Alfa'), ('T17B', 1, 'Beta'), ('X17', 1, 'Outro')")
+        Executa("delete from WConnectionStrings where ConnectionId in (1701, 1702); delete from WConnection where Id in (1701, 1702); insert into WConnection (Id, Description) values (1701, 'Base'), (1702, 'Parada'); insert into WConnectionStrings (ConnectionId, Description, ConnectionString, [Current], Active) values (1701, 'Leitura', @p0, 1, 1), (1702, 'Leitura', @p1, 1, 1)",
+                Conexao, Conexao.Replace("127.0.0.1," & Porta, "127.0.0.1,1") & ";Connect Timeout=2")
+        Using janela As New Form, sql As New ExtensibilitySQL With {.Dock = DockStyle.Fill}
+            janela.Controls.Add(sql)
+            janela.Show()
+            sql.Initialize(Conexao)
+            Assert.Contains(sql.ConnectionStrings, Function(c) c.Identifier = 1701 AndAlso c.Description = "Base - Leitura")
+            sql.SQL = "select Modulo, [Description] from AMS_AtribTiposModulos where Modulo like @Prefixo order by Modulo"
+            sql.ColunaValor = "Modulo"
+            sql.ColunaDescricao = "Nome"
+            Assert.Equal(("", "Modulo"), (DirectCast(Membro17(sql, "cmbValor"), DevExpress.XtraEditors.BaseEdit).ErrorText, sql.ColunaValor))
+            Assert.Contains("(Nome)", DirectCast(Membro17(sql, "cmbDescricao"), DevExpress.XtraEditors.BaseEdit).ErrorText)
+
+            Dim testa = Function(ligacao As Integer) Respondendo17(Sub()
+                                                                      sql.ConnStrID = ligacao
+                                                                      Chama17(sql, "btnTestar_Click", Nothing, EventArgs.Empty)
+                                                                  End Sub,
+                                                                  Sub(f)
+                                                                      If TypeOf f Is ListagemVariablesEditForm Then
+                                                                          Dim variaveis = DirectCast(Membro17(f, "grdVariables"), MyDXGrid).MainView
+                                                                          DirectCast(variaveis, GridView).SetRowCellValue(0, "Value", "T17%")
+                                                                          Grava(f, "txtOkCancelOperation")
+                                                                      Else
+                                                                          f.DialogResult = DialogResult.OK
+                                                                      End If
+                                                                  End Sub)
+            Assert.Empty(testa(1701))
+            Assert.Equal({"T17A", "T17B"}, DirectCast(sql.Grelha17().DataSource, DataTable).AsEnumerable().Select(Function(r) CStr(r("Modulo"))))
+            Assert.NotEmpty(testa(1702))
+            Assert.Null(sql.Grelha17().DataSource)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ColunaSql_AcceptsAOneValueQueryOnTheListedFields_AndRefusesOthers()
+        Dim campos = New List(Of Lanletia.Shared.Libraries.Helpers.StringHelper) From {New Lanletia.Shared.Libraries.Helpers.StringHelper("Prefixo", "Prefixo")}
+        Using formulario As New AdicionarColunaSQLForm(Conexao, campos)
+            formulario.Show()
+            Dim tenta = Function(texto As String)
+                            DirectCast(Membro17(formulario, "editSqlQuery"), DevExpress.XtraEditors.BaseEdit).EditValue = texto
+                            DirectCast(Membro17(formulario, "editNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
+                            Return Respondendo17(Sub() Grava(formulario, "OkCancelOperation1"), Sub(f) If TypeOf f Is ListagemVariablesEditForm Then Grava(f, "txtOkCancelOperation") Else f.DialogResult = DialogResult.OK)
+                        End Function
+            Assert.Contains(tenta("select count(1) from AMS_AtribTiposModulos where Modulo like @Outro"), Function(m) m.Contains("não pertence à lista de campos"))
+            Assert.Contains(tenta("select Modulo from AMS_AtribTiposModulos"), Function(m) m.Contains("1 coluna com 1 linha"))
+            Assert.Null(formulario.Query)
+            Const consulta = "select count(1) from AMS_AtribTiposModulos where Modulo like @Prefixo"
+            Assert.Empty(tenta(consulta))
+            Assert.Equal((consulta, "Total"), (formulario.Query, formulario.NomeColuna))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NovaColuna_NameAndTypeAreRequired_AndTheTypeGivesTheFormat()
+        Using formulario As New ConfiguraNovaColunaForm
+            formulario.Show()
+            Dim guarda = Function() Respondendo17(Sub() Grava(formulario, "txtOkCancelOperation"), Sub(f) f.DialogResult = DialogResult.OK)
+            Assert.Equal({"O nome da coluna e o tipo de dados são obrigatórios!"}, guarda())
+            DirectCast(Membro17(formulario, "txtNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
+            DirectCast(Membro17(formulario, "editTipoDado"), DevExpress.XtraEditors.BaseEdit).EditValue = CInt(DevExpress.Data.UnboundColumnType.Decimal)
+            Assert.Empty(guarda())
+            Assert.Equal(("Total", CInt(DevExpress.Data.UnboundColumnType.Decimal), 1, True), (formulario.NomeColuna, formulario.TipoDados, formulario.Formato, formulario.AbreEditor))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mascara_ThePickedMaskIsTriedInTheTestBox_AndWrittenBackOnOk()
+        Dim item As New RepositoryItemTextEdit
+        item.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
+        item.Mask.EditMask = "n2"
+        Using formulario As New MaskHelperForm With {.RepositoryItem = item}
+            formulario.Show()
+            Dim tipo = DirectCast(Membro17(formulario, "maskTypeCombobox"), DevExpress.XtraEditors.ComboBoxEdit)
+            Dim mascara = DirectCast(Membro17(formulario, "editEditMask"), DevExpress.XtraEditors.TextEdit)
+            Dim teste = DirectCast(Membro17(formulario, "editTest"), DevExpress.XtraEditors.TextEdit)
+            Assert.Equal(("n2", DevExpress.XtraEditors.Mask.MaskType.Numeric), (mascara.Text, formulario.GetSelectedMaskType()))
+
+            tipo.SelectedIndex = tipo.Properties.Items.IndexOf(formulario.GetType().GetMethod("GetEnumNameByValue", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {DevExpress.XtraEditors.Mask.MaskType.RegEx}))
+            DirectCast(Membro17(formulario, "listMasks"), DevExpress.XtraEditors.ListBoxControl).SelectedIndex = 0
+            Assert.Equal("(0?\d|1\d|2[0-3])\:[0-5]\d", mascara.Text)
+            Assert.Equal(DevExpress.XtraEditors.Mask.MaskType.RegEx, teste.Properties.Mask.MaskType)
+            Assert.False(teste.Properties.ReadOnly)
+
+            formulario.DialogResult = DialogResult.OK
+            formulario.Close()
+        End Using
+        Assert.Equal((DevExpress.XtraEditors.Mask.MaskType.RegEx, "(0?\d|1\d|2[0-3])\:[0-5]\d"), (item.Mask.MaskType, item.Mask.EditMask))
+    End Sub
+
     ''' <summary>The gallery window a host hands in: it adds one image to those it is given.</summary>
     Private Class Galeria17
         Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria
@@ -403,6 +495,11 @@ Module Janelas17
             tipo = tipo.BaseType
         Loop
         Throw New MissingMemberException(dono.GetType().Name, nome)
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function Grelha17(sql As ExtensibilitySQL) As MyDXGrid
+        Return DirectCast(Membro17(sql, "grdResultados"), MyDXGrid)
     End Function
 
     Public Function Controlador17(modulo As String) As ExtensibilityController
