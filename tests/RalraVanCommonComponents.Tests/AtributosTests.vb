@@ -415,6 +415,32 @@ Public Class AtributosTests
         Assert.Equal((DevExpress.XtraEditors.Mask.MaskType.RegEx, "(0?\d|1\d|2[0-3])\:[0-5]\d"), (item.Mask.MaskType, item.Mask.EditMask))
     End Sub
 
+    <Fact>
+    Public Sub SemOsProgramasDeDocumentosEInqueritos_ThePanelStillWorks_AndTheirButtonsDoNothing()
+        Limpa("T17E")
+        Atributo(171701, "F", "Contrato", "T17E")
+        Atributo(171702, "I", "Satisfacao", "T17E")
+        Executa("update AMS_Atributos set SurveyID=5 where CodAtributo=171702")
+        Using janela As New Form
+            Dim painel = AbrePainel(janela, "T17E")
+            Assert.Null(Membro17(painel, "DocumentHelper"))
+            Assert.Null(Membro17(painel, "InqueritoHelper"))
+            Assert.Null(Membro17(painel, "FormulaHelper"))
+            For Each tipo In {Attribute.enumType.File, Attribute.enumType.Survey}
+                Dim h = Linha(painel, tipo)
+                DirectCast(painel.Grelha.MainView, GridView).SetRowCellValue(h, "Valor", "12")
+                Dim botoes = DirectCast(Editor(painel, h), RepositoryItemButtonEdit)
+                Assert.Equal({1, 2, 3}, botoes.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton).Select(Function(b) CInt(b.Tag)).Where(Function(t) t < 4).OrderBy(Function(t) t))
+                Dim edicao = DirectCast(botoes.CreateEditor(), DevExpress.XtraEditors.ButtonEdit)
+                For Each b In botoes.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton)
+                    Assert.Empty(Respondendo17(Sub() edicao.PerformClick(b), Sub(f) f.DialogResult = DialogResult.OK))
+                Next
+                Assert.Equal("12", Controlador(painel).Attributes(h).Valor)
+            Next
+            Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.RecalcularFormulas)
+        End Using
+    End Sub
+
     ''' <summary>The gallery window a host hands in: it adds one image to those it is given.</summary>
     Private Class Galeria17
         Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria
