@@ -63,7 +63,7 @@ Public Class AtributosTests
     <Fact>
     Public Sub Painel_EachTypeGetsItsEditor_AndTheValuesAreSavedAndReadBack()
         Executa("delete from AMS_AtribTiposModulos where Modulo like 'T17%'; insert into AMS_AtribTiposModulos (Modulo, Ativo, [Description]) values ('T17A', 1, 'Alfa'), ('T17B', 1, 'Beta')")
-        Executa("delete from AMS_AtributosModulo where CodModulo='T17P'; delete from DL_Extensibility_Fields where Module='T17P'")
+        Limpa("T17P")
         Dim tipos = {("T", "Texto"), ("N", "Numero"), ("D", "Data"), ("H", "Hora"), ("B", "Sim/Nao"), ("S", "Lista"), ("W", "HTML"), ("X", "Titulo")}
         For i = 0 To tipos.Length - 1
             Atributo(171001 + i, tipos(i).Item1, tipos(i).Item2, "T17P", sql:=If(tipos(i).Item1 = "S", "select Modulo, [Description] from AMS_AtribTiposModulos where Modulo like 'T17%'", Nothing), ordem:=i)
