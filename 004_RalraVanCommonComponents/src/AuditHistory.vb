@@ -45,8 +45,6 @@ Public Class AuditHistory
     End Sub
 
     Private Sub AuditHistory_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-
-        OnLoad(e)
         Me.Inicia()
 
     End Sub

@@ -1,0 +1,117 @@
+''' <summary>Part 004's audit dialogs on 003's audit log.</summary>
+Public Class AuditTests
+
+    Private Const Consulta As String = "select '<Sector><Registo><NodeKey>' + cast(@Id as varchar(10)) + '</NodeKey><Descr>' + @Descr + '</Descr></Registo></Sector>'"
+
+    ''' <summary>A Sector row changed from 'Antes' to 'Depois' with the reason given, audited as 003 does it.</summary>
+    Private Shared Function Alterado(id As Integer, motivo As String) As (Config As AuditLog.Configuration, Chaves As List(Of AuditLog.Configuration.Key))
+        Dim config As New AuditLog.Configuration With {.ModuleName = "T16Audit", .ModuleEntry = "Sector", .Description = "Sectores", .TableName = "Sector",
+            .Query = Consulta, .ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory, .DetailedChanges = True}
+        Assert.True(AuditLog.SetConfiguration(Conexao, 1, config).HasNoErrors)
+        config = AuditLog.GetConfiguration(Conexao, 1, "T16Audit", "Sector")
+        Executa("delete from AuditLog where Keys=@p0; delete from Sector where Id=@p1; insert into Sector (Id, Descr) values (@p1, 'Antes')", $"[Id:{id}]", id)
+        Dim chaves As New List(Of AuditLog.Configuration.Key) From {New AuditLog.Configuration.Key("Id", id, GetType(Integer))}
+        Using cn As New SqlConnection(Conexao)
+            cn.Open()
+            Dim tran = cn.BeginTransaction()
+            Dim servico As New AuditLogServico(tran, 1, chaves, config)
+            servico.SetPreAuditoria(AuditLog.Audit.enumOperation.Change)
+            Using cmd As New SqlCommand("update Sector set Descr='Depois' where Id=@Id", cn, tran)
+                cmd.Parameters.AddWithValue("@Id", id)
+                cmd.ExecuteNonQuery()
+            End Using
+            Assert.True(servico.SetPosAuditoria(New AuditoriaDetalhe(motivo, AuditLog.Audit.enumMode.Manual)).HasNoErrors)
+            tran.Commit()
+        End Using
+        Return (config, chaves)
+    End Function
+
+    <Fact>
+    Public Sub HistoryForm_ShowsTheRecordsChangeWithItsReasonAndValues()
+        Dim alteracao = Alterado(16101, "Correção do nome")
+        Using form As New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = 1}
+            form.Show()
+            form.LoadAuditLogs(alteracao.Config, alteracao.Chaves)
+            Dim historico = Membro(form, "AuditHistory1")
+            Assert.Equal("Correção do nome", Membro(historico, "txtReason").EditValue)
+            Assert.Equal("[Id:16101]", Membro(historico, "txtKeys").Text)
+            Assert.Equal(1, Membro(historico, "grdAuditsView").RowCount)
+            ' The change per table: one grid with the row before and the row after.
+            Dim grelha = DirectCast(Membro(historico, "txtFlowLayout"), Control).Controls(0).Controls.OfType(Of MyDXGrid).Single()
+            Dim tabela = DirectCast(grelha.DataSource, DataTable)
+            Assert.Equal({"Antes", "Depois"}, tabela.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).OrderBy(Function(x) x))
+
+            ' Filters: the search button (shown on request) reloads through the form with the reason typed.
+            form.AllowSearch = True
+            historico.ShowSearchButton = True
+            Membro(historico, "txtReasonFilter").EditValue = "outro motivo"
+            Membro(historico, "btnPesquisar").PerformClick()
+            Assert.Equal(0, Membro(historico, "grdAuditsView").RowCount)
+            Membro(historico, "txtReasonFilter").EditValue = "nome"
+            Membro(historico, "btnPesquisar").PerformClick()
+            Assert.Equal(1, Membro(historico, "grdAuditsView").RowCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DiffForm_ShowsEachTablesValuesBeforeAndAfter()
+        Dim alteracao = Alterado(16102, "Revisão")
+        Dim audit = AuditLog.GetAudits(Conexao, 1, New AuditLog.Audit.Filter With {.ModuleName = "T16Audit", .Keys = alteracao.Chaves}).Single()
+        Using form As New AuditDiffForm()
+            form.Show()
+            form.Audit = audit
+            Dim controlos = DirectCast(Membro(form, "txtFlowLayout"), Control).Controls
+            Assert.Equal("Registo | 16102", controlos.OfType(Of DevExpress.XtraEditors.LabelControl).Single().Text)
+            Dim tabela = DirectCast(controlos.OfType(Of MyDXGrid).Single().DataSource, DataTable)
+            Assert.Equal({"Antes", "Depois"}, tabela.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).OrderBy(Function(x) x))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConfigurationForm_EditsSavedAndReadBackThrough003()
+        Dim config = Alterado(16103, "x").Config
+        Using form As New AuditConfigurationForm With {.Configuration = config}
+            AddHandler form.SaveEvent, Sub(o, e) e.Cancel = AuditLog.SetConfiguration(Conexao, 1, form.Configuration).HasErrors
+            form.Show()
+            Assert.Equal("Sectores", Membro(form, "txtDescription").EditValue)
+            Membro(form, "txtDescription").EditValue = "Sectores da empresa"
+            Membro(form, "txtReasonInput").EditValue = CInt(AuditLog.Configuration.enumReasonInput.NotAsk)
+            Membro(form, "btnSave").PerformClick()
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+        End Using
+        Dim lida = AuditLog.GetConfiguration(Conexao, 1, "T16Audit", "Sector")
+        Assert.Equal("Sectores da empresa", lida.Description)
+        Assert.Equal(AuditLog.Configuration.enumReasonInput.NotAsk, lida.ReasonInput)
+    End Sub
+
+    <Fact>
+    Public Sub MandatoryReason_RefusedWhileEmpty()
+        Dim audit As New AuditLog.Audit()
+        Using form As New AuditReasonForm With {.Configuration = New AuditLog.Configuration With {.ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory}, .Audit = audit}
+            form.Show()
+            Dim gravar = DirectCast(Membro(form, "btnSave"), Control)
+            Assert.False(gravar.Enabled)
+            Chama(form, "OnKeyUp", New KeyEventArgs(Keys.Escape))
+            Assert.Equal(DialogResult.None, form.DialogResult)
+            Membro(form, "txtReason").EditValue = "Pedido do cliente"
+            Assert.Equal("Pedido do cliente", audit.Reason)
+            Assert.True(gravar.Enabled)
+        End Using
+        Using form As New AuditReasonForm With {.Configuration = New AuditLog.Configuration With {.ReasonInput = AuditLog.Configuration.enumReasonInput.AskNotMandatory}, .Audit = New AuditLog.Audit()}
+            form.Show()
+            Assert.True(DirectCast(Membro(form, "btnSave"), Control).Enabled)
+        End Using
+
+        Using form As New Forms.ReasonForm With {.Title = "Motivo"}
+            form.Show()
+            Dim botoes = DirectCast(Membro(form, "txtOkCancelOperation"), OkCancelOperation)
+            Assert.False(botoes.Enabled)
+            Membro(form, "txtReason").EditValue = "Anulado"
+            Assert.True(botoes.Enabled)
+            botoes.ButtonSave.PerformClick()
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+            Assert.Equal("Anulado", form.Reason)
+        End Using
+    End Sub
+
+End Class
