@@ -30,26 +30,26 @@ Public Class AuditTests
     Public Sub HistoryForm_ShowsTheRecordsChangeWithItsReasonAndValues()
         Dim alteracao = Alterado(16101, "Correção do nome")
         Using form As New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = 1}
-            form.Show()
+            Mostra16(form)
             form.LoadAuditLogs(alteracao.Config, alteracao.Chaves)
-            Dim historico = Membro(form, "AuditHistory1")
-            Assert.Equal("Correção do nome", Membro(historico, "txtReason").EditValue)
-            Assert.Equal("[Id:16101]", Membro(historico, "txtKeys").Text)
-            Assert.Equal(1, Membro(historico, "grdAuditsView").RowCount)
+            Dim historico = Membro16(form, "AuditHistory1")
+            Assert.Equal("Correção do nome", Membro16(historico, "txtReason").EditValue)
+            Assert.Equal("[Id:16101]", Membro16(historico, "txtKeys").Text)
+            Assert.Equal(1, Membro16(historico, "grdAuditsView").RowCount)
             ' The change per table: one grid with the row before and the row after.
-            Dim grelha = DirectCast(Membro(historico, "txtFlowLayout"), Control).Controls(0).Controls.OfType(Of MyDXGrid).Single()
+            Dim grelha = DirectCast(Membro16(historico, "txtFlowLayout"), Control).Controls(0).Controls.OfType(Of MyDXGrid).Single()
             Dim tabela = DirectCast(grelha.DataSource, DataTable)
             Assert.Equal({"Antes", "Depois"}, tabela.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).OrderBy(Function(x) x))
 
             ' Filters: the search button (shown on request) reloads through the form with the reason typed.
             form.AllowSearch = True
             historico.ShowSearchButton = True
-            Membro(historico, "txtReasonFilter").EditValue = "outro motivo"
-            Membro(historico, "btnPesquisar").PerformClick()
-            Assert.Equal(0, Membro(historico, "grdAuditsView").RowCount)
-            Membro(historico, "txtReasonFilter").EditValue = "nome"
-            Membro(historico, "btnPesquisar").PerformClick()
-            Assert.Equal(1, Membro(historico, "grdAuditsView").RowCount)
+            Membro16(historico, "txtReasonFilter").EditValue = "outro motivo"
+            Membro16(historico, "btnPesquisar").PerformClick()
+            Assert.Equal(0, Membro16(historico, "grdAuditsView").RowCount)
+            Membro16(historico, "txtReasonFilter").EditValue = "nome"
+            Membro16(historico, "btnPesquisar").PerformClick()
+            Assert.Equal(1, Membro16(historico, "grdAuditsView").RowCount)
         End Using
     End Sub
 
@@ -58,9 +58,9 @@ Public Class AuditTests
         Dim alteracao = Alterado(16102, "Revisão")
         Dim audit = AuditLog.GetAudits(Conexao, 1, New AuditLog.Audit.Filter With {.ModuleName = "T16Audit", .Keys = alteracao.Chaves}).Single()
         Using form As New AuditDiffForm()
-            form.Show()
+            Mostra16(form)
             form.Audit = audit
-            Dim controlos = DirectCast(Membro(form, "txtFlowLayout"), Control).Controls
+            Dim controlos = DirectCast(Membro16(form, "txtFlowLayout"), Control).Controls
             Assert.Equal("Registo | 16102", controlos.OfType(Of DevExpress.XtraEditors.LabelControl).Single().Text)
             Dim tabela = DirectCast(controlos.OfType(Of MyDXGrid).Single().DataSource, DataTable)
             Assert.Equal({"Antes", "Depois"}, tabela.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).OrderBy(Function(x) x))
@@ -72,11 +72,11 @@ Public Class AuditTests
         Dim config = Alterado(16103, "x").Config
         Using form As New AuditConfigurationForm With {.Configuration = config}
             AddHandler form.SaveEvent, Sub(o, e) e.Cancel = AuditLog.SetConfiguration(Conexao, 1, form.Configuration).HasErrors
-            form.Show()
-            Assert.Equal("Sectores", Membro(form, "txtDescription").EditValue)
-            Membro(form, "txtDescription").EditValue = "Sectores da empresa"
-            Membro(form, "txtReasonInput").EditValue = CInt(AuditLog.Configuration.enumReasonInput.NotAsk)
-            Membro(form, "btnSave").PerformClick()
+            Mostra16(form)
+            Assert.Equal("Sectores", Membro16(form, "txtDescription").EditValue)
+            Membro16(form, "txtDescription").EditValue = "Sectores da empresa"
+            Membro16(form, "txtReasonInput").EditValue = CInt(AuditLog.Configuration.enumReasonInput.NotAsk)
+            Membro16(form, "btnSave").PerformClick()
             Assert.Equal(DialogResult.OK, form.DialogResult)
         End Using
         Dim lida = AuditLog.GetConfiguration(Conexao, 1, "T16Audit", "Sector")
@@ -88,25 +88,25 @@ Public Class AuditTests
     Public Sub MandatoryReason_RefusedWhileEmpty()
         Dim audit As New AuditLog.Audit()
         Using form As New AuditReasonForm With {.Configuration = New AuditLog.Configuration With {.ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory}, .Audit = audit}
-            form.Show()
-            Dim gravar = DirectCast(Membro(form, "btnSave"), Control)
+            Mostra16(form)
+            Dim gravar = DirectCast(Membro16(form, "btnSave"), Control)
             Assert.False(gravar.Enabled)
-            Chama(form, "OnKeyUp", New KeyEventArgs(Keys.Escape))
+            Chama16(form, "OnKeyUp", New KeyEventArgs(Keys.Escape))
             Assert.Equal(DialogResult.None, form.DialogResult)
-            Membro(form, "txtReason").EditValue = "Pedido do cliente"
+            Membro16(form, "txtReason").EditValue = "Pedido do cliente"
             Assert.Equal("Pedido do cliente", audit.Reason)
             Assert.True(gravar.Enabled)
         End Using
         Using form As New AuditReasonForm With {.Configuration = New AuditLog.Configuration With {.ReasonInput = AuditLog.Configuration.enumReasonInput.AskNotMandatory}, .Audit = New AuditLog.Audit()}
-            form.Show()
-            Assert.True(DirectCast(Membro(form, "btnSave"), Control).Enabled)
+            Mostra16(form)
+            Assert.True(DirectCast(Membro16(form, "btnSave"), Control).Enabled)
         End Using
 
         Using form As New Forms.ReasonForm With {.Title = "Motivo"}
-            form.Show()
-            Dim botoes = DirectCast(Membro(form, "txtOkCancelOperation"), OkCancelOperation)
+            Mostra16(form)
+            Dim botoes = DirectCast(Membro16(form, "txtOkCancelOperation"), OkCancelOperation)
             Assert.False(botoes.Enabled)
-            Membro(form, "txtReason").EditValue = "Anulado"
+            Membro16(form, "txtReason").EditValue = "Anulado"
             Assert.True(botoes.Enabled)
             botoes.ButtonSave.PerformClick()
             Assert.Equal(DialogResult.OK, form.DialogResult)

@@ -366,10 +366,12 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItemGridLookUpEditBase : RepositoryItemLookUpEditBase
     {
         DevExpress.XtraGrid.Views.Grid.GridView view;
-        public RepositoryItemGridLookUpEditBase() { view = new DevExpress.XtraGrid.Views.Grid.GridView(); }
+        // The popup's own grid: the view belongs to it from the start (code reads View.GridControl before any popup).
+        readonly DevExpress.XtraGrid.GridControl popupGrid = new DevExpress.XtraGrid.GridControl();
+        public RepositoryItemGridLookUpEditBase() { View = new DevExpress.XtraGrid.Views.Grid.GridView(); }
         /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView).</summary>
-        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set => view = value; }
-        public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => view = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
+        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set { view = value; if (view != null && view.GridControl == null) view.GridControl = popupGrid; } }
+        public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => View = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
         public PopupFilterMode PopupFilterMode { get; set; }
         public bool ShowFooter { get; set; }
     }
