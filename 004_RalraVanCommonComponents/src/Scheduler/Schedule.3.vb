@@ -265,9 +265,9 @@ Partial Public Class Schedule
         Next
 
         Dim aAreas As New List(Of String)
-        For Each iArea As Area In txtAreas.CheckedItems
+        For Each iArea As String In txtAreas.CheckedItems
             ' Area ids are de-duplicated, so an area checked twice is stored once.
-            If Not aAreas.Any(Function(a) a = iArea.Id) Then aAreas.Add(iArea.Id)
+            If Not aAreas.Any(Function(a) a = iArea) Then aAreas.Add(iArea)
         Next
         _SearchFilter.AreasSelecionadas = aAreas
         _SearchFilter.View = (cbView.EditValue)

@@ -244,7 +244,7 @@ Namespace Scheduler
             Dim lstAppoints As List(Of SharedScheduler.Appointment) = Nothing
             Try
                 lstAppoints = SharedScheduler.GetAppointments(StConnection, 0, 0, Filter)
-            Catch appointmentsException As System.Data.SqlClient.SqlException
+            Catch appointmentsException As Microsoft.Data.SqlClient.SqlException
                 ' On a database failure the storage keeps the appointments it already shows, and
                 ' the previous value of IsFilterChanged stays as it was.
                 lstAppoints = Nothing

@@ -366,11 +366,9 @@ namespace DevExpress.XtraEditors.Repository
     public partial class RepositoryItemGridLookUpEditBase : RepositoryItemLookUpEditBase
     {
         DevExpress.XtraGrid.Views.Grid.GridView view;
-        // The popup's own grid: the view belongs to it from the start (code reads View.GridControl before any popup).
-        readonly DevExpress.XtraGrid.GridControl popupGrid = new DevExpress.XtraGrid.GridControl();
         public RepositoryItemGridLookUpEditBase() { View = new DevExpress.XtraGrid.Views.Grid.GridView(); }
-        /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView).</summary>
-        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set { view = value; if (view != null && view.GridControl == null) view.GridControl = popupGrid; } }
+        /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView), held by the item's embedded grid control until a popup shows it.</summary>
+        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set { view = value; if (view != null && view.GridControl == null) new DevExpress.XtraGrid.GridControl().MainView = view; } }
         public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => View = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
         public PopupFilterMode PopupFilterMode { get; set; }
         public bool ShowFooter { get; set; }
