@@ -481,7 +481,7 @@ CREATE TABLE ScheduleResourcesExt (
     CONSTRAINT PK_ScheduleResourcesExt PRIMARY KEY (Area, ScheduleId, ResourceId)
 )
 GO
-CREATE TABLE ScheduleLabels (Id int NOT NULL PRIMARY KEY, Descr varchar(200) NULL, Color int NULL)
+CREATE TABLE ScheduleLabels (Id int NOT NULL PRIMARY KEY, Label varchar(200) NULL, Color varchar(50) NULL)
 GO
 CREATE TABLE AMS_Integra (
     Id int NOT NULL PRIMARY KEY,

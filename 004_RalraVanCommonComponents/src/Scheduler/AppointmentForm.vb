@@ -23,7 +23,8 @@ Namespace Scheduler
             Next
             If AppointmentId > 0 Then
                 Dim parametros() As Object = Nothing
-                DBHelper.AdicionaParametros(parametros, "Id", SqlDbType.Int, AppointmentId)
+                DBHelper.LimpaParametros(parametros)
+                DBHelper.AdicionaParametros(parametros, "@Id", SqlDbType.Int, AppointmentId)
                 Dim dados = DBHelper.ExecuteDataSet(conexao, "select AlertaTipo, AlertaValor from Schedule where Id=@Id; " &
                                                     "select Email from ScheduleExternalResources where ScheduleId=@Id and isnull(Activo, 1) = 1 order by Ln", parametros)
                 If dados.Tables(0).Rows.Count > 0 Then
