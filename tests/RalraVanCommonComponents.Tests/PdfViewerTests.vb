@@ -50,4 +50,67 @@ Public Class PdfViewerTests
         End Using
     End Sub
 
+    ''' <summary>The scanner settings the host keeps (handed to the dialog as its service).</summary>
+    Private Class Definicoes
+        Implements Interfaces.IScannerDefinicoes
+        Public Property Id As Integer Implements Interfaces.IScannerDefinicoes.Id
+        Public Property UtilizadorId As Integer Implements Interfaces.IScannerDefinicoes.UtilizadorId
+        Public Property ModuloId As Integer Implements Interfaces.IScannerDefinicoes.ModuloId
+        Public Property MaquinaId As String Implements Interfaces.IScannerDefinicoes.MaquinaId
+        Public Property ScannerNome As String Implements Interfaces.IScannerDefinicoes.ScannerNome
+        Public Property Cor As Integer Implements Interfaces.IScannerDefinicoes.Cor
+        Public Property DPI As Integer Implements Interfaces.IScannerDefinicoes.DPI
+        Public Property Zoom As Integer Implements Interfaces.IScannerDefinicoes.Zoom
+    End Class
+
+    Private Class Servico
+        Implements Interfaces.IScannerDefinicoesServico
+        Public ReadOnly Gravadas As New List(Of Interfaces.IScannerDefinicoes)
+        Public Function GetDefinicoesScanners(conexao As String) As IEnumerable(Of Interfaces.IScannerDefinicoes) Implements Interfaces.IScannerDefinicoesServico.GetDefinicoesScanners
+            Return Gravadas
+        End Function
+        Public Function GetDefinicoesScanners(conexao As String, utilizadorId As Integer, moduloId As Integer, scannerNome As String) As IEnumerable(Of Interfaces.IScannerDefinicoes) Implements Interfaces.IScannerDefinicoesServico.GetDefinicoesScanners
+            Return Gravadas.Where(Function(d) d.UtilizadorId = utilizadorId AndAlso d.ModuloId = moduloId AndAlso d.ScannerNome = scannerNome)
+        End Function
+        Public Function GetDefinicoesScanner(conexao As String, chave As Integer) As Interfaces.IScannerDefinicoes Implements Interfaces.IScannerDefinicoesServico.GetDefinicoesScanner
+            Return Gravadas.FirstOrDefault(Function(d) d.Id = chave)
+        End Function
+        Public Function NovasDefinicoesScanner(utilizadorId As Integer, maquinaId As String, moduloId As Integer, dpi As Integer, cor As Integer) As Interfaces.IScannerDefinicoes Implements Interfaces.IScannerDefinicoesServico.NovasDefinicoesScanner
+            Return New Definicoes With {.UtilizadorId = utilizadorId, .MaquinaId = maquinaId, .ModuloId = moduloId, .DPI = dpi, .Cor = cor}
+        End Function
+        Public Function SetDefinicoesScanner(conexao As String, definicoesScanner As Interfaces.IScannerDefinicoes) As BError Implements Interfaces.IScannerDefinicoesServico.SetDefinicoesScanner
+            If Not Gravadas.Contains(definicoesScanner) Then Gravadas.Add(definicoesScanner)
+            Return New BError()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ScannerSettings_ShowsTheGivenSettings_SavesTheChangesThroughTheService()
+        Dim servico As New Servico()
+        Dim atuais As New Definicoes With {.Id = 1, .UtilizadorId = 1, .ModuloId = 5, .MaquinaId = "PC1", .Cor = 2, .DPI = 300, .Zoom = 100}
+        Using form As New DefinicoesScannerForm(Conexao, 1, "PC1", 5, "Scanner A", servico, atuais)
+            Mostra16(form)
+            Assert.Equal({2, 300, 100}, {CInt(Membro16(form, "cmbCor").EditValue), CInt(Membro16(form, "cmbDPI").EditValue), CInt(Membro16(form, "editZoom").EditValue)})
+            Membro16(form, "editZoom").EditValue = 120
+            Dim mensagens = Respondendo16(Sub() DirectCast(Membro16(form, "txtOkCancel"), OkCancelOperation).ButtonSave.PerformClick())
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+            Assert.Same(atuais, servico.Gravadas.Single())
+            Assert.Equal((120, "Scanner A"), (atuais.Zoom, atuais.ScannerNome))
+        End Using
+
+        ' No settings yet: a mandatory field left empty is refused; filled in, new settings are made by the service.
+        Using form As New DefinicoesScannerForm(Conexao, 1, "PC1", 6, "Scanner B", servico)
+            Mostra16(form)
+            Dim gravar = DirectCast(Membro16(form, "txtOkCancel"), OkCancelOperation).ButtonSave
+            Assert.Contains("O campo Cor é obrigatório", Respondendo16(Sub() gravar.PerformClick()).Single())
+            Assert.Single(servico.Gravadas)
+            Membro16(form, "cmbCor").EditValue = 1
+            Membro16(form, "cmbDPI").EditValue = 200
+            Membro16(form, "editZoom").EditValue = 80
+            Respondendo16(Sub() gravar.PerformClick())
+            Dim novas = servico.Gravadas.Last()
+            Assert.Equal((6, "PC1", "Scanner B", 1, 200, 80), (novas.ModuloId, novas.MaquinaId, novas.ScannerNome, novas.Cor, novas.DPI, novas.Zoom))
+        End Using
+    End Sub
+
 End Class
