@@ -34,4 +34,70 @@ Public Class NotificationFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TemplatesForm_CreatesEditsAndDeletesATemplate()
+        Dim tipo = "T16" & Guid.NewGuid().ToString("N")
+        Dim ModelosDoTipo = Function() Lanletia.GalveTor.Shared.Libraries.Notifications.GetTemplates(Conexao, New Lanletia.GalveTor.Shared.Libraries.Notifications.Template.Filter With {.Type = tipo})
+        Using form As New TemplatesForm With {.ConnectionString = Conexao}
+            Mostra16(form)
+            Membro16(form, "btnNew").PerformClick()
+            Membro16(form, "txtDescription").EditValue = "Aviso de visita"
+            Membro16(form, "txtSubject").EditValue = "Visita marcada"
+            Membro16(form, "txtType").EditValue = tipo
+            Membro16(form, "txtActive").EditValue = True
+            DirectCast(Membro16(form, "txtTemplate"), DevExpress.XtraRichEdit.RichEditControl).Document.HtmlText = "<p>A visita esta marcada.</p>"
+            Membro16(form, "btnSave").PerformClick()
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+        End Using
+        Dim criado = ModelosDoTipo().Single()
+        Assert.Equal(("Aviso de visita", "Visita marcada", True), (criado.Description, criado.Subject, criado.Active))
+        Assert.Contains("A visita esta marcada.", criado.Template)
+
+        Using form As New TemplatesForm With {.ConnectionString = Conexao}
+            Mostra16(form)
+            form.Template = form.Templates.Single(Function(t) t.Id = criado.Id)
+            Membro16(form, "txtDescription").EditValue = "Aviso de visita (cliente)"
+            Membro16(form, "btnSave").PerformClick()
+        End Using
+        Assert.Equal("Aviso de visita (cliente)", ModelosDoTipo().Single().Description)
+
+        Using form As New TemplatesForm With {.ConnectionString = Conexao}
+            Mostra16(form)
+            form.Template = form.Templates.Single(Function(t) t.Id = criado.Id)
+            Membro16(form, "btnDelete").PerformClick()
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+        End Using
+        Assert.Empty(ModelosDoTipo())
+    End Sub
+
+    <Fact>
+    Public Sub AccountsForm_SavesTestsAndDeletesAnAccount()
+        Dim nome = "T16 " & Guid.NewGuid().ToString("N")
+        Using smtp As New SmtpStandIn()
+            Using form As New AccountsForm With {.ConnectionString = Conexao}
+                Mostra16(form)
+                Membro16(form, "btnNew").PerformClick()
+                Membro16(form, "txtDescr").EditValue = nome
+                Membro16(form, "txtSMTPFrom").EditValue = "lanletia@example.test"
+                Membro16(form, "txtSMTPHost").EditValue = "127.0.0.1"
+                Membro16(form, "txtSMTPPort").Value = smtp.Porta
+                Membro16(form, "txtSMTPUserName").EditValue = "lanletia"
+                Membro16(form, "btnSave").PerformClick()
+                Assert.Equal(DialogResult.OK, form.DialogResult)
+            End Using
+            Dim conta = Lanletia.GalveTor.Shared.Libraries.Notifications.GetAccounts(Conexao).Single(Function(a) a.Descr = nome)
+            Assert.Equal(("127.0.0.1", smtp.Porta), (conta.SMTPHost, conta.SMTPPort))
+
+            ' The test runs 007's account checks; the form has no field for the test address (nor does 007 keep one), so it is reported missing.
+            Using form As New AccountsForm With {.ConnectionString = Conexao}
+                Mostra16(form)
+                form.Account = form.Accounts.Single(Function(a) a.ID = conta.ID)
+                Assert.Contains("email da conta", Respondendo16(Sub() Membro16(form, "btnTest").PerformClick()).Single())
+                Membro16(form, "btnDelete").PerformClick()
+                Assert.Equal(DialogResult.OK, form.DialogResult)
+            End Using
+            Assert.DoesNotContain(Lanletia.GalveTor.Shared.Libraries.Notifications.GetAccounts(Conexao), Function(a) a.Descr = nome)
+        End Using
+    End Sub
+
 End Class
