@@ -90,7 +90,7 @@ Partial Class AddContactsForm
         Me.txtOkCancelOperation.ConfirmOnCancel = True
         Me.txtOkCancelOperation.HasCalcelButton = True
         Me.txtOkCancelOperation.HasSaveButton = True
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Add
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Edit
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveIcon = CType(resources.GetObject("txtOkCancelOperation.SaveIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveText = "OK"

@@ -100,4 +100,26 @@ Public Class NotificationFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AddContactsForm_AddsTheChosenContactToTheFieldPicked()
+        Executa("delete from Colab where ID=1611; insert into Colab (ID, Nome, Email, Activo) values (1611, 'Rita T16', 'rita16@example.test', 1)")
+        Dim extra As New List(Of Lanletia.GalveTor.Shared.Libraries.Notifications.SuggestedContact) From {New Lanletia.GalveTor.Shared.Libraries.Notifications.SuggestedContact With {.Nome = "Cliente", .Email = "cliente@example.test"}}
+        Using form As New AddContactsForm(Conexao, "gestor@example.test", "", "", extra)
+            Mostra16(form)
+            Dim vista = DirectCast(Membro16(form, "grdContactView"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim contactos = Enumerable.Range(0, vista.RowCount).Select(Function(i) DirectCast(vista.GetRow(i), Lanletia.GalveTor.Shared.Libraries.Notifications.SuggestedContact).Email).ToList()
+            Assert.Equal("cliente@example.test", contactos(0))
+            Assert.Contains("rita16@example.test", contactos)
+
+            vista.ClearSelection()
+            vista.SelectRow(contactos.IndexOf("rita16@example.test"))
+            Membro16(form, "btnTo").PerformClick()
+            vista.ClearSelection()
+            vista.SelectRow(0)
+            Membro16(form, "btnBCC").PerformClick()
+            DirectCast(Membro16(form, "txtOkCancelOperation"), OkCancelOperation).ButtonSave.PerformClick()
+            Assert.Equal(("gestor@example.test; rita16@example.test", "", "cliente@example.test"), (form.ToContacts, form.CCContacts, form.BCCContacts))
+        End Using
+    End Sub
+
 End Class
