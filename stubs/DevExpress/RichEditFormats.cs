@@ -175,7 +175,8 @@ namespace DevExpress.Docs.Stub
         public static string ToHtml(IEnumerable<string> paragraphs)
         {
             var sb = new StringBuilder("<!DOCTYPE html>\r\n<html><head><meta charset=\"utf-8\"></head><body>\r\n");
-            foreach (var p in paragraphs) sb.Append("<p>").Append(System.Net.WebUtility.HtmlEncode(p)).Append("</p>\r\n");
+            // Only markup characters are escaped: the page is UTF-8, other characters (such as a template's §field§) stay as typed.
+            foreach (var p in paragraphs) sb.Append("<p>").Append(p.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("\"", "&quot;")).Append("</p>\r\n");
             return sb.Append("</body></html>").ToString();
         }
 

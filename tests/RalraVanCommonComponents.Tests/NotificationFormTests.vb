@@ -122,4 +122,36 @@ Public Class NotificationFormTests
         End Using
     End Sub
 
+    ''' <summary>A notification type a module exports: its properties are the fields a template may hold.</summary>
+    <ComponentModel.Composition.Export(GetType(Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes))>
+    Public Class EncomendaT16
+        Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes
+        Public Property Identifier As String = "EncomendaT16" Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.Identifier
+        Public Property Name As String = "Encomenda" Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.Name
+        Public Property AditionalFields As Dictionary(Of String, Object) Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.AditionalFields
+        Public Property PropertyDescriptions As Dictionary(Of String, String) Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.PropertyDescriptions
+        Public Property Numero As Integer
+        <ComponentModel.DisplayName("Cliente")>
+        Public Property NomeCliente As String
+    End Class
+
+    <Fact>
+    Public Sub MyTemplateEditor_ListsTheTypesFields_AndInsertsTheChosenOne()
+        Using form As New Form, editor As New MyTemplateEditor With {.TemplateName = "EncomendaT16", .Dock = DockStyle.Fill}
+            form.Controls.Add(editor)
+            Mostra16(form)
+            editor.Inicia("RalraVanCommonComponents.Tests")
+            Dim arvore = DirectCast(Membro16(editor, "Tree"), Infragistics.Win.UltraWinTree.UltraTree)
+            Dim limite = Now.AddSeconds(10)
+            Do While arvore.Nodes.Count = 0 AndAlso Now < limite
+                Application.DoEvents()
+            Loop
+            Assert.Equal({"§Cliente§:NomeCliente", "§Numero§:Numero"}, arvore.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key & ":" & n.Text).OrderBy(Function(x) x))
+
+            arvore.SelectedNode = arvore.Nodes("§Numero§")
+            Chama16(editor, "Tree_DoubleClick", arvore, EventArgs.Empty)
+            Assert.Contains("§Numero§", editor.HTML)
+        End Using
+    End Sub
+
 End Class

@@ -3,11 +3,12 @@ Imports SharedScheduler = Lanletia.Shared.Libraries.Scheduler
 ''' <summary>Part 004's Scheduler.Schedule control on 003's scheduler.</summary>
 Public Class ScheduleTests
 
-    ''' <summary>Employee 1601 in sector 161 and an appointment of theirs tomorrow at 10:00.</summary>
+    ''' <summary>Employee 1601 in sector 161, responsible for 161, and an appointment of theirs tomorrow at 10:00.</summary>
     Private Shared Function NovaMarcacao() As SharedScheduler.Appointment
-        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id=1601; delete from ColabSec where ColabID=1601; delete from Sector where Id=161")
+        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id=1601; delete from ColabSec where ColabID=1601; delete from Sector where Id=161; delete from RespColab where RespID=161; delete from Resp where Id=161")
         Executa("insert into Sector (Id, Descr) values (161, 'Oficina'); insert into ColabSec (ColabID, SectorId) values (1601, 161);
-                 insert into IM_Users (Id, Name, Employee_Id, Email, Type, Active) values (1601, 'Ana T16', 1601, 'ana16@lanletia.test', 1, 1)")
+                 insert into IM_Users (Id, Name, Employee_Id, Email, Type, Active) values (1601, 'Ana T16', 1601, 'ana16@lanletia.test', 1, 1);
+                 insert into Resp (Id, Descr, activo) values (161, 'Manutenção T16', 1); insert into RespColab (RespID, ColabID) values (161, 1601)")
         Dim amanha = Today.AddDays(1)
         Dim marcacao As New SharedScheduler.Appointment With {.Subject = "Revisão T16", .Location = "Oficina", .Description = "", .LabelId = 1, .StartDate = amanha.AddHours(10), .EndDate = amanha.AddHours(11),
             .Resources = New List(Of SharedScheduler.Appointment.Resource) From {New SharedScheduler.Appointment.Resource With {.ResourceId = "1601"}},

@@ -383,7 +383,7 @@ Partial Public Class Schedule
         ' Takes the responsibility behind the toggled item, keeps only those of its resources that
         ' are also in Resources, and passes their ids on. First throws if no responsibility has
         ' that item's Id.
-        Dim oListId As List(Of String) = Responsibilities.First(Function(R) R.Id = CType(txtResponsabilities.Items.Item(e.Index).Value, Responsibility).Id).Resources.Where(Function(r) Resources.Any(Function(res) res.Id = r.Id)).Select(Function(rs) Resources.First(Function(res) res.Id = rs.Id).Id).ToList
+        Dim oListId As List(Of String) = Responsibilities.First(Function(R) R.Id = CStr(txtResponsabilities.GetItemValue(e.Index))).Resources.Where(Function(r) Resources.Any(Function(res) res.Id = r.Id)).Select(Function(rs) Resources.First(Function(res) res.Id = rs.Id).Id).ToList
         ChangeUsersSelectionById(oListId, e.State = CheckState.Checked)
         txtEmployees.EndUpdate()
         schedulerControl.EndUpdate()
