@@ -3,12 +3,17 @@ Imports SharedScheduler = Lanletia.Shared.Libraries.Scheduler
 ''' <summary>Part 004's Scheduler.Schedule control on 003's scheduler.</summary>
 Public Class ScheduleTests
 
-    ''' <summary>Employee 1601 in sector 161, responsible for 161, and an appointment of theirs tomorrow at 10:00.</summary>
+    ''' <summary>No saved search filter; employee 1601 in sector 161, responsible for 161, and an appointment of theirs tomorrow at 10:00.</summary>
     Private Shared Function NovaMarcacao() As SharedScheduler.Appointment
-        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id=1601; delete from ColabSec where ColabID=1601; delete from Sector where Id=161; delete from RespColab where RespID=161; delete from Resp where Id=161")
+        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id=1601; delete from ColabSec where ColabID=1601; delete from Sector where Id=161; delete from RespColab where RespID=161; delete from Resp where Id=161;
+                 delete from ScheduleExt where Area='T16Obras'; delete from ScheduleResourcesExt where Area='T16Obras';
+                 delete from DL_LayoutUsers where LayoutId in (select Id from DL_Layouts where ModuleName='Schedule' and Property='Search'); delete from DL_Layouts where ModuleName='Schedule' and Property='Search'")
         Executa("insert into Sector (Id, Descr) values (161, 'Oficina'); insert into ColabSec (ColabID, SectorId) values (1601, 161);
                  insert into IM_Users (Id, Name, Employee_Id, Email, Type, Active) values (1601, 'Ana T16', 1601, 'ana16@lanletia.test', 1, 1);
                  insert into Resp (Id, Descr, activo) values (161, 'Manutenção T16', 1); insert into RespColab (RespID, ColabID) values (161, 1601)")
+        ' An appointment of another module (read only, opened by the host).
+        Executa("insert into ScheduleExt (Area, Id, Subject, Location, StartDate, EndDate, ModuleId, ModuleEntry, RecordId) values ('T16Obras', '9', 'Obra T16', '', @p0, @p1, 77, 'Obras', 'OB-9');
+                 insert into ScheduleResourcesExt (Area, ScheduleId, ResourceId) values ('T16Obras', '9', 1601)", Today.AddDays(1).AddHours(14), Today.AddDays(1).AddHours(15))
         Dim amanha = Today.AddDays(1)
         Dim marcacao As New SharedScheduler.Appointment With {.Subject = "Revisão T16", .Location = "Oficina", .Description = "", .LabelId = 1, .StartDate = amanha.AddHours(10), .EndDate = amanha.AddHours(11),
             .Resources = New List(Of SharedScheduler.Appointment.Resource) From {New SharedScheduler.Appointment.Resource With {.ResourceId = "1601"}},
@@ -26,7 +31,7 @@ Public Class ScheduleTests
         Configura("TaskManager", "AptNotif", "N")
         ConfigurationController.Reload(Conexao)
         Using form As New Form With {.Width = 1200, .Height = 800}
-            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .ModuleId = 0, .AtivaTemporizador = False}
+            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda;T16Obras") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .ModuleId = 0, .AtivaTemporizador = False}
             Dim erros As New List(Of BError)
             AddHandler agenda.MsgErroEvent, Sub(e) erros.Add(e)
             form.Controls.Add(agenda)
@@ -64,11 +69,57 @@ Public Class ScheduleTests
             Assert.Equal(1602, criada.LabelId)
             Assert.Equal({"1601"}, criada.Resources.Select(Function(r) r.ResourceId))
 
+            ' Opened: the appointment form of the schedule; another module's appointment goes to the host.
+            Dim abertos As New List(Of Form)
+            Respondendo16(Sub() agenda.OpenAppointment(CStr(nova.Id)), Sub(f)
+                                                                          abertos.Add(f)
+                                                                          f.DialogResult = DialogResult.Cancel
+                                                                      End Sub)
+            Assert.IsType(Of Global.RalraVan.CommonComponents.Scheduler.AppointmentForm)(Assert.Single(abertos))
+            Dim pedidos As New List(Of String)
+            AddHandler agenda.OpenModuleEvent, Sub(modulo As Integer, entrada As String, registo As String, ByRef aberto As Boolean)
+                                                   pedidos.Add($"{modulo}/{entrada}/{registo}")
+                                                   aberto = True
+                                               End Sub
+            agenda.OpenAppointment("T16Obras_9")
+            Assert.Equal({"77/Obras/OB-9"}, pedidos)
+
             ' Deleted.
             armazem.Appointments.Remove(mostrada)
             Assert.Null(SharedScheduler.GetAppointment(Conexao, 1601, 1, marcacao.Id))
             Assert.Equal(3, erros.Count)
             Assert.All(erros, Sub(e) Assert.False(e.HasErrors))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Schedule_SearchFilterSavedAsDefault_IsAppliedOnTheNextStart()
+        NovaMarcacao()
+        Configura("TaskManager", "AptNotif", "N")
+        ConfigurationController.Reload(Conexao)
+        Dim Areas = Function(agenda As Global.RalraVan.CommonComponents.Scheduler.Schedule) DirectCast(Membro16(agenda, "txtAreas"), DevExpress.XtraEditors.CheckedListBoxControl)
+        Using form As New Form
+            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda;T16Obras") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .AtivaTemporizador = False}
+            form.Controls.Add(agenda)
+            Mostra16(form)
+            agenda.Initialize()
+            Dim lista = Areas(agenda)
+            lista.SetItemChecked(Enumerable.Range(0, 2).Single(Function(i) CStr(lista.GetItemValue(i)) = "T16Obras"), False)
+            ' The filter menu's "save" and "set as default".
+            Dim controlador = Membro16(agenda, "_LayoutController")
+            Dim mensagens = Respondendo16(Sub()
+                                              Chama16(controlador, "GuardaFiltro", New Object() {Nothing})
+                                              Chama16(controlador, "PredefinirFiltro", DirectCast(Membro16(controlador, "Layouts"), IEnumerable).Cast(Of LayoutManager.Layout).Single())
+                                          End Sub)
+            Assert.Equal({"Filtro gravado com sucesso", "Filtro gravado com sucesso"}, mensagens)
+        End Using
+        Using form As New Form
+            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda;T16Obras") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .AtivaTemporizador = False}
+            form.Controls.Add(agenda)
+            Mostra16(form)
+            agenda.Initialize()
+            Dim lista = Areas(agenda)
+            Assert.Equal({"Agenda"}, lista.CheckedItems.Cast(Of Object).Select(Function(v) CStr(v)))
         End Using
     End Sub
 

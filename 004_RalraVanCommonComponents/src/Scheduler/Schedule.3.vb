@@ -290,7 +290,7 @@ Partial Public Class Schedule
         ' area id is in the saved list. Example: four areas and saved ids for the second and
         ' fourth give indices 1 and 3.
         For Each AreaAtiva In txtAreas.CheckedIndices
-            If _SearchFilter.AreasSelecionadas.Any(Function(a) a = CType(txtAreas.Items(AreaAtiva).Value, Area).Id) Then
+            If _SearchFilter.AreasSelecionadas.Any(Function(a) a = CStr(txtAreas.GetItemValue(AreaAtiva))) Then
                 LisMesmoEnum.Add(AreaAtiva)
             End If
         Next
