@@ -84,6 +84,15 @@ Public Class ScheduleTests
             agenda.OpenAppointment("T16Obras_9")
             Assert.Equal({"77/Obras/OB-9"}, pedidos)
 
+            ' Outlook export: the calendar is chosen in SynchForm (no Outlook here: no calendars, nothing exported).
+            Dim sincronizacao As Form = Nothing
+            Respondendo16(Sub() Membro16(agenda, "btnSynchronize").PerformClick(), Sub(f)
+                                                                                      sincronizacao = f
+                                                                                      f.DialogResult = DialogResult.OK
+                                                                                  End Sub)
+            Assert.IsType(Of SynchForm)(sincronizacao)
+            Assert.Equal(100, Membro16(agenda, "txtSynchProgress").Properties.Maximum)
+
             ' Deleted.
             armazem.Appointments.Remove(mostrada)
             Assert.Null(SharedScheduler.GetAppointment(Conexao, 1601, 1, marcacao.Id))
