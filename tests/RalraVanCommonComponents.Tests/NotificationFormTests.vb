@@ -154,4 +154,35 @@ Public Class NotificationFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AdicionarDestinatario_ListsAndFiltersAddressees_AndReturnsTheChosen()
+        Executa("delete from Resp where Id in (1621, 1622); delete from Sector where Id=1621; delete from Colab where ID in (1621, 1622)")
+        Executa("insert into Resp (Id, Descr, activo) values (1621, 'Qualidade T16', 1); insert into Resp (Id, Descr, activo) values (1622, 'D''Avila T16', 1);
+                 insert into Sector (Id, Descr) values (1621, 'Montagem T16');
+                 insert into Colab (ID, Nome, Email, Activo, Externo) values (1621, 'Ana T16', 'ana16@example.test', 1, 0); insert into Colab (ID, Nome, Email, Activo, Externo) values (1622, 'Rui T16', 'rui16@example.test', 1, 0)")
+        NovoUtilizador("t16dest", "x", "t16dest@example.test")
+        Dim escolhidos As New List(Of String)
+        Using form As New AdicionarDestinatarioForm With {.ConString = Conexao, .MostraUtilizador = True, .MostraEmail = True}
+            AddHandler form.MySecReturnEvent, Sub(nos) escolhidos.AddRange(nos.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key))
+            Mostra16(form)
+            Dim Textos = Function(arvore As String) DirectCast(Membro16(form, arvore), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Text).ToList()
+            Assert.Contains("Qualidade T16", Textos("TreeResponsabilidades"))
+            Assert.Contains("t16dest - <t16dest@example.test>", Textos("TreeUtilizadores"))
+            Dim sector = DirectCast(Membro16(form, "TreeSetores"), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Single(Function(n) n.Text = "Montagem T16")
+            Assert.Equal({"SR§1621", "SC§1621"}, sector.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key))
+
+            ' Filters: the typed text (a quote included) narrows each list.
+            Membro16(form, "EditResp").Text = "D'Avila"
+            Assert.Equal({"D'Avila T16"}, Textos("TreeResponsabilidades"))
+            Membro16(form, "EditColaboradores").Text = "Rui T16"
+            Dim grelha = DirectCast(Membro16(form, "ColabGrid1"), ColabGrid).myGrid
+            Assert.Equal({1622}, grelha.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Select(Function(r) CInt(r.Cells("ID").Value)))
+
+            ' The chosen sector's collaborators go back to the caller on a double-click.
+            DirectCast(Membro16(form, "TreeSetores"), TreeView).SelectedNode = sector.Nodes(1)
+            Chama16(form, "TreeSetores_DoubleClick", Membro16(form, "TreeSetores"), EventArgs.Empty)
+            Assert.Equal({"SC§1621"}, escolhidos)
+        End Using
+    End Sub
+
 End Class
