@@ -265,9 +265,9 @@ Partial Public Class Schedule
         Next
 
         Dim aAreas As New List(Of String)
-        For Each iArea As Area In txtAreas.CheckedItems
+        For Each iArea As String In txtAreas.CheckedItems
             ' Area ids are de-duplicated, so an area checked twice is stored once.
-            If Not aAreas.Any(Function(a) a = iArea.Id) Then aAreas.Add(iArea.Id)
+            If Not aAreas.Any(Function(a) a = iArea) Then aAreas.Add(iArea)
         Next
         _SearchFilter.AreasSelecionadas = aAreas
         _SearchFilter.View = (cbView.EditValue)
@@ -290,7 +290,7 @@ Partial Public Class Schedule
         ' area id is in the saved list. Example: four areas and saved ids for the second and
         ' fourth give indices 1 and 3.
         For Each AreaAtiva In txtAreas.CheckedIndices
-            If _SearchFilter.AreasSelecionadas.Any(Function(a) a = CType(txtAreas.Items(AreaAtiva).Value, Area).Id) Then
+            If _SearchFilter.AreasSelecionadas.Any(Function(a) a = CStr(txtAreas.GetItemValue(AreaAtiva))) Then
                 LisMesmoEnum.Add(AreaAtiva)
             End If
         Next
@@ -383,7 +383,7 @@ Partial Public Class Schedule
         ' Takes the responsibility behind the toggled item, keeps only those of its resources that
         ' are also in Resources, and passes their ids on. First throws if no responsibility has
         ' that item's Id.
-        Dim oListId As List(Of String) = Responsibilities.First(Function(R) R.Id = CType(txtResponsabilities.Items.Item(e.Index).Value, Responsibility).Id).Resources.Where(Function(r) Resources.Any(Function(res) res.Id = r.Id)).Select(Function(rs) Resources.First(Function(res) res.Id = rs.Id).Id).ToList
+        Dim oListId As List(Of String) = Responsibilities.First(Function(R) R.Id = CStr(txtResponsabilities.GetItemValue(e.Index))).Resources.Where(Function(r) Resources.Any(Function(res) res.Id = r.Id)).Select(Function(rs) Resources.First(Function(res) res.Id = rs.Id).Id).ToList
         ChangeUsersSelectionById(oListId, e.State = CheckState.Checked)
         txtEmployees.EndUpdate()
         schedulerControl.EndUpdate()
