@@ -47,7 +47,7 @@ Public Class IconManager
     ''' </summary>
     Public Shared Function GetIcon(ByVal TipoIcon As enumDocIcons) As Image
         Try
-            Dim sPath As String = New FileInfo(Assembly.GetExecutingAssembly().Location).Directory.FullName & "\Icons\" & TipoIcon.ToString & ".png"
+            Dim sPath As String = Path.Combine(New FileInfo(Assembly.GetExecutingAssembly().Location).Directory.FullName, "Icons", TipoIcon.ToString & ".png")
 
             If File.Exists(sPath) Then
                 Return Image.FromFile(sPath)
@@ -67,7 +67,7 @@ Public Class IconManager
     ''' </summary>
     Public Shared Function GetIcon(ByVal TipoIcon As enumIcons) As Image
         Try
-            Dim sPath As String = New FileInfo(Assembly.GetExecutingAssembly().Location).Directory.FullName & "\Icons\" & TipoIcon.ToString & ".png"
+            Dim sPath As String = Path.Combine(New FileInfo(Assembly.GetExecutingAssembly().Location).Directory.FullName, "Icons", TipoIcon.ToString & ".png")
 
             If File.Exists(sPath) Then
                 Return Image.FromFile(sPath)
