@@ -41,7 +41,8 @@ Public Class TranslateSingleFieldForm
         StConnection = StConnection_
         Languages = TranslationBLL.GetLanguages(StConnection)
         CurrentLog = TranslationBLL.GetTranslatedField(StConnection, ID, ModuleName, Atribute)
-        If CurrentLog Is Nothing Then
+        ' GetTranslatedField gives an empty field (no ID) when nothing is stored yet.
+        If CurrentLog Is Nothing OrElse CurrentLog.ID Is Nothing Then
             CurrentLog = New TranslationBLL.TranslateField()
             CurrentLog.Atributo = Atribute
             CurrentLog.ID = ID

@@ -144,12 +144,11 @@ Public Class TranslationBLL
             ' user confirms.
             If CurrentLog Is Nothing Then
                 If MessageController.Instance.ShowMessage("Apagar traduções do registo?", MessageController.enumIcon.Question) = DialogResult.Yes Then
-                    While ds_translations.Tables(NomeDsTranslations).Rows.Count > 0
-                        ds_translations.Tables(NomeDsTranslations).Rows.RemoveAt(0)
-                    End While
-                    While ds_translations.Tables(NomeDsLanguages).Rows.Count > 0
-                        ds_translations.Tables(NomeDsLanguages).Rows.RemoveAt(0)
-                    End While
+                    ' Delete (not RemoveAt, which only detaches the row) so the adapter deletes it; the dataset holds no
+                    ' languages table.
+                    For Each linha In ds_translations.Tables(NomeDsTranslations).Select()
+                        linha.Delete()
+                    Next
                 End If
             Else
                 ' An empty translation list is treated as a removal request only when rows are
@@ -157,9 +156,9 @@ Public Class TranslationBLL
                 If CurrentLog.Translations.Count = 0 Then
                     If ds_translations.Tables(NomeDsTranslations).Rows.Count > 0 Then
                         If MessageController.Instance.ShowMessage("Apagar traduções do registo?", MessageController.enumIcon.Question) = DialogResult.Yes Then
-                            While ds_translations.Tables(NomeDsTranslations).Rows.Count > 0
-                                ds_translations.Tables(NomeDsTranslations).Rows.RemoveAt(0)
-                            End While
+                            For Each linha In ds_translations.Tables(NomeDsTranslations).Select()
+                                linha.Delete()
+                            Next
                         Else
                             Return Result
                         End If
@@ -262,12 +261,11 @@ Public Class TranslationBLL
             ' The user is asked only when translations exist. If none exist, or the answer is No,
             ' the method returns without writing.
             If ds_translations.Tables(NomeDsTranslations).Rows.Count > 0 AndAlso MessageController.Instance.ShowMessage($"Apagar traduções do registo '{CodRegisto}'?", MessageController.enumIcon.Question) = DialogResult.Yes Then
-                While ds_translations.Tables(NomeDsTranslations).Rows.Count > 0
-                    ds_translations.Tables(NomeDsTranslations).Rows.RemoveAt(0)
-                End While
-                While ds_translations.Tables(NomeDsLanguages).Rows.Count > 0
-                    ds_translations.Tables(NomeDsLanguages).Rows.RemoveAt(0)
-                End While
+                ' Delete (not RemoveAt, which only detaches the row) so the adapter deletes it; the dataset holds no
+                ' languages table.
+                For Each linha In ds_translations.Tables(NomeDsTranslations).Select()
+                    linha.Delete()
+                Next
             Else
                 Return Result
             End If

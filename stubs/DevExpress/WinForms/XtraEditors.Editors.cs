@@ -557,7 +557,7 @@ namespace DevExpress.XtraEditors
         public event EventHandler CheckedChanged;
         public bool Checked { get => CheckState == CheckState.Checked; set => EditValue = Properties.ValueOf(value ? CheckState.Checked : CheckState.Unchecked); }
         public CheckState CheckState { get => Properties.StateOf(EditValue); set => EditValue = Properties.ValueOf(value); }
-        public override string Text { get => Properties.Caption; set => Properties.Caption = value; }
+        public override string Text { get => Properties.Caption ?? ""; set => Properties.Caption = value; }
         protected override void OnEditValueChanged()
         {
             base.OnEditValueChanged();

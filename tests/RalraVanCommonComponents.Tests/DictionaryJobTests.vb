@@ -1,0 +1,98 @@
+''' <summary>Dictionary jobs of part 004: translating screens after sign-in, the dictionary maintenance control and field translations.</summary>
+Public Class DictionaryJobTests
+
+    <Fact>
+    Public Sub DictionaryController_TranslatesTheForm_AnUnknownTextStaysAndIsPostedAsUntranslated()
+        Executa("delete from Dictionaries where ID=1410; insert into Dictionaries (ID, [Key], Value, CodeLang) values (1410, 'Gravar registo', 'Save record', 'en-US')")
+        Dim livre As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        livre.Start()
+        Dim porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
+        livre.Stop()
+        Using api As New Net.HttpListener()
+            api.Prefixes.Add($"http://127.0.0.1:{porta}/")
+            api.Start()
+            Configura("Dictionary", "EndpointAddress", $"http://127.0.0.1:{porta}/api/dictionary")
+            Configura("Dictionary", "AuthenticationToken", "Token-14")
+            Configura("Dictionary", "PostUntranslatedEntrys", "1")
+            Try
+                DictionaryController.Initialize(Conexao, 1, Nothing, Nothing, "en-US")
+                Using janela As New Form With {.Text = "Texto sem tradução 14"}
+                    Dim botao As New Button With {.Text = "Gravar registo"}
+                    Dim painel As New Panel()
+                    painel.Controls.Add(botao)
+                    janela.Controls.Add(painel)
+                    janela.Show()
+                    DictionaryController.Instance.TranslateForm(janela)
+                    Assert.Equal("Save record", botao.Text)
+                    Assert.Equal("Texto sem tradução 14", janela.Text)
+                End Using
+
+                ' The dictionary service's loop looks for new keys every 30 seconds.
+                Dim pedido = api.GetContextAsync()
+                Assert.True(pedido.Wait(TimeSpan.FromSeconds(45)))
+                Dim corpo = New StreamReader(pedido.Result.Request.InputStream).ReadToEnd()
+                Assert.Equal("Token-14", pedido.Result.Request.Headers("Authorization"))
+                Assert.Contains("""Key"":""Texto sem tradução 14""", corpo)
+                Assert.Contains("""CodeLang"":""en-US""", corpo)
+                pedido.Result.Response.StatusCode = 201
+                pedido.Result.Response.Close()
+            Finally
+                Configura("Dictionary", "PostUntranslatedEntrys", "0")
+                DictionaryController.Initialize(Conexao, 0, Nothing, Nothing, "pt-PT")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DictionaryControl_ListsAddsAndEditsEntries()
+        Executa("delete from Dictionaries where [Key] like 'T14 %'")
+        Executa("if not exists (select 1 from WLanguages where Code='en-US') insert into WLanguages (ID, Descr, Code) values (9141, 'English (US)', 'en-US')")
+        Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries"))
+        Executa("insert into Dictionaries (ID, [Key], Value, CodeLang) values (@p0, 'T14 Fechar', 'Close', 'en-US')", id)
+        Using janela As New Form(), controlo As New Dictionary()
+            janela.Controls.Add(controlo)
+            janela.Show()
+            controlo.Inicialize(Conexao, 1, Nothing, Nothing, "pt-PT")
+            Dim vista = CType(Campo(Of DevExpress.XtraGrid.GridControl)(controlo, "grdDictionaries").MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
+
+            vista.FocusedRowHandle = linha
+            vista.SetRowCellValue(linha, "Value", "Close window")
+            vista.AddNewRow()
+            vista.SetRowCellValue(vista.FocusedRowHandle, "Key", "T14 Abrir")
+            vista.SetRowCellValue(vista.FocusedRowHandle, "Value", "Open")
+            vista.SetRowCellValue(vista.FocusedRowHandle, "CodeLang", "en-US")
+            vista.UpdateCurrentRow()
+            Dim mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+
+            Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
+            Assert.Equal("Close window", CStr(Executa("select Value from Dictionaries where ID=@p0", id)))
+            Assert.Equal("Open", CStr(Executa("select Value from Dictionaries where [Key]='T14 Abrir' and CodeLang='en-US'")))
+            Assert.Contains("T14 Abrir", Enumerable.Range(0, vista.RowCount).Select(Function(h) CStr(vista.GetRowCellValue(h, "Key"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TranslateSingleFieldForm_StoresAndReadsAFieldsTranslationPerLanguage_AndTheRecordsAreDeleted()
+        Executa("delete from AMS_Descricao_Lingua where Modulo='T14Modulo'")
+        Executa("if not exists (select 1 from WLanguages where Code='en-GB') insert into WLanguages (ID, Descr, Code) values (9131, 'English', 'en-GB')")
+        Executa("if not exists (select 1 from WLanguages where Code='es-ES') insert into WLanguages (ID, Descr, Code) values (9132, 'Español', 'es-ES')")
+        For Each texto In {"Blue", "Navy"}
+            Using janela As New TranslateSingleFieldForm()
+                Assert.False(janela.Inicia(Conexao, "14", "T14Modulo", "Descricao").HasErrors)
+                janela.Show()
+                Dim traducoes = CType(Campo(Of DevExpress.XtraGrid.GridControl)(janela, "dgTraducoes").DataSource, List(Of TranslationBLL.TranslatedValues))
+                Assert.Contains(traducoes, Function(t) t.LanguageCode = "es-ES" AndAlso t.LanguageDescr = "Español")
+                traducoes.Single(Function(t) t.LanguageCode = "en-GB").Text = texto
+                Assert.Empty(Responde(Sub() Campo(Of DevExpress.XtraEditors.SimpleButton)(janela, "btnSave").PerformClick(), DialogResult.OK))
+                Assert.Equal(DialogResult.OK, janela.DialogResult)
+            End Using
+            Dim lido = TranslationBLL.GetTranslatedField(Conexao, "14", "T14Modulo", "Descricao")
+            Assert.Equal({"en-GB:" & texto & ":English"}, lido.Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}:{t.LanguageDescr}"))
+        Next
+
+        Assert.False(Responde(Sub() Assert.False(TranslationBLL.ApagaRegisto(Conexao, "14", "T14Modulo").HasErrors), DialogResult.Yes).Count = 0)
+        Assert.Empty(TranslationBLL.GetTranslatedField(Conexao, "14", "T14Modulo", "Descricao").Translations)
+    End Sub
+
+End Class
