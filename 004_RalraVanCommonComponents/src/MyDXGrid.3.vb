@@ -389,8 +389,8 @@ Partial Public Class MyDXGrid
     ''' <summary>
     ''' Shared fields, so every MyDXGrid instance sees the same lists.
     ''' </summary>
-    Private Shared _Layouts As List(Of LayoutManager.Layout)
-    Private Shared _ModuleSearchHistory As List(Of String)
+    Private Shared _Layouts As New List(Of LayoutManager.Layout)
+    Private Shared _ModuleSearchHistory As New List(Of String)
 
     Private Shared Property Layouts As List(Of LayoutManager.Layout)
         Get

@@ -232,8 +232,11 @@ Public Module BUtils
         Add
         Update
         Search
-        ''' <summary>Read only: the dialog only closes.</summary>
-        View
+        ''' <summary>
+        ''' The mode the dialogs' designers set, after HasSaveButton = True: their Save button stays (Normal's value;
+        ''' OkCancelOperation hides Save in any other mode).
+        ''' </summary>
+        View = Normal
     End Enum
 
     ''' <summary>Value of a lookup's ModuleLinkAction (an Integer; 0 = no link).</summary>

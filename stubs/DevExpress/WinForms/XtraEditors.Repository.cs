@@ -367,8 +367,12 @@ namespace DevExpress.XtraEditors.Repository
     {
         DevExpress.XtraGrid.Views.Grid.GridView view;
         public RepositoryItemGridLookUpEditBase() { view = new DevExpress.XtraGrid.Views.Grid.GridView(); }
-        /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView).</summary>
-        public DevExpress.XtraGrid.Views.Grid.GridView View { get => view; set => view = value; }
+        /// <summary>The grid view shown in the popup (a DevExpress.XtraGrid GridView), inside the popup's own grid control.</summary>
+        public DevExpress.XtraGrid.Views.Grid.GridView View
+        {
+            get { if (view.GridControl == null) view.GridControl = new DevExpress.XtraGrid.GridControl(); return view; }
+            set => view = value;
+        }
         public DevExpress.XtraGrid.Views.Base.ColumnView PopupView { get => view; set => view = value as DevExpress.XtraGrid.Views.Grid.GridView ?? view; }
         public PopupFilterMode PopupFilterMode { get; set; }
         public bool ShowFooter { get; set; }
