@@ -41,7 +41,7 @@ Public Class DictionaryController
             ' Only a non-empty value is cached, so a missing or empty setting is read from
             ' configuration again on every access.
             If String.IsNullOrEmpty(Me.PostUntranslatedEntrysConfiguration) Then
-                Me.PostUntranslatedEntrysConfiguration = ACStr(Configurations.GetValorChave(Me.ConnectionString, "Dictionary", "PostUntranslatedEntrys"))
+                Me.PostUntranslatedEntrysConfiguration = BUtils.ACStr(Configurations.GetValorChave(Me.ConnectionString, "Dictionary", "PostUntranslatedEntrys"))
             End If
             ' Posting is enabled only when the setting is exactly "1".
             Return Me.PostUntranslatedEntrysConfiguration = "1"
@@ -82,13 +82,13 @@ Public Class DictionaryController
             ' This reads configuration through ConnectionString, so it must run after the fields
             ' above are assigned.
             If Me.PostUntranslatedEntrysConfigurationActive Then
-                Dim endpoint As String = ACStr(Configurations.GetValorChave(connectionString, "Dictionary", "EndpointAddress"))
+                Dim endpoint As String = BUtils.ACStr(Configurations.GetValorChave(connectionString, "Dictionary", "EndpointAddress"))
                 If Not String.IsNullOrEmpty(endpoint) Then
                     ' A sync service is created only for an initialized instance with posting
                     ' enabled and a non-empty endpoint. Otherwise SyncService stays Nothing and
                     ' nothing is posted.
                     Me.SyncService = New PostDictionaryEntriesService(endpoint,
-                                                                      ACStr(Configurations.GetValorChave(connectionString, "Dictionary", "AuthenticationToken")),
+                                                                      BUtils.ACStr(Configurations.GetValorChave(connectionString, "Dictionary", "AuthenticationToken")),
                                                                       codeLang)
                 End If
             End If
@@ -103,7 +103,7 @@ Public Class DictionaryController
     Private Sub LoadDictionariesToTranslate()
         ' The storage is rebuilt from the current fields, so a listagem set through SetListagemID
         ' is used on reload.
-        Me.DictionaryStorage = New DictionaryStorage(ConnectionString, UserId, ACStr(UnitId), EntId, CodeLang, Keys, ListagemID, ListagemEspecifica)
+        Me.DictionaryStorage = New DictionaryStorage(ConnectionString, UserId, BUtils.ACStr(UnitId), EntId, CodeLang, Keys, ListagemID, ListagemEspecifica)
     End Sub
 #End Region
 
@@ -177,7 +177,7 @@ Public Class DictionaryController
                 ' A malformed string throws here and is rethrown as BErrorException.
                 Dim builder As New Microsoft.Data.SqlClient.SqlConnectionStringBuilder(Me.ConnectionString)
                 Me.SyncService.PushTranslation(key,
-                                               ACStr(String.Format("ModuloID: " & ACStrNullable(ModuloID) & " | Servidor: " & builder.DataSource & " | Base de Dados: " & builder.InitialCatalog & " | Utilizador PC: " & Environment.UserName & " | Nome PC: " & Environment.MachineName))
+                                               BUtils.ACStr(String.Format("ModuloID: " & BUtils.ACStrNullable(ModuloID) & " | Servidor: " & builder.DataSource & " | Base de Dados: " & builder.InitialCatalog & " | Utilizador PC: " & Environment.UserName & " | Nome PC: " & Environment.MachineName))
                                                )
             End If
 

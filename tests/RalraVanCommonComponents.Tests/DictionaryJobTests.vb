@@ -4,43 +4,57 @@ Public Class DictionaryJobTests
     <Fact>
     Public Sub DictionaryController_TranslatesTheForm_AnUnknownTextStaysAndIsPostedAsUntranslated()
         Executa("delete from Dictionaries where ID=1410; insert into Dictionaries (ID, [Key], Value, CodeLang) values (1410, 'Gravar registo', 'Save record', 'en-US')")
-        Dim livre As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        livre.Start()
-        Dim porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
-        livre.Stop()
-        Using api As New Net.HttpListener()
-            api.Prefixes.Add($"http://127.0.0.1:{porta}/")
-            api.Start()
-            Configura("Dictionary", "EndpointAddress", $"http://127.0.0.1:{porta}/api/dictionary")
-            Configura("Dictionary", "AuthenticationToken", "Token-14")
-            Configura("Dictionary", "PostUntranslatedEntrys", "1")
-            Try
-                DictionaryController.Initialize(Conexao, 1, Nothing, Nothing, "en-US")
-                Using janela As New Form With {.Text = "Texto sem tradução 14"}
-                    Dim botao As New Button With {.Text = "Gravar registo"}
-                    Dim painel As New Panel()
-                    painel.Controls.Add(botao)
-                    janela.Controls.Add(painel)
-                    janela.Show()
-                    DictionaryController.Instance.TranslateForm(janela)
-                    Assert.Equal("Save record", botao.Text)
-                    Assert.Equal("Texto sem tradução 14", janela.Text)
-                End Using
+        ' The dictionary API: a listener on this machine that reads one request and answers 201.
+        Dim api As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        api.Start()
+        Configura("Dictionary", "EndpointAddress", $"http://127.0.0.1:{CType(api.LocalEndpoint, Net.IPEndPoint).Port}/api/dictionary")
+        Configura("Dictionary", "AuthenticationToken", "Token-14")
+        Configura("Dictionary", "PostUntranslatedEntrys", "1")
+        Try
+            DictionaryController.Initialize(Conexao, 1, Nothing, Nothing, "en-US")
+            Using janela As New Form With {.Text = "Texto sem tradução 14"}
+                Dim botao As New Button With {.Text = "Gravar registo"}
+                Dim painel As New Panel()
+                painel.Controls.Add(botao)
+                janela.Controls.Add(painel)
+                janela.Show()
+                DictionaryController.Instance.TranslateForm(janela)
+                Assert.Equal("Save record", botao.Text)
+                Assert.Equal("Texto sem tradução 14", janela.Text)
+            End Using
 
-                ' The dictionary service's loop looks for new keys every 30 seconds.
-                Dim pedido = api.GetContextAsync()
-                Assert.True(pedido.Wait(TimeSpan.FromSeconds(45)))
-                Dim corpo = New StreamReader(pedido.Result.Request.InputStream).ReadToEnd()
-                Assert.Equal("Token-14", pedido.Result.Request.Headers("Authorization"))
-                Assert.Contains("""Key"":""Texto sem tradução 14""", corpo)
-                Assert.Contains("""CodeLang"":""en-US""", corpo)
-                pedido.Result.Response.StatusCode = 201
-                pedido.Result.Response.Close()
-            Finally
-                Configura("Dictionary", "PostUntranslatedEntrys", "0")
-                DictionaryController.Initialize(Conexao, 0, Nothing, Nothing, "pt-PT")
-            End Try
-        End Using
+            ' The dictionary service's loop looks for new keys every 30 seconds.
+            Dim ligacao = api.AcceptTcpClientAsync()
+            Assert.True(ligacao.Wait(TimeSpan.FromSeconds(45)))
+            Using cliente = ligacao.Result, canal = cliente.GetStream()
+                canal.ReadTimeout = 10000
+                Dim leitor As New StreamReader(canal, Text.Encoding.UTF8)
+                Dim cabecalhos As New List(Of String)
+                Do
+                    Dim linha = leitor.ReadLine()
+                    If String.IsNullOrEmpty(linha) Then Exit Do
+                    cabecalhos.Add(linha)
+                Loop
+                Dim escreve = Sub(texto As String)
+                                  Dim bytes = Text.Encoding.ASCII.GetBytes(texto)
+                                  canal.Write(bytes, 0, bytes.Length)
+                              End Sub
+                If cabecalhos.Any(Function(c) c.StartsWith("Expect: 100-continue", StringComparison.OrdinalIgnoreCase)) Then escreve("HTTP/1.1 100 Continue" & vbCrLf & vbCrLf)
+                Dim corpo As New Text.StringBuilder()
+                Do While Not corpo.ToString().EndsWith("}")
+                    corpo.Append(ChrW(leitor.Read()))
+                Loop
+                escreve("HTTP/1.1 201 Created" & vbCrLf & "Content-Length: 0" & vbCrLf & vbCrLf)
+                Assert.StartsWith("POST /api/dictionary ", cabecalhos(0))
+                Assert.Contains("Authorization: Token-14", cabecalhos)
+                Assert.Contains("""Key"":""Texto sem tradução 14""", corpo.ToString())
+                Assert.Contains("""CodeLang"":""en-US""", corpo.ToString())
+            End Using
+        Finally
+            api.Stop()
+            Configura("Dictionary", "PostUntranslatedEntrys", "0")
+            DictionaryController.Initialize(Conexao, 0, Nothing, Nothing, "pt-PT")
+        End Try
     End Sub
 
     <Fact>
