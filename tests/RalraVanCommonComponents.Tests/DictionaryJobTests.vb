@@ -90,13 +90,13 @@ Public Class DictionaryJobTests
     Public Sub TranslateSingleFieldForm_StoresAndReadsAFieldsTranslationPerLanguage_AndTheRecordsAreDeleted()
         Executa("delete from AMS_Descricao_Lingua where Modulo='T14Modulo'")
         Executa("if not exists (select 1 from WLanguages where Code='en-GB') insert into WLanguages (ID, Descr, Code) values (9131, 'English', 'en-GB')")
-        Executa("if not exists (select 1 from WLanguages where Code='es-ES') insert into WLanguages (ID, Descr, Code) values (9132, 'Español', 'es-ES')")
+        Executa("delete from WLanguages where ID=9142; insert into WLanguages (ID, Descr, Code) values (9142, 'Français', 'fr-FR')")
         For Each texto In {"Blue", "Navy"}
             Using janela As New TranslateSingleFieldForm()
                 Assert.False(janela.Inicia(Conexao, "14", "T14Modulo", "Descricao").HasErrors)
                 janela.Show()
                 Dim traducoes = CType(Campo(Of DevExpress.XtraGrid.GridControl)(janela, "dgTraducoes").DataSource, List(Of TranslationBLL.TranslatedValues))
-                Assert.Contains(traducoes, Function(t) t.LanguageCode = "es-ES" AndAlso t.LanguageDescr = "Español")
+                Assert.Contains(traducoes, Function(t) t.LanguageCode = "fr-FR" AndAlso t.LanguageDescr = "Français")
                 traducoes.Single(Function(t) t.LanguageCode = "en-GB").Text = texto
                 Assert.Empty(Responde(Sub() Campo(Of DevExpress.XtraEditors.SimpleButton)(janela, "btnSave").PerformClick(), DialogResult.OK))
                 Assert.Equal(DialogResult.OK, janela.DialogResult)
@@ -107,6 +107,7 @@ Public Class DictionaryJobTests
 
         Assert.False(Responde(Sub() Assert.False(TranslationBLL.ApagaRegisto(Conexao, "14", "T14Modulo").HasErrors), DialogResult.Yes).Count = 0)
         Assert.Empty(TranslationBLL.GetTranslatedField(Conexao, "14", "T14Modulo", "Descricao").Translations)
+        Executa("delete from WLanguages where ID=9142")
     End Sub
 
 End Class
