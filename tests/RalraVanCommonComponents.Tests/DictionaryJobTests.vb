@@ -61,7 +61,9 @@ Public Class DictionaryJobTests
     Public Sub DictionaryControl_ListsAddsAndEditsEntries()
         Executa("delete from Dictionaries where [Key] like 'T14 %'")
         Executa("if not exists (select 1 from WLanguages where Code='en-US') insert into WLanguages (ID, Descr, Code) values (9141, 'English (US)', 'en-US')")
-        Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries"))
+        ' The client's dictionary: IDs below 10,000,000.
+        Configura("Dictionary", "DictionaryMode", "C")
+        Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries where ID < 10000000"))
         Executa("insert into Dictionaries (ID, [Key], Value, CodeLang) values (@p0, 'T14 Fechar', 'Close', 'en-US')", id)
         Using janela As New Form(), controlo As New Dictionary()
             janela.Controls.Add(controlo)
