@@ -71,7 +71,7 @@ Partial Class AtributoValorTabelaDadosForm
         Me.txtOkCancelOperation.HasSaveAndNew = False
         Me.txtOkCancelOperation.HasSaveButton = True
         Me.txtOkCancelOperation.Location = New System.Drawing.Point(174, 404)
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Normal
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveAndNewIcon = CType(resources.GetObject("txtOkCancelOperation.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveAndNewText = "Guardar e Novo"

@@ -141,7 +141,7 @@ Partial Class Dictionary
         Me.txtOkCancelOperation.HasSaveAndNew = False
         Me.txtOkCancelOperation.HasSaveButton = True
         resources.ApplyResources(Me.txtOkCancelOperation, "txtOkCancelOperation")
-        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.View
+        Me.txtOkCancelOperation.Mode = Lanletia.GalveTor.Shared.Libraries.BUtils.enumMode.Normal
         Me.txtOkCancelOperation.Name = "txtOkCancelOperation"
         Me.txtOkCancelOperation.SaveAndNewIcon = CType(resources.GetObject("txtOkCancelOperation.SaveAndNewIcon"), System.Drawing.Image)
         Me.txtOkCancelOperation.SaveAndNewText = "Guardar e Novo"

@@ -232,11 +232,8 @@ Public Module BUtils
         Add
         Update
         Search
-        ''' <summary>
-        ''' The mode the dialogs' designers set, after HasSaveButton = True: their Save button stays (Normal's value;
-        ''' OkCancelOperation hides Save in any other mode).
-        ''' </summary>
-        View = Normal
+        ''' <summary>Read only: the dialog only closes.</summary>
+        View
     End Enum
 
     ''' <summary>Value of a lookup's ModuleLinkAction (an Integer; 0 = no link).</summary>

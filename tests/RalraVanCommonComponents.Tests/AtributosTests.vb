@@ -8,11 +8,6 @@ Imports Painel17 = RalraVan.CommonComponents.Extensibility.Extensibility
 ''' <summary>Part 004's additional-attributes control and its dialogs, on the SQL Server stand-in (rows written by each test).</summary>
 Public Class AtributosTests
 
-    ''' <summary>The messages of these jobs come as message boxes (the default), whatever mode another test left behind.</summary>
-    Public Sub New()
-        MessageController.Initialize(String.Empty, MessageController.enumMessageMode.MessageBox, Nothing)
-    End Sub
-
     ''' <summary>An attribute of the type (its one-letter code), fixed in the module so LoadFixed shows it.</summary>
     Private Shared Function Atributo(id As Integer, tipo As String, descricao As String, modulo As String, Optional obrigatorio As String = "N", Optional sql As String = Nothing, Optional grupo As Integer? = Nothing, Optional ordem As Integer = 1, Optional fixo As Boolean = True) As Attribute
         Executa("delete from DL_Extensibility_Fields where AttributeId=@p0; delete from DL_Extensibility_FieldsHistory where AttributeId=@p0; delete from AMS_AtributosModulo where CodAtributo=@p0; delete from AMS_Atributos where CodAtributo=@p0", id)
