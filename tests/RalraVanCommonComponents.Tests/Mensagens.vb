@@ -11,6 +11,9 @@ Friend Class MensagensPorOmissaoAttribute
         If Not ligado Then
             ligado = True
             AddHandler Application.ThreadException, Sub(o, e) Console.Error.WriteLine(e.Exception)
+            ' The AI service reads the rewrite authors once per process, whichever dialog asks first: the tests' authors are
+            ' in place before any test runs.
+            Configura("Global", "ServicoLLM_AutoresReescrita", "Camões; ;Pessoa ")
         End If
         MessageController.Initialize(String.Empty, MessageController.enumMessageMode.MessageBox, Nothing)
     End Sub
