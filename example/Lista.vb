@@ -124,35 +124,49 @@ Public Class Lista
 
         ' Audit, notifications, scheduler, PDF
         Entradas.Add("AuditHistory", Sub() Aloja(New AuditHistory With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}, "AuditHistory"))
-        Entradas.Add("AuditHistoryForm", Sub() Mostra(New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}))
+        Entradas.Add("AuditHistoryForm", Sub()
+                                             Dim historico As New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}
+                                             historico.LoadAuditLogs(Lanletia.Shared.Libraries.AuditLog.GetConfigurations(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Configuration.Filter).FirstOrDefault(), New List(Of Lanletia.Shared.Libraries.AuditLog.Configuration.Key))
+                                             Mostra(historico)
+                                         End Sub)
         Entradas.Add("AuditConfigurationForm", Sub()
                                                    Dim configuracao As New AuditConfigurationForm With {
                                                        .Configuration = If(Lanletia.Shared.Libraries.AuditLog.GetConfigurations(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Configuration.Filter).FirstOrDefault(), New Lanletia.Shared.Libraries.AuditLog.Configuration)}
                                                    AddHandler configuracao.SaveEvent, Sub(s, e) e.Cancel = Lanletia.Shared.Libraries.AuditLog.SetConfiguration(Conexao, Perfil.UserId, configuracao.Configuration).HasErrors
                                                    Mostra(configuracao)
                                                End Sub)
-        Entradas.Add("AuditReasonForm", Sub() Mostra(New AuditReasonForm()))
+        Entradas.Add("AuditReasonForm", Sub() Mostra(New AuditReasonForm With {.Configuration = New Lanletia.Shared.Libraries.AuditLog.Configuration(), .Audit = New Lanletia.Shared.Libraries.AuditLog.Audit()}))
         Entradas.Add("ReasonForm", Sub() Mostra(New RalraVan.CommonComponents.Forms.ReasonForm()))
-        Entradas.Add("NotificationForm", Sub() Mostra(New NotificationForm With {.ConnectionString = Conexao, .LanguageCode = Lingua}))
+        Entradas.Add("NotificationForm", Sub() Mostra(New NotificationForm With {.ConnectionString = Conexao, .TemplateType = "ProfileNotification", .LanguageCode = Lingua, .Notification = New Lanletia.GalveTor.Shared.Libraries.Notifications.Notification()}))
         Entradas.Add("TemplatesForm", Sub() Mostra(New TemplatesForm With {.ConnectionString = Conexao}))
         Entradas.Add("AccountsForm", Sub() Mostra(New AccountsForm With {.ConnectionString = Conexao}))
         Entradas.Add("AddContactsForm", Sub() Mostra(New AddContactsForm(Conexao)))
         Entradas.Add("AdicionarDestinatarioForm", Sub() Mostra(New AdicionarDestinatarioForm With {.ConString = Conexao}))
         Entradas.Add("Schedule", Sub()
-                                     Dim agenda As New RalraVan.CommonComponents.Scheduler.Schedule With {.StConnection = Conexao, .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId}
-                                     agenda.Initialize()
-                                     Aloja(agenda, "Schedule")
+                                     ' The control starts once its form is shown.
+                                     Dim agenda As New RalraVan.CommonComponents.Scheduler.Schedule("Agenda") With {.StConnection = Conexao, .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId, .Dock = DockStyle.Fill}
+                                     Using formulario As New Form With {.Text = "Schedule", .ClientSize = New Size(900, 600)}
+                                         formulario.Controls.Add(agenda)
+                                         AddHandler formulario.Shown, Sub() agenda.Initialize()
+                                         formulario.ShowDialog(Me)
+                                     End Using
                                  End Sub)
         Entradas.Add("PDFViewer", Sub()
                                       Using escolha As New OpenFileDialog With {.Filter = "PDF|*.pdf"}
-                                          If escolha.ShowDialog(Me) = DialogResult.OK Then Mostra(New PDFViewer With {.FileName = escolha.FileName, .AllowSave = True, .AllowPrint = True})
+                                          If escolha.ShowDialog(Me) = DialogResult.OK Then Mostra(New PDFViewer With {.OpenAs = PDFViewer.PDFFileFormat.File, .FileName = escolha.FileName, .AllowSave = True, .AllowPrint = True})
                                       End Using
                                   End Sub)
 
         ' Additional attributes
         Entradas.Add("Extensibility", Sub()
-                                          Dim atributos As New RalraVan.CommonComponents.Extensibility.Extensibility()
-                                          atributos.Initialize(New ExtensibilityController With {.ConnectionString = Conexao, .ModuleName = "Colab", .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId})
+                                          ' The additional attributes of one record: the signed-in user's collaborator row.
+                                          Dim controlador As New ExtensibilityController With {.ConnectionString = Conexao, .ModuleName = "Colab", .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId}
+                                          Dim atributos As New RalraVan.CommonComponents.Extensibility.Extensibility With {.AllowDelete = True}
+                                          atributos.Initialize(controlador)
+                                          Dim chave = CStr(Perfil.EmployeeId)
+                                          controlador.Attributes = Lanletia.Shared.Libraries.Extensibility.GetAttributesValues(Conexao, controlador.ModuleName, chave)
+                                          controlador.LoadFixed()
+                                          controlador.Attributes.ForEach(Sub(a) a.Key = chave)
                                           Aloja(atributos, "Extensibility")
                                       End Sub)
         Entradas.Add("ExtensibilitySQL", Sub()
