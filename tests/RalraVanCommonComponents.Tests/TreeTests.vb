@@ -34,7 +34,7 @@ Public Class TreeTests
     End Sub
 
     <Fact>
-    Public Sub Gantt_ShowsTheTasks_AndTheFilterKeepsSubtasks()
+    Public Sub Gantt_ShowsTheTasks_TheFilterKeepsSubtasks_AndExportsThem()
         Using f As New Form, gantt As New MyGanttControl
             f.Controls.Add(gantt)
             gantt.DataSource = Tarefas()
@@ -42,6 +42,18 @@ Public Class TreeTests
             Assert.Equal(5, Visiveis(gantt.Nodes).Count())
             gantt.ActiveFilterString = "[Nome] = 'Fase B'"
             Assert.Equal({"Fase B", "Tarefa B1"}, Visiveis(gantt.Nodes))
+            ' The popup menu's "Exportar para Word/Excel" write the tasks shown to the file chosen.
+            Dim pasta = IO.Path.Combine(IO.Path.GetTempPath(), "i15gantt")
+            IO.Directory.CreateDirectory(pasta)
+            gantt.ExportToDocx(IO.Path.Combine(pasta, "gantt.docx"))
+            gantt.ExportToXlsx(IO.Path.Combine(pasta, "gantt.xlsx"))
+            For Each ficheiro In {"gantt.docx", "gantt.xlsx"}
+                Using zip = IO.Compression.ZipFile.OpenRead(IO.Path.Combine(pasta, ficheiro))
+                    Dim texto = String.Concat(zip.Entries.Where(Function(e) e.FullName.EndsWith(".xml")).Select(Function(e) New IO.StreamReader(e.Open()).ReadToEnd()))
+                    Assert.Contains("Tarefa B1", texto)
+                    Assert.DoesNotContain("Fase A", texto)
+                End Using
+            Next
         End Using
     End Sub
 

@@ -85,4 +85,31 @@ Public Class WidgetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Rating_StarClickedSetsTheValue_UnlessReadOnly()
+        Using estrelas As New MyRating
+            estrelas.CreateControl()
+            Dim e3 = DirectCast(estrelas.Controls.Find("e3", True)(0), PictureBox)
+            Evento(e3, "Click", EventArgs.Empty)
+            Assert.Equal(3, estrelas.azs)
+            Assert.NotNull(e3.Image)
+            estrelas.MyReadOnly = True
+            Evento(DirectCast(estrelas.Controls.Find("e5", True)(0), PictureBox), "Click", EventArgs.Empty)
+            Assert.Equal(3, estrelas.azs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Totalizador_ShowsTheCountAndKeepsItsCaptionWhenUpdated()
+        Using tot As New Totalizador
+            tot.Initialize("Abertos", New Bitmap(16, 16), 5, Color.Red, Color.White)
+            Dim contagem = tot.Controls.Find("LabelCount", True)(0)
+            Assert.Equal("5", contagem.Text)
+            tot.AtualizaContador(12)
+            Assert.Equal("12", contagem.Text)
+            Assert.Equal("Abertos", tot.Controls.Find("LabelText", True)(0).Text)
+            Assert.Equal(Color.White, contagem.ForeColor)
+        End Using
+    End Sub
+
 End Class
