@@ -67,17 +67,21 @@ Public Class EditorTests
     Public Sub Editors_ModesLockAndUnlock_AndTakeTheConfiguredColours()
         Configura("Global", "CorPesquisa", Color.FromArgb(255, 250, 240, 200).ToArgb().ToString())
         Configura("Global", "CorConsulta", Color.FromArgb(255, 230, 230, 230).ToArgb().ToString())
-        Using f As New Form, t As New MyTextEdit, m As New MyMemoEdit, c As New MyCheckEdit, d As New MyDateEdit
-            f.Controls.AddRange({t, m, c, d})
+        Using f As New Form, t As New MyTextEdit, m As New MyMemoEdit, c As New MyCheckEdit, d As New MyDateEdit, h As New MyTimeEdit
+            f.Controls.AddRange({t, m, c, d, h})
             f.Show()
-            For Each modo In New Action(Of Boolean)() {Sub(b) t.EmConsulta = b, Sub(b) m.EmConsulta = b, Sub(b) c.EmConsulta = b, Sub(b) d.EmConsulta = b}
+            For Each modo In New Action(Of Boolean)() {Sub(b) t.EmConsulta = b, Sub(b) m.EmConsulta = b, Sub(b) c.EmConsulta = b, Sub(b) d.EmConsulta = b, Sub(b) h.EmConsulta = b}
                 modo(True)
             Next
-            Assert.True(t.Properties.ReadOnly AndAlso m.Properties.ReadOnly AndAlso c.Properties.ReadOnly AndAlso d.Properties.ReadOnly)
+            Assert.True(t.Properties.ReadOnly AndAlso m.Properties.ReadOnly AndAlso c.Properties.ReadOnly AndAlso d.Properties.ReadOnly AndAlso h.Properties.ReadOnly)
             t.EmPesquisa = True
             Assert.False(t.Properties.ReadOnly)
             d.EditValue = New Date(2026, 3, 4)
             Assert.Equal(New Date(2026, 3, 4), d.Value)
+            h.State = True
+            Assert.False(h.Properties.ReadOnly)
+            h.Value = New Date(1, 1, 1, 14, 30, 0)
+            Assert.Equal(New Date(1, 1, 1, 14, 30, 0), h.EditValue)
 
             t.AtribuiCorPesquisa(Conexao, 0)
             Assert.Equal(Color.FromArgb(255, 250, 240, 200).ToArgb(), t.BackColor.ToArgb())

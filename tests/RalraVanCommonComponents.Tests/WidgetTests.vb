@@ -112,4 +112,26 @@ Public Class WidgetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TileLayout_ShowsTheListsTiles_ARefreshDropsTheRemoved_AndAClickGivesTheTile()
+        Dim vendas As New ComponentesVisuais.MyTileLayout.MyTile("12", "Vendas", DevExpress.XtraEditors.TileItemSize.Medium) With {.TagTypeName = "LINK"}
+        Dim compras As New ComponentesVisuais.MyTileLayout.MyTile("13", "Compras", DevExpress.XtraEditors.TileItemSize.Wide) With {.TagTypeName = "LINK"}
+        Dim grupos As New List(Of ComponentesVisuais.MyTileLayout.MyTileGroup) From {New ComponentesVisuais.MyTileLayout.MyTileGroup("G1", "Documentos", New List(Of ComponentesVisuais.MyTileLayout.MyTile) From {vendas, compras})}
+        Using f As New Form, mosaico As New ComponentesVisuais.MyTileLayout
+            f.Controls.Add(mosaico)
+            f.Show()
+            mosaico.Inicia(Conexao, grupos)
+            Assert.Equal("Documentos", mosaico.ExistsGroup("GROUP_G1").Text)
+            Assert.NotNull(mosaico.ExistsTile("LINK_13"))
+            grupos(0).Tiles.Remove(compras)
+            mosaico.MyRefreshTiles()
+            Assert.Null(mosaico.ExistsTile("LINK_13"))
+            Dim clicado As Object = Nothing
+            AddHandler mosaico.MyTileClickEvent, Sub(o) clicado = o
+            Dim botao = Todos(mosaico).OfType(Of Button).Single(Function(b) b.Tag Is mosaico.ExistsTile("LINK_12"))
+            Evento(botao, "MouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+            Assert.Same(vendas, clicado)
+        End Using
+    End Sub
+
 End Class
