@@ -132,4 +132,25 @@ Public Class ScheduleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ScheduleAppointmentFormController_ChangesOfTheCopy_AreSavedToTheAppointment()
+        Dim marcacao = NovaMarcacao()
+        Configura("TaskManager", "AptNotif", "N")
+        ConfigurationController.Reload(Conexao)
+        Using form As New Form
+            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .AtivaTemporizador = False}
+            form.Controls.Add(agenda)
+            Mostra16(form)
+            agenda.Initialize()
+            Dim armazem = DirectCast(Membro16(agenda, "schedulerStorage"), DevExpress.XtraScheduler.SchedulerDataStorage)
+            Dim mostrada = armazem.Appointments.Cast(Of DevExpress.XtraScheduler.Appointment).Single(Function(a) CStr(a.Id) = marcacao.Id)
+            Dim controlador As New ScheduleAppointmentFormController(DirectCast(Membro16(agenda, "schedulerControl"), DevExpress.XtraScheduler.SchedulerControl), mostrada)
+            Assert.Equal(marcacao.Id, controlador.ScheduleId())
+            controlador.EditedAppointmentCopy.Subject = "Revisão T16 (controlador)"
+            Assert.Equal("Revisão T16", SharedScheduler.GetAppointment(Conexao, 1601, 1, marcacao.Id).Subject)
+            controlador.ApplyChanges()
+            Assert.Equal("Revisão T16 (controlador)", SharedScheduler.GetAppointment(Conexao, 1601, 1, marcacao.Id).Subject)
+        End Using
+    End Sub
+
 End Class
