@@ -153,4 +153,28 @@ Public Class ScheduleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Schedule_Print_PreviewsTheWeekOfTheCheckedEmployees()
+        NovaMarcacao()
+        Configura("TaskManager", "AptNotif", "N")
+        ConfigurationController.Reload(Conexao)
+        Using form As New Form
+            Dim agenda As New Global.RalraVan.CommonComponents.Scheduler.Schedule("Agenda") With {.StConnection = Conexao, .UserId = 1, .EmployeeId = 1601, .AtivaTemporizador = False}
+            form.Controls.Add(agenda)
+            Mostra16(form)
+            agenda.Initialize()
+            ' The checked employees are the print's resources while the week preview is open; the filter is emptied after.
+            Membro16(agenda, "txtEmployees").CheckAll()
+            Dim filtro = DirectCast(Membro16(agenda, "Filter"), Lanletia.Shared.Libraries.Scheduler.Filter)
+            Dim impressos As New List(Of String)
+            Respondendo16(Sub() Chama16(agenda, "DoBtPrint_Click", Nothing, EventArgs.Empty), Sub(f)
+                                                                                               Assert.IsType(Of PrintPreviewDialog)(f)
+                                                                                               impressos.AddRange(filtro.Resources.Select(Function(r) CStr(r)))
+                                                                                               f.DialogResult = DialogResult.Cancel
+                                                                                           End Sub)
+            Assert.Contains("1601", impressos)
+            Assert.Empty(filtro.Resources)
+        End Using
+    End Sub
+
 End Class
