@@ -8,12 +8,14 @@ Module Dialogos
     Public Function Responde(acao As Action, resposta As Func(Of Form, DialogResult)) As List(Of String)
         Dim textos As New List(Of String)
         Dim respondidas As New HashSet(Of Form)
+        ' Windows already open (another test's, left behind) are not this action's.
+        Dim antes As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)())
         Using relogio As New Timer With {.Interval = 50}
             AddHandler relogio.Tick,
                 Sub()
                     respondidas.RemoveWhere(Function(f) f.IsDisposed OrElse Not f.Visible)
                     For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                        If f.Modal AndAlso f.Visible AndAlso respondidas.Add(f) Then
+                        If f.Modal AndAlso f.Visible AndAlso Not antes.Contains(f) AndAlso respondidas.Add(f) Then
                             textos.Add(f.Text & ": " & String.Join(" ", TextosDe(f)))
                             f.DialogResult = resposta(f)
                         End If

@@ -6,11 +6,16 @@
 <AttributeUsage(AttributeTargets.Assembly)>
 Friend Class MensagensPorOmissaoAttribute
     Inherits Xunit.Sdk.BeforeAfterTestAttribute
-    Private Shared ligado As Boolean
+    Private Shared configurado As Boolean
+    ''' <summary>Window handlers' exceptions are handled per thread, and the tests run on more than one.</summary>
+    <ThreadStatic> Private Shared ligado As Boolean
     Public Overrides Sub Before(metodo As Reflection.MethodInfo)
         If Not ligado Then
             ligado = True
             AddHandler Application.ThreadException, Sub(o, e) Console.Error.WriteLine(e.Exception)
+        End If
+        If Not configurado Then
+            configurado = True
             ' The AI service reads the rewrite authors once per process, whichever dialog asks first: the tests' authors are
             ' in place before any test runs.
             Configura("Global", "ServicoLLM_AutoresReescrita", "Camões; ;Pessoa ")

@@ -51,6 +51,8 @@ Partial Public Class Schedule
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The refresh timer is not one of the components: left running, it reloaded a closed control every minute.
+            If disposing Then Timer.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try
