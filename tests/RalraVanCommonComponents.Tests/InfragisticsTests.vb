@@ -46,6 +46,40 @@ Public Class InfragisticsTests
     End Sub
 
     <Fact>
+    Public Sub myIGGrid_OpensTheUsersSavedLayout_AndATypedKeyReplacesTheCell()
+        Dim pasta = Path.Combine(Path.GetTempPath(), "igg" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(pasta & "Utilizadores/ana")
+        File.WriteAllText(pasta & "Utilizadores/ana/FrmColab_grelha.xml", "<Layout><Override AllowRowFiltering=""True""/><Band><Column Key=""Email"" Hidden=""True""/><Column Key=""Nome"" Width=""180""/></Band></Layout>")
+        Dim dados As New DataTable
+        dados.Columns.Add("Nome")
+        dados.Columns.Add("Email")
+        dados.Rows.Add("Ana", "ana@x.pt")
+        Using f As New Form, g As New myIGGrid With {.Name = "grelha", .Alterar = True, .ControlTeclas = True, .Context_Menu = True}, u As New ComponentesVisuais.MyUltraGrid With {.DataSource = dados}
+            f.Controls.AddRange({g, u})
+            g.DataSource = dados
+            f.Show()
+            ' The layout saved for the user, form and grid is applied, with the filter row's provider; with no file the layout stays.
+            Assert.True(g.AbreConfiguracao(pasta, "ana", "FrmColab", True))
+            Assert.True(g.DisplayLayout.Bands(0).Columns("Email").Hidden)
+            Assert.Equal(180, g.DisplayLayout.Bands(0).Columns("Nome").Width)
+            Assert.IsType(Of Infragistics.Win.SupportDialogs.FilterUIProvider.UltraGridFilterUIProvider)(g.DisplayLayout.Override.FilterUIProvider)
+            Assert.Equal(Cursors.Help, g.Cursor)
+            Assert.True(g.AbreConfiguracao(pasta, "rui", "FrmColab", True))
+            Assert.True(g.DisplayLayout.Bands(0).Columns("Email").Hidden)
+
+            ' With key control, a key typed on a cell not in edit mode replaces its value.
+            Dim vista = g.Controls.OfType(Of DataGridView).Single()
+            vista.CurrentCell = vista.Rows(0).Cells(vista.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.Tag Is g.DisplayLayout.Bands(0).Columns("Nome")).Index)
+            Chama16(g, "OnKeyPress", New KeyPressEventArgs("Z"c))
+            g.PerformAction(UltraGridAction.ExitEditMode)
+            Assert.Equal("Z", dados.Rows(0)("Nome"))
+
+            u.MyAtivaRTFColuna(u.DisplayLayout.Bands(0).Columns("Nome"))
+            Assert.IsType(Of Lanletia.QuavaTia.Controls.RichTextEditorCommon.EmbeddableEditors.RichTextEditor)(u.DisplayLayout.Bands(0).Columns("Nome").Editor)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub IGFields_SearchAndConsultModes_TakeTheSharedColours()
         AMS_MyBaseControls.CorPesquisa = Color.LightYellow
         AMS_MyBaseControls.CorConsulta = Color.Gainsboro

@@ -105,6 +105,8 @@ Public Class SessionTests
                 Assert.Equal(DialogResult.OK, MessageController.Instance.ShowMessage("Exportação concluída.", MessageController.enumIcon.Success))
                 Dim alerta = Application.OpenForms.Cast(Of Form)().Except(antes).Single()
                 Assert.Contains("Exportação concluída.", String.Join(" ", Todos(alerta).Select(Function(c) c.Text)))
+                ' The alert's icon is looked up through SyncImageWrapper, at the 32x32 size the path names.
+                Assert.Equal(New Drawing.Size(32, 32), DirectCast(alerta, DevExpress.XtraBars.Alerter.AlertForm).Info.Image.Size)
                 alerta.Close()
             End Using
         Finally

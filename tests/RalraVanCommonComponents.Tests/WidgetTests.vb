@@ -14,6 +14,27 @@ Public Class WidgetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FormularioQuadrado_KeepsTheFrameSquareWhileAnEdgeOrCornerIsDragged()
+        Dim lparam = Runtime.InteropServices.Marshal.AllocHGlobal(16)
+        Try
+            Using f As New FormularioQuadrado
+                f.Show()
+                Assert.False(f.MaximizeBox)
+                ' The frame being dragged comes in WM_SIZING's rectangle (wParam the edge); the form writes back the square one.
+                For Each caso In {(2, New FormularioQuadrado.RECT With {.Left = 10, .Top = 20, .Right = 310, .Bottom = 120}, New FormularioQuadrado.RECT With {.Left = 10, .Top = 20, .Right = 310, .Bottom = 320}),
+                                  (4, New FormularioQuadrado.RECT With {.Left = 10, .Top = 20, .Right = 310, .Bottom = 120}, New FormularioQuadrado.RECT With {.Left = 210, .Top = 20, .Right = 310, .Bottom = 120})}
+                    Runtime.InteropServices.Marshal.StructureToPtr(caso.Item2, lparam, False)
+                    Dim args = New Object() {Message.Create(f.Handle, 532, New IntPtr(caso.Item1), lparam)}
+                    GetType(FormularioQuadrado).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, args)
+                    Assert.Equal(caso.Item3, Runtime.InteropServices.Marshal.PtrToStructure(Of FormularioQuadrado.RECT)(lparam))
+                Next
+            End Using
+        Finally
+            Runtime.InteropServices.Marshal.FreeHGlobal(lparam)
+        End Try
+    End Sub
+
     ''' <summary>Raises a control's protected On&lt;evento&gt; as the user's mouse would.</summary>
     Private Shared Sub Evento(c As Control, evento As String, args As EventArgs)
         GetType(Control).GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {args})
