@@ -32,6 +32,12 @@ Public Class GridTests
             Assert.Equal({"ID", "Nome", "Valor"}, v.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Select(Function(c) c.FieldName))
             v.FocusedRowHandle = 1
             Assert.Equal("Bruno", v.GetFocusedRowCellValue("Nome"))
+            ' Ctrl+C copies the selected row's cells; more than one cell, so with the captions (SetBaseConfiguration's copy rule).
+            v.ClearSelection()
+            v.SelectRow(1)
+            Dim quadro = g.Controls.OfType(Of DataGridView).Single()
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(quadro, {New KeyEventArgs(Keys.Control Or Keys.C)})
+            Assert.Equal("ID" & vbTab & "Nome" & vbTab & "Valor" & Environment.NewLine & "2" & vbTab & "Bruno" & vbTab & "20", Clipboard.GetText())
             v.ActiveFilterString = "[Valor] > 5"
             Assert.Equal(2, v.DataRowCount)
 

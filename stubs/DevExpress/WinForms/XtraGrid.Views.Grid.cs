@@ -74,6 +74,18 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridCell[] GetSelectedCells() => GetSelectedRows().SelectMany(h => VisibleColumns.Select(c => new GridCell(h, c))).ToArray();
         public GridCell[] GetSelectedCells(int rowHandle) => VisibleColumns.Select(c => new GridCell(rowHandle, c)).ToArray();
 
+        /// <summary>Copies the selected cells' display texts, tab-separated a row a line, with the captions first when the clipboard options (or, left
+        /// at Default, OptionsBehavior) ask for column headers. Ctrl+C in the grid does the same.</summary>
+        public void CopyToClipboard()
+        {
+            var cells = GetSelectedCells();
+            if (OptionsClipboard.AllowCopy == DefaultBoolean.False || cells.Length == 0) return;
+            bool headers = OptionsClipboard.CopyColumnHeaders == DefaultBoolean.Default ? OptionsBehavior.CopyToClipboardWithColumnHeaders : OptionsClipboard.CopyColumnHeaders == DefaultBoolean.True;
+            var lines = cells.GroupBy(c => c.RowHandle).Select(r => string.Join("\t", r.Select(c => GetRowCellDisplayText(c.RowHandle, c.Column)))).ToList();
+            if (headers) lines.Insert(0, string.Join("\t", cells.Select(c => c.Column).Distinct().Select(c => c.GetCaption())));
+            Clipboard.SetText(string.Join(Environment.NewLine, lines));
+        }
+
         public void BestFitColumns() { foreach (var c in VisibleColumns) c.Width = Math.Max(c.MinWidth, TextRenderer.MeasureText(c.GetCaption(), SystemFonts.DefaultFont).Width + 24); }
         public void BestFitColumns(bool fitOnlyVisibleRows) => BestFitColumns();
         public void CollapseAllDetails() { }

@@ -577,7 +577,11 @@ namespace DevExpress.XtraGrid.Views.Base
             t.LostFocus += (s, e) => V()?.RaiseLostFocus();
             t.MouseClick += (s, e) => V()?.RaiseClick(new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
             t.MouseDoubleClick += (s, e) => V()?.RaiseDoubleClick(new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
-            t.KeyDown += (s, e) => V()?.RaiseKeyDown(e);
+            t.KeyDown += (s, e) =>
+            {
+                V()?.RaiseKeyDown(e);
+                if (!e.Handled && e.KeyData == (Keys.Control | Keys.C) && V() is GridView gv) { gv.CopyToClipboard(); e.Handled = true; }
+            };
             t.KeyUp += (s, e) => V()?.RaiseKeyUp(e);
             t.KeyPress += (s, e) => V()?.RaiseKeyPress(e);
             t.MouseDown += (s, e) => V()?.RaiseMouseDown(e);
