@@ -34,6 +34,15 @@ Public Class PdfViewerTests
             Assert.Contains("Anexo de medições", visor.GetSelectionContent().Text)
             Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Always, Membro16(form, "PdfFileSaveAsBarItem1").Visibility)
             Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Never, Membro16(form, "PdfFilePrintBarItem1").Visibility)
+            ' Save As writes the open document under the name given in the save dialog.
+            Dim copia = Path.Combine(Path.GetTempPath(), "T16 copia.pdf")
+            File.Delete(copia)
+            Respondendo16(Sub() DirectCast(Membro16(form, "PdfFileSaveAsBarItem1"), DevExpress.XtraBars.BarItem).PerformClick(),
+                          Sub(f)
+                              Todos(f).OfType(Of ComboBox).First(Function(c) c.Visible AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = copia
+                              Todos(f).OfType(Of Button).First(Function(b) b.Text.Contains("Save")).PerformClick()
+                          End Sub)
+            Assert.Equal(File.ReadAllBytes(ficheiro), File.ReadAllBytes(copia))
         End Using
 
         ' From a stream, whose text the read-aloud takes (page by page) through 003.

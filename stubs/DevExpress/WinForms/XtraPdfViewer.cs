@@ -64,8 +64,20 @@ namespace DevExpress.XtraPdfViewer
         public void LoadDocument(string fileName) => Open(File.ReadAllBytes(fileName));
         public void LoadDocument(Stream stream) => Open(DevExpress.Pdf.PdfDocumentProcessor.ReadAll(stream));
 
+        private byte[] document;
+        public void SaveDocument(string fileName) => File.WriteAllBytes(fileName, document ?? throw new InvalidOperationException("No document is open"));
+
+        /// <summary>The Save As command: a save dialog for a .pdf name, then the open document written there.</summary>
+        internal void SaveDocumentAs()
+        {
+            if (document == null) return;
+            using (var dialog = new SaveFileDialog { Filter = "PDF Files (*.pdf)|*.pdf", DefaultExt = "pdf" })
+                if (dialog.ShowDialog(FindForm()) == DialogResult.OK) SaveDocument(dialog.FileName);
+        }
+
         private void Open(byte[] bytes)
         {
+            document = bytes;
             using (var doc = PdfDocument.Open(bytes))
                 pages = doc.GetPages().Select(p => ContentOrderTextExtractor.GetText(p).Replace("\n", Environment.NewLine)).ToList();
             CurrentPageNumber = 1;
@@ -81,7 +93,7 @@ namespace DevExpress.XtraPdfViewer
 
 namespace DevExpress.XtraPdfViewer.Bars
 {
-    /// <summary>Binds the viewer's bar items to a viewer (plain: the items carry no command of their own).</summary>
+    /// <summary>Binds the viewer's bar items to a viewer: Save As and the page buttons run on it; the other items carry no command.</summary>
     public partial class PdfBarController : Component, ISupportInitialize
     {
         public PdfBarController() { }
@@ -89,7 +101,15 @@ namespace DevExpress.XtraPdfViewer.Bars
         public List<BarItem> BarItems { get; } = new List<BarItem>();
         public PdfViewer Control { get; set; }
         public void BeginInit() { }
-        public void EndInit() { }
+        public void EndInit()
+        {
+            foreach (var item in BarItems)
+            {
+                if (item is PdfFileSaveAsBarItem) item.ItemClick += (s, e) => Control?.SaveDocumentAs();
+                else if (item is PdfPreviousPageBarItem) item.ItemClick += (s, e) => { if (Control != null) Control.CurrentPageNumber--; };
+                else if (item is PdfNextPageBarItem) item.ItemClick += (s, e) => { if (Control != null) Control.CurrentPageNumber++; };
+            }
+        }
     }
 
     public partial class PdfFileOpenBarItem : BarButtonItem { }
