@@ -84,13 +84,21 @@ Public Class ScheduleTests
             agenda.OpenAppointment("T16Obras_9")
             Assert.Equal({"77/Obras/OB-9"}, pedidos)
 
-            ' Outlook export: the calendar is chosen in SynchForm (no Outlook here: no calendars, nothing exported).
-            Dim sincronizacao As Form = Nothing
-            Respondendo16(Sub() Membro16(agenda, "btnSynchronize").PerformClick(), Sub(f)
-                                                                                      sincronizacao = f
-                                                                                      f.DialogResult = DialogResult.OK
-                                                                                  End Sub)
-            Assert.IsType(Of SynchForm)(sincronizacao)
+            ' Outlook export to the calendar chosen in SynchForm (the Outlook stand-in's): each item carries its employees' e-mails
+            ' as resources and their names after the location; exported again, the same items are updated.
+            Dim calendario = DevExpress.XtraScheduler.Outlook.OutlookExchangeHelper.StandInCalendars.Values.Single()
+            calendario.Clear()
+            For vez = 1 To 2
+                Dim sincronizacao As Form = Nothing
+                Respondendo16(Sub() Membro16(agenda, "btnSynchronize").PerformClick(), Sub(f)
+                                                                                          sincronizacao = f
+                                                                                          f.DialogResult = DialogResult.OK
+                                                                                      End Sub)
+                Assert.IsType(Of SynchForm)(sincronizacao)
+                Assert.Equal(armazem.Appointments.Count, calendario.Count)
+            Next
+            Dim exportada = calendario.Single(Function(i) i.Location = "Oficina" & vbCrLf & "Ana T16")
+            Assert.Equal(("ana16@lanletia.test", Microsoft.Office.Interop.Outlook.OlMeetingStatus.olNonMeeting), (exportada.Resources, exportada.MeetingStatus))
             Assert.Equal(100, Membro16(agenda, "txtSynchProgress").Properties.Maximum)
 
             ' Deleted.

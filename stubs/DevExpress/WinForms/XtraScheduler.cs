@@ -1146,6 +1146,9 @@ namespace DevExpress.XtraScheduler.Exchange
         public event ExchangeExceptionEventHandler OnException;
         public abstract void Synchronize();
 
+        protected void RaiseSynchronizing(AppointmentSynchronizingEventArgs e) => AppointmentSynchronizing?.Invoke(this, e);
+        protected void RaiseSynchronized(AppointmentSynchronizedEventArgs e) => AppointmentSynchronized?.Invoke(this, e);
+
         /// <summary>Reports an exchange failure to OnException; unhandled (no handler) it is thrown.</summary>
         protected void RaiseException(Exception ex)
         {
@@ -1173,17 +1176,53 @@ namespace DevExpress.XtraScheduler.Outlook
         public Interop._AppointmentItem OutlookAppointment { get; }
     }
 
-    /// <summary>Outlook is a host program that is not on this machine: there are no calendars to list.</summary>
+    /// <summary>Outlook is a host program that is not rebuilt: this stand-in keeps one in-memory mailbox whose calendar folder takes
+    /// the exported items (StandInCalendars, by folder path; nothing is kept between runs).</summary>
     public static partial class OutlookExchangeHelper
     {
-        public static string[] GetOutlookCalendarPaths() => new string[0];
+        public static Dictionary<string, List<Microsoft.Office.Interop.Outlook.AppointmentItem>> StandInCalendars { get; } =
+            new Dictionary<string, List<Microsoft.Office.Interop.Outlook.AppointmentItem>> { [@"\\Outlook\Calendar"] = new List<Microsoft.Office.Interop.Outlook.AppointmentItem>() };
+        public static string[] GetOutlookCalendarPaths() => StandInCalendars.Keys.ToArray();
     }
 
-    /// <summary>Exports to an Outlook calendar; with no Outlook on this machine, Synchronize reports that to OnException.</summary>
+    /// <summary>An item of the stand-in's Outlook calendar.</summary>
+    internal sealed class StandInOutlookAppointment : Interop._AppointmentItem, Microsoft.Office.Interop.Outlook.AppointmentItem
+    {
+        public string EntryID { get; } = Guid.NewGuid().ToString("N");
+        public string Subject { get; set; }
+        public DateTime Start { get; set; }
+        public DateTime End { get; set; }
+        public bool AllDayEvent { get; set; }
+        public string Location { get; set; }
+        public string Resources { get; set; }
+        public Microsoft.Office.Interop.Outlook.OlMeetingStatus MeetingStatus { get; set; }
+    }
+
+    /// <summary>Exports the storage's appointments to the chosen calendar folder: each one, unless AppointmentSynchronizing cancels it, is
+    /// written to the Outlook item whose EntryID its ForeignIdFieldName custom field keeps (a new item the first time).</summary>
     public partial class OutlookExportSynchronizer : Exchange.AppointmentExportSynchronizer, ISupportCalendarFolders
     {
         public OutlookExportSynchronizer(SchedulerDataStorage storage) : base(storage) { }
         public string CalendarFolderName { get; set; }
-        public override void Synchronize() => RaiseException(new InvalidOperationException("Outlook is not available on this machine."));
+        public override void Synchronize()
+        {
+            if (!OutlookExchangeHelper.StandInCalendars.TryGetValue(CalendarFolderName ?? "", out var calendar))
+            {
+                RaiseException(new InvalidOperationException("Outlook has no calendar folder " + CalendarFolderName));
+                return;
+            }
+            foreach (var apt in Storage.Appointments.Cast<Appointment>().ToList())
+            {
+                var id = string.IsNullOrEmpty(ForeignIdFieldName) ? null : apt.CustomFields[ForeignIdFieldName] as string;
+                var item = calendar.OfType<StandInOutlookAppointment>().FirstOrDefault(i => i.EntryID == id) ?? new StandInOutlookAppointment();
+                item.Subject = apt.Subject; item.Start = apt.Start; item.End = apt.End; item.AllDayEvent = apt.AllDay; item.Location = apt.Location;
+                var e = new OutlookAppointmentSynchronizingEventArgs(apt, item);
+                RaiseSynchronizing(e);
+                if (e.Cancel) continue;
+                if (!calendar.Contains(item)) calendar.Add(item);
+                if (!string.IsNullOrEmpty(ForeignIdFieldName)) apt.CustomFields[ForeignIdFieldName] = item.EntryID;
+                RaiseSynchronized(new Exchange.AppointmentSynchronizedEventArgs(apt));
+            }
+        }
     }
 }
