@@ -8,6 +8,7 @@ Public Class Lista
     Private ReadOnly Conexao As String
     Private ReadOnly Perfil As IProfile
     Private ReadOnly Lingua As String
+    Private ReadOnly Scanner As New DefinicoesScanner
     Private ReadOnly Entradas As New SortedDictionary(Of String, Action)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly lstEntradas As New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False}
 
@@ -151,6 +152,8 @@ Public Class Lista
                                          formulario.ShowDialog(Me)
                                      End Using
                                  End Sub)
+        Entradas.Add("DefinicoesScannerForm", Sub() Mostra(New DefinicoesScannerForm(Conexao, Perfil.UserId, Environment.MachineName, 0, "Scanner", Scanner,
+                                                                                     Scanner.GetDefinicoesScanners(Conexao, Perfil.UserId, 0, "Scanner").FirstOrDefault())))
         Entradas.Add("PDFViewer", Sub()
                                       Using escolha As New OpenFileDialog With {.Filter = "PDF|*.pdf"}
                                           If escolha.ShowDialog(Me) = DialogResult.OK Then Mostra(New PDFViewer With {.OpenAs = PDFViewer.PDFFileFormat.File, .FileName = escolha.FileName, .AllowSave = True, .AllowPrint = True})
