@@ -175,9 +175,8 @@ Public Class ScheduleTests
             Membro16(agenda, "txtEmployees").CheckAll()
             Dim filtro = DirectCast(Membro16(agenda, "Filter"), Lanletia.Shared.Libraries.Scheduler.Filter)
             Dim impressos As New List(Of String)
-            ' Without printers the preview also shows the print system's error box: it is answered too.
             Respondendo16(Sub() Chama16(agenda, "DoBtPrint_Click", Nothing, EventArgs.Empty), Sub(f)
-                                                                                               If TypeOf f IsNot PrintPreviewDialog Then f.DialogResult = DialogResult.OK : Return
+                                                                                               Assert.IsType(Of DevExpress.XtraPrinting.Preview.PrintPreviewFormEx)(f)
                                                                                                impressos.AddRange(filtro.Resources.Select(Function(r) CStr(r)))
                                                                                                f.DialogResult = DialogResult.Cancel
                                                                                            End Sub)

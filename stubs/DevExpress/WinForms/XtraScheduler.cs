@@ -8,7 +8,6 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Drawing;
-using System.Drawing.Printing;
 using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
@@ -879,24 +878,23 @@ namespace DevExpress.XtraScheduler
             }
         }
 
-        /// <summary>Previews the list of appointments (one line each) in WinForms' print preview.</summary>
+        /// <summary>Previews the list of appointments (one line each) in the print preview window of the printing stand-in.</summary>
         public void ShowPrintPreview(SchedulerPrintStyle printStyle)
         {
             var lines = list.Items.Cast<ListViewItem>().Select(i => string.Join("  |  ", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text))).ToList();
             int next = 0;
-            using (var doc = new PrintDocument())
-            using (var dialog = new PrintPreviewDialog { Document = doc })
+            var font = Font;
+            using (var ps = new DevExpress.XtraPrinting.PrintingSystem())
+            using (var preview = new DevExpress.XtraPrinting.Preview.PrintPreviewFormEx { PrintingSystem = ps })
             {
-                doc.BeginPrint += (s, e) => next = 0;
-                doc.PrintPage += (s, e) =>
+                ps.Painter = (g, bounds, page) =>
                 {
-                    var font = Font;
-                    float y = e.MarginBounds.Top;
-                    for (; next < lines.Count && y + font.Height <= e.MarginBounds.Bottom; next++, y += font.Height)
-                        e.Graphics.DrawString(lines[next], font, Brushes.Black, e.MarginBounds.Left, y);
-                    e.HasMorePages = next < lines.Count;
+                    if (page == 0) next = 0;
+                    for (float y = bounds.Top; next < lines.Count && y + font.Height <= bounds.Bottom; next++, y += font.Height)
+                        g.DrawString(lines[next], font, Brushes.Black, bounds.Left, y);
+                    return next < lines.Count;
                 };
-                dialog.ShowDialog(FindForm());
+                preview.ShowDialog(FindForm());
             }
         }
 
