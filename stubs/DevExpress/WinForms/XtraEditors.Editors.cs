@@ -209,6 +209,8 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemMemoEdit();
         public new RepositoryItemMemoEdit Properties => (RepositoryItemMemoEdit)base.Properties;
         public bool UseOptimizedRendering { get; set; }
+        // Mono leaves a multiline TextBox docked in a plain Control at one line's height: the view is sized here.
+        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); if (MaskBox != null) MaskBox.Bounds = DisplayRectangle; }
         protected internal override void ApplyProperties()
         {
             if (MaskBox != null && Properties is RepositoryItemMemoEdit m) { MaskBox.ScrollBars = m.ScrollBars; MaskBox.WordWrap = m.WordWrap; }

@@ -200,11 +200,17 @@ namespace DevExpress.XtraLayout
             Invalidate();
         }
 
+        /// <summary>The item's bounds in the control; as the real root group fills the control, the designer's widths are stretched or
+        /// narrowed to the control's width (heights stay as designed).</summary>
         Rectangle AbsoluteBounds(BaseLayoutItem item)
         {
             var p = item.Location;
             for (var g = item.Parent; g != null && g != root; g = g.Parent) p.Offset(g.Location.X + g.ContentOffset.X, g.Location.Y + g.ContentOffset.Y);
-            return new Rectangle(p, item.Size);
+            int design = root.Items.Count == 0 ? 0 : root.Items.Max(i => i.Location.X + i.Size.Width);
+            if (design <= 0 || ClientSize.Width <= 0) return new Rectangle(p, item.Size);
+            double k = ClientSize.Width / (double)design;
+            int x = (int)Math.Round(p.X * k), right = (int)Math.Round((p.X + item.Size.Width) * k);
+            return new Rectangle(x, p.Y, right - x, item.Size.Height);
         }
 
         Rectangle CaptionlessBounds(BaseLayoutItem item)
@@ -238,7 +244,7 @@ namespace DevExpress.XtraLayout
             if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(this, e.Location);
         }
 
-        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); if (root != null && Dock == DockStyle.Fill) root.Size = ClientSize; }
+        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); if (root != null && Dock == DockStyle.Fill) root.Size = ClientSize; else ArrangeItems(); }
 
         // Layout persistence: a plain XML of this stand-in's own (one element per item, in order within its group).
         public void SaveLayoutToStream(Stream stream) => LayoutXml().Save(stream);

@@ -44,6 +44,9 @@ namespace DevExpress.XtraPdfViewer
             box.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) PopupMenuShowing?.Invoke(this, new PdfPopupMenuShowingEventArgs(new BarItemLinkCollection())); };
         }
 
+        // Mono leaves a multiline TextBox docked in a plain Control at one line's height: the view is sized here.
+        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); box.Bounds = DisplayRectangle; }
+
         public object MenuManager { get; set; }
         public PdfZoomMode ZoomMode { get; set; } = PdfZoomMode.PageLevel;
         public int PageCount => pages.Count;

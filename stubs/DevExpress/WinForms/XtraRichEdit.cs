@@ -80,6 +80,9 @@ namespace DevExpress.XtraRichEdit
             RefreshView();
         }
 
+        // Mono leaves a multiline TextBox docked in a plain Control at one line's height: the view is sized here.
+        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); box.Bounds = DisplayRectangle; }
+
         public NativeDocument Document => server.Document;
         public RichEditControlOptions Options { get; } = new RichEditControlOptions();
         public RichEditViewRepository Views { get; } = new RichEditViewRepository();
