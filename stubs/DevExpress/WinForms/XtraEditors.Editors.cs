@@ -118,7 +118,7 @@ namespace DevExpress.XtraEditors
     public partial class TextEdit : BaseEdit
     {
         readonly TextBoxMaskBox box;
-        readonly Label prompt = new Label { Dock = DockStyle.Fill, ForeColor = SystemColors.GrayText, Visible = false, AutoSize = false };
+        readonly Label prompt = new Label { Dock = DockStyle.Fill, ForeColor = SystemColors.GrayText, BackColor = SystemColors.Window, Visible = false, AutoSize = false };
 
         public TextEdit()
         {
@@ -156,12 +156,12 @@ namespace DevExpress.XtraEditors
             OnTextChanged(EventArgs.Empty);
         }
 
-        /// <summary>Shows the display text (the edit text while focused); an empty editor shows NullValuePrompt over the box.</summary>
+        /// <summary>Shows the display text (the edit text while focused); an empty editor shows NullValuePrompt (else the advanced mode's label) over the box.</summary>
         protected override void UpdateDisplay()
         {
             if (updatingDisplay || box == null) return;
             bool empty = EditValue == null || EditValue is DBNull || EditValue as string == "";
-            prompt.Text = Properties.NullValuePrompt;
+            prompt.Text = Properties.NullValuePrompt.Length > 0 ? Properties.NullValuePrompt : Properties.AdvancedModeOptions.Label ?? "";
             prompt.Visible = empty && prompt.Text.Length > 0 && box.Visible && (!box.Focused || Properties.ShowNullValuePromptWhenFocused);
             if (prompt.Visible) prompt.BringToFront();
             string text = box.Focused ? EditTextOf(EditValue) : GetDisplayText();
