@@ -340,6 +340,16 @@ Partial Public Class MyDXGrid
                     CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miSubmenu)
                     GetCurrentLayouts.ForEach(
                             Sub(f)
+                                ' Each layout is applied from its own submenu; one the user may update can also be made the
+                                ' default, edited or deleted (the operations OnIssueMenuItemClick dispatches).
+                                Dim miLayout As New DXSubMenuItem(f.Description)
+                                miSubmenu.Items.Add(miLayout)
+                                miLayout.Items.Add(CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Aplicar"), f, Nothing, MenuColumnInfo.enumOperation.ApplyLayout, False, columnInfo))
+                                If f.AllowUpdate Then
+                                    If Not f.IsDefault Then miLayout.Items.Add(CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Predefinir"), f, Nothing, MenuColumnInfo.enumOperation.IsDefaultLayout, False, columnInfo))
+                                    miLayout.Items.Add(CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Editar"), f, Nothing, MenuColumnInfo.enumOperation.EditLayout, False, columnInfo))
+                                    miLayout.Items.Add(CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Apagar"), f, Nothing, MenuColumnInfo.enumOperation.DeleteLayout, False, columnInfo))
+                                End If
                             End Sub)
                 End If
                 Dim MenuLayout As Layout

@@ -95,6 +95,30 @@ Public Class LayoutTests
         Assert.Equal(0, CInt(Executa("select count(*) from DL_Layouts where ModuleName='T15Grelha'")))
     End Sub
 
+    <Fact>
+    Public Sub GridLayout_AppliedAndDeletedFromTheColumnMenu()
+        Limpa("T15Grelha")
+        Using f = Janela()
+            Dim g = Grelha(f, NovoUtilizador("t15menu", "x"))
+            Dim v = DirectCast(g.MainView, GridView)
+            v.Columns("ID").Visible = False
+            g.SaveLayout()
+            v.Columns("ID").Visible = True
+            ' The column menu lists the user's layouts, each with its operations.
+            Dim opcao = Function(nome As String)
+                            Dim quadro = g.Controls.OfType(Of DataGridView).Single()
+                            Dim cabecalho = quadro.GetCellDisplayRectangle(0, -1, False)
+                            Dim e As New PopupMenuShowingEventArgs(New DevExpress.XtraGrid.Menu.GridViewColumnMenu(v), v.CalcHitInfo(cabecalho.X + 5, cabecalho.Y + 5), GridMenuType.Column, Point.Empty)
+                            Chama16(g, "GridView_PopupMenuShowing", v, e)
+                            Return Item(DirectCast(DirectCast(Item(e.Menu, "Layouts"), DXSubMenuItem).Items(0), DXSubMenuItem), nome)
+                        End Function
+            opcao("Aplicar").GenerateClickEvent()
+            Assert.False(v.Columns("ID").Visible)
+            opcao("Apagar").GenerateClickEvent()
+            Assert.Equal(0, CInt(Executa("select count(*) from DL_Layouts where ModuleName='T15Grelha'")))
+        End Using
+    End Sub
+
     Public Class FiltroT15
         Public Property Texto As String
         Public Property Numero As Integer
