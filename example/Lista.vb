@@ -152,8 +152,12 @@ Public Class Lista
                                          formulario.ShowDialog(Me)
                                      End Using
                                  End Sub)
-        Entradas.Add("DefinicoesScannerForm", Sub() Mostra(New DefinicoesScannerForm(Conexao, Perfil.UserId, Environment.MachineName, 0, "Scanner", Scanner,
-                                                                                     Scanner.GetDefinicoesScanners(Conexao, Perfil.UserId, 0, "Scanner").FirstOrDefault())))
+        Entradas.Add("DefinicoesScannerForm", Sub()
+                                                  ' The settings the host keeps for the user, or the host's defaults the first time.
+                                                  Dim atuais = If(Scanner.GetDefinicoesScanners(Conexao, Perfil.UserId, 0, "Scanner").FirstOrDefault(), Scanner.NovasDefinicoesScanner(Perfil.UserId, Environment.MachineName, 0, 300, 1))
+                                                  If atuais.Zoom = 0 Then atuais.Zoom = 100
+                                                  Mostra(New DefinicoesScannerForm(Conexao, Perfil.UserId, Environment.MachineName, 0, "Scanner", Scanner, atuais))
+                                              End Sub)
         Entradas.Add("PDFViewer", Sub()
                                       Using escolha As New OpenFileDialog With {.Filter = "PDF|*.pdf"}
                                           If escolha.ShowDialog(Me) = DialogResult.OK Then Mostra(New PDFViewer With {.OpenAs = PDFViewer.PDFFileFormat.File, .FileName = escolha.FileName, .AllowSave = True, .AllowPrint = True})
