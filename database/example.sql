@@ -75,3 +75,9 @@ INSERT INTO Dictionaries (ID, [Key], Value, CodeLang, DataAlteracao, Sampling) V
     (7, 'Utilizador', 'Usuario', 'es-ES', '2026-01-01', 0),
     (8, 'Palavra-Passe', 'Contraseña', 'es-ES', '2026-01-01', 0),
     (9, 'Mensagem de exemplo.', 'Mensaje de ejemplo.', 'es-ES', '2026-01-01', 0)
+
+-------------------------------------------------------------------------------- scheduler: the users the Schedule control lists and an appointment of Ana's today at 10:00
+INSERT INTO IM_Users (Id, Name, Employee_Id, Email, Type, Active) VALUES (1, 'Ana Exemplo', 1, 'ana@exemplo.local', 1, 1), (2, 'Bruno Exemplo', 2, 'bruno@exemplo.local', 1, 1)
+INSERT INTO Schedule (Id, Subject, Location, LabelId, StartDate, EndDate, AllDayEvent, ShowAs, Description, Activo, DataCriacao, UtCriacao, DataAlt, UtAlt) VALUES
+    (1, 'Reunião de exemplo', 'Sala 1', 1, DATEADD(HOUR, 10, CAST(CAST(GETDATE() AS date) AS datetime)), DATEADD(HOUR, 11, CAST(CAST(GETDATE() AS date) AS datetime)), 0, 0, '', 1, GETDATE(), 1, GETDATE(), 1)
+INSERT INTO ScheduleResources (ScheduleId, Ln, ResourceId, Activo, DataCriacao, UtCriacao, DataAlt, UtAlt) VALUES (1, 1, 1, 1, GETDATE(), 1, GETDATE(), 1)

@@ -977,8 +977,10 @@ namespace DevExpress.XtraScheduler.UI
             var grid = new TableLayoutPanel { Dock = DockStyle.Fill, ColumnCount = 2 };
             var subject = new TextBox { Text = a.Subject, Dock = DockStyle.Fill, ReadOnly = ReadOnly };
             var location = new TextBox { Text = a.Location, Dock = DockStyle.Fill, ReadOnly = ReadOnly };
-            var start = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.Start < DateTimePicker.MinimumDateTime ? DateTime.Now : a.Start, Enabled = !ReadOnly };
-            var end = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = "g", Value = a.End < DateTimePicker.MinimumDateTime ? DateTime.Now : a.End, Enabled = !ReadOnly };
+            // A custom format is a pattern ("g" alone would be the era): the culture's short date and time.
+            var shown = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern + " " + CultureInfo.CurrentCulture.DateTimeFormat.ShortTimePattern;
+            var start = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = shown, Value = a.Start < DateTimePicker.MinimumDateTime ? DateTime.Now : a.Start, Enabled = !ReadOnly };
+            var end = new DateTimePicker { Format = DateTimePickerFormat.Custom, CustomFormat = shown, Value = a.End < DateTimePicker.MinimumDateTime ? DateTime.Now : a.End, Enabled = !ReadOnly };
             var allDay = new CheckBox { Checked = a.AllDay, Enabled = !ReadOnly };
             var description = new TextBox { Text = a.Description, Multiline = true, Dock = DockStyle.Fill, Height = 80, ReadOnly = ReadOnly };
             foreach (var (caption, control) in new (string, Control)[] { ("Subject", subject), ("Location", location), ("Start", start), ("End", end), ("All day", allDay), ("Description", description) })
