@@ -20,7 +20,7 @@ Public Class AtributosTests
     Private Shared Function Editor(painel As Painel17, linha As Integer) As RepositoryItem
         Dim vista = DirectCast(painel.Grelha.MainView, GridView)
         Dim e As New CustomRowCellEditEventArgs(linha, vista.Columns("Valor"), Nothing)
-        Chama17(painel, "grdViewExtensibility_CustomRowCellEdit", vista, e)
+        Chama16(painel, "grdViewExtensibility_CustomRowCellEdit", vista, e)
         Return e.RepositoryItem
     End Function
 
@@ -53,7 +53,7 @@ Public Class AtributosTests
     End Function
 
     Private Shared Function Controlador(painel As Painel17) As ExtensibilityController
-        Return DirectCast(Membro17(painel, "Controller"), ExtensibilityController)
+        Return DirectCast(Membro16(painel, "Controller"), ExtensibilityController)
     End Function
 
     Private Shared Sub SemErros(resultado As BError)
@@ -90,7 +90,7 @@ Public Class AtributosTests
             ' The HTML value is edited in the popup editor that its button opens.
             Dim html = DirectCast(Editor(painel, Linha(painel, Attribute.enumType.HTML)), RepositoryItemButtonEdit)
             vista.FocusedRowHandle = Linha(painel, Attribute.enumType.HTML)
-            Respondendo17(Sub() DirectCast(html.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(html.Buttons(0)),
+            Respondendo16(Sub() DirectCast(html.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(html.Buttons(0)),
                           Sub(f)
                               f.Controls.OfType(Of MyRichTextEditor).Single().HtmlText = "<p>ola</p>"
                               f.Close()
@@ -117,9 +117,9 @@ Public Class AtributosTests
         Using janela As New Form
             Dim painel = AbrePainel(janela, "T17H")
             Dim vistos As New List(Of String)
-            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.History),
+            Respondendo16(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.History),
                           Sub(f)
-                              Dim grelha = DirectCast(Membro17(f, "grdExtensibility"), MyDXGrid)
+                              Dim grelha = DirectCast(Membro16(f, "grdExtensibility"), MyDXGrid)
                               vistos.AddRange(DirectCast(grelha.DataSource, IEnumerable(Of AttributeChange)).Select(Function(h) h.Value))
                               f.Close()
                           End Sub)
@@ -139,16 +139,16 @@ Public Class AtributosTests
             Dim codigos = Function() Controlador(painel).Attributes.Select(Function(a) a.CodAtributo).OrderBy(Function(c) c).ToList()
             Assert.Equal({171201}, codigos())
 
-            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddAttribute),
+            Respondendo16(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddAttribute),
                           Sub(f)
-                              DirectCast(Membro17(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = "171202"
+                              DirectCast(Membro16(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = "171202"
                               f.DialogResult = DialogResult.OK
                           End Sub)
             Assert.Equal({171201, 171202}, codigos())
 
-            Respondendo17(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddGroup),
+            Respondendo16(Sub() Menu(painel, Painel17.ExtensibilityMenuColumnInfo.enumOperation.AddGroup),
                           Sub(f)
-                              DirectCast(Membro17(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = 17101
+                              DirectCast(Membro16(f, "txtGroup"), DevExpress.XtraEditors.BaseEdit).EditValue = 17101
                               f.DialogResult = DialogResult.OK
                           End Sub)
             Assert.Equal({171201, 171202, 171203}, codigos())
@@ -169,13 +169,13 @@ Public Class AtributosTests
             vista.ClearSelection()
             vista.FocusedRowHandle = 0
             vista.SelectRow(0)
-            Dim tecla = Sub() Chama17(painel, "grdViewExtensibility_KeyUp", vista, New KeyEventArgs(Keys.Delete))
+            Dim tecla = Sub() Chama16(painel, "grdViewExtensibility_KeyUp", vista, New KeyEventArgs(Keys.Delete))
 
-            Dim perguntas = Respondendo17(tecla, Sub(f) f.DialogResult = DialogResult.No)
+            Dim perguntas = Respondendo16(tecla, Sub(f) f.DialogResult = DialogResult.No)
             Assert.NotEmpty(perguntas.Single())
             Assert.Equal(2, Controlador(painel).Attributes.Count)
 
-            Respondendo17(tecla, Sub(f) f.DialogResult = DialogResult.Yes)
+            Respondendo16(tecla, Sub(f) f.DialogResult = DialogResult.Yes)
             Assert.Equal({"Dois"}, Controlador(painel).Attributes.Select(Function(x) x.Descricao))
             Assert.Equal(1, vista.RowCount)
             SemErros(Dados.SetAttributesValues(Conexao, 1, "T17D", "K1", Controlador(painel).Attributes))
@@ -184,7 +184,7 @@ Public Class AtributosTests
     End Sub
 
     Private Shared Sub Grava(formulario As Form, nome As String)
-        DirectCast(Membro17(formulario, nome), OkCancelOperation).ButtonSave.PerformClick()
+        DirectCast(Membro16(formulario, nome), OkCancelOperation).ButtonSave.PerformClick()
     End Sub
 
     <Fact>
@@ -194,16 +194,16 @@ Public Class AtributosTests
         Using formulario As New AdditionalFieldsForm
             formulario.Show()
             formulario.Initialize(Controlador17(AdditionalFieldsForm.ExtensibilityModuleName), New Lanletia.Shared.Libraries.Scheduler.Appointment With {.Id = "A17", .Subject = "Visita"})
-            Dim painel = DirectCast(Membro17(formulario, "txtExtensibility"), Painel17)
+            Dim painel = DirectCast(Membro16(formulario, "txtExtensibility"), Painel17)
             Dim vista = DirectCast(painel.Grelha.MainView, GridView)
             Assert.Equal({"Lote"}, Controlador(painel).Attributes.Select(Function(a) a.Descricao))
 
-            Dim mensagens = Respondendo17(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK)
+            Dim mensagens = Respondendo16(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK)
             Assert.Contains("O atributo Lote é obrigatório.", mensagens.Single())
             Assert.Equal(0, CInt(Executa("select count(1) from DL_Extensibility_Fields where [Key]='A17'")))
 
             vista.SetRowCellValue(0, "Valor", "L-9")
-            Assert.Empty(Respondendo17(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK))
+            Assert.Empty(Respondendo16(Sub() Grava(formulario, "btnSaveCancel"), Sub(f) f.DialogResult = DialogResult.OK))
             Assert.Equal({"L-9"}, Dados.GetAttributesValues(Conexao, AdditionalFieldsForm.ExtensibilityModuleName, "A17").Select(Function(a) a.Valor))
         End Using
     End Sub
@@ -221,9 +221,9 @@ Public Class AtributosTests
             Dim painel = AbrePainel(janela, "T17T")
             Dim botao = DirectCast(Editor(painel, 0), RepositoryItemButtonEdit)
             Dim mensagens As New List(Of String)
-            mensagens.AddRange(Respondendo17(Sub() DirectCast(botao.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(botao.Buttons(0)),
+            mensagens.AddRange(Respondendo16(Sub() DirectCast(botao.CreateEditor(), DevExpress.XtraEditors.ButtonEdit).PerformClick(botao.Buttons(0)),
                 Sub(f)
-                    Dim linhas = DirectCast(DirectCast(Membro17(f, "grdTabelaDados"), MyDXGrid).MainView, GridView)
+                    Dim linhas = DirectCast(DirectCast(Membro16(f, "grdTabelaDados"), MyDXGrid).MainView, GridView)
                     Dim dia = linhas.Columns("CA_171502").ColumnEdit
                     Assert.Equal(New Date(2026, 3, 1).ToString("d"), dia.GetDisplayText("2026-03-01"))
                     Assert.Equal(New Date(2026, 1, 1, 14, 30, 0).ToString("t"), linhas.Columns("CA_171503").ColumnEdit.GetDisplayText("14:30"))
@@ -233,7 +233,7 @@ Public Class AtributosTests
                     Next
                     linhas.SetRowCellValue(0, "CA_171502", "2026-03-01")
                     linhas.SetRowCellValue(1, "CA_171504", "B")
-                    mensagens.AddRange(Respondendo17(Sub() Grava(f, "txtOkCancelOperation"), Sub(m) m.DialogResult = DialogResult.OK))
+                    mensagens.AddRange(Respondendo16(Sub() Grava(f, "txtOkCancelOperation"), Sub(m) m.DialogResult = DialogResult.OK))
                     Assert.True(f.Visible)
                     linhas.DeleteRow(2)
                     Grava(f, "txtOkCancelOperation")
@@ -303,9 +303,9 @@ Public Class AtributosTests
         Try
             Using formulario As New AdicionarImagemDeUrlForm
                 formulario.Show()
-                Dim endereco = DirectCast(Membro17(formulario, "editHiperligacao"), DevExpress.XtraEditors.TextEdit)
-                Dim figura = DirectCast(Membro17(formulario, "PictureEdit1"), DevExpress.XtraEditors.PictureEdit)
-                Dim escreve = Function(url As String) Respondendo17(Sub() endereco.EditValue = url, Sub(f) f.DialogResult = DialogResult.OK)
+                Dim endereco = DirectCast(Membro16(formulario, "editHiperligacao"), DevExpress.XtraEditors.TextEdit)
+                Dim figura = DirectCast(Membro16(formulario, "PictureEdit1"), DevExpress.XtraEditors.PictureEdit)
+                Dim escreve = Function(url As String) Respondendo16(Sub() endereco.EditValue = url, Sub(f) f.DialogResult = DialogResult.OK)
 
                 Assert.Contains("text/html", escreve($"http://127.0.0.1:{porta}/pagina").Single())
                 Assert.Null(figura.Image)
@@ -336,16 +336,16 @@ Public Class AtributosTests
             sql.SQL = "select Modulo, [Description] from AMS_AtribTiposModulos where Modulo like @Prefixo order by Modulo"
             sql.ColunaValor = "Modulo"
             sql.ColunaDescricao = "Nome"
-            Assert.Equal(("", "Modulo"), (DirectCast(Membro17(sql, "cmbValor"), DevExpress.XtraEditors.BaseEdit).ErrorText, sql.ColunaValor))
-            Assert.Contains("(Nome)", DirectCast(Membro17(sql, "cmbDescricao"), DevExpress.XtraEditors.BaseEdit).ErrorText)
+            Assert.Equal(("", "Modulo"), (DirectCast(Membro16(sql, "cmbValor"), DevExpress.XtraEditors.BaseEdit).ErrorText, sql.ColunaValor))
+            Assert.Contains("(Nome)", DirectCast(Membro16(sql, "cmbDescricao"), DevExpress.XtraEditors.BaseEdit).ErrorText)
 
-            Dim testa = Function(ligacao As Integer) Respondendo17(Sub()
+            Dim testa = Function(ligacao As Integer) Respondendo16(Sub()
                                                                       sql.ConnStrID = ligacao
-                                                                      Chama17(sql, "btnTestar_Click", Nothing, EventArgs.Empty)
+                                                                      Chama16(sql, "btnTestar_Click", Nothing, EventArgs.Empty)
                                                                   End Sub,
                                                                   Sub(f)
                                                                       If TypeOf f Is ListagemVariablesEditForm Then
-                                                                          Dim variaveis = DirectCast(Membro17(f, "grdVariables"), MyDXGrid).MainView
+                                                                          Dim variaveis = DirectCast(Membro16(f, "grdVariables"), MyDXGrid).MainView
                                                                           DirectCast(variaveis, GridView).SetRowCellValue(0, "Value", "T17%")
                                                                           Grava(f, "txtOkCancelOperation")
                                                                       Else
@@ -365,9 +365,9 @@ Public Class AtributosTests
         Using formulario As New AdicionarColunaSQLForm(Conexao, campos)
             formulario.Show()
             Dim tenta = Function(texto As String)
-                            DirectCast(Membro17(formulario, "editSqlQuery"), DevExpress.XtraEditors.BaseEdit).EditValue = texto
-                            DirectCast(Membro17(formulario, "editNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
-                            Return Respondendo17(Sub() Grava(formulario, "OkCancelOperation1"), Sub(f) If TypeOf f Is ListagemVariablesEditForm Then Grava(f, "txtOkCancelOperation") Else f.DialogResult = DialogResult.OK)
+                            DirectCast(Membro16(formulario, "editSqlQuery"), DevExpress.XtraEditors.BaseEdit).EditValue = texto
+                            DirectCast(Membro16(formulario, "editNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
+                            Return Respondendo16(Sub() Grava(formulario, "OkCancelOperation1"), Sub(f) If TypeOf f Is ListagemVariablesEditForm Then Grava(f, "txtOkCancelOperation") Else f.DialogResult = DialogResult.OK)
                         End Function
             Assert.Contains(tenta("select count(1) from AMS_AtribTiposModulos where Modulo like @Outro"), Function(m) m.Contains("não pertence à lista de campos"))
             Assert.Contains(tenta("select Modulo from AMS_AtribTiposModulos"), Function(m) m.Contains("1 coluna com 1 linha"))
@@ -382,10 +382,10 @@ Public Class AtributosTests
     Public Sub NovaColuna_NameAndTypeAreRequired_AndTheTypeGivesTheFormat()
         Using formulario As New ConfiguraNovaColunaForm
             formulario.Show()
-            Dim guarda = Function() Respondendo17(Sub() Grava(formulario, "txtOkCancelOperation"), Sub(f) f.DialogResult = DialogResult.OK)
+            Dim guarda = Function() Respondendo16(Sub() Grava(formulario, "txtOkCancelOperation"), Sub(f) f.DialogResult = DialogResult.OK)
             Assert.Equal({"O nome da coluna e o tipo de dados são obrigatórios!"}, guarda())
-            DirectCast(Membro17(formulario, "txtNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
-            DirectCast(Membro17(formulario, "editTipoDado"), DevExpress.XtraEditors.BaseEdit).EditValue = CInt(DevExpress.Data.UnboundColumnType.Decimal)
+            DirectCast(Membro16(formulario, "txtNomeColuna"), DevExpress.XtraEditors.BaseEdit).EditValue = "Total"
+            DirectCast(Membro16(formulario, "editTipoDado"), DevExpress.XtraEditors.BaseEdit).EditValue = CInt(DevExpress.Data.UnboundColumnType.Decimal)
             Assert.Empty(guarda())
             Assert.Equal(("Total", CInt(DevExpress.Data.UnboundColumnType.Decimal), 1, True), (formulario.NomeColuna, formulario.TipoDados, formulario.Formato, formulario.AbreEditor))
         End Using
@@ -398,13 +398,13 @@ Public Class AtributosTests
         item.Mask.EditMask = "n2"
         Using formulario As New MaskHelperForm With {.RepositoryItem = item}
             formulario.Show()
-            Dim tipo = DirectCast(Membro17(formulario, "maskTypeCombobox"), DevExpress.XtraEditors.ComboBoxEdit)
-            Dim mascara = DirectCast(Membro17(formulario, "editEditMask"), DevExpress.XtraEditors.TextEdit)
-            Dim teste = DirectCast(Membro17(formulario, "editTest"), DevExpress.XtraEditors.TextEdit)
+            Dim tipo = DirectCast(Membro16(formulario, "maskTypeCombobox"), DevExpress.XtraEditors.ComboBoxEdit)
+            Dim mascara = DirectCast(Membro16(formulario, "editEditMask"), DevExpress.XtraEditors.TextEdit)
+            Dim teste = DirectCast(Membro16(formulario, "editTest"), DevExpress.XtraEditors.TextEdit)
             Assert.Equal(("n2", DevExpress.XtraEditors.Mask.MaskType.Numeric), (mascara.Text, formulario.GetSelectedMaskType()))
 
             tipo.SelectedIndex = tipo.Properties.Items.IndexOf(formulario.GetType().GetMethod("GetEnumNameByValue", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {DevExpress.XtraEditors.Mask.MaskType.RegEx}))
-            DirectCast(Membro17(formulario, "listMasks"), DevExpress.XtraEditors.ListBoxControl).SelectedIndex = 0
+            DirectCast(Membro16(formulario, "listMasks"), DevExpress.XtraEditors.ListBoxControl).SelectedIndex = 0
             Assert.Equal("(0?\d|1\d|2[0-3])\:[0-5]\d", mascara.Text)
             Assert.Equal(DevExpress.XtraEditors.Mask.MaskType.RegEx, teste.Properties.Mask.MaskType)
             Assert.False(teste.Properties.ReadOnly)
@@ -423,9 +423,9 @@ Public Class AtributosTests
         Executa("update AMS_Atributos set SurveyID=5 where CodAtributo=171702")
         Using janela As New Form
             Dim painel = AbrePainel(janela, "T17E")
-            Assert.Null(Membro17(painel, "DocumentHelper"))
-            Assert.Null(Membro17(painel, "InqueritoHelper"))
-            Assert.Null(Membro17(painel, "FormulaHelper"))
+            Assert.Null(Membro16(painel, "DocumentHelper"))
+            Assert.Null(Membro16(painel, "InqueritoHelper"))
+            Assert.Null(Membro16(painel, "FormulaHelper"))
             For Each tipo In {Attribute.enumType.File, Attribute.enumType.Survey}
                 Dim h = Linha(painel, tipo)
                 DirectCast(painel.Grelha.MainView, GridView).SetRowCellValue(h, "Valor", "12")
@@ -433,7 +433,7 @@ Public Class AtributosTests
                 Assert.Equal({1, 2, 3}, botoes.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton).Select(Function(b) CInt(b.Tag)).Where(Function(t) t < 4).OrderBy(Function(t) t))
                 Dim edicao = DirectCast(botoes.CreateEditor(), DevExpress.XtraEditors.ButtonEdit)
                 For Each b In botoes.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton)
-                    Assert.Empty(Respondendo17(Sub() edicao.PerformClick(b), Sub(f) f.DialogResult = DialogResult.OK))
+                    Assert.Empty(Respondendo16(Sub() edicao.PerformClick(b), Sub(f) f.DialogResult = DialogResult.OK))
                 Next
                 Assert.Equal("12", Controlador(painel).Attributes(h).Valor)
             Next
@@ -498,66 +498,16 @@ Public Class AtributosTests
 
 End Class
 
-''' <summary>Reaches the private handlers and designer controls of part 004's forms, and answers their modal windows.</summary>
+''' <summary>The attribute tests' grid and controller of an extensibility module.</summary>
 Module Janelas17
-
-    Public Function Chama17(dono As Object, nome As String, ParamArray args() As Object) As Object
-        Dim tipo = dono.GetType()
-        Do While tipo IsNot Nothing
-            Dim m = tipo.GetMethod(nome, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
-            If m IsNot Nothing Then Return m.Invoke(dono, args)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingMethodException(dono.GetType().Name, nome)
-    End Function
-
-    Public Function Membro17(dono As Object, nome As String) As Object
-        Dim tipo = dono.GetType()
-        Do While tipo IsNot Nothing
-            Dim f = tipo.GetField(nome, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
-            If f IsNot Nothing Then Return f.GetValue(dono)
-            Dim p = tipo.GetProperty(nome, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
-            If p IsNot Nothing Then Return p.GetValue(dono)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingMemberException(dono.GetType().Name, nome)
-    End Function
 
     <Runtime.CompilerServices.Extension>
     Public Function Grelha17(sql As ExtensibilitySQL) As MyDXGrid
-        Return DirectCast(Membro17(sql, "grdResultados"), MyDXGrid)
+        Return DirectCast(Membro16(sql, "grdResultados"), MyDXGrid)
     End Function
 
     Public Function Controlador17(modulo As String) As ExtensibilityController
         Return New ExtensibilityController With {.ConnectionString = Conexao, .ModuleName = modulo, .UserId = 1, .EmployeeId = 1}
-    End Function
-
-    ''' <summary>
-    ''' While the action runs, each modal window that opens (a message box or a dialog) is handed to the answer, which closes
-    ''' it; the texts of the message boxes are collected.
-    ''' </summary>
-    Public Function Respondendo17(acao As Action, resposta As Action(Of Form)) As List(Of String)
-        Dim textos As New List(Of String)
-        Dim falha As Exception = Nothing
-        Dim abertas = Application.OpenForms.Cast(Of Form).ToList()
-        Using relogio As New Timer With {.Interval = 50}
-            AddHandler relogio.Tick, Sub()
-                                         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not abertas.Contains(x)).ToList()
-                                             If TypeOf f Is DevExpress.XtraEditors.XtraMessageBoxForm Then textos.Add(String.Join(" ", f.Controls.OfType(Of Label).Select(Function(l) l.Text)))
-                                             abertas.Add(f)
-                                             Try
-                                                 resposta(f)
-                                             Catch ex As Exception
-                                                 If falha Is Nothing Then falha = ex
-                                                 f.DialogResult = DialogResult.Cancel
-                                             End Try
-                                         Next
-                                     End Sub
-            relogio.Start()
-            acao()
-        End Using
-        If falha IsNot Nothing Then Throw New Exception(falha.Message, falha)
-        Return textos
     End Function
 
 End Module
