@@ -36,7 +36,7 @@ Public Class GridTests
             v.ClearSelection()
             v.SelectRow(1)
             Dim quadro = g.Controls.OfType(Of DataGridView).Single()
-            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(quadro, {New KeyEventArgs(Keys.Control Or Keys.C)})
+            Chama16(quadro, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.C))
             Assert.Equal("ID" & vbTab & "Nome" & vbTab & "Valor" & Environment.NewLine & "2" & vbTab & "Bruno" & vbTab & "20", Clipboard.GetText())
             v.ActiveFilterString = "[Valor] > 5"
             Assert.Equal(2, v.DataRowCount)

@@ -1189,9 +1189,6 @@ namespace DevExpress.XtraScheduler.Outlook
     internal sealed class StandInOutlookAppointment : Interop._AppointmentItem, Microsoft.Office.Interop.Outlook.AppointmentItem
     {
         public string EntryID { get; } = Guid.NewGuid().ToString("N");
-        public string Subject { get; set; }
-        public DateTime Start { get; set; }
-        public DateTime End { get; set; }
         public bool AllDayEvent { get; set; }
         public string Location { get; set; }
         public string Resources { get; set; }
@@ -1215,7 +1212,7 @@ namespace DevExpress.XtraScheduler.Outlook
             {
                 var id = string.IsNullOrEmpty(ForeignIdFieldName) ? null : apt.CustomFields[ForeignIdFieldName] as string;
                 var item = calendar.OfType<StandInOutlookAppointment>().FirstOrDefault(i => i.EntryID == id) ?? new StandInOutlookAppointment();
-                item.Subject = apt.Subject; item.Start = apt.Start; item.End = apt.End; item.AllDayEvent = apt.AllDay; item.Location = apt.Location;
+                item.AllDayEvent = apt.AllDay; item.Location = apt.Location;
                 var e = new OutlookAppointmentSynchronizingEventArgs(apt, item);
                 RaiseSynchronizing(e);
                 if (e.Cancel) continue;
