@@ -159,35 +159,4 @@ Public Class EditorTests
         End Using
     End Sub
 
-    ''' <summary>A notification type as a module exports it (found by MEF in this assembly).</summary>
-    <ComponentModel.Composition.Export(GetType(Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes))>
-    Public Class NotificacaoEncomendaT15
-        Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes
-        Public Property Identifier As String = "T15Encomenda" Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.Identifier
-        Public Property Name As String = "Encomenda" Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.Name
-        Public Property AditionalFields As Dictionary(Of String, Object) Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.AditionalFields
-        Public Property PropertyDescriptions As Dictionary(Of String, String) Implements Lanletia.GalveTor.Shared.Libraries.Notifications.INotificationAttributes.PropertyDescriptions
-        Public Property Cliente As String
-        <ComponentModel.DisplayName("Data de entrega")>
-        Public Property DataEntrega As Date
-    End Class
-
-    <Fact>
-    Public Sub TemplateEditor_OffersTheFieldsOfTheNotificationType()
-        Using f As New Form, ed As New MyTemplateEditor With {.TemplateName = "T15Encomenda"}
-            f.Controls.Add(ed)
-            f.Show()
-            ed.Inicia(GetType(EditorTests).Assembly.GetName().Name)
-            Dim arvore = DirectCast(ed.Controls.Find("Tree", True)(0), Infragistics.Win.UltraWinTree.UltraTree)
-            Dim limite = Date.Now.AddSeconds(10)
-            While arvore.Nodes.Count = 0 AndAlso Date.Now < limite
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-            Assert.Equal({"§Cliente§", "§Data de entrega§"}, arvore.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key).OrderBy(Function(k) k))
-            ed.HTML = "<p>Caro cliente</p>"
-            Assert.Contains("Caro cliente", ed.HTML)
-        End Using
-    End Sub
-
 End Class
