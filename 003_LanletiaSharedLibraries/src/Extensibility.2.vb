@@ -135,6 +135,8 @@ Partial Public Class Extensibility
                                                         f.Sequencia = BUtils.ACInt(rows(CInt(i)).Item("Sequencia"))
                                                         f.Key = BUtils.ACStr(rows(CInt(i)).Item(keyField_))
                                                     End Sub)
+            ' A gallery's value is the key of its items in AMS_Multimedia: they go with it, as the save reads them.
+            values.Where(Function(v) v.Type = Attribute.enumType.ImageGallery AndAlso Not String.IsNullOrEmpty(v.Valor)).ToList().ForEach(Sub(v) v.ValorObj = Controladores.ControladorMultimedia.GetMultimedias(Transaction, ContextosMultimedia.Attributes, v.Valor))
 
             Return values
 

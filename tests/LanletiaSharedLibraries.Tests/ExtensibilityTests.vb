@@ -113,7 +113,7 @@ Public Class ExtensibilityTests
     <Fact>
     Public Sub ImageGallery_ImagesAreSavedUnderTheAttributeKey_AndDeletedWhenTheGalleryIsEmptied()
         Dim galeria = Atributo(97501, "P", "Fotos", "T_GAL")
-        Dim fotos = New List(Of Interfaces.Multimedia.IMultimedia) From {New Imagem With {.Nome = "frente", .Photo = {1, 2, 3}}}
+        Dim fotos = New List(Of Interfaces.Multimedia.IMultimedia) From {New Controladores.Multimedia With {.Nome = "frente", .Photo = {1, 2, 3}}}
         Executa("delete from AMS_Multimedia where [Key]='97501-T_GAL-K1'")
 
         Dim imagens = Valor(galeria, Nothing)
@@ -137,46 +137,5 @@ Public Class ExtensibilityTests
         Assert.Contains("Lanletia.GalveTor.QMS.Modules", Erros(gravado))
         Assert.Equal(0, CInt(Executa("select count(1) from DL_Extensibility_Fields where Module='T_INQ'")))
     End Sub
-
-    ''' <summary>An image of a gallery, as the gallery window hands it over.</summary>
-    Private Class Imagem
-        Implements Interfaces.Multimedia.IMultimedia
-        Property ID As Integer Implements Interfaces.Multimedia.IMultimedia.ID
-        Property Key As String Implements Interfaces.Multimedia.IMultimedia.Key
-        Property ModuloID As Integer Implements Interfaces.Multimedia.IMultimedia.ModuloID
-        Property Nome As String Implements Interfaces.Multimedia.IMultimedia.Nome
-        Property Notes_HTML As String Implements Interfaces.Multimedia.IMultimedia.Notes_HTML
-        Property Notes_RTF As String Implements Interfaces.Multimedia.IMultimedia.Notes_RTF
-        Property Notes_TXT As String Implements Interfaces.Multimedia.IMultimedia.Notes_TXT
-        Property Photo As Byte() Implements Interfaces.Multimedia.IMultimedia.Photo
-        Property Thumbnail As Byte() Implements Interfaces.Multimedia.IMultimedia.Thumbnail
-        Property CamposAdicionais As IEnumerable(Of Extensibility.AttributeValue) Implements Interfaces.Multimedia.IMultimedia.CamposAdicionais
-        Property IdentificadorTemporario As Guid? Implements Interfaces.Multimedia.IMultimedia.IdentificadorTemporario
-        ReadOnly Property AllowNew As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowNew
-        ReadOnly Property AllowRemove As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowRemove
-        ReadOnly Property AllowUpdate As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowUpdate
-        Sub AtualizaDetalhesParciaisCarregados(todos As Boolean) Implements Interfaces.Multimedia.IMultimedia.AtualizaDetalhesParciaisCarregados
-        End Sub
-        Sub AtualizaFotoCarregada(carregada As Boolean) Implements Interfaces.Multimedia.IMultimedia.AtualizaFotoCarregada
-        End Sub
-        Function Clone() As Object Implements Interfaces.Multimedia.IMultimedia.Clone
-            Return MemberwiseClone()
-        End Function
-        Function GetCodigoHash() As String Implements Interfaces.Multimedia.IMultimedia.GetCodigoHash
-            Return Nome
-        End Function
-        Function GetCodigoHashInicial() As String Implements Interfaces.Multimedia.IMultimedia.GetCodigoHashInicial
-            Return Nome
-        End Function
-        Function TodosOsCamposCarregados() As Boolean Implements Interfaces.Multimedia.IMultimedia.TodosOsCamposCarregados
-            Return True
-        End Function
-        Function FotoCarregada() As Boolean Implements Interfaces.Multimedia.IMultimedia.FotoCarregada
-            Return True
-        End Function
-        Function DetalhesParciaisCarregados() As Boolean Implements Interfaces.Multimedia.IMultimedia.DetalhesParciaisCarregados
-            Return True
-        End Function
-    End Class
 
 End Class

@@ -247,10 +247,10 @@ Public Class AtributosTests
     End Sub
 
     <Fact>
-    Public Sub Galeria_TheGalleryWindowTheHostSetsGivesTheImages_AndTheyAreSavedUnderTheAttributeKey()
+    Public Sub Galeria_TheGalleryWindowTheHostSetsGivesTheImages_AndTheyAreSavedUnderTheAttributeKey_AndKeptWhenReadBackAndSavedAgain()
         Limpa("T17M")
         Executa("delete from AMS_Multimedia where [Key]='171601-T17M-K1'")
-        Atributo(171601, "P", "Fotos", "T17M")
+        Atributo(171601, "P", "Fotos", "T17M", "S")
         Using janela As New Form
             Dim painel = AbrePainel(janela, "T17M")
             Dim botao = DirectCast(Editor(painel, 0), RepositoryItemButtonEdit)
@@ -267,6 +267,10 @@ Public Class AtributosTests
             End Try
             Assert.Equal({"171601-T17M-K1"}, fotos().Select(Function(m) m.Key))
             SemErros(Dados.SetAttributesValues(Conexao, 1, "T17M", "K1", Controlador(painel).Attributes))
+            ' Read back, the mandatory gallery carries its image and is filled; saved again, the image stays.
+            Dim lidos = Dados.GetAttributesValues(Conexao, "T17M", "K1")
+            Assert.False(lidos.Single().HasError)
+            SemErros(Dados.SetAttributesValues(Conexao, 1, "T17M", "K1", lidos))
             Assert.Equal({7, 8}, CType(Executa("select Photo from AMS_Multimedia where ModuloID=@p0 and [Key]='171601-T17M-K1'", CInt(ContextosMultimedia.Attributes)), Byte()).Select(Function(b) CInt(b)))
         End Using
     End Sub
@@ -446,53 +450,13 @@ Public Class AtributosTests
         Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria
         Property Multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.Multimedias
         Function AbreGaleria(conexao As String, utilizadorId As Integer, moduloId As Integer, soLeitura As Boolean, chave As String, multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia), usaAtributos As Boolean, codGrupoAtributosGaleria As Integer?) As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.AbreGaleria
-            Return multimedias.Concat({New Foto17 With {.Nome = "frente", .Key = chave, .ModuloID = moduloId, .Photo = {7, 8}}}).ToList()
+            Return multimedias.Concat({New Lanletia.Shared.Libraries.Controladores.Multimedia With {.Nome = "frente", .Key = chave, .ModuloID = moduloId, .Photo = {7, 8}}}).ToList()
         End Function
         Function AbreOuAtulizaGaleriaNaoModal(conexao As String, utilizadorId As Integer, moduloId As Integer, chave As String, multimedias As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia), usaAtributos As Boolean, codGrupoAtributosGaleria As Integer?) As Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.AbreOuAtulizaGaleriaNaoModal
             Return Me
         End Function
         Function GaleriaAberta() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IGaleria.GaleriaAberta
             Return False
-        End Function
-    End Class
-
-    Private Class Foto17
-        Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia
-        Property ID As Integer Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.ID
-        Property Key As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Key
-        Property ModuloID As Integer Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.ModuloID
-        Property Nome As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Nome
-        Property Notes_HTML As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_HTML
-        Property Notes_RTF As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_RTF
-        Property Notes_TXT As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Notes_TXT
-        Property Photo As Byte() Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Photo
-        Property Thumbnail As Byte() Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Thumbnail
-        Property CamposAdicionais As IEnumerable(Of AttributeValue) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.CamposAdicionais
-        Property IdentificadorTemporario As Guid? Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.IdentificadorTemporario
-        ReadOnly Property AllowNew As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowNew
-        ReadOnly Property AllowRemove As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowRemove
-        ReadOnly Property AllowUpdate As Boolean = True Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AllowUpdate
-        Sub AtualizaDetalhesParciaisCarregados(todos As Boolean) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AtualizaDetalhesParciaisCarregados
-        End Sub
-        Sub AtualizaFotoCarregada(carregada As Boolean) Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.AtualizaFotoCarregada
-        End Sub
-        Function Clone() As Object Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.Clone
-            Return MemberwiseClone()
-        End Function
-        Function GetCodigoHash() As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.GetCodigoHash
-            Return Nome
-        End Function
-        Function GetCodigoHashInicial() As String Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.GetCodigoHashInicial
-            Return Nome
-        End Function
-        Function TodosOsCamposCarregados() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.TodosOsCamposCarregados
-            Return True
-        End Function
-        Function FotoCarregada() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.FotoCarregada
-            Return True
-        End Function
-        Function DetalhesParciaisCarregados() As Boolean Implements Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia.DetalhesParciaisCarregados
-            Return True
         End Function
     End Class
 

@@ -49,6 +49,12 @@ Namespace Controladores
             Return result
         End Function
 
+        ''' <summary>The items stored under the module and key, photos loaded.</summary>
+        Public Shared Function GetMultimedias(transacao As Microsoft.Data.SqlClient.SqlTransaction, moduloId As Integer, chave As String) As List(Of Interfaces.Multimedia.IMultimedia)
+            Dim dados = DBHelper.ExecuteDataSet(transacao, "select * from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key order by ID", Parametros(moduloId, chave), "AMS_Multimedia")
+            Return dados.Tables(0).AsEnumerable().Select(Function(r) CType(New Multimedia(r), Interfaces.Multimedia.IMultimedia)).ToList()
+        End Function
+
         Public Shared Function ApagaMultimedias(transacao As Microsoft.Data.SqlClient.SqlTransaction, moduloId As Integer, chave As String) As BError
             Dim result As New BError
             DBHelper.ExecuteUpdate(transacao, "delete from AMS_Multimedia where ModuloID=@ModuloID and [Key]=@Key", Parametros(moduloId, chave))
@@ -69,6 +75,68 @@ Namespace Controladores
             Return Galeria.AbreGaleria(conexao, utilizadorId, contexto, soLeitura, chave, multimedias, usaAtributos, codGrupoAtributosGaleria)
         End Function
 
+    End Class
+
+    ''' <summary>An item of a gallery, as AMS_Multimedia keeps it.</summary>
+    Public Class Multimedia
+        Implements Interfaces.Multimedia.IMultimedia
+
+        Private _fotoCarregada As Boolean = True
+        Private _detalhesCarregados As Boolean = True
+        Private ReadOnly _hashInicial As String
+
+        Sub New()
+            _hashInicial = GetCodigoHash()
+        End Sub
+
+        Friend Sub New(r As DataRow)
+            ID = CInt(r("ID")) : ModuloID = CInt(r("ModuloID")) : Key = BUtils.ACStr(r("Key"))
+            Nome = BUtils.ACStrNullable(r("Nome")) : Notes_HTML = BUtils.ACStrNullable(r("Notes_HTML")) : Notes_RTF = BUtils.ACStrNullable(r("Notes_RTF")) : Notes_TXT = BUtils.ACStrNullable(r("Notes_TXT"))
+            Photo = TryCast(r("Photo"), Byte()) : Thumbnail = TryCast(r("Thumbnail"), Byte())
+            _hashInicial = GetCodigoHash()
+        End Sub
+
+        Property ID As Integer Implements Interfaces.Multimedia.IMultimedia.ID
+        Property Key As String Implements Interfaces.Multimedia.IMultimedia.Key
+        Property ModuloID As Integer Implements Interfaces.Multimedia.IMultimedia.ModuloID
+        Property Nome As String Implements Interfaces.Multimedia.IMultimedia.Nome
+        Property Notes_HTML As String Implements Interfaces.Multimedia.IMultimedia.Notes_HTML
+        Property Notes_RTF As String Implements Interfaces.Multimedia.IMultimedia.Notes_RTF
+        Property Notes_TXT As String Implements Interfaces.Multimedia.IMultimedia.Notes_TXT
+        Property Photo As Byte() Implements Interfaces.Multimedia.IMultimedia.Photo
+        Property Thumbnail As Byte() Implements Interfaces.Multimedia.IMultimedia.Thumbnail
+        Property CamposAdicionais As IEnumerable(Of Extensibility.AttributeValue) Implements Interfaces.Multimedia.IMultimedia.CamposAdicionais
+        Property IdentificadorTemporario As Guid? Implements Interfaces.Multimedia.IMultimedia.IdentificadorTemporario
+        ReadOnly Property AllowNew As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowNew
+        ReadOnly Property AllowRemove As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowRemove
+        ReadOnly Property AllowUpdate As Boolean = True Implements Interfaces.Multimedia.IMultimedia.AllowUpdate
+
+        Sub AtualizaDetalhesParciaisCarregados(todosOsCamposCarregados As Boolean) Implements Interfaces.Multimedia.IMultimedia.AtualizaDetalhesParciaisCarregados
+            _detalhesCarregados = todosOsCamposCarregados
+        End Sub
+        Sub AtualizaFotoCarregada(fotoCarregada As Boolean) Implements Interfaces.Multimedia.IMultimedia.AtualizaFotoCarregada
+            _fotoCarregada = fotoCarregada
+        End Sub
+        Function Clone() As Object Implements Interfaces.Multimedia.IMultimedia.Clone
+            Return MemberwiseClone()
+        End Function
+        Function GetCodigoHash() As String Implements Interfaces.Multimedia.IMultimedia.GetCodigoHash
+            Using sha = Security.Cryptography.SHA256.Create()
+                Return Convert.ToBase64String(sha.ComputeHash(Text.Encoding.UTF8.GetBytes(String.Join("|", Nome, Notes_HTML, Notes_RTF, Notes_TXT, Convert.ToBase64String(If(Photo, New Byte() {})), Convert.ToBase64String(If(Thumbnail, New Byte() {}))))))
+            End Using
+        End Function
+        Function GetCodigoHashInicial() As String Implements Interfaces.Multimedia.IMultimedia.GetCodigoHashInicial
+            Return _hashInicial
+        End Function
+        Function TodosOsCamposCarregados() As Boolean Implements Interfaces.Multimedia.IMultimedia.TodosOsCamposCarregados
+            Return _fotoCarregada AndAlso _detalhesCarregados
+        End Function
+        Function FotoCarregada() As Boolean Implements Interfaces.Multimedia.IMultimedia.FotoCarregada
+            Return _fotoCarregada
+        End Function
+        Function DetalhesParciaisCarregados() As Boolean Implements Interfaces.Multimedia.IMultimedia.DetalhesParciaisCarregados
+            Return _detalhesCarregados
+        End Function
     End Class
 
 End Namespace
