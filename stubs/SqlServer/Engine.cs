@@ -442,6 +442,10 @@ class Engine
             Exec($"CREATE TRIGGER IF NOT EXISTS [rvi_{name}_{rv.Name}] AFTER INSERT ON [{name}] BEGIN UPDATE [{name}] SET [{rv.Name}] = tsql_rv() WHERE rowid = NEW.rowid; END");
             Exec($"CREATE TRIGGER IF NOT EXISTS [rvu_{name}_{rv.Name}] AFTER UPDATE ON [{name}] BEGIN UPDATE [{name}] SET [{rv.Name}] = tsql_rv() WHERE rowid = NEW.rowid; END");
         }
+        // a date/time is kept as one text form whatever form its literal had ('2026-01-01'), so it compares as SQL Server's does
+        foreach (var dc in td.Cols.Where(c => c.Type.Name is "datetime" or "smalldatetime" or "date" or "datetime2"))
+            foreach (var (on, p) in new[] { ("INSERT", "dti"), ($"UPDATE OF [{dc.Name}]", "dtu") })
+                Exec($"CREATE TRIGGER IF NOT EXISTS [{p}_{name}_{dc.Name}] AFTER {on} ON [{name}] WHEN NEW.[{dc.Name}] <> tsql_convert('{dc.Type.Name}', NEW.[{dc.Name}]) BEGIN UPDATE [{name}] SET [{dc.Name}] = tsql_convert('{dc.Type.Name}', NEW.[{dc.Name}]) WHERE rowid = NEW.rowid; END");
         Tables[name] = td;
         Exec($"INSERT INTO sys_objects(name, type) VALUES ('{name}', 'U')");
     }
