@@ -31,7 +31,8 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridView() { }
         public GridView(GridControl ownerGrid) { GridControl = ownerGrid; }
 
-        public GridOptionsBehavior OptionsBehavior { get; } = new GridOptionsBehavior();
+        GridOptionsBehavior optionsBehavior;
+        public GridOptionsBehavior OptionsBehavior => optionsBehavior ??= new GridOptionsBehavior { View = this };
         public GridOptionsView OptionsView { get; } = new GridOptionsView();
         public GridOptionsSelection OptionsSelection { get; } = new GridOptionsSelection();
         public GridOptionsDetail OptionsDetail { get; } = new GridOptionsDetail();
@@ -171,7 +172,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             GridViewMenu menu = null;
             var type = GridMenuType.User;
             if (hi.InColumnPanel) { type = GridMenuType.Column; menu = new GridViewColumnMenu(this) { Column = hi.Column }; }
-            else if (hi.InRow) { type = GridMenuType.Row; if (hi.RowHandle != FocusedRowHandle) FocusedRowHandle = hi.RowHandle; }
+            else if (hi.InRow) { type = GridMenuType.Row; menu = new GridViewMenu(this); if (hi.RowHandle != FocusedRowHandle) FocusedRowHandle = hi.RowHandle; }
             var e = new PopupMenuShowingEventArgs(menu, hi, type, pt);
             MenuShowing = e;
             try { PopupMenuShowing?.Invoke(this, e); } finally { MenuShowing = null; }
@@ -196,7 +197,10 @@ namespace DevExpress.XtraGrid.Views.Grid
     // ---- options (cosmetic except Editable, ReadOnly, MultiSelect, AllowAddRows, NewItemRowPosition, AutoPopulateColumns) ----
     public partial class GridOptionsBehavior
     {
-        public bool Editable { get; set; } = true;
+        internal GridView View;
+        bool editable = true;
+        /// <summary>Applied to the shown table at once.</summary>
+        public bool Editable { get => editable; set { editable = value; View?.SyncTable(); } }
         public bool ReadOnly { get; set; }
         public DefaultBoolean AllowAddRows { get; set; } = DefaultBoolean.Default;
         public DefaultBoolean AllowDeleteRows { get; set; } = DefaultBoolean.Default;
