@@ -396,8 +396,8 @@ Public Class Dictionary
     Private Sub grdDictionariesView_CellValueChanged(sender As Object, e As CellValueChangedEventArgs) Handles grdDictionariesView.CellValueChanged
         'PODE HAVER VARIAS LINHAS ALTERADAS
 
-        'Recupero o ID da linha que está selecionada
-        Dim ID As Integer = grdDictionariesView.GetFocusedRowCellValue("ID")
+        'Recupero o ID da linha que foi alterada
+        Dim ID As Integer = grdDictionariesView.GetRowCellValue(e.RowHandle, "ID")
 
         'Se não foi adicionada ainda adicino agora para o save
         If Not IdsParaGravar.Contains(ID) Then

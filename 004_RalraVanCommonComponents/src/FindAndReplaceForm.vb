@@ -84,6 +84,7 @@ Public Class FindAndReplaceForm
             currentRowHandle = 0
         End If
         WaitFormController.Instance.ShowWaitForm()
+        Try
         For i As Integer = currentRowHandle To _myGridView.DataRowCount - 1
             ' The column is looked up by the field name "Value", which must exist in the bound
             ' view.
@@ -128,7 +129,6 @@ Public Class FindAndReplaceForm
 
                     End If
                     If Modo = Modo.Replace Or Modo = Modo.Find Then
-                        WaitFormController.Instance.CloseWaitForm()
                         Exit Sub
                     End If
 
@@ -168,7 +168,9 @@ Public Class FindAndReplaceForm
             End If
 
         Next
-        WaitFormController.Instance.CloseWaitForm()
+        Finally
+            WaitFormController.Instance.CloseWaitForm()
+        End Try
     End Sub
     ''' <summary>
     ''' Selects the row, moves the grid's focused row to it and scrolls it into view.
