@@ -58,22 +58,50 @@ Public Class DictionaryJobTests
     End Sub
 
     <Fact>
-    Public Sub DictionaryControl_ListsAddsAndEditsEntries()
+    Public Sub DictionaryControl_ListsAddsAndEditsEntries_AndFindsAndReplacesFromTheRowMenu()
         Executa("delete from Dictionaries where [Key] like 'T14 %'")
         Executa("if not exists (select 1 from WLanguages where Code='en-US') insert into WLanguages (ID, Descr, Code) values (9141, 'English (US)', 'en-US')")
-        ' The client's dictionary: IDs below 10,000,000.
+        ' The client's dictionary: IDs below 10,000,000. The dates are literals, as database/example.sql writes them.
         Configura("Dictionary", "DictionaryMode", "C")
         Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries where ID < 10000000"))
-        Executa("insert into Dictionaries (ID, [Key], Value, CodeLang) values (@p0, 'T14 Fechar', 'Close', 'en-US')", id)
+        Executa("insert into Dictionaries (ID, [Key], Value, CodeLang, DataAlteracao) values (@p0, 'T14 Fechar', 'Close', 'en-US', '2026-01-01'), (@p0 + 1, 'T14 Sair', 'Exit T14x', 'en-US', '2026-01-01')", id)
         Using janela As New Form(), controlo As New Dictionary()
             janela.Controls.Add(controlo)
             janela.Show()
             controlo.Inicialize(Conexao, 1, Nothing, Nothing, "pt-PT")
-            Dim vista = CType(Campo(Of DevExpress.XtraGrid.GridControl)(controlo, "grdDictionaries").MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim grade = Campo(Of DevExpress.XtraGrid.GridControl)(controlo, "grdDictionaries")
+            Dim vista = CType(grade.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
             Dim linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
 
-            vista.FocusedRowHandle = linha
-            vista.SetRowCellValue(linha, "Value", "Close window")
+            ' A cell typed into as soon as the grid shows.
+            Dim tabela = grade.Controls.OfType(Of DataGridView)().Single()
+            tabela.CurrentCell = tabela.Rows(linha).Cells("Value")
+            Assert.True(tabela.BeginEdit(True))
+            tabela.EditingControl.Text = "Close window"
+            tabela.EndEdit()
+            Assert.Equal("Close window", vista.GetRowCellValue(linha, "Value"))
+
+            ' The row's menu (right-click on the cell), its "Localizar e substituir": Substituir tudo, then Localizar.
+            Dim menu As DevExpress.Utils.Menu.DXPopupMenu = Nothing
+            AddHandler vista.PopupMenuShowing, Sub(o, e)
+                                                   menu = e.Menu
+                                                   e.Allow = False
+                                               End Sub
+            Dim celula = tabela.GetCellDisplayRectangle(tabela.CurrentCell.ColumnIndex, linha, False)
+            Chama16(tabela, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, celula.X + 3, celula.Y + 3, 0))
+            Assert.Equal(linha, vista.FocusedRowHandle)
+            Assert.Equal(3, menu.Items.Count)
+            menu.Items.Single(Function(i) Dictionary.MenuColumnInfo.EnumOperation.FindAndReplace.Equals(i.Tag)).GenerateClickEvent()
+            Using procura = Application.OpenForms.OfType(Of FindAndReplaceForm)().Single()
+                Membro16(procura, "textLocalizar").EditValue = "T14x"
+                Membro16(procura, "textSubstituir").EditValue = "T14y"
+                Membro16(procura, "buttonReplaceAll").PerformClick()
+                Membro16(procura, "textLocalizar").EditValue = "T14y"
+                Membro16(procura, "buttonFind").PerformClick()
+                Assert.Equal("Exit T14y", vista.GetFocusedRowCellValue("Value"))
+                Assert.Null(Membro16(WaitFormController.Instance, "janela"))
+            End Using
+
             vista.AddNewRow()
             vista.SetRowCellValue(vista.FocusedRowHandle, "Key", "T14 Abrir")
             vista.SetRowCellValue(vista.FocusedRowHandle, "Value", "Open")
@@ -83,6 +111,7 @@ Public Class DictionaryJobTests
 
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal("Close window", CStr(Executa("select Value from Dictionaries where ID=@p0", id)))
+            Assert.Equal("Exit T14y", CStr(Executa("select Value from Dictionaries where ID=@p0", id + 1)))
             Assert.Equal("Open", CStr(Executa("select Value from Dictionaries where [Key]='T14 Abrir' and CodeLang='en-US'")))
             Assert.Contains("T14 Abrir", Enumerable.Range(0, vista.RowCount).Select(Function(h) CStr(vista.GetRowCellValue(h, "Key"))))
         End Using
