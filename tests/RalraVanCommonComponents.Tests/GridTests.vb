@@ -38,6 +38,9 @@ Public Class GridTests
             Dim quadro = g.Controls.OfType(Of DataGridView).Single()
             Chama16(quadro, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.C))
             Assert.Equal("ID" & vbTab & "Nome" & vbTab & "Valor" & Environment.NewLine & "2" & vbTab & "Bruno" & vbTab & "20", Clipboard.GetText())
+            ' "Exportar grelha expandida" writes the selected rows, in a sheet named after the grid's view.
+            Dim expandida = g.TrataDataSetParaExportar().Tables(0)
+            Assert.Equal({"2", "Bruno", "20"}, expandida.Rows.Cast(Of DataRow).Single().ItemArray)
             v.ActiveFilterString = "[Valor] > 5"
             Assert.Equal(2, v.DataRowCount)
 

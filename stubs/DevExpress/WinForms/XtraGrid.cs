@@ -57,13 +57,13 @@ namespace DevExpress.XtraGrid
             ColumnView.Wire(this);
         }
 
-        /// <summary>The view the grid shows; a plain GridView is made when none was assigned.</summary>
+        /// <summary>The view the grid shows; a plain GridView, named as the designer names one, is made when none was assigned.</summary>
         [DefaultValue(null)]
         public BaseView MainView
         {
             get
             {
-                if (mainView == null && !IsDisposed) { defaultView = new GridView(); MainView = defaultView; }
+                if (mainView == null && !IsDisposed) { defaultView = new GridView { Name = nameof(GridView) + (ViewCollection.Count + 1) }; MainView = defaultView; }
                 return mainView;
             }
             set
