@@ -98,6 +98,7 @@ Public Class MyTreeList
 
         'Aplicar Filtro
         ApplyRecursiveFilter()
+        CarregaPermissoesGravarLayout()
 
         ' This is set last, so the popup menu never reads Layouts before LoadLayouts has
         ' filled it.

@@ -1,3 +1,4 @@
+Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Nodes
 
 ''' <summary>MyTreeList and MyGanttControl: nodes from a list, a column filter that keeps the matches' subtrees, layouts.</summary>
@@ -24,24 +25,39 @@ Public Class TreeTests
     <Fact>
     Public Sub TreeList_FilterKeepsTheMatchedNodesWithTheirSubtree_Expanded()
         Using f As New Form, arvore As New MyTreeList
+            arvore.Dock = DockStyle.Fill
             f.Controls.Add(arvore)
             arvore.DataSource = Tarefas()
             f.Show()
             arvore.ActiveFilterString = "[Nome] = 'Fase A'"
             Assert.Equal({"Fase A", "Tarefa A1", "Passo A1.1"}, Visiveis(arvore.Nodes))
             Assert.True(arvore.Nodes(0).Nodes(0).Expanded)
+            ' The column menu offers to save a new layout once the layouts are on (the save permissions load with them).
+            arvore.AtivaConfiguracaoLayouts(Conexao, "T15Arvore", "", NovoUtilizador("t15arvore", "x"))
+            Dim gravarNovo = Function()
+                                 Dim e As New PopupMenuShowingEventArgs(New Menu.TreeListMenu(arvore), arvore.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
+                                 Chama16(arvore, "TreeList_PopupMenuShowing", arvore, e)
+                                 Return e.Menu.Items.First(Function(i) i.Caption = "Gravar Novo Layout").Enabled
+                             End Function
+            Assert.True(Threading.SpinWait.SpinUntil(gravarNovo, 5000))
         End Using
     End Sub
 
     <Fact>
     Public Sub Gantt_ShowsTheTasks_TheFilterKeepsSubtasks_AndExportsThem()
         Using f As New Form, gantt As New MyGanttControl
+            gantt.Dock = DockStyle.Fill
             f.Controls.Add(gantt)
             gantt.DataSource = Tarefas()
             f.Show()
             Assert.Equal(5, Visiveis(gantt.Nodes).Count())
             gantt.ActiveFilterString = "[Nome] = 'Fase B'"
             Assert.Equal({"Fase B", "Tarefa B1"}, Visiveis(gantt.Nodes))
+            ' A right-click on the column header opens the layout and export menu.
+            gantt.AtivaConfiguracaoLayouts(Conexao, "T15Gantt", "", NovoUtilizador("t15gantt", "x"))
+            Dim menu As New PopupMenuShowingEventArgs(New Menu.TreeListMenu(gantt), gantt.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
+            Chama16(gantt, "GanttControll_PopupMenuShowing", gantt, menu)
+            Assert.Contains("Exportar para Excel", menu.Menu.Items.Select(Function(i) i.Caption))
             ' The popup menu's "Exportar para Word/Excel" write the tasks shown to the file chosen.
             Dim pasta = IO.Path.Combine(IO.Path.GetTempPath(), "i15gantt")
             IO.Directory.CreateDirectory(pasta)

@@ -26,6 +26,7 @@ namespace DevExpress.XtraTreeList
     public partial class TreeList : Control, ISupportInitialize
     {
         internal readonly TreeView View;
+        private readonly Label header;
         private object dataSource;
         private string filterText = "";
         private int updateLock;
@@ -34,11 +35,14 @@ namespace DevExpress.XtraTreeList
         {
             View = new TreeView { Dock = DockStyle.Fill, HideSelection = false, FullRowSelect = true };
             Controls.Add(View);
+            header = new Label { Dock = DockStyle.Top, Height = 20, BorderStyle = BorderStyle.FixedSingle, TextAlign = ContentAlignment.MiddleLeft };
+            Controls.Add(header);
+            header.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location + (Size)header.Location); };
             Columns = new TreeListColumnCollection(this);
             Nodes = new TreeListNodes(this, null);
             NodesIterator = new TreeListNodesIterator(this);
             View.AfterSelect += (s, e) => { var n = e.Node?.Tag as TreeListNode; if (n != FocusedNode) { var old = FocusedNode; focused = n; FocusedNodeChanged?.Invoke(this, new FocusedNodeChangedEventArgs(old, n)); } };
-            View.MouseUp += (s, e) => { OnMouseUp(e); if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
+            View.MouseUp += (s, e) => { OnMouseUp(e); if (e.Button == MouseButtons.Right) ShowMenu(e.Location + (Size)View.Location); };
             View.MouseDown += (s, e) => OnMouseDown(e);
             View.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
             View.DoubleClick += (s, e) => OnDoubleClick(e);
@@ -132,6 +136,7 @@ namespace DevExpress.XtraTreeList
         {
             if (updateLock > 0) return;
             View.BeginUpdate();
+            header.Text = string.Join("  |  ", Columns.VisibleColumns.Select(c => c.GetCaption()));
             View.Nodes.Clear();
             void Add(TreeNodeCollection into, IEnumerable<TreeListNode> nodes)
             {
@@ -149,9 +154,11 @@ namespace DevExpress.XtraTreeList
             View.EndUpdate();
         }
 
+        /// <summary>The point is in the control's coordinates; the header row (one strip of the column captions) is its column panel.</summary>
         public TreeListHitInfo CalcHitInfo(Point pt)
         {
-            var t = View.HitTest(pt);
+            if (header.Bounds.Contains(pt)) return new TreeListHitInfo { HitInfoType = HitInfoType.ColumnPanel };
+            var t = View.HitTest(pt - (Size)View.Location);
             var hi = new TreeListHitInfo { Node = t.Node?.Tag as TreeListNode };
             hi.HitInfoType = hi.Node != null ? HitInfoType.Cell : HitInfoType.Empty;
             hi.Column = hi.Node != null ? Columns.VisibleColumns.FirstOrDefault() : null;
