@@ -98,14 +98,13 @@ Public Class LayoutFormularioServico
 #Region "Permissões para gravar o Layout"
 
   Protected Sub CarregaPermissoesGravarLayout()
-    ' Both permission backing fields are written from a thread-pool task, so until it has run,
-    ' both properties still read their initial False.
+    ' The task runs before this returns, so the flags read next are the user's.
     Dim tarefa As New Task(Sub()
                              Me._UtilizadorPodeGravarLayoutAdmin = Me.Supervisor
                              Me._UtilizadorPodeGravarNovoLayout = Lanletia.Shared.Libraries.LayoutManager.UtilizadorPodeGravarNovoLayout(Me.Conexao, Me.UtilizadorId, New Layout.Filter() With {.ModuleName = NomeFormulario, .Property = NomeFormulario})
                            End Sub)
 
-    tarefa.Start()
+    tarefa.RunSynchronously()
   End Sub
 
 #End Region

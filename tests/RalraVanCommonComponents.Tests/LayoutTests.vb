@@ -190,7 +190,10 @@ Public Class LayoutTests
         Using f = Janela()
             Dim lc = Ecra(f)
             Dim servico As New LayoutFormularioServico(Conexao, utilizador, "T15Ecra", False)
-            servico.ConfiguraLayoutsEcra(lc)
+            ' Run as a task of the window's own thread, so a task it starts and leaves running would only run after it:
+            ' the layout menu (customization) is on as the form opens, its save permission loaded first.
+            Call New Task(Sub() servico.ConfiguraLayoutsEcra(lc)).RunSynchronously(TaskScheduler.FromCurrentSynchronizationContext())
+            Assert.True(lc.AllowCustomization)
             lc.Root.Items.First(Function(i) i.Name = "itemEmail").Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Never
             lc.Root.Items.First(Function(i) i.Name = "itemNome").Size = New Size(333, 40)
             servico.ExecutaOperacoes_LayoutControl(servico.CreateMenuItem("Gravar", Nothing, Nothing, LayoutFormularioServico.MenuColumnInfo.enumOperation.SaveLayout, False, lc), EventArgs.Empty)
