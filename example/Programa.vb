@@ -8,6 +8,8 @@ Module Programa
     Sub Main(args As String())
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
+        ' An error raised in a dialog (its Load or handlers) reaches Application.ThreadException, shown as Lista.Abre shows it.
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
 
         Dim abrir As String = Nothing
         Dim argumentos As New List(Of String)(args)
@@ -33,6 +35,13 @@ Module Programa
             lingua = login.LoginController.SelectedLanguage
         End Using
 
+        ' The session runs in the language chosen at sign-in (an IETF tag such as "pt-PT" or "en-US"), on every thread.
+        Dim cultura As New Globalization.CultureInfo(lingua)
+        Threading.Thread.CurrentThread.CurrentCulture = cultura
+        Threading.Thread.CurrentThread.CurrentUICulture = cultura
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = cultura
+        Globalization.CultureInfo.DefaultThreadCurrentUICulture = cultura
+
         AuthenticationController.Initialize(profile)
         ConfigurationController.Initialize(conexao)
         DictionaryController.Initialize(conexao, profile.UserId, profile.UnitId, profile.EntID, lingua)
@@ -43,6 +52,7 @@ Module Programa
         Dim lista As New Lista(conexao, profile, lingua)
         MessageController.Initialize(String.Empty, MessageController.enumMessageMode.MessageBox, lista)
         If abrir IsNot Nothing Then AddHandler lista.Shown, Sub() lista.Abre(abrir)
+        AddHandler Application.ThreadException, Sub(s, e) lista.MostraErro(If(Form.ActiveForm, lista).Text, e.Exception)
         Application.Run(lista)
     End Sub
 
