@@ -37,6 +37,8 @@ UPDATE Utilizadores SET IntegrityCheck = CONVERT(VARCHAR(128), HASHBYTES('MD5', 
 INSERT INTO AMS_Configuracoes_Modulo (Modulo, Chave, Valor) VALUES
     ('Global', 'AppKey', '4'),
     ('Global', 'AUTHTYPE', '0'),
+    -- screen layouts of the dialogs (APopUpForm, LayoutFormularioServico)
+    ('Global', 'SistemaLayoutsEcra', '1'),
     -- failed sign-ins: at 3 the DPO (responsibility 1) is told by e-mail (template ProfileNotification)
     ('Auth', 'MaxFailedLogin', '3'),
     ('GDPR', 'DPO', '1'),
@@ -57,6 +59,14 @@ INSERT INTO AMS_Configuracoes_Modulo (Modulo, Chave, Valor) VALUES
     ('Azure', 'RegiaoVozParaTexto', 'exemplo'),
     ('Azure', 'ChaveVozParaTexto', 'exemplo'),
     ('Azure', 'TipoTranscricao', '2')
+
+-------------------------------------------------------------------------------- audit log (003): the collaborators' audit configuration, a change of Ana's record and an access (no record)
+-- PreXML/PosXML are the snapshots as 003 keeps them (GZip of the record's XML: Ana's e-mail before and after; empty text for the access)
+INSERT INTO AuditLogConfiguration (ModuleName, ModuleEntry, Description, TableName, Query, ReasonInput, Active, LogAccesses, SearchPrefix, DetailedChanges) VALUES
+    ('Colab', 'Colab', 'Colaboradores', 'Colab', 'select ''<Colab><Registo><NodeKey>'' + cast(@ID as varchar(10)) + ''</NodeKey><Nome>'' + @Nome + ''</Nome><Email>'' + @Email + ''</Email></Registo></Colab>''', 1, 1, 1, '', 1)
+INSERT INTO AuditLog ([Date], UserId, ModuleName, ModuleEntry, Operation, Keys, PreXML, PosXML, Reason, MachineName, DomainName, UserAccount, IP, Mode) VALUES
+    (DATEADD(DAY, -1, GETDATE()), 1, 'Colab', 'Colab', 2, '[ID:1]', CONVERT(varbinary(max), '1F8B0800000000000203B3B1AFC8CD51284B2D2ACECCCFB35532D433505248CD4BCE4FC9CC4BB7550A0D71D3B550B2B7B371CECF494CB2B3094A4DCF2C2EC9B7B3F1CB4F49F54EADB433B4D187318162B9A9768E79890AAE15A9B90539F92029A0888D6B6E62668E5D625EA2432A4442AFA0C4461F226AA30F37521F6207007FBBA7AC91000000', 2), CONVERT(varbinary(max), '1F8B08000000000002033D8D410AC2400C45AF32CCDE8EDDB9485345EA467021F600B10D6520938815696FDFCA60779FF7E07DA8A724EECBEF319A56BE2CF6DEB176D6471D2ADF3E2EBB83AF11CE26F444B8F310C78F21DCACE72BCF5842F8CF9525C693926B264E2FB19F5A093489A220291D398B42AC2381900584AD1AF2CD02690217F094000000', 2), 'Correção do e-mail', 'exemplo', 'exemplo', 'exemplo', '127.0.0.1', 1),
+    (GETDATE(), 1, 'Colab', 'Colab', 4, '', CONVERT(varbinary(max), '1F8B080000000000020303000000000000000000', 2), CONVERT(varbinary(max), '1F8B080000000000020303000000000000000000', 2), '', 'exemplo', 'exemplo', 'exemplo', '127.0.0.1', 1)
 
 -------------------------------------------------------------------------------- e-mail: the account and the templates of the sign-in messages
 INSERT INTO WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, SMTPUserName, SMTPPassword, IsDefault) VALUES (1, 'Geral', 'exemplo@localhost', 'localhost', 25, 'exemplo', '', 1)

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The example's one window after sign-in: part 004's dialogs and controls by name. A double-click (or Enter) opens the chosen
-''' one as a caller does, with the connection string and the signed-in user; a control is shown in a plain form.
+''' one as a caller does, with the connection string and the signed-in user; a control is shown in the part's dialog base, APopUpForm.
 ''' </summary>
 Public Class Lista
     Inherits Form
@@ -70,7 +70,17 @@ Public Class Lista
                                        Aloja(arvore, "MyTreeList")
                                    End Sub)
         Entradas.Add("MyGanttControl", Sub()
-                                           Dim gantt As New MyGanttControl()
+                                           ' Tasks as a caller gives them, in the Gantt's default fields: key, parent, caption, start and finish.
+                                           Dim tarefas As New DataTable
+                                           tarefas.Columns.Add("ID", GetType(Integer))
+                                           tarefas.Columns.Add("ParentID", GetType(Integer))
+                                           tarefas.Columns.Add("Text")
+                                           tarefas.Columns.Add("StartDate", GetType(Date))
+                                           tarefas.Columns.Add("FinishDate", GetType(Date))
+                                           tarefas.Rows.Add(1, DBNull.Value, "Projeto de exemplo", Today, Today.AddDays(10))
+                                           tarefas.Rows.Add(2, 1, "Análise", Today, Today.AddDays(3))
+                                           tarefas.Rows.Add(3, 1, "Desenvolvimento", Today.AddDays(3), Today.AddDays(10))
+                                           Dim gantt As New MyGanttControl With {.DataSource = tarefas}
                                            gantt.AtivaConfiguracaoLayouts(Conexao, "MyGanttControl", "", Perfil.UserId)
                                            Aloja(gantt, "MyGanttControl")
                                        End Sub)
@@ -93,6 +103,7 @@ Public Class Lista
         Entradas.Add("MySearchlookUpEdit", Sub()
                                                Dim pesquisa As New MySearchlookUpEdit()
                                                pesquisa.Inicia(Colaboradores(), "ID", "Nome", "ID", "Nome", Conexao, "MySearchlookUpEdit", Perfil.UserId)
+                                               pesquisa.AtivaConfiguracaoLayouts(Conexao, "MySearchlookUpEdit", "", Perfil.UserId)
                                                Aloja(pesquisa, "MySearchlookUpEdit")
                                            End Sub)
         Entradas.Add("MyCheckedComboBoxEdit", Sub()
@@ -100,7 +111,13 @@ Public Class Lista
                                                   combo.Inicia(Colaboradores(), ",", "ID", "Nome")
                                                   Aloja(combo, "MyCheckedComboBoxEdit")
                                               End Sub)
-        Entradas.Add("MyTileLayout", Sub() Aloja(New MyTileLayout(), "MyTileLayout"))
+        Entradas.Add("MyTileLayout", Sub()
+                                         ' One group of tiles, one a collaborator: numeric Key and TagTypeName "LINK", as the control reads them.
+                                         Dim mosaico As New MyTileLayout()
+                                         Dim tiles = Colaboradores().Rows.Cast(Of DataRow).Select(Function(r) New MyTileLayout.MyTile(CStr(r("ID")), CStr(r("Nome")), DevExpress.XtraEditors.TileItemSize.Wide) With {.TagTypeName = "LINK"}).ToList()
+                                         mosaico.Inicia(Conexao, New List(Of MyTileLayout.MyTileGroup) From {New MyTileLayout.MyTileGroup("1", "Colaboradores", tiles)})
+                                         Aloja(mosaico, "MyTileLayout")
+                                     End Sub)
         Entradas.Add("ColabGrid", Sub()
                                       Dim colab As New ColabGrid With {.StConnection = Conexao}
                                       colab.Inicia()
@@ -118,13 +135,21 @@ Public Class Lista
         Entradas.Add("MyRichTextEditor", Sub() Aloja(New MyRichTextEditor(), "MyRichTextEditor"))
         Entradas.Add("EditorTexto", Sub() Mostra(New EditorTexto(String.Empty, EditorTexto.TipoInput.Rtf)))
         Entradas.Add("MyTemplateEditor", Sub()
-                                             Dim modelo As New MyTemplateEditor()
+                                             Dim modelo As New MyTemplateEditor With {.TemplateName = "ProfileNotification"}
                                              modelo.Inicia()
                                              Aloja(modelo, "MyTemplateEditor")
                                          End Sub)
 
         ' Audit, notifications, scheduler, PDF
-        Entradas.Add("AuditHistory", Sub() Aloja(New AuditHistory With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}, "AuditHistory"))
+        Entradas.Add("AuditHistory", Sub()
+                                         ' The first audited module, its filter, and the search a caller runs when the control asks (on load and Pesquisar).
+                                         Dim configuracao = Lanletia.Shared.Libraries.AuditLog.GetConfigurations(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Configuration.Filter).First()
+                                         Dim historico As New AuditHistory With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True, .ShowSearchButton = True, .Configuration = configuracao,
+                                             .AuditFilter = New Lanletia.Shared.Libraries.AuditLog.Audit.Filter With {.ModuleName = configuracao.ModuleName, .ModuleEntry = configuracao.ModuleEntry}}
+                                         AddHandler historico.FilterEvent, Sub() historico.Audits = Lanletia.Shared.Libraries.AuditLog.GetAudits(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Audit.Filter With {
+                                             .ModuleName = configuracao.ModuleName, .ModuleEntry = configuracao.ModuleEntry, .KeyFilter = historico.KeyFilter, .ReasonFilter = historico.ReasonFilter, .ShowAccesses = historico.ShowAccesses, .SearchPrefix = configuracao.SearchPrefix})
+                                         Aloja(historico, "AuditHistory")
+                                     End Sub)
         Entradas.Add("AuditHistoryForm", Sub()
                                              Dim historico As New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = Perfil.UserId, .AllowSearch = True}
                                              historico.LoadAuditLogs(Lanletia.Shared.Libraries.AuditLog.GetConfigurations(Conexao, Perfil.UserId, New Lanletia.Shared.Libraries.AuditLog.Configuration.Filter).FirstOrDefault(), New List(Of Lanletia.Shared.Libraries.AuditLog.Configuration.Key))
@@ -146,7 +171,7 @@ Public Class Lista
         Entradas.Add("Schedule", Sub()
                                      ' The control starts once its form is shown.
                                      Dim agenda As New RalraVan.CommonComponents.Scheduler.Schedule("Agenda") With {.StConnection = Conexao, .UserId = Perfil.UserId, .EmployeeId = Perfil.EmployeeId, .Dock = DockStyle.Fill}
-                                     Using formulario As New Form With {.Text = "Schedule", .ClientSize = New Size(900, 600)}
+                                     Using formulario As New APopUpForm With {.Text = "Schedule", .ClientSize = New Size(900, 600)}
                                          formulario.Controls.Add(agenda)
                                          AddHandler formulario.Shown, Sub() agenda.Initialize()
                                          formulario.ShowDialog(Me)
@@ -184,7 +209,7 @@ Public Class Lista
         Entradas.Add("AdicionarColunaSQLForm", Sub() Mostra(New AdicionarColunaSQLForm(Conexao, New List(Of Lanletia.Shared.Libraries.Helpers.StringHelper))))
         Entradas.Add("ConfiguraNovaColunaForm", Sub() Mostra(New ConfiguraNovaColunaForm()))
         Entradas.Add("ListagemVariablesEditForm", Sub() Mostra(New ListagemVariablesEditForm()))
-        Entradas.Add("MaskHelperForm", Sub() Mostra(New MaskHelperForm()))
+        Entradas.Add("MaskHelperForm", Sub() Mostra(New MaskHelperForm With {.RepositoryItem = New MyTextEdit().Properties}))
         Entradas.Add("AdicionarImagemDeUrlForm", Sub() Mostra(New AdicionarImagemDeUrlForm()))
         ' A dialog of the part with a text field: right-click gives the AI helpers and spell check, Ctrl+Alt+Y dictates.
         Entradas.Add("APopUpForm", Sub()
@@ -210,9 +235,14 @@ Public Class Lista
         Try
             abrir()
         Catch ex As Exception
-            BError.LogSystemError(ex)
-            MessageController.Instance.ShowMessage(nome, ex.Message, ex.ToString(), MessageController.enumIcon.Error)
+            MostraErro(nome, ex)
         End Try
+    End Sub
+
+    ''' <summary>Logs the error and shows it as the part shows errors (also for an error raised later in an open dialog).</summary>
+    Public Sub MostraErro(titulo As String, ex As Exception)
+        BError.LogSystemError(ex)
+        MessageController.Instance.ShowMessage(titulo, ex.Message, ex.ToString(), MessageController.enumIcon.Error)
     End Sub
 
     Private Function Colaboradores() As DataTable
@@ -227,7 +257,7 @@ Public Class Lista
 
     Private Sub Aloja(controlo As Control, nome As String)
         controlo.Dock = DockStyle.Fill
-        Using formulario As New Form With {.Text = nome, .ClientSize = New Size(900, 600)}
+        Using formulario As New APopUpForm With {.Text = nome, .ClientSize = New Size(900, 600)}
             formulario.Controls.Add(controlo)
             formulario.ShowDialog(Me)
         End Using
