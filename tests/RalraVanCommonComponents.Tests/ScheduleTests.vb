@@ -5,7 +5,7 @@ Public Class ScheduleTests
 
     ''' <summary>No saved search filter; employee 1601 in sector 161, responsible for 161, and an appointment of theirs tomorrow at 10:00.</summary>
     Private Shared Function NovaMarcacao() As SharedScheduler.Appointment
-        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id=1601; delete from ColabSec where ColabID=1601; delete from Sector where Id=161; delete from RespColab where RespID=161; delete from Resp where Id=161;
+        Executa("delete from ScheduleResources where ResourceId='1601' or ScheduleId in (select Id from Schedule where Subject like '%T16%'); delete from Schedule where Subject like '%T16%'; delete from IM_Users where Id in (1601, 1602); delete from ColabSec where ColabID in (1601, 1602); delete from Sector where Id=161; delete from RespColab where RespID=161; delete from Resp where Id=161;
                  delete from ScheduleExt where Area='T16Obras'; delete from ScheduleResourcesExt where Area='T16Obras';
                  delete from DL_LayoutUsers where LayoutId in (select Id from DL_Layouts where ModuleName='Schedule' and Property='Search'); delete from DL_Layouts where ModuleName='Schedule' and Property='Search'")
         Executa("insert into Sector (Id, Descr) values (161, 'Oficina'); insert into ColabSec (ColabID, SectorId) values (1601, 161);
@@ -164,6 +164,7 @@ Public Class ScheduleTests
     <Fact>
     Public Sub Schedule_Print_PreviewsTheWeekOfTheCheckedEmployees()
         NovaMarcacao()
+        Executa("insert into IM_Users (Id, Name, Employee_Id, Email, Type, Active) values (1602, 'Bruno T16', 1602, 'bruno16@lanletia.test', 1, 1); insert into ColabSec (ColabID, SectorId) values (1602, 161)")
         Configura("TaskManager", "AptNotif", "N")
         ConfigurationController.Reload(Conexao)
         Using form As New Form
@@ -171,6 +172,11 @@ Public Class ScheduleTests
             form.Controls.Add(agenda)
             Mostra16(form)
             agenda.Initialize()
+            ' Employees ticked (as the sector, responsibility and grid ticks do) are shown, one unticked is no longer.
+            Dim armazem = DirectCast(Membro16(agenda, "schedulerStorage"), DevExpress.XtraScheduler.SchedulerDataStorage)
+            Chama16(agenda, "ChangeUsersSelectionById", New List(Of String) From {"1601", "1602"}, True)
+            Chama16(agenda, "ChangeUsersSelectionById", New List(Of String) From {"1601"}, False)
+            Assert.Equal({"Bruno T16 (P)"}, armazem.Resources.Cast(Of DevExpress.XtraScheduler.Resource).Where(Function(r) r.Visible).Select(Function(r) r.Caption))
             ' The checked employees are the print's resources while the week preview is open; the filter is emptied after.
             Membro16(agenda, "txtEmployees").CheckAll()
             Dim filtro = DirectCast(Membro16(agenda, "Filter"), Lanletia.Shared.Libraries.Scheduler.Filter)

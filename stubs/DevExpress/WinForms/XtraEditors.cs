@@ -205,7 +205,7 @@ namespace DevExpress.XtraEditors
         public new void SetItemChecked(int index, bool value) => SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked);
         public new void SetItemCheckState(int index, CheckState state)
         {
-            if (GetItemCheckState(index) == state) return;
+            if (GetItemCheckState(index) == state && (!(base.Items[index] is CheckedListBoxItem ci) || ci.CheckState == state)) return;
             settingState = true;
             try { base.SetItemCheckState(index, state); } finally { settingState = false; }
             if (base.Items[index] is CheckedListBoxItem it) it.CheckState = state;
