@@ -15,18 +15,19 @@ Public Class SessionTests
         Using dono As New Form()
             dono.Show()
             Dim pins As New Queue(Of String)({"1234", ""})
-            Dim pedidos = 0
+            Dim botoes As New List(Of Integer)
             Dim permissao As Boolean = True
             Dim dialogos = Responde(Sub() permissao = New AdministrationCheck(dono).CheckPermission(),
                                     Function(f)
                                         If TypeOf f Is DevExpress.XtraEditors.XtraMessageBoxForm Then Return DialogResult.OK
-                                        pedidos += 1
+                                        botoes.Add(Todos(f).OfType(Of Button).Count())
                                         If pins.Count = 0 Then Return DialogResult.Cancel
                                         Campo(Of DevExpress.XtraEditors.TextEdit)(f, "txtPin").EditValue = pins.Dequeue()
                                         Return DialogResult.OK
                                     End Function)
             Assert.False(permissao)
-            Assert.Equal(3, pedidos)
+            ' Asked three times, each time with its OK and Cancel buttons once.
+            Assert.Equal({2, 2, 2}, botoes)
             Assert.Equal(2, dialogos.Where(Function(d) d.Contains("Senha errada.")).Count())
             Assert.DoesNotContain(dialogos, Function(d) d.Contains("Senha correta."))
         End Using

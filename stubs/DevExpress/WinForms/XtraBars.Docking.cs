@@ -246,9 +246,11 @@ namespace DevExpress.XtraBars.Docking2010.Customization
         public FlyoutInfo Info { get; }
         public Control FlyoutControl { get; set; }
 
+        FlowLayoutPanel buttons;
         protected override void OnLoad(EventArgs e)
         {
-            var buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, FlowDirection = FlowDirection.RightToLeft, AutoSize = true };
+            if (buttons != null) { base.OnLoad(e); return; } // shown again: its control and buttons are in place
+            buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, FlowDirection = FlowDirection.RightToLeft, AutoSize = true };
             foreach (var command in (Info.Action?.Commands ?? new List<FlyoutCommand>()).Reverse())
             {
                 var b = new Button { Text = command.Text, DialogResult = command.Result, AutoSize = true };
