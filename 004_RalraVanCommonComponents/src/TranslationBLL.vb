@@ -206,9 +206,11 @@ Public Class TranslationBLL
 
             ' Only the rows added, changed or deleted since the fill are passed to the adapters.
             Dim _dsMudancas As DataSet = ds_translations.GetChanges()
-            For Each SqlData As SqlDataAdapter In DataAdapterTranslations.Values
-                SqlData.Update(_dsMudancas)
-            Next
+            If _dsMudancas IsNot Nothing Then
+                For Each SqlData As SqlDataAdapter In DataAdapterTranslations.Values
+                    SqlData.Update(_dsMudancas)
+                Next
+            End If
 
             If Not Result.HasErrors Then
                 SqlTran.Commit()

@@ -93,18 +93,19 @@ Public Class DictionaryJobTests
         Executa("delete from AMS_Descricao_Lingua where Modulo='T14Modulo'")
         Executa("if not exists (select 1 from WLanguages where Code='en-GB') insert into WLanguages (ID, Descr, Code) values (9131, 'English', 'en-GB')")
         Executa("delete from WLanguages where ID=9142; insert into WLanguages (ID, Descr, Code) values (9142, 'Français', 'fr-FR')")
-        For Each texto In {"Blue", "Navy"}
+        ' Saved first with nothing typed: nothing to write, no error.
+        For Each texto In {Nothing, "Blue", "Navy"}
             Using janela As New TranslateSingleFieldForm()
                 Assert.False(janela.Inicia(Conexao, "14", "T14Modulo", "Descricao").HasErrors)
                 janela.Show()
                 Dim traducoes = CType(Campo(Of DevExpress.XtraGrid.GridControl)(janela, "dgTraducoes").DataSource, List(Of TranslationBLL.TranslatedValues))
                 Assert.Contains(traducoes, Function(t) t.LanguageCode = "fr-FR" AndAlso t.LanguageDescr = "Français")
-                traducoes.Single(Function(t) t.LanguageCode = "en-GB").Text = texto
+                If texto IsNot Nothing Then traducoes.Single(Function(t) t.LanguageCode = "en-GB").Text = texto
                 Assert.Empty(Responde(Sub() Campo(Of DevExpress.XtraEditors.SimpleButton)(janela, "btnSave").PerformClick(), DialogResult.OK))
                 Assert.Equal(DialogResult.OK, janela.DialogResult)
             End Using
             Dim lido = TranslationBLL.GetTranslatedField(Conexao, "14", "T14Modulo", "Descricao")
-            Assert.Equal({"en-GB:" & texto & ":English"}, lido.Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}:{t.LanguageDescr}"))
+            Assert.Equal(If(texto Is Nothing, New String() {}, {"en-GB:" & texto & ":English"}), lido.Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}:{t.LanguageDescr}"))
         Next
 
         Assert.False(Responde(Sub() Assert.False(TranslationBLL.ApagaRegisto(Conexao, "14", "T14Modulo").HasErrors), DialogResult.Yes).Count = 0)
