@@ -37,6 +37,8 @@ Public Class DefinicoesScannerForm
     End Sub
 
     Private Sub txtOkCancel_SaveEvent(ByVal sender As System.Object, ByVal e As OkCancelOperation.OperationEventArgs) Handles txtOkCancel.SaveEvent
+        ' The dialog stays open for a correction; it closes below only once the settings are saved.
+        e.Cancel = True
         ' Only the first empty field is reported per save attempt, checked in the order Cor, DPI,
         ' Zoom.
         If cmbCor.EditValue Is Nothing Then
@@ -69,7 +71,6 @@ Public Class DefinicoesScannerForm
         DefinicoesScanner.ScannerNome = ScannerNome
 
         Dim oError As BError = Servico.SetDefinicoesScanner(Conexao, DefinicoesScanner)
-        ' On failure DialogResult stays unset, so the dialog remains open for correction.
         If oError.HasErrors() Then
             MessageController.Instance.ShowMessage(oError.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Information)
             Exit Sub

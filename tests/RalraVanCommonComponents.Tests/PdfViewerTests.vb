@@ -112,6 +112,7 @@ Public Class PdfViewerTests
             Mostra16(form)
             Dim gravar = DirectCast(Membro16(form, "txtOkCancel"), OkCancelOperation).ButtonSave
             Assert.Contains("O campo Cor é obrigatório", Respondendo16(Sub() gravar.PerformClick()).Single())
+            Assert.Equal(DialogResult.None, form.DialogResult)
             Assert.Single(servico.Gravadas)
             Membro16(form, "cmbCor").EditValue = 1
             Membro16(form, "cmbDPI").EditValue = 200
