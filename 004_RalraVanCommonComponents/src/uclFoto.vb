@@ -190,7 +190,7 @@ Public Class uclFoto
 
                 Catch ex As Exception
                     ' Could not load the image - probably related to Windows file system permissions.
-                    MessageBox.Show("Cannot display the image: " & FileName.Substring(FileName.LastIndexOf("\"c)) _
+                    MessageBox.Show("Cannot display the image: " & IO.Path.GetFileName(FileName) _
                         & ". You may not have permission to read the file, or " & _
                         "it may be corrupt." & vbLf & vbLf & "Reported error: " & ex.Message)
                 End Try

@@ -85,6 +85,17 @@ Public Class WidgetTests
             Using ms As New MemoryStream(foto.FotoThumb_Bytes), thumb As New Bitmap(ms)
                 Assert.Equal(New Size(128, 128), thumb.Size)
             End Using
+            ' "Adicionar" with a file that is not a picture: the photo stays and the code's own message is shown.
+            Dim naoImagem = Path.Combine(Path.GetTempPath(), "t16-nao-imagem.txt")
+            File.WriteAllText(naoImagem, "texto")
+            DirectCast(Membro16(foto, "OpenFileDialog1"), OpenFileDialog).FileName = naoImagem
+            Dim janelas As New List(Of Form)
+            Respondendo16(Sub() Membro16(foto, "btnAdd").PerformClick(), Sub(j)
+                                                                             janelas.Add(j)
+                                                                             If janelas.Count = 1 Then Todos(j).OfType(Of Button).Single(Function(b) b.Text = "Open").PerformClick() Else j.DialogResult = DialogResult.OK
+                                                                         End Sub)
+            Assert.Equal(2, janelas.Count)
+            Assert.Equal(New Size(300, 200), foto.FotoFullSize.Size)
             foto.Limpar()
             Assert.False(CBool(foto.HasImage))
             Assert.Null(foto.FotoFullSize_Bytes)
