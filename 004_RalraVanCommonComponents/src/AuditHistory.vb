@@ -548,12 +548,6 @@ Public Class AuditHistory
         ' audits are shown.
         Configuration = configuracaoAuditLog
         Me.Audits = audits
-
-        ' This loads the first entry in the order returned by GetAudits, not the grid's date
-        ' order.
-        If audits IsNot Nothing AndAlso audits.Count > 0 Then
-            Me.Audit = audits.FirstOrDefault()
-        End If
     End Sub
 
     Private Sub btnPesquisar_Click(sender As Object, e As EventArgs) Handles btnPesquisar.Click

@@ -3,39 +3,43 @@ Public Class AuditTests
 
     Private Const Consulta As String = "select '<Sector><Registo><NodeKey>' + cast(@Id as varchar(10)) + '</NodeKey><Descr>' + @Descr + '</Descr></Registo></Sector>'"
 
-    ''' <summary>A Sector row changed from 'Antes' to 'Depois' with the reason given, audited as 003 does it.</summary>
-    Private Shared Function Alterado(id As Integer, motivo As String) As (Config As AuditLog.Configuration, Chaves As List(Of AuditLog.Configuration.Key))
+    ''' <summary>A Sector row changed from 'Antes' to 'Depois' once for each reason given, audited as 003 does it.</summary>
+    Private Shared Function Alterado(id As Integer, ParamArray motivos() As String) As (Config As AuditLog.Configuration, Chaves As List(Of AuditLog.Configuration.Key))
         Dim config As New AuditLog.Configuration With {.ModuleName = "T16Audit", .ModuleEntry = "Sector", .Description = "Sectores", .TableName = "Sector",
             .Query = Consulta, .ReasonInput = AuditLog.Configuration.enumReasonInput.AskMandatory, .DetailedChanges = True}
         Assert.True(AuditLog.SetConfiguration(Conexao, 1, config).HasNoErrors)
         config = AuditLog.GetConfiguration(Conexao, 1, "T16Audit", "Sector")
-        Executa("delete from AuditLog where Keys=@p0; delete from Sector where Id=@p1; insert into Sector (Id, Descr) values (@p1, 'Antes')", $"[Id:{id}]", id)
+        Executa("delete from AuditLog where Keys=@p0", $"[Id:{id}]")
         Dim chaves As New List(Of AuditLog.Configuration.Key) From {New AuditLog.Configuration.Key("Id", id, GetType(Integer))}
-        Using cn As New SqlConnection(Conexao)
-            cn.Open()
-            Dim tran = cn.BeginTransaction()
-            Dim servico As New AuditLogServico(tran, 1, chaves, config)
-            servico.SetPreAuditoria(AuditLog.Audit.enumOperation.Change)
-            Using cmd As New SqlCommand("update Sector set Descr='Depois' where Id=@Id", cn, tran)
-                cmd.Parameters.AddWithValue("@Id", id)
-                cmd.ExecuteNonQuery()
+        For Each motivo In motivos
+            Executa("delete from Sector where Id=@p0; insert into Sector (Id, Descr) values (@p0, 'Antes')", id)
+            Using cn As New SqlConnection(Conexao)
+                cn.Open()
+                Dim tran = cn.BeginTransaction()
+                Dim servico As New AuditLogServico(tran, 1, chaves, config)
+                servico.SetPreAuditoria(AuditLog.Audit.enumOperation.Change)
+                Using cmd As New SqlCommand("update Sector set Descr='Depois' where Id=@Id", cn, tran)
+                    cmd.Parameters.AddWithValue("@Id", id)
+                    cmd.ExecuteNonQuery()
+                End Using
+                Assert.True(servico.SetPosAuditoria(New AuditoriaDetalhe(motivo, AuditLog.Audit.enumMode.Manual)).HasNoErrors)
+                tran.Commit()
             End Using
-            Assert.True(servico.SetPosAuditoria(New AuditoriaDetalhe(motivo, AuditLog.Audit.enumMode.Manual)).HasNoErrors)
-            tran.Commit()
-        End Using
+        Next
         Return (config, chaves)
     End Function
 
     <Fact>
     Public Sub HistoryForm_ShowsTheRecordsChangeWithItsReasonAndValues()
-        Dim alteracao = Alterado(16101, "Correção do nome")
+        ' Changed twice: the newest change, listed first and selected, shows its details.
+        Dim alteracao = Alterado(16101, "Primeira revisão", "Correção do nome")
         Using form As New AuditHistoryForm With {.StConnection = Conexao, .CurrentUser = 1}
             Mostra16(form)
             form.LoadAuditLogs(alteracao.Config, alteracao.Chaves)
             Dim historico = Membro16(form, "AuditHistory1")
             Assert.Equal("Correção do nome", Membro16(historico, "txtReason").EditValue)
             Assert.Equal("[Id:16101]", Membro16(historico, "txtKeys").Text)
-            Assert.Equal(1, Membro16(historico, "grdAuditsView").RowCount)
+            Assert.Equal(2, Membro16(historico, "grdAuditsView").RowCount)
             ' The change per table: one grid with the row before and the row after.
             Dim grelha = DirectCast(Membro16(historico, "txtFlowLayout"), Control).Controls(0).Controls.OfType(Of MyDXGrid).Single()
             Dim tabela = DirectCast(grelha.DataSource, DataTable)
