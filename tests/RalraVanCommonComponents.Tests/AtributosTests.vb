@@ -374,7 +374,7 @@ Public Class AtributosTests
                             Return Respondendo16(Sub() Grava(formulario, "OkCancelOperation1"), Sub(f) If TypeOf f Is ListagemVariablesEditForm Then Grava(f, "txtOkCancelOperation") Else f.DialogResult = DialogResult.OK)
                         End Function
             Assert.Contains(tenta("select count(1) from AMS_AtribTiposModulos where Modulo like @Outro"), Function(m) m.Contains("não pertence à lista de campos"))
-            Assert.Contains(tenta("select Modulo from AMS_AtribTiposModulos"), Function(m) m.Contains("1 coluna com 1 linha"))
+            Assert.Contains(tenta("select 1 as Um, 2 as Dois"), Function(m) m.Contains("1 coluna com 1 linha"))
             Assert.Null(formulario.Query)
             Const consulta = "select count(1) from AMS_AtribTiposModulos where Modulo like @Prefixo"
             Assert.Empty(tenta(consulta))
