@@ -177,8 +177,10 @@ Public Class ScheduleTests
             Chama16(agenda, "ChangeUsersSelectionById", New List(Of String) From {"1601", "1602"}, True)
             Chama16(agenda, "ChangeUsersSelectionById", New List(Of String) From {"1601"}, False)
             Assert.Equal({"Bruno T16 (P)"}, armazem.Resources.Cast(Of DevExpress.XtraScheduler.Resource).Where(Function(r) r.Visible).Select(Function(r) r.Caption))
+            ' A click on Ana's row of the employees grid ticks her again (RowClick selects the row, its check box field follows).
+            Dim grelha = DirectCast(Membro16(agenda, "grdEmployeesView"), DevExpress.XtraGrid.Views.Grid.GridView)
+            grelha.SelectRow(Enumerable.Range(0, grelha.DataRowCount).First(Function(h) CStr(grelha.GetRowCellValue(h, "Id")) = "1601"))
             ' The checked employees are the print's resources while the week preview is open; the filter is emptied after.
-            Membro16(agenda, "txtEmployees").CheckAll()
             Dim filtro = DirectCast(Membro16(agenda, "Filter"), Lanletia.Shared.Libraries.Scheduler.Filter)
             Dim impressos As New List(Of String)
             Respondendo16(Sub() Chama16(agenda, "DoBtPrint_Click", Nothing, EventArgs.Empty), Sub(f)
@@ -186,7 +188,7 @@ Public Class ScheduleTests
                                                                                                impressos.AddRange(filtro.Resources.Select(Function(r) CStr(r)))
                                                                                                f.DialogResult = DialogResult.Cancel
                                                                                            End Sub)
-            Assert.Contains("1601", impressos)
+            Assert.Equal({"1601", "1602"}, impressos.OrderBy(Function(r) r))
             Assert.Empty(filtro.Resources)
         End Using
     End Sub

@@ -180,7 +180,10 @@ namespace DevExpress.XtraEditors.Controls
         public CheckedListBoxItem(object value, string description) : base(value) { Description = description; }
         public CheckedListBoxItem(object value, bool isChecked) : base(value) { CheckState = isChecked ? CheckState.Checked : CheckState.Unchecked; }
         public CheckedListBoxItem(object value, string description, CheckState checkState) : this(value, description) { CheckState = checkState; }
-        public CheckState CheckState { get; set; }
+        CheckState checkState;
+        internal CheckedListBoxControl Owner;
+        /// <summary>Set in code, the owner's box shows it (and CheckedIndices counts it).</summary>
+        public CheckState CheckState { get => checkState; set { checkState = value; Owner?.ShowItemState(this); } }
         public bool Enabled { get; set; } = true;
     }
 

@@ -195,7 +195,7 @@ namespace DevExpress.XtraEditors
             foreach (var row in Repository.ListData.GetRows(dataSource))
             {
                 var v = Repository.ListData.Field(row, valueMember);
-                base.Items.Add(new CheckedListBoxItem(v, Convert.ToString(string.IsNullOrEmpty(displayMember) ? v : Repository.ListData.Field(row, displayMember), CultureInfo.CurrentCulture)));
+                base.Items.Add(new CheckedListBoxItem(v, Convert.ToString(string.IsNullOrEmpty(displayMember) ? v : Repository.ListData.Field(row, displayMember), CultureInfo.CurrentCulture)) { Owner = this });
             }
         }
 
@@ -210,6 +210,13 @@ namespace DevExpress.XtraEditors
             try { base.SetItemCheckState(index, state); } finally { settingState = false; }
             if (base.Items[index] is CheckedListBoxItem it) it.CheckState = state;
             ItemCheck?.Invoke(this, new DevExpress.XtraEditors.Controls.ItemCheckEventArgs(index, state));
+        }
+        internal void ShowItemState(CheckedListBoxItem item)
+        {
+            int i = base.Items.IndexOf(item);
+            if (i < 0 || GetItemCheckState(i) == item.CheckState) return;
+            settingState = true;
+            try { base.SetItemCheckState(i, item.CheckState); } finally { settingState = false; }
         }
         public void CheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, true); }
         public void UnCheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, false); }

@@ -431,12 +431,17 @@ namespace DevExpress.XtraGrid.Views.Base
         public void SelectAll() { foreach (var s in rows) selected.Add(s); SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
         public void ClearSelection() { selected.Clear(); SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
         private int selLock;
+        // In CheckBoxRowSelect mode a click outside the check boxes leaves the selection as it is.
+        internal bool CheckBoxRows => this is Grid.GridView gv && gv.OptionsSelection.MultiSelectMode == Grid.GridMultiSelectMode.CheckBoxRowSelect;
         public void BeginSelection() => selLock++;
         public void EndSelection() { if (selLock > 0) selLock--; if (selLock == 0) SelectionDone(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle); }
 
         private void SelectionDone(CollectionChangeAction action, int handle)
         {
             if (selLock > 0) return;
+            // CheckBoxRowSelect: the row selected or unselected (all rows after a batch) writes its CheckBoxSelectorField.
+            var field = CheckBoxRows ? ((Grid.GridView)this).OptionsSelection.CheckBoxSelectorField : "";
+            for (int h = 0; field != "" && h < rows.Count; h++) if ((handle < 0 || h == handle) && !Equals(GetRowCellValue(h, field), selected.Contains(rows[h]))) SetRowCellValue(h, field, selected.Contains(rows[h]));
             if (IsShown && !syncing)
             {
                 syncing = true;
@@ -544,7 +549,7 @@ namespace DevExpress.XtraGrid.Views.Base
             t.SelectionChanged += (s, e) =>
             {
                 var v = V();
-                if (v == null || v.syncing || !v.MultiSelect) return;
+                if (v == null || v.syncing || !v.MultiSelect || v.CheckBoxRows) return;
                 v.selected.Clear();
                 foreach (DataGridViewRow r in t.SelectedRows) if (v.IsValidRowHandle(r.Index)) v.selected.Add(v.rows[r.Index]);
                 v.SelectionChanged?.Invoke(v, new SelectionChangedEventArgs(CollectionChangeAction.Refresh, GridControl.InvalidRowHandle));

@@ -783,7 +783,7 @@ namespace DevExpress.XtraScheduler
 
         void StorageChanged(object sender, EventArgs e) => RefreshList();
 
-        void RefreshList()
+        internal void RefreshList()
         {
             if (updateCount > 0) return;
             var selected = SelectedAppointments.Select(a => a.Id).Where(id => id != null).Select(Convert.ToString).ToList();
@@ -1016,6 +1016,8 @@ namespace DevExpress.XtraScheduler.UI
     {
         SchedulerControl schedulerControl;
         SchedulerDataStorage storage;
+        // A resource ticked or unticked is shown or hidden at once.
+        public ResourcesCheckedListBoxControl() { ItemCheck += (s, e) => schedulerControl?.RefreshList(); }
         public SchedulerControl SchedulerControl
         {
             get => schedulerControl;
@@ -1057,7 +1059,7 @@ namespace DevExpress.XtraScheduler.UI
                 foreach (var r in storage.Resources)
                 {
                     bool isChecked = !uncheckedIds.Contains(Convert.ToString(r.Id));
-                    Items.Add(new XtraEditors.Controls.CheckedListBoxItem(new ResourceCheckedListBoxItem(r), isChecked), isChecked);
+                    Items.Add(new XtraEditors.Controls.CheckedListBoxItem(new ResourceCheckedListBoxItem(r), isChecked) { Owner = this }, isChecked);
                 }
             EndUpdate();
         }
