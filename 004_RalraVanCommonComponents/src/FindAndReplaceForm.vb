@@ -85,22 +85,61 @@ Public Class FindAndReplaceForm
         End If
         WaitFormController.Instance.ShowWaitForm()
         Try
-        For i As Integer = currentRowHandle To _myGridView.DataRowCount - 1
-            ' The column is looked up by the field name "Value", which must exist in the bound
-            ' view.
-            Dim str As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value"))
-            Dim compStr As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value")).ToLower
+            For i As Integer = currentRowHandle To _myGridView.DataRowCount - 1
+                ' The column is looked up by the field name "Value", which must exist in the bound
+                ' view.
+                Dim str As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value"))
+                Dim compStr As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value")).ToLower
 
-            ' In whole-value mode a row is handled only when the entire cell text equals the
-            ' search text.
-            If checkPalavraCompleta.EditValue Then
-                'só vai processar em caso de palavra completa
-                If str = procurar Then
+                ' In whole-value mode a row is handled only when the entire cell text equals the
+                ' search text.
+                If checkPalavraCompleta.EditValue Then
+                    'só vai processar em caso de palavra completa
+                    If str = procurar Then
+                        If (checkCaseSensitive.EditValue) Then
+                            'caso Sensitive
+                            If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
+                                _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.Ordinal))
+                                MakeRowSelectedAndVisible(i)
+                                If Modo = Modo.Replace Then
+                                    Exit Sub
+                                End If
+                            Else
+                                'find
+                                If str.IndexOf(procurar, 0, StringComparison.Ordinal) > -1 Then
+                                    MakeRowSelectedAndVisible(i)
+                                    Exit Sub
+                                End If
+                            End If
+
+                        Else
+                            'caso IgnoreCase
+                            If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
+                                _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.OrdinalIgnoreCase))
+                                MakeRowSelectedAndVisible(i)
+                                If Modo = Modo.Replace Then
+                                    Exit Sub
+                                End If
+                            Else
+                                If str.IndexOf(procurar, 0, StringComparison.OrdinalIgnoreCase) > -1 Then
+                                    MakeRowSelectedAndVisible(i)
+                                    Exit Sub
+                                End If
+                            End If
+
+                        End If
+                        If Modo = Modo.Replace Or Modo = Modo.Find Then
+                            Exit Sub
+                        End If
+
+                    End If
+
+                Else
+                    'não é palavra completa
                     If (checkCaseSensitive.EditValue) Then
                         'caso Sensitive
                         If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
                             _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.Ordinal))
-                            MakeRowSelectedAndVisible(i)
                             If Modo = Modo.Replace Then
                                 Exit Sub
                             End If
@@ -116,7 +155,6 @@ Public Class FindAndReplaceForm
                         'caso IgnoreCase
                         If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
                             _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.OrdinalIgnoreCase))
-                            MakeRowSelectedAndVisible(i)
                             If Modo = Modo.Replace Then
                                 Exit Sub
                             End If
@@ -126,48 +164,10 @@ Public Class FindAndReplaceForm
                                 Exit Sub
                             End If
                         End If
-
-                    End If
-                    If Modo = Modo.Replace Or Modo = Modo.Find Then
-                        Exit Sub
-                    End If
-
-                End If
-
-            Else
-                'não é palavra completa
-                If (checkCaseSensitive.EditValue) Then
-                    'caso Sensitive
-                    If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
-                        _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.Ordinal))
-                        If Modo = Modo.Replace Then
-                            Exit Sub
-                        End If
-                    Else
-                        'find
-                        If str.IndexOf(procurar, 0, StringComparison.Ordinal) > -1 Then
-                            MakeRowSelectedAndVisible(i)
-                            Exit Sub
-                        End If
-                    End If
-
-                Else
-                    'caso IgnoreCase
-                    If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
-                        _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.OrdinalIgnoreCase))
-                        If Modo = Modo.Replace Then
-                            Exit Sub
-                        End If
-                    Else
-                        If str.IndexOf(procurar, 0, StringComparison.OrdinalIgnoreCase) > -1 Then
-                            MakeRowSelectedAndVisible(i)
-                            Exit Sub
-                        End If
                     End If
                 End If
-            End If
 
-        Next
+            Next
         Finally
             WaitFormController.Instance.CloseWaitForm()
         End Try

@@ -1,4 +1,3 @@
-Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Nodes
 
 ''' <summary>MyTreeList and MyGanttControl: nodes from a list, a column filter that keeps the matches' subtrees, layouts.</summary>
@@ -35,7 +34,7 @@ Public Class TreeTests
             ' The column menu offers to save a new layout once the layouts are on (the save permissions load with them).
             arvore.AtivaConfiguracaoLayouts(Conexao, "T15Arvore", "", NovoUtilizador("t15arvore", "x"))
             Dim gravarNovo = Function()
-                                 Dim e As New PopupMenuShowingEventArgs(New Menu.TreeListMenu(arvore), arvore.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
+                                 Dim e As New DevExpress.XtraTreeList.PopupMenuShowingEventArgs(New DevExpress.XtraTreeList.Menu.TreeListMenu(arvore), arvore.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
                                  Chama16(arvore, "TreeList_PopupMenuShowing", arvore, e)
                                  Return e.Menu.Items.First(Function(i) i.Caption = "Gravar Novo Layout").Enabled
                              End Function
@@ -55,7 +54,7 @@ Public Class TreeTests
             Assert.Equal({"Fase B", "Tarefa B1"}, Visiveis(gantt.Nodes))
             ' A right-click on the column header opens the layout and export menu.
             gantt.AtivaConfiguracaoLayouts(Conexao, "T15Gantt", "", NovoUtilizador("t15gantt", "x"))
-            Dim menu As New PopupMenuShowingEventArgs(New Menu.TreeListMenu(gantt), gantt.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
+            Dim menu As New DevExpress.XtraTreeList.PopupMenuShowingEventArgs(New DevExpress.XtraTreeList.Menu.TreeListMenu(gantt), gantt.CalcHitInfo(New Point(5, 5)), New Point(5, 5))
             Chama16(gantt, "GanttControll_PopupMenuShowing", gantt, menu)
             Assert.Contains("Exportar para Excel", menu.Menu.Items.Select(Function(i) i.Caption))
             ' The popup menu's "Exportar para Word/Excel" write the tasks shown to the file chosen.
