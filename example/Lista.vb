@@ -135,8 +135,9 @@ Public Class Lista
         Entradas.Add("MyRichTextEditor", Sub() Aloja(New MyRichTextEditor(), "MyRichTextEditor"))
         Entradas.Add("EditorTexto", Sub() Mostra(New EditorTexto(String.Empty, EditorTexto.TipoInput.Rtf)))
         Entradas.Add("MyTemplateEditor", Sub()
+                                             ' Started once shown: its fields come through Invoke, which needs the control's window.
                                              Dim modelo As New MyTemplateEditor With {.TemplateName = "ProfileNotification"}
-                                             modelo.Inicia()
+                                             AddHandler modelo.Load, Sub() modelo.Inicia()
                                              Aloja(modelo, "MyTemplateEditor")
                                          End Sub)
 
