@@ -8,7 +8,13 @@ Public Class SigningTests
         Dim aleatorio As New Org.BouncyCastle.Security.SecureRandom()
         Dim gerador As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
         gerador.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(aleatorio, 2048))
-        Dim chaves = gerador.GenerateKeyPair()
+        ' Mono's certificate store drops a private key one of whose numbers begins with a zero byte (its DER is refused, about 1 key in 25), so such keys are drawn again.
+        Dim chaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair
+        Dim privada As Org.BouncyCastle.Crypto.Parameters.RsaPrivateCrtKeyParameters
+        Do
+            chaves = gerador.GenerateKeyPair()
+            privada = CType(chaves.Private, Org.BouncyCastle.Crypto.Parameters.RsaPrivateCrtKeyParameters)
+        Loop Until privada.Exponent.BitLength > 2040 AndAlso {privada.P, privada.Q, privada.DP, privada.DQ, privada.QInv}.All(Function(n) n.BitLength > 1016)
         Dim dn As New Org.BouncyCastle.Asn1.X509.X509Name("CN=" & nome)
         Dim certificado As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
         certificado.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ProbablePrime(62, aleatorio))
