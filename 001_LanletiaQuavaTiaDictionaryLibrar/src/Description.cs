@@ -149,8 +149,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                                 DBHelper.AdicionaParametros(ref args, "@DataAlt", SqlDbType.DateTime, now);
 
                                 DBHelper.AdicionaParametros(ref args, "@Id", SqlDbType.VarChar, description.Id);
-                                DBHelper.AdicionaParametros(ref args, "@Atributo", SqlDbType.VarChar, description.FieldName);
-                                DBHelper.AdicionaParametros(ref args, "@Modulo", SqlDbType.VarChar, description.ModuleName);
+                                DBHelper.AdicionaParametros(ref args, "@Atributo", SqlDbType.VarChar, fieldName);
+                                DBHelper.AdicionaParametros(ref args, "@Modulo", SqlDbType.VarChar, moduleName);
                                 DBHelper.AdicionaParametros(ref args, "@CodLingua", SqlDbType.Int, translation.Language.Id);
 
                                 DBHelper.ExecuteUpdate(connectionString, "UPDATE AMS_Descricao_Lingua " +
@@ -170,8 +170,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         {
                             DBHelper.LimpaParametros(ref args);
                             DBHelper.AdicionaParametros(ref args, "@Id", SqlDbType.VarChar, description.Id);
-                            DBHelper.AdicionaParametros(ref args, "@Atributo", SqlDbType.VarChar, description.FieldName);
-                            DBHelper.AdicionaParametros(ref args, "@Modulo", SqlDbType.VarChar, description.ModuleName);
+                            DBHelper.AdicionaParametros(ref args, "@Atributo", SqlDbType.VarChar, fieldName);
+                            DBHelper.AdicionaParametros(ref args, "@Modulo", SqlDbType.VarChar, moduleName);
                             DBHelper.AdicionaParametros(ref args, "@CodLingua", SqlDbType.Int, translation.Language.Id);
                             DBHelper.AdicionaParametros(ref args, "@DescricaoTxt", SqlDbType.NVarChar, BUtils.ACNullableStr(translation.Text));
                             DBHelper.AdicionaParametros(ref args, "@Descricao", SqlDbType.NVarChar, BUtils.ACNullableStr(translation.RTF));
