@@ -75,6 +75,15 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Tests
             traducaoEn.SetText("");
             Assert.True(Description.Set(Conexao, 1, descricao).HasNoErrors);
             Assert.Null(Description.GetById(Conexao, 1, id, "Descricao", "Artigos").Translations.Single(t => t.Language.Id == en.Id).Text);
+
+            // A list is saved, inserted and then updated, under the field and module given, not its descriptions' own (unset here).
+            var semCampo = new Description { Id = Guid.NewGuid().ToString("N"), Translations = new List<Translation> { traducaoPt } };
+            foreach (var texto in new[] { "Mesa", "Cadeira" })
+            {
+                traducaoPt.SetText(texto);
+                Assert.True(Description.Set(Conexao, 1, "Descricao", "Artigos", new List<Description> { semCampo }).HasNoErrors);
+                Assert.Equal(texto, Description.GetById(Conexao, 1, semCampo.Id, "Descricao", "Artigos").Translations.Single(t => t.Language.Id == pt.Id).Text);
+            }
         }
 
         [Fact]
