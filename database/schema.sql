@@ -589,7 +589,7 @@ CREATE TABLE WConnectionStrings (
     Active bit NULL
 )
 GO
--- attribute tables that AtributoUtilizado (003/Extensibility.4.vb) searches for a CodAtributo
+-- attribute tables that AtributoUtilizado (003/Extensibility.AttributesAndGroups.vb) searches for a CodAtributo
 CREATE TABLE AMS_CamposAdicionaisTiposCliente (CodAtributo int NULL)
 GO
 CREATE TABLE ProjTiposProj_CamposAdicionais (CodAtributo int NULL)

@@ -1,5 +1,5 @@
 // Stand-in for Microsoft.Office.Interop.Outlook: Outlook is a host program and is not rebuilt. Only the appointment item that
-// 004/Scheduler/Schedule.4.vb reaches by casting the scheduler's Outlook item, and the meeting status it sets, are declared.
+// 004/Scheduler/Schedule.SyncAndPermissions.vb reaches by casting the scheduler's Outlook item, and the meeting status it sets, are declared.
 namespace Microsoft.Office.Interop.Outlook
 {
     public enum OlMeetingStatus

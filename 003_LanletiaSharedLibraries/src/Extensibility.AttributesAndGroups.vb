@@ -472,7 +472,7 @@ Partial Public Class Extensibility
             End If
 
             ' Lines of attributes no longer in the group are deleted; the others are written over
-            ' (description, order and default value) or added with the next Ln (Extensibility.8.vb).
+            ' (description, order and default value) or added with the next Ln (Extensibility.SaveStates.vb).
             Dim linhas As New co(Nothing) With {.qs = ds, .qt = ln, .qu = da, .qv = New ci(Nothing) With {.qd = Group, .qe = Transaction}}
             ds.Tables(TableName_Group_Attributes).Select().ToList().ForEach(AddressOf linhas.qv.qh)
             Group.Attributes.ForEach(AddressOf linhas.qw)

@@ -11,7 +11,7 @@ Partial Public Class Extensibility
     ''' </summary>
     Public Shared Function SetAttributesValuesHistory(Transaction As SqlTransaction, UserId As Integer, [Module] As String, Key As String, AttributesHistory As List(Of AttributeValue)) As BError
         Dim result As New BError
-        ' Rows of the history (Extensibility.8.vb); every row saved in one call gets the same time.
+        ' Rows of the history (Extensibility.SaveStates.vb); every row saved in one call gets the same time.
         Dim history As New bx(Nothing) With {.ov = New DataSet, .ow = TableNameHistory, .ox = DateTime.Now, .oy = UserId, .oz = [Module], .pa = Key,
             .pb = New Dictionary(Of String, SqlDataAdapter), .pc = Transaction}
         DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, history.pb, history.ov, TableNameHistory)
@@ -230,7 +230,7 @@ Partial Public Class Extensibility
         End If
 
 
-        ' Module lines of the attribute (Extensibility.8.vb).
+        ' Module lines of the attribute (Extensibility.SaveStates.vb).
         Dim modulos As New bz(Nothing) With {.pf = GetModuleTypes(Transaction.Connection.ConnectionString), .pg = Attribute, .ph = Transaction}
 
         ' Every selected module must be one of the codes returned by GetModuleTypes.

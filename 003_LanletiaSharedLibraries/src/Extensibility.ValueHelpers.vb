@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Members that the other halves of Extensibility call and none of them holds: the state of the attribute save (bu),
-''' the older factory name of AttributeValue (Extensibility.2) on the current model, and Attribute.toBoolean.
+''' the older factory name of AttributeValue (Extensibility.AttributesValues.vb) on the current model, and Attribute.toBoolean.
 ''' </summary>
 Partial Public Class Extensibility
 

@@ -608,7 +608,7 @@ Partial Public Class Extensibility
 
         Dim bError_ = New BError
 
-        ' State of the save (Extensibility.8.vb); save.oh collects the values whose change goes to the history.
+        ' State of the save (Extensibility.SaveStates.vb); save.oh collects the values whose change goes to the history.
         Dim save As New bu With {.nz = bError_, .oa = KeyField, .ob = Key, .oc = Transaction, .od = Attributes, .oe = [Module], .of = TableName, .og = UserId}
 
         ' Separators carry no value and are not validated. Mandatory values and the validation SQL of each attribute.
