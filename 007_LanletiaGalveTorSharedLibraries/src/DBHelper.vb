@@ -1264,7 +1264,7 @@ Public Class DBHelper
 
 #End Region
 
-#Region "PC: 523278 - 10.0B - Botão Consistência SQL (Implementação inicial)"
+#Region "Botão Consistência SQL"
     Public Shared Function GetSQLQueryColumnList(connectionString As String, queryString As String) As ArrayList
         Try
             Dim retorno As New ArrayList
@@ -1294,7 +1294,7 @@ Public Class DBHelper
     End Function
 #End Region
 
-#Region "PC: 534234 - 10.0B - Botão Consistência SQL (Implementação inicial)"
+#Region "Botão Consistência SQL"
     Public Shared Function GetListaColunasDeQuery(ByVal conexao As String, query As String, parametrosSql As Object(), ByRef erros As BError) As ArrayList
         Try
             Dim retorno As New ArrayList
