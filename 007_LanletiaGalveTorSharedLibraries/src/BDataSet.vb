@@ -292,13 +292,13 @@ Public Class BDataSet
         }
         ' A generated name is used for the parameter instead of the token text, and every
         ' occurrence of the token points to it.
-        Dim columnName = "@" & randomGenerator.Generate
+        Dim parameterName = "@" & randomGenerator.Generate
         Dim reg = New Regex("\[@@[C|c][O|o][L|l][A|a][B|b][A|a][C|c][T|t][U|u][A|a][L|l]\]")
         For Each m As Match In reg.Matches(StSQL)
-            StSQL = StSQL.Replace(m.Value, columnName)
+            StSQL = StSQL.Replace(m.Value, parameterName)
         Next
         ' One parameter carries ColabID for all replaced occurrences.
-        DBHelper.AdicionaParametros(parms, columnName, SqlDbType.Int, ColabID)
+        DBHelper.AdicionaParametros(parms, parameterName, SqlDbType.Int, ColabID)
     End Sub
 
     ''' <summary> Retorna a string SQL passada sem a parte de ORDER BY, se houver algum.

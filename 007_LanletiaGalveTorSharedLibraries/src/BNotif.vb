@@ -1083,7 +1083,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
         End Function
 
         Public Function SendSMS_YourDotStore(ByVal CellNumber As String, ByVal SMSMsg As String) As Boolean
-            Dim trgtmp As String
+            Dim mensagemCodificada As String
             Dim u() As String
             Dim WC As System.Net.WebClient
 
@@ -1122,7 +1122,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
                 End If
 
                 ' The message is URL-encoded twice before it goes into the query string.
-                trgtmp = System.Web.HttpUtility.UrlEncode(System.Web.HttpUtility.UrlEncode(SMSMsg))
+                mensagemCodificada = System.Web.HttpUtility.UrlEncode(System.Web.HttpUtility.UrlEncode(SMSMsg))
 
                 Dim gw As String = "2"
                 If Not String.IsNullOrEmpty(_SMSX_GateWay) Then gw = _SMSX_GateWay
@@ -1142,7 +1142,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
                 WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_user")), SafeUID(_SMSUid))
                 WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_password")), _SMSPwd)
                 WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_to")), CellNumber)
-                WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_text")), trgtmp)
+                WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_text")), mensagemCodificada)
                 WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_from")), _SMSPhoneFrom)
                 WC.QueryString.Set(WC.QueryString.Keys(getKeyIndex(WC.QueryString.Keys, "X_gateway")), gw)
                 If String.IsNullOrEmpty(_SMSX_Suid) Then

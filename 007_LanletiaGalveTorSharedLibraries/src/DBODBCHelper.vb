@@ -8,9 +8,9 @@ Public Class DBOdbcHelper
     Public Shared Function CreateOpenConnection(ByVal conexao As String) As OdbcConnection
 
         ' The connection is returned open, and the caller is responsible for closing it.
-        Dim oConnPS1 As OdbcConnection = New OdbcConnection(conexao)
-        oConnPS1.Open()
-        Return oConnPS1
+        Dim cn As OdbcConnection = New OdbcConnection(conexao)
+        cn.Open()
+        Return cn
 
     End Function
 #End Region
@@ -19,9 +19,9 @@ Public Class DBOdbcHelper
     Public Shared Function CreateTransactedConnection(ByVal conexao As String) As OdbcTransaction
         ' The caller owns the returned transaction, must commit or roll back, and must close its
         ' Connection, which is the only route to the connection opened here.
-        Dim oConnPS1 As OdbcConnection = New OdbcConnection(conexao)
-        oConnPS1.Open()
-        Return oConnPS1.BeginTransaction()
+        Dim cn As OdbcConnection = New OdbcConnection(conexao)
+        cn.Open()
+        Return cn.BeginTransaction()
     End Function
 #Region "[ filling dataset ]"
     ' filling dataset
@@ -266,13 +266,13 @@ Public Class DBOdbcHelper
 
     Public Shared Function ExecuteScalar(ByVal conexao As String, ByVal sql As String, ByVal parametrosSQL() As Object, Optional timout As Integer = -1) As Object
 
-        Dim oConnPS1 As OdbcConnection = CreateOpenConnection(conexao)
+        Dim cn As OdbcConnection = CreateOpenConnection(conexao)
 
         ' This is the same driver test, applied directly to the connection string.
         If PodeUsarTransactionLevel(conexao) Then
             sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" & sql
         End If
-        Dim cmd As OdbcCommand = New OdbcCommand(sql, oConnPS1)
+        Dim cmd As OdbcCommand = New OdbcCommand(sql, cn)
         If timout <> -1 Then
             cmd.CommandTimeout = timout
         End If
@@ -280,10 +280,10 @@ Public Class DBOdbcHelper
 
         HandleObjectParameters(cmd, parametrosSQL)
         Dim retorno As Object = cmd.ExecuteScalar()
-        If oConnPS1.State <> ConnectionState.Closed Then
-            oConnPS1.Close()
+        If cn.State <> ConnectionState.Closed Then
+            cn.Close()
         End If
-        oConnPS1.Dispose()
+        cn.Dispose()
         Return retorno
 
     End Function
@@ -352,12 +352,12 @@ Public Class DBOdbcHelper
     Public Shared Function ExecuteUpdate(ByVal conexao As String, ByVal cmdText As String, ByVal parametrosSQL() As Object, Optional timout As Integer = -1) As Integer
         ' This overload owns its connection: it opens it, runs the update and disposes it before
         ' returning the row count.
-        Dim oConnPS1 As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As Integer = ExecuteUpdate(oConnPS1, cmdText, parametrosSQL, timout)
-        If oConnPS1.State <> ConnectionState.Closed Then
-            oConnPS1.Close()
+        Dim cn As OdbcConnection = CreateOpenConnection(conexao)
+        Dim retorno As Integer = ExecuteUpdate(cn, cmdText, parametrosSQL, timout)
+        If cn.State <> ConnectionState.Closed Then
+            cn.Close()
         End If
-        oConnPS1.Dispose()
+        cn.Dispose()
         Return retorno
     End Function
 

@@ -1858,31 +1858,31 @@ Public Class Notifications
             retorno.ListagemId = BUtils.ACIntNullable(row("ListagemId"))
 
             retorno.Details.AddRange(dataSet.Tables(1).Select($"TemplateId={retorno.Id}").
-                                     Select(Function(currentRow2)
-                                                Dim detailTemplateRow As DataRow = dataSet.Tables(3).Select($"Id={CType(currentRow2("DetailTemplateId"), Integer)}").FirstOrDefault
+                                     Select(Function(currentRow)
+                                                Dim detailTemplateRow As DataRow = dataSet.Tables(3).Select($"Id={CType(currentRow("DetailTemplateId"), Integer)}").FirstOrDefault
                                                 Dim detailTemplate As Template = Nothing
                                                 ' A detail template already built in this tree is
                                                 ' not built again, which ends recursion on cycles.
                                                 ' Its Template is left Nothing.
-                                                If detailTemplateRow IsNot Nothing AndAlso Not loadedDetailTemplates.Any(Function(a) a = BUtils.ACInt(currentRow2("DetailTemplateId"))) Then
-                                                    loadedDetailTemplates.Add(BUtils.ACInt(currentRow2("DetailTemplateId")))
+                                                If detailTemplateRow IsNot Nothing AndAlso Not loadedDetailTemplates.Any(Function(a) a = BUtils.ACInt(currentRow("DetailTemplateId"))) Then
+                                                    loadedDetailTemplates.Add(BUtils.ACInt(currentRow("DetailTemplateId")))
                                                     detailTemplate = GetNewTemplate(detailTemplateRow, dataSet, loadedDetailTemplates)
                                                 End If
-                                                Return New Detail() With {.TemplateId = CType(currentRow2("TemplateId"), Integer),
-                                                                          .DetailTemplateId = CType(currentRow2("DetailTemplateId"), Integer),
-                                                                          .Type = BUtils.ACStr(currentRow2("Type")),
+                                                Return New Detail() With {.TemplateId = CType(currentRow("TemplateId"), Integer),
+                                                                          .DetailTemplateId = CType(currentRow("DetailTemplateId"), Integer),
+                                                                          .Type = BUtils.ACStr(currentRow("Type")),
                                                                           .Template = detailTemplate}
                                             End Function).ToList)
 
-            retorno.Languages.AddRange((From currentRow2 As DataRow In dataSet.Tables(2).Select($"TemplateId={retorno.Id}")
-                                  Select New Template.Language() With {.TemplateId = CType(currentRow2("TemplateId"), Integer),
-                                          .LanguageCode = CType(currentRow2("LanguageCode"), String),
-                                          .Subject = CType(currentRow2("Subject"), String),
-                                          .Template = CType(currentRow2("Template"), String),
-                                          .DataCriacao = CType(currentRow2("DataCriacao"), Date),
-                                          .UtCriacao = CType(currentRow2("UtCriacao"), Integer),
-                                          .DataAlt = CType(currentRow2("DataAlt"), Date),
-                                          .UtAlt = CType(currentRow2("UtAlt"), Integer)}).ToList)
+            retorno.Languages.AddRange((From currentRow As DataRow In dataSet.Tables(2).Select($"TemplateId={retorno.Id}")
+                                  Select New Template.Language() With {.TemplateId = CType(currentRow("TemplateId"), Integer),
+                                          .LanguageCode = CType(currentRow("LanguageCode"), String),
+                                          .Subject = CType(currentRow("Subject"), String),
+                                          .Template = CType(currentRow("Template"), String),
+                                          .DataCriacao = CType(currentRow("DataCriacao"), Date),
+                                          .UtCriacao = CType(currentRow("UtCriacao"), Integer),
+                                          .DataAlt = CType(currentRow("DataAlt"), Date),
+                                          .UtAlt = CType(currentRow("UtAlt"), Integer)}).ToList)
 
             Return retorno
         End Function
