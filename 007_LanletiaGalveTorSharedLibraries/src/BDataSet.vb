@@ -199,7 +199,7 @@ Public Class BDataSet
             If lastValues.Count > 0 Then
                 Dim i As Integer = 0
                 For Each sn As String In FieldNames
-                    If lastValues(i) <> dr(sn.ToString) Then
+                    If lastValues(i) <> dr(sn) Then
                         isMatch = False 'No a match 
                     End If
                     i += 1
@@ -216,7 +216,7 @@ Public Class BDataSet
             Else
                 lastValues = New ArrayList
                 For Each sn As String In FieldNames
-                    lastValues.Add(dr(sn.ToString)) 'Set the fields 
+                    lastValues.Add(dr(sn)) 'Set the fields 
                 Next
 
             End If

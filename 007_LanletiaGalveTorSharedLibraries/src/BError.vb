@@ -508,7 +508,7 @@ Public Class BError
                             items.Add(New Models.Error(row.Item("Descr")))
                         Next row
                     Else
-                        items.Add(New Models.Error(BResourceManager.GetString("ErrInterno").ToString()))
+                        items.Add(New Models.Error(BResourceManager.GetString("ErrInterno")))
                     End If
                 End If
             End If
@@ -516,7 +516,7 @@ Public Class BError
             ' Any failure while building the list is replaced by the generic ErrInterno
             ' message, so callers always get a list.
             items.Clear()
-            items.Add(New Models.Error(BResourceManager.GetString("ErrInterno").ToString()))
+            items.Add(New Models.Error(BResourceManager.GetString("ErrInterno")))
         End Try
         Return items
     End Function
@@ -719,7 +719,7 @@ Public Class BError
         Me.Excecoes.Add(ex)
     End Sub
     Public Function SetError(ByVal descr As String, Optional ByVal type As enumErrorType = enumErrorType.Validate) As Integer
-        Return CType(SetError(Me.myDataSet, descr, type), Integer)
+        Return SetError(Me.myDataSet, descr, type)
     End Function
 
     Public Shared Function SetError(ByRef dset As DataSet, ByVal descr As String, ByVal type As enumErrorType) As Integer
@@ -1682,7 +1682,7 @@ Public Class BError
 
             ' Each cell goes through ToString, so DBNull becomes an empty string and counts as
             ' not filled.
-            fieldText = CType(table.Rows(count).Item(columnName), Object).ToString()
+            fieldText = table.Rows(count).Item(columnName).ToString()
 
             fieldText = Trim(fieldText)
 

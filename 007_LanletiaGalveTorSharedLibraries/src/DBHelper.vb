@@ -1320,7 +1320,7 @@ Public Class DBHelper
 
             Return retorno
         Catch ex As Exception
-            erros.SetError(ex.Message.ToString(), BError.enumErrorType.Validate)
+            erros.SetError(ex.Message, BError.enumErrorType.Validate)
             Return Nothing
         End Try
     End Function

@@ -1624,7 +1624,7 @@ Public Class Notifications
             Public Property Type() As enumType
 
             Public Overrides Function ToString() As String
-                Return Convert.ToString("ID: " & EmployeeId & "   Email: ") & Email
+                Return "ID: " & EmployeeId & "   Email: " & Email
             End Function
 
             ''' <summary>
