@@ -376,7 +376,6 @@ Public Class BDataSet
 
     Public Shared Function GetDataSource(ConnString As String, SQL As String, Filter As String, Top As Integer) As DataTable
 
-        Dim sqlResult As String = String.Empty
         Dim parms As Object() = Nothing
         ' The same parms array, holding @Filter, is used for both the schema fill and the
         ' final fill.
@@ -410,8 +409,7 @@ Public Class BDataSet
         Dim NewDS As New DataSet
         ' SetTop sees a statement starting with "select ", so it adds or lowers TOP on the
         ' outer query.
-        sqlResult = BDataSet.SetTop(SB.ToString, Top)
-        DBHelper.FillDataSet(ConnString, sqlResult, parms, NewDS, "TableName")
+        DBHelper.FillDataSet(ConnString, BDataSet.SetTop(SB.ToString, Top), parms, NewDS, "TableName")
         Return NewDS.Tables(0)
     End Function
 End Class

@@ -525,8 +525,7 @@ Public Class BError
     ''' Returns all error entries of a specific type in a string list
     ''' </summary>
     Public Function GetErrorsAsList(Optional errorType As enumErrorType = enumErrorType.Validate) As List(Of String)
-        Dim items As List(Of Models.Error) = GetErrorsAsStructure(errorType)
-        Return items.Select(Function(x) x.GetErrorAsString()).ToList()
+        Return GetErrorsAsStructure(errorType).Select(Function(x) x.GetErrorAsString()).ToList()
     End Function
 
     ''' <summary>

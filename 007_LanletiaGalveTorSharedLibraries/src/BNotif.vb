@@ -356,13 +356,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
                     ' retried with SendByOldMethod. Only a failure there reaches the outer Catch
                     ' and counts as an error.
                     Try
-                        Dim SMTPHost As String = account.SMTPHost
-                        Dim SMTPPort As Integer = account.SMTPPort
-                        Dim SMTPUsername As String = account.SMTPUserName
-                        Dim SMTPPassword As String = account.SMTPPassword
-                        Dim SMTPFrom As String = account.SMTPFrom
-
-                        Send(SMTPHost, SMTPPort, SMTPUsername, SMTPPassword, SMTPFrom, mensagem, R("Assunto"), TdList, CcList, BccList, At, account.EnableSSL, account.ReadReceipt, BUtils.ACIntNullable(account.Tls), account.TargetName)
+                        Send(account.SMTPHost, account.SMTPPort, account.SMTPUserName, account.SMTPPassword, account.SMTPFrom, mensagem, R("Assunto"), TdList, CcList, BccList, At, account.EnableSSL, account.ReadReceipt, BUtils.ACIntNullable(account.Tls), account.TargetName)
                     Catch ex As Exception
                         BError.LogSystemError("ERROR! ******* Attention! Using old email sending system! ********")
                         BError.LogSystemError(ex)
@@ -963,7 +957,6 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
         ''' is returned.
         ''' </summary>
         Private Function getPhone(ByVal s As String, ByVal b As Byte) As String
-            Dim Num As String
             Dim Ret As String
             Dim tmp() As String = s.Split(")")
             If tmp.Length > 1 Then
@@ -976,13 +969,9 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
                 tmp = New String() {"", tmp(0)}
             End If
             If b = 1 Then
-                Num = tmp(1)
-
-                Ret = Num
+                Ret = tmp(1)
             Else
-                Num = tmp(0)
-
-                Ret = Num
+                Ret = tmp(0)
             End If
             Return Ret
         End Function

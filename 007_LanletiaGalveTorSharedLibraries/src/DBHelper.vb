@@ -236,14 +236,11 @@ Public Class DBHelper
     Public Shared Function CreateTransactedConnection(ByVal conexao As String) As SqlTransaction
 
         Dim connection As SqlConnection = Nothing
-        Dim transacao As SqlTransaction = Nothing
 
         connection = New SqlConnection(conexao)
         connection.Open()
 
-        transacao = connection.BeginTransaction
-
-        Return transacao
+        Return connection.BeginTransaction
 
     End Function
 

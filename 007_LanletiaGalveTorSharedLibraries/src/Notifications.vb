@@ -290,9 +290,7 @@ Public Class Notifications
 
             For Each column As DataColumn In result.Tables(0).Columns
                 Dim columnName As String = column.ColumnName
-                Dim pValue As String = BUtils.ACStr(row(columnName))
-
-                newKeys.Add(New Key With {.Name = columnName, .KeyType = Key.EnumType.String, .Type = GetType(String), .Value = pValue})
+                newKeys.Add(New Key With {.Name = columnName, .KeyType = Key.EnumType.String, .Type = GetType(String), .Value = BUtils.ACStr(row(columnName))})
             Next
         End If
 
@@ -806,8 +804,6 @@ Public Class Notifications
     ''' </summary>
     Public Shared Function HasTemplatesByType(ByVal transaction As SqlTransaction, ByVal type As String) As Boolean
         Try
-            Dim hasTemplates As Boolean
-
             Dim sb As New Text.StringBuilder
             Dim parameters As Object() = Nothing
             DBHelper.LimpaParametros(parameters)
@@ -815,9 +811,7 @@ Public Class Notifications
 
             sb.AppendFormat("SELECT count(*) FROM {0} where Type=@Type and Active=1", TableName_Template)
 
-            hasTemplates = BUtils.ACInt(DBHelper.ExecuteScalar(transaction, sb.ToString, parameters)) > 0
-
-            Return hasTemplates
+            Return BUtils.ACInt(DBHelper.ExecuteScalar(transaction, sb.ToString, parameters)) > 0
         Catch ex As Exception
             Throw New BErrorException(ex)
         End Try
@@ -1004,10 +998,7 @@ Public Class Notifications
                                                  detailRow = localDs.Tables(TableName_Detail).Select(filtroString, String.Empty, DataViewRowState.CurrentRows)(0)
                                              End If
 
-                                             Dim templateDetail As Template.Detail = line
-
-                                             detailRow("DetailTemplateId") = BUtils.ACInt(templateDetail.DetailTemplateId)
-                                             templateDetail = Nothing
+                                             detailRow("DetailTemplateId") = BUtils.ACInt(line.DetailTemplateId)
 
                                              If insert_mode_detail Then
                                                  localDs.Tables(TableName_Detail).Rows.Add(detailRow)
