@@ -587,11 +587,11 @@ Public Class BError
         ' Writes the same texts that Registo.MapeiaOperacaoBD reads back: 0 is Created, 1 is
         ' Updated and 2 is Deleted.
         Select Case operacao
-            Case 0
+            Case enumOperSuccess.CreatedRecord
                 opcao = "Created"
-            Case 1
+            Case enumOperSuccess.EditedRecord
                 opcao = "Updated"
-            Case 2
+            Case enumOperSuccess.DeletedRecord
                 opcao = "Deleted"
         End Select
 
@@ -1851,11 +1851,11 @@ Public Class BError
             Private Function MapeiaOperacao(operacao As Nullable(Of enumOperSuccess)) As String
                 Dim stringOperacao As String = String.Empty
                 Select Case operacao
-                    Case 0
+                    Case enumOperSuccess.CreatedRecord
                         stringOperacao = "Created"
-                    Case 1
+                    Case enumOperSuccess.EditedRecord
                         stringOperacao = "Updated"
-                    Case 2
+                    Case enumOperSuccess.DeletedRecord
                         stringOperacao = "Deleted"
                 End Select
                 Return stringOperacao

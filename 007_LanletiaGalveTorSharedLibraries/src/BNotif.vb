@@ -519,8 +519,7 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
             If tls = TlsTypes.Tls10 Then System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls
             If tls = TlsTypes.Tls11 Then System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls11
             If tls = TlsTypes.Tls12 Then System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-            ' 12288 is the same value as TlsTypesProtocol.Tls13.
-            If tls = TlsTypes.Tls13 Then System.Net.ServicePointManager.SecurityProtocol = CType(12288, Net.SecurityProtocolType)
+            If tls = TlsTypes.Tls13 Then System.Net.ServicePointManager.SecurityProtocol = CType(TlsTypesProtocol.Tls13, Net.SecurityProtocolType)
 
             Dim smtp As System.Net.Mail.SmtpClient = New System.Net.Mail.SmtpClient
             Dim M As MailMessage

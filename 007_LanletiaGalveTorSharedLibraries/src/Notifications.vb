@@ -109,7 +109,7 @@ Public Class Notifications
             End If
 
             'Acrescenta tratamento para tipo recorrendo a listagem
-            If template IsNot Nothing AndAlso template.Tipo = 3 AndAlso template.ListagemId IsNot Nothing Then
+            If template IsNot Nothing AndAlso template.Tipo = BNotif.enumTipoMensagem.Listagem AndAlso template.ListagemId IsNot Nothing Then
 
                 Dim reportController = ControladorListagens(connstring, 0)
 
