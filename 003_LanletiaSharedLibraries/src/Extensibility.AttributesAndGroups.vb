@@ -324,7 +324,7 @@ Partial Public Class Extensibility
 
                 ' SqlClient rejects a command on a connection with a pending transaction unless the
                 ' command carries that transaction. This points each adapter's commands at it.
-                da.Keys.ToList.ForEach(AddressOf New cg(Nothing) With {.py = da, .pz = New ch(Nothing) With {.qb = Transaction}}.qa)
+                da.Keys.ToList.ForEach(AddressOf New AdapterTransactionBinder(Nothing) With {.Adapters = da, .Holder = New TransactionHolder(Nothing) With {.Transaction = Transaction}}.SetAdapterTransaction)
 
                 ' GetChanges returns Nothing when no row in either table changed.
                 Dim changes = ds.GetChanges()
@@ -473,13 +473,13 @@ Partial Public Class Extensibility
 
             ' Lines of attributes no longer in the group are deleted; the others are written over
             ' (description, order and default value) or added with the next Ln (Extensibility.SaveStates.vb).
-            Dim linhas As New co(Nothing) With {.qs = ds, .qt = ln, .qu = da, .qv = New ci(Nothing) With {.qd = Group, .qe = Transaction}}
-            ds.Tables(TableName_Group_Attributes).Select().ToList().ForEach(AddressOf linhas.qv.qh)
-            Group.Attributes.ForEach(AddressOf linhas.qw)
+            Dim linhas As New GroupAttributeLines(Nothing) With {.GroupDataSet = ds, .LastLn = ln, .Adapters = da, .Scope = New GroupScope(Nothing) With {.TargetGroup = Group, .Transaction = Transaction}}
+            ds.Tables(TableName_Group_Attributes).Select().ToList().ForEach(AddressOf linhas.Scope.DeleteRowIfRemovedFromGroup)
+            Group.Attributes.ForEach(AddressOf linhas.WriteGroupLine)
 
             ' Same reason as in DeleteAttribute: the adapters' commands must carry the open
             ' transaction.
-            da.Keys.ToList.ForEach(AddressOf linhas.qx)
+            da.Keys.ToList.ForEach(AddressOf linhas.SetAdapterTransaction)
 
             ' Always holds at least the group row, because it is either added or reassigned above.
             Dim changes = ds.GetChanges()

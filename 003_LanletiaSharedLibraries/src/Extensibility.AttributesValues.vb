@@ -608,11 +608,11 @@ Partial Public Class Extensibility
 
         Dim bError_ = New BError
 
-        ' State of the save (Extensibility.SaveStates.vb); save.oh collects the values whose change goes to the history.
-        Dim save As New bu With {.nz = bError_, .oa = KeyField, .ob = Key, .oc = Transaction, .od = Attributes, .oe = [Module], .of = TableName, .og = UserId}
+        ' State of the save (Extensibility.SaveStates.vb); save.ChangedValues collects the values whose change goes to the history.
+        Dim save As New AttributeValuesSave With {.Errors = bError_, .KeyField = KeyField, .KeyValue = Key, .Transaction = Transaction, .Values = Attributes, .ModuleName = [Module], .ValuesTableName = TableName, .UserId = UserId}
 
         ' Separators carry no value and are not validated. Mandatory values and the validation SQL of each attribute.
-        Attributes.Where(Function(a) a.Type <> Extensibility.Attribute.enumType.Separator).ToList.ForEach(AddressOf save.oi)
+        Attributes.Where(Function(a) a.Type <> Extensibility.Attribute.enumType.Separator).ToList.ForEach(AddressOf save.ValidateValue)
 
         ' Every attribute except separators is validated first and all errors are collected.
         ' If any attribute fails, nothing is read or written.
@@ -644,13 +644,13 @@ Partial Public Class Extensibility
 
             ' Stored values of attributes no longer sent are deleted (with their image galleries)
             ' before the incoming values are written, so these two steps must keep this order.
-            Dim rows As New bw(Nothing) With {.om = fieldKey, .oo = dSExtensibilityField, .op = dataAdaptners, .oq = save}
-            dSExtensibilityField.Tables(TableName).Select.ToList.ForEach(AddressOf rows.os)
+            Dim rows As New AttributeValueRows(Nothing) With {.AttributeIdColumn = fieldKey, .ValuesDataSet = dSExtensibilityField, .Adapters = dataAdaptners, .Save = save}
+            dSExtensibilityField.Tables(TableName).Select.ToList.ForEach(AddressOf rows.DeleteValueNotSent)
 
             'os "permanetes" vão substituir o valor que estava lá 
             'Os que vêm com novo valor vão ser acrescentados 
 
-            Attributes.ForEach(AddressOf rows.ot)
+            Attributes.ForEach(AddressOf rows.WriteValue)
 
 
             ' Nothing is written when a value reported an error. The errors are returned,
@@ -658,7 +658,7 @@ Partial Public Class Extensibility
             If bError_.HasNoErrors = True Then
 
 
-                dataAdaptners.Keys.ToList.ForEach(AddressOf rows.ou)
+                dataAdaptners.Keys.ToList.ForEach(AddressOf rows.SetAdapterTransaction)
 
                 If TableName <> "DL_Extensibility_Fields" Then
                     dSExtensibilityField.Tables(TableName).Columns("ControlTS").ReadOnly = True
@@ -675,7 +675,7 @@ Partial Public Class Extensibility
                                             UserId,
                                             [Module],
                                             Key,
-                                            save.oh))
+                                            save.ChangedValues))
 
             End If
 

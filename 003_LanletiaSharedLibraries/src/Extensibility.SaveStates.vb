@@ -13,36 +13,36 @@ Partial Public Class Extensibility
 
 #Region "Assign Values"
 
-    Partial Private Class bu
-        Public nz As Lanletia.GalveTor.[Shared].Libraries.BError
-        Public oa As String
-        Public ob As String
-        Public oc As SqlTransaction
+    Partial Private Class AttributeValuesSave
+        Public Errors As Lanletia.GalveTor.[Shared].Libraries.BError
+        Public KeyField As String
+        Public KeyValue As String
+        Public Transaction As SqlTransaction
 
-        Friend Sub oi(a As AttributeValue)
-            If a.HasError Then nz.SetArgs(nz.SetError(My.Resources.Messages.AtributoObrigatorio, Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate), a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+        Friend Sub ValidateValue(a As AttributeValue)
+            If a.HasError Then Errors.SetArgs(Errors.SetError(My.Resources.Messages.AtributoObrigatorio, Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate), a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
 
             If Not String.IsNullOrEmpty(a.SQLValida) Then
                 Try
                     Dim v_parameters As Object() = Nothing
                     Lanletia.GalveTor.[Shared].Libraries.DBHelper.LimpaParametros(v_parameters)
-                    Lanletia.GalveTor.[Shared].Libraries.DBHelper.AdicionaParametros(v_parameters, Me.oa, SqlDbType.VarChar, Me.ob)
+                    Lanletia.GalveTor.[Shared].Libraries.DBHelper.AdicionaParametros(v_parameters, Me.KeyField, SqlDbType.VarChar, Me.KeyValue)
 
                     Dim valor As String = If(IsNothing(a.Valor), String.Empty, a.Valor)
                     Lanletia.GalveTor.[Shared].Libraries.DBHelper.AdicionaParametros(v_parameters, "valor", SqlDbType.VarChar, valor)
-                    Lanletia.GalveTor.[Shared].Libraries.DBHelper.ExecuteUpdate(Me.oc, SubstituiValor(a.SQLValida.ToLower().Replace("'[@valor]'", "@valor"), valor), v_parameters)
+                    Lanletia.GalveTor.[Shared].Libraries.DBHelper.ExecuteUpdate(Me.Transaction, SubstituiValor(a.SQLValida.ToLower().Replace("'[@valor]'", "@valor"), valor), v_parameters)
                 Catch ex As SqlException
                     If Lanletia.GalveTor.[Shared].Libraries.BError.IsSQLValidationException(ex) Then
-                        nz.SetError(ex) 'SQL Exception with user defined error
+                        Errors.SetError(ex) 'SQL Exception with user defined error
                     Else
-                        Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
-                        nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
-                        nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                        Dim id = Errors.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
+                        Errors.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                        Errors.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
                     End If
                 Catch ex As Exception
-                    Dim id = nz.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
-                    nz.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
-                    nz.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                    Dim id = Errors.SetError("Erro ao executar o SQL de validação do campo {0}; '{1}'", Lanletia.GalveTor.[Shared].Libraries.BError.enumErrorType.Validate)
+                    Errors.SetArgs(id, a.Descricao, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
+                    Errors.SetArgs(id, ex.Message, Lanletia.GalveTor.[Shared].Libraries.BError.enumArgType.Value)
                 End Try
             End If
         End Sub
@@ -71,61 +71,61 @@ Partial Public Class Extensibility
 
 #Region "Obj Attributes"
 
-    Private Class bw
-        Public om As String
-        Public oo As DataSet
-        Public op As Dictionary(Of String, SqlDataAdapter)
-        Public oq As bu
+    Private Class AttributeValueRows
+        Public AttributeIdColumn As String
+        Public ValuesDataSet As DataSet
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Save As AttributeValuesSave
 
-        Public Sub New(other As bw)
+        Public Sub New(other As AttributeValueRows)
             If other IsNot Nothing Then
-                Me.om = other.om
-                Me.oo = other.oo
-                Me.op = other.op
+                Me.AttributeIdColumn = other.AttributeIdColumn
+                Me.ValuesDataSet = other.ValuesDataSet
+                Me.Adapters = other.Adapters
             End If
         End Sub
 
-        Friend Sub os(r As DataRow)
-            If Not oq.od.Any(Function(a) a.CodAtributo = CInt(r(om))) Then
-                Dim res As Lanletia.GalveTor.[Shared].Libraries.BError = Controladores.ControladorMultimedia.ApagaMultimedias(oq.oc, 20074, String.Format("{0}-{1}-{2}", r(om), oq.oe, oq.ob))
+        Friend Sub DeleteValueNotSent(r As DataRow)
+            If Not Save.Values.Any(Function(a) a.CodAtributo = CInt(r(AttributeIdColumn))) Then
+                Dim res As Lanletia.GalveTor.[Shared].Libraries.BError = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", r(AttributeIdColumn), Save.ModuleName, Save.KeyValue))
                 If res.HasErrors() Then
-                    oq.nz.Merge(res)
+                    Save.Errors.Merge(res)
                 End If
                 r.Delete()
             End If
         End Sub
 
-        Friend Sub ot(item As AttributeValue)
-            Dim filtro As String = String.Format("{0}={1}", om, item.CodAtributo)
-            Dim isNew As Boolean = oo.Tables(oq.[of]).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
+        Friend Sub WriteValue(item As AttributeValue)
+            Dim filtro As String = String.Format("{0}={1}", AttributeIdColumn, item.CodAtributo)
+            Dim isNew As Boolean = ValuesDataSet.Tables(Save.ValuesTableName).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
             Dim row As DataRow = Nothing
             If isNew Then
-                row = oo.Tables(oq.[of]).NewRow()
-                row(oq.oa) = oq.ob
-                row(om) = item.CodAtributo
+                row = ValuesDataSet.Tables(Save.ValuesTableName).NewRow()
+                row(Save.KeyField) = Save.KeyValue
+                row(AttributeIdColumn) = item.CodAtributo
             Else
-                row = oo.Tables(oq.[of]).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
+                row = ValuesDataSet.Tables(Save.ValuesTableName).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
             End If
 
             If isNew AndAlso item.Type = Attribute.enumType.Survey AndAlso String.IsNullOrEmpty(item.Valor) Then
                 Dim helper As IInqueritoHelper = (New Lanletia.GalveTor.[Shared].Libraries.Factory(Of IInqueritoHelper) With {.[Class] = "Lanletia.GalveTor.QMS.Modules.InqueritoHelper", .Assembly = "Lanletia.GalveTor.QMS.Modules"}).CreateIntance()
-                helper.Inicia(oq.oc.Connection.ConnectionString, oq.oe, oq.og)
-                item.Valor = helper.NovoParticipanteInquerito(oq.ob, item.SurveyID.Value)
+                helper.Inicia(Save.Transaction.Connection.ConnectionString, Save.ModuleName, Save.UserId)
+                item.Valor = helper.NovoParticipanteInquerito(Save.KeyValue, item.SurveyID.Value)
             End If
 
-            If oq.[of] = "DL_Extensibility_Fields" Then
+            If Save.ValuesTableName = "DL_Extensibility_Fields" Then
                 If isNew OrElse String.Compare(item.Valor, BUtils.ACStr(row("Value"))) <> 0 Then
-                    oq.oh.Add(item)
+                    Save.ChangedValues.Add(item)
                 End If
             ElseIf isNew OrElse String.Compare(item.Valor, BUtils.ACStr(row("Valor"))) <> 0 Then
-                oq.oh.Add(item)
+                Save.ChangedValues.Add(item)
             End If
 
-            If oq.[of] = "DL_Extensibility_Fields" Then
+            If Save.ValuesTableName = "DL_Extensibility_Fields" Then
                 row("Sequencia") = item.Sequencia
-                row("Module") = oq.oe
+                row("Module") = Save.ModuleName
                 If item.Type = Attribute.enumType.ImageGallery AndAlso item.ValorObj IsNot Nothing Then
-                    row("Value") = String.Format("{0}-{1}-{2}", item.CodAtributo, oq.oe, oq.ob)
+                    row("Value") = String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue)
                 Else
                     row("Value") = item.Valor
                 End If
@@ -134,7 +134,7 @@ Partial Public Class Extensibility
             Else
                 row("Sequencia") = item.Sequencia
                 If item.Type = Attribute.enumType.ImageGallery AndAlso item.ValorObj IsNot Nothing Then
-                    row("Valor") = String.Format("{0}-{1}-{2}", item.CodAtributo, oq.oe, oq.ob)
+                    row("Valor") = String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue)
                 Else
                     row("Valor") = item.Valor
                 End If
@@ -142,26 +142,26 @@ Partial Public Class Extensibility
             End If
 
             If isNew Then
-                oo.Tables(oq.[of]).Rows.Add(row)
+                ValuesDataSet.Tables(Save.ValuesTableName).Rows.Add(row)
             Else
-                oo.Tables(oq.[of]).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
+                ValuesDataSet.Tables(Save.ValuesTableName).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
             End If
 
             If item.Type = Attribute.enumType.ImageGallery Then
                 Dim res As New Lanletia.GalveTor.[Shared].Libraries.BError()
                 If item.ValorObj Is Nothing Then
-                    res = Controladores.ControladorMultimedia.ApagaMultimedias(oq.oc, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, oq.oe, oq.ob))
+                    res = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue))
                 Else
-                    res = Controladores.ControladorMultimedia.SetMultimedias(oq.oc, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, oq.oe, oq.ob), CType(item.ValorObj, List(Of Interfaces.Multimedia.IMultimedia)))
+                    res = Controladores.ControladorMultimedia.SetMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue), CType(item.ValorObj, List(Of Interfaces.Multimedia.IMultimedia)))
                 End If
                 If res.HasErrors() Then
-                    oq.nz.Merge(res)
+                    Save.Errors.Merge(res)
                 End If
             End If
         End Sub
 
-        Friend Sub ou(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.op.Item(k), Me.oq.oc)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Save.Transaction)
         End Sub
     End Class
 
@@ -169,43 +169,43 @@ Partial Public Class Extensibility
 
 #Region "Save Attributes"
 
-    Private Class bx
-        Public ov As DataSet
-        Public ow As String
-        Public ox As Date
-        Public oy As Integer
-        Public oz As String
-        Public pa As String
-        Public pb As Dictionary(Of String, SqlDataAdapter)
-        Public pc As SqlTransaction
+    Private Class AttributeHistoryRows
+        Public HistoryDataSet As DataSet
+        Public HistoryTableName As String
+        Public SavedAt As Date
+        Public UserId As Integer
+        Public ModuleName As String
+        Public KeyValue As String
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As bx)
+        Public Sub New(other As AttributeHistoryRows)
             If other IsNot Nothing Then
-                Me.ov = other.ov
-                Me.ow = other.ow
-                Me.ox = other.ox
-                Me.oy = other.oy
-                Me.oz = other.oz
-                Me.pa = other.pa
-                Me.pb = other.pb
-                Me.pc = other.pc
+                Me.HistoryDataSet = other.HistoryDataSet
+                Me.HistoryTableName = other.HistoryTableName
+                Me.SavedAt = other.SavedAt
+                Me.UserId = other.UserId
+                Me.ModuleName = other.ModuleName
+                Me.KeyValue = other.KeyValue
+                Me.Adapters = other.Adapters
+                Me.Transaction = other.Transaction
             End If
         End Sub
 
-        Friend Sub pd(item As AttributeValue)
-            Dim row As DataRow = ov.Tables(ow).NewRow()
-            row("Date") = ox
-            row("UserId") = oy
-            row("Module") = oz
-            row("Key") = pa
+        Friend Sub AddHistoryRow(item As AttributeValue)
+            Dim row As DataRow = HistoryDataSet.Tables(HistoryTableName).NewRow()
+            row("Date") = SavedAt
+            row("UserId") = UserId
+            row("Module") = ModuleName
+            row("Key") = KeyValue
             row("AttributeId") = item.Id
             row("Value") = item.Valor
             row("ValueRTF") = item.ValorRtf
-            ov.Tables(ow).Rows.Add(row)
+            HistoryDataSet.Tables(HistoryTableName).Rows.Add(row)
         End Sub
 
-        Friend Sub pe(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.pb.Item(k), Me.pc)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Transaction)
         End Sub
 
     End Class
@@ -214,25 +214,25 @@ Partial Public Class Extensibility
 
 #Region "ModuleType Attributes"
 
-    Private Class bz
-        Public pf As List(Of ModuleType)
-        Public pg As Attribute
-        Public ph As SqlTransaction
+    Private Class AttributeModules
+        Public ModuleTypes As List(Of ModuleType)
+        Public TargetAttribute As Attribute
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As bz)
+        Public Sub New(other As AttributeModules)
             If other IsNot Nothing Then
-                Me.pf = other.pf
-                Me.pg = other.pg
-                Me.ph = other.ph
+                Me.ModuleTypes = other.ModuleTypes
+                Me.TargetAttribute = other.TargetAttribute
+                Me.Transaction = other.Transaction
             End If
         End Sub
 
-        Friend Function pi(m As Attribute.[Module]) As Boolean
-            Return Not pf.Any(Function(m2) m2.Identifier = m.CodModulo)
+        Friend Function IsUnknownModule(m As Attribute.[Module]) As Boolean
+            Return Not ModuleTypes.Any(Function(m2) m2.Identifier = m.CodModulo)
         End Function
 
-        Friend Sub pj(r As DataRow)
-            If Not pg.Modules.Any(Function(a) a.CodModulo = CStr(r.Item("CodModulo"))) Then
+        Friend Sub DeleteRowIfModuleRemoved(r As DataRow)
+            If Not TargetAttribute.Modules.Any(Function(a) a.CodModulo = CStr(r.Item("CodModulo"))) Then
                 r.Delete()
             End If
         End Sub
@@ -242,177 +242,177 @@ Partial Public Class Extensibility
 
 #Region "Save ModuleType Attributes"
 
-    Private Class cd
-        Public po As DataSet
-        Public pp As Integer
-        Public pq As Dictionary(Of String, SqlDataAdapter)
-        Public pr As bz
+    Private Class AttributeModuleLines
+        Public AttributeDataSet As DataSet
+        Public LastLn As Integer
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Modules As AttributeModules
 
-        Public Sub New(other As cd)
+        Public Sub New(other As AttributeModuleLines)
             If other IsNot Nothing Then
-                Me.po = other.po
-                Me.pp = other.pp
-                Me.pq = other.pq
+                Me.AttributeDataSet = other.AttributeDataSet
+                Me.LastLn = other.LastLn
+                Me.Adapters = other.Adapters
             End If
         End Sub
 
-        Friend Sub ps(a As Attribute.[Module])
+        Friend Sub WriteModuleLine(a As Attribute.[Module])
             Dim filtro As String = String.Format("CodModulo='{0}'", a.CodModulo)
-            Dim isNew As Boolean = po.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
+            Dim isNew As Boolean = AttributeDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
             Dim row As DataRow = Nothing
             If isNew Then
-                row = po.Tables(TableName_Module).NewRow()
-                pp += 1
-                row("Ln") = pp
-                row("CodAtributo") = pr.pg.Id
+                row = AttributeDataSet.Tables(TableName_Module).NewRow()
+                LastLn += 1
+                row("Ln") = LastLn
+                row("CodAtributo") = Modules.TargetAttribute.Id
             Else
-                row = po.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
+                row = AttributeDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
             End If
             row("CodModulo") = a.CodModulo
             row("Fixo") = a.Fixo
             row("Ordem") = BUtils.ACNullableInt(a.Order)
             If isNew Then
-                po.Tables(TableName_Module).Rows.Add(row)
+                AttributeDataSet.Tables(TableName_Module).Rows.Add(row)
             Else
-                po.Tables(TableName_Module).Columns("ControlTS").ReadOnly = False
-                po.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
-                po.Tables(TableName_Module).Columns("ControlTS").ReadOnly = True
+                AttributeDataSet.Tables(TableName_Module).Columns("ControlTS").ReadOnly = False
+                AttributeDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
+                AttributeDataSet.Tables(TableName_Module).Columns("ControlTS").ReadOnly = True
             End If
         End Sub
 
-        Friend Sub pt(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.pq.Item(k), Me.pr.ph)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Modules.Transaction)
         End Sub
 
     End Class
 
 #End Region
 
-    Private Class ce
-        Public pu As String
+    Private Class KeyNameMatch
+        Public KeyName As String
 
-        Public Sub New(other As ce)
+        Public Sub New(other As KeyNameMatch)
             If other IsNot Nothing Then
-                Me.pu = other.pu
+                Me.KeyName = other.KeyName
             End If
         End Sub
 
-        Friend Function pv(r As Key) As Boolean
-            Return r.Name.ToLower() = pu.ToLower()
+        Friend Function HasKeyName(r As Key) As Boolean
+            Return r.Name.ToLower() = KeyName.ToLower()
         End Function
     End Class
 
-    Private Class cf
-        Public pw As System.Text.StringBuilder
+    Private Class ParameterDeclarations
+        Public Builder As System.Text.StringBuilder
 
-        Public Sub New(other As cf)
+        Public Sub New(other As ParameterDeclarations)
             If other IsNot Nothing Then
-                Me.pw = other.pw
+                Me.Builder = other.Builder
             End If
         End Sub
 
-        Friend Sub px(keyItem As Key)
-            pw.Append(String.Format("@{0} {1}", keyItem.Name, DBHelper.TypeToSqlDbType(keyItem.Type).ToString()))
+        Friend Sub AppendDeclaration(keyItem As Key)
+            Builder.Append(String.Format("@{0} {1}", keyItem.Name, DBHelper.TypeToSqlDbType(keyItem.Type).ToString()))
         End Sub
     End Class
 
-    Private Class cg
-        Public py As Dictionary(Of String, SqlDataAdapter)
-        Public pz As ch
+    Private Class AdapterTransactionBinder
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Holder As TransactionHolder
 
-        Public Sub New(other As cg)
+        Public Sub New(other As AdapterTransactionBinder)
             If other IsNot Nothing Then
-                Me.py = other.py
+                Me.Adapters = other.Adapters
             End If
         End Sub
 
-        Friend Sub qa(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.py.Item(k), Me.pz.qb)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Holder.Transaction)
         End Sub
     End Class
 
-    Private Class ch
-        Public qb As SqlTransaction
+    Private Class TransactionHolder
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As ch)
+        Public Sub New(other As TransactionHolder)
             If other IsNot Nothing Then
-                Me.qb = other.qb
+                Me.Transaction = other.Transaction
             End If
         End Sub
     End Class
 
 #Region "Group Attributes"
 
-    Private Class ci
-        Public qc As List(Of Attribute)
-        Public qd As Group
-        Public qe As SqlTransaction
+    Private Class GroupScope
+        Public ModuleAttributes As List(Of Attribute)
+        Public TargetGroup As Group
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As ci)
+        Public Sub New(other As GroupScope)
             If other IsNot Nothing Then
-                Me.qc = other.qc
-                Me.qd = other.qd
-                Me.qe = other.qe
+                Me.ModuleAttributes = other.ModuleAttributes
+                Me.TargetGroup = other.TargetGroup
+                Me.Transaction = other.Transaction
             End If
         End Sub
 
-        Friend Function qf(a As Group.Attribute) As Boolean
-            Return Not qc.Any(Function(a2) a2.Id = a.CodAtributo)
+        Friend Function IsNotModuleAttribute(a As Group.Attribute) As Boolean
+            Return Not ModuleAttributes.Any(Function(a2) a2.Id = a.CodAtributo)
         End Function
 
-        Friend Function qg(a As Group.Attribute) As Boolean
-            Return Not qc.Any(Function(a2) a2.Id = a.CodAtributo)
+        Friend Function IsOutsideModuleAttributes(a As Group.Attribute) As Boolean
+            Return Not ModuleAttributes.Any(Function(a2) a2.Id = a.CodAtributo)
         End Function
 
-        Friend Sub qh(r As DataRow)
-            If Not qd.Attributes.Any(Function(a) a.CodAtributo = CInt(r("CodAtributo"))) Then
+        Friend Sub DeleteRowIfRemovedFromGroup(r As DataRow)
+            If Not TargetGroup.Attributes.Any(Function(a) a.CodAtributo = CInt(r("CodAtributo"))) Then
                 r.Delete()
             End If
         End Sub
     End Class
 
-    Private Class cl
-        Public qm As List(Of Attribute)
+    Private Class AttributeDescriptions
+        Public Attributes As List(Of Attribute)
 
-        Public Sub New(other As cl)
+        Public Sub New(other As AttributeDescriptions)
             If other IsNot Nothing Then
-                Me.qm = other.qm
+                Me.Attributes = other.Attributes
             End If
         End Sub
 
-        Friend Function qn(a As Group.Attribute) As String
-            Return String.Format("'{0}'", qm.FirstOrDefault(Function(a3) a3.Id = a.CodAtributo).Descricao)
+        Friend Function QuotedDescription(a As Group.Attribute) As String
+            Return String.Format("'{0}'", Attributes.FirstOrDefault(Function(a3) a3.Id = a.CodAtributo).Descricao)
         End Function
     End Class
 
 #End Region
 
 #Region "Save Group Attributes"
-    Private Class co
-        Public qs As DataSet
-        Public qt As Integer
-        Public qu As Dictionary(Of String, SqlDataAdapter)
-        Public qv As ci
+    Private Class GroupAttributeLines
+        Public GroupDataSet As DataSet
+        Public LastLn As Integer
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Scope As GroupScope
 
-        Public Sub New(other As co)
+        Public Sub New(other As GroupAttributeLines)
             If other IsNot Nothing Then
-                Me.qs = other.qs
-                Me.qt = other.qt
-                Me.qu = other.qu
+                Me.GroupDataSet = other.GroupDataSet
+                Me.LastLn = other.LastLn
+                Me.Adapters = other.Adapters
             End If
         End Sub
 
-        Friend Sub qw(a As Group.Attribute)
+        Friend Sub WriteGroupLine(a As Group.Attribute)
             Dim filtro As String = String.Format("CodAtributo={0}", a.CodAtributo)
-            Dim isNew As Boolean = qs.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
+            Dim isNew As Boolean = GroupDataSet.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
             Dim row As DataRow = Nothing
             If isNew Then
-                row = qs.Tables(TableName_Group_Attributes).NewRow()
-                qt += 1
-                row("Ln") = qt
-                row("IDGrupo") = qv.qd.Id
+                row = GroupDataSet.Tables(TableName_Group_Attributes).NewRow()
+                LastLn += 1
+                row("Ln") = LastLn
+                row("IDGrupo") = Scope.TargetGroup.Id
             Else
-                row = qs.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
+                row = GroupDataSet.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
             End If
             row("CodAtributo") = a.CodAtributo
             row("Descricao") = a.Descricao
@@ -420,74 +420,74 @@ Partial Public Class Extensibility
             row("ValorDefault") = a.ValorDefault
             row("ValorDefaultRtf") = a.ValorDefaultRtf
             If isNew Then
-                qs.Tables(TableName_Group_Attributes).Rows.Add(row)
+                GroupDataSet.Tables(TableName_Group_Attributes).Rows.Add(row)
             Else
-                qs.Tables(TableName_Group_Attributes).Columns("ControlTS").ReadOnly = False
-                qs.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
-                qs.Tables(TableName_Group_Attributes).Columns("ControlTS").ReadOnly = True
+                GroupDataSet.Tables(TableName_Group_Attributes).Columns("ControlTS").ReadOnly = False
+                GroupDataSet.Tables(TableName_Group_Attributes).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
+                GroupDataSet.Tables(TableName_Group_Attributes).Columns("ControlTS").ReadOnly = True
             End If
         End Sub
 
-        Friend Sub qx(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.qu.Item(k), Me.qv.qe)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Scope.Transaction)
         End Sub
     End Class
 #End Region
 
 #Region "Save Module Attributes"
 
-    Private Class cp
-        Public qy As Dictionary(Of String, SqlDataAdapter)
-        Public qz As SqlTransaction
+    Private Class ModuleAdapterTransactionBinder
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As cp)
+        Public Sub New(other As ModuleAdapterTransactionBinder)
             If other IsNot Nothing Then
-                Me.qy = other.qy
-                Me.qz = other.qz
+                Me.Adapters = other.Adapters
+                Me.Transaction = other.Transaction
             End If
         End Sub
 
-        Friend Sub ra(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.qy.Item(k), Me.qz)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Transaction)
         End Sub
     End Class
 
-    Private Class cq
-        Public rb As DataSet
-        Public rc As Dictionary(Of String, SqlDataAdapter)
-        Public rd As cr
+    Private Class ModuleLinesUpdate
+        Public ModuleDataSet As DataSet
+        Public Adapters As Dictionary(Of String, SqlDataAdapter)
+        Public Holder As ModuleTransactionHolder
 
-        Public Sub New(other As cq)
+        Public Sub New(other As ModuleLinesUpdate)
             If other IsNot Nothing Then
-                Me.rb = other.rb
-                Me.rc = other.rc
+                Me.ModuleDataSet = other.ModuleDataSet
+                Me.Adapters = other.Adapters
             End If
         End Sub
 
-        Friend Sub re(a As Attribute.[Module])
+        Friend Sub UpdateModuleLine(a As Attribute.[Module])
             Dim filtro As String = String.Format("CodModulo='{0}' and CodAtributo={1}", a.CodModulo, a.AttributeId)
-            Dim isNew As Boolean = rb.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
+            Dim isNew As Boolean = ModuleDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows).Length = 0
             Dim row As DataRow = Nothing
             If Not isNew Then
-                row = rb.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
+                row = ModuleDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0)
                 row("CodModulo") = a.CodModulo
                 row("Ordem") = BUtils.ACNullableInt(a.Order)
                 row("Fixo") = BUtils.ACNullableBool(a.Fixo)
-                rb.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
+                ModuleDataSet.Tables(TableName_Module).Select(filtro, String.Empty, DataViewRowState.CurrentRows)(0).ItemArray = row.ItemArray
             End If
         End Sub
 
-        Friend Sub rf(k As String)
-            DBHelper.SetDataAdapterTransaction(Me.rc.Item(k), Me.rd.rg)
+        Friend Sub SetAdapterTransaction(k As String)
+            DBHelper.SetDataAdapterTransaction(Me.Adapters.Item(k), Me.Holder.Transaction)
         End Sub
     End Class
 
-    Private Class cr
-        Public rg As SqlTransaction
+    Private Class ModuleTransactionHolder
+        Public Transaction As SqlTransaction
 
-        Public Sub New(other As cr)
+        Public Sub New(other As ModuleTransactionHolder)
             If other IsNot Nothing Then
-                Me.rg = other.rg
+                Me.Transaction = other.Transaction
             End If
         End Sub
     End Class

@@ -12,16 +12,16 @@ Partial Public Class Extensibility
     Public Shared Function SetAttributesValuesHistory(Transaction As SqlTransaction, UserId As Integer, [Module] As String, Key As String, AttributesHistory As List(Of AttributeValue)) As BError
         Dim result As New BError
         ' Rows of the history (Extensibility.SaveStates.vb); every row saved in one call gets the same time.
-        Dim history As New bx(Nothing) With {.ov = New DataSet, .ow = TableNameHistory, .ox = DateTime.Now, .oy = UserId, .oz = [Module], .pa = Key,
-            .pb = New Dictionary(Of String, SqlDataAdapter), .pc = Transaction}
-        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, history.pb, history.ov, TableNameHistory)
+        Dim history As New AttributeHistoryRows(Nothing) With {.HistoryDataSet = New DataSet, .HistoryTableName = TableNameHistory, .SavedAt = DateTime.Now, .UserId = UserId, .ModuleName = [Module], .KeyValue = Key,
+            .Adapters = New Dictionary(Of String, SqlDataAdapter), .Transaction = Transaction}
+        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, history.Adapters, history.HistoryDataSet, TableNameHistory)
 
-        AttributesHistory.ForEach(AddressOf history.pd)
+        AttributesHistory.ForEach(AddressOf history.AddHistoryRow)
 
         ' Each adapter is flushed inside the caller's transaction, and committing is left to
         ' the caller.
-        history.pb.Keys.ToList.ForEach(Sub(v)
-                                           DBHelper.BatchUpdate(Transaction, history.pb(v), history.ov)
+        history.Adapters.Keys.ToList.ForEach(Sub(v)
+                                           DBHelper.BatchUpdate(Transaction, history.Adapters(v), history.HistoryDataSet)
                                        End Sub)
 
         Return result
@@ -231,10 +231,10 @@ Partial Public Class Extensibility
 
 
         ' Module lines of the attribute (Extensibility.SaveStates.vb).
-        Dim modulos As New bz(Nothing) With {.pf = GetModuleTypes(Transaction.Connection.ConnectionString), .pg = Attribute, .ph = Transaction}
+        Dim modulos As New AttributeModules(Nothing) With {.ModuleTypes = GetModuleTypes(Transaction.Connection.ConnectionString), .TargetAttribute = Attribute, .Transaction = Transaction}
 
         ' Every selected module must be one of the codes returned by GetModuleTypes.
-        If Attribute.Modules.Any(AddressOf modulos.pi) Then
+        If Attribute.Modules.Any(AddressOf modulos.IsUnknownModule) Then
             result.SetError("Existem módulos selecionados que não são válidos.")
         End If
 
@@ -363,11 +363,11 @@ Partial Public Class Extensibility
 
             ' Stored module rows whose CodModulo is no longer in Attribute.Modules are marked for
             ' deletion. Select() returns an array, so deleting while iterating over it is allowed.
-            dsDataSet.Tables(TableName_Module).Select.ToList.ForEach(AddressOf modulos.pj)
+            dsDataSet.Tables(TableName_Module).Select.ToList.ForEach(AddressOf modulos.DeleteRowIfModuleRemoved)
 
             ' A module is matched by CodModulo: a matched row takes its Fixo and Ordem, and a
             ' module with no match is added as a new line.
-            Attribute.Modules.ForEach(AddressOf New cd(Nothing) With {.po = dsDataSet, .pp = maxln, .pq = DADic, .pr = modulos}.ps)
+            Attribute.Modules.ForEach(AddressOf New AttributeModuleLines(Nothing) With {.AttributeDataSet = dsDataSet, .LastLn = maxln, .Adapters = DADic, .Modules = modulos}.WriteModuleLine)
 
             ' Attribute and module rows are saved through their own adapters within the same
             ' transaction.
@@ -461,7 +461,7 @@ Partial Public Class Extensibility
                              If s.Length > 0 Then
                                  s.Append(", ")
                              End If
-                             Call New cf(Nothing) With {.pw = s}.px(v)
+                             Call New ParameterDeclarations(Nothing) With {.Builder = s}.AppendDeclaration(v)
                          End Sub)
         Else
             Return Nothing

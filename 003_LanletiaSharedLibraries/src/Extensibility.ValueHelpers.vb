@@ -1,20 +1,20 @@
 ''' <summary>
-''' Members that the other halves of Extensibility call and none of them holds: the state of the attribute save (bu),
+''' Members that the other halves of Extensibility call and none of them holds: the state of the attribute save (AttributeValuesSave),
 ''' the older factory name of AttributeValue (Extensibility.AttributesValues.vb) on the current model, and Attribute.toBoolean.
 ''' </summary>
 Partial Public Class Extensibility
 
-    Partial Private Class bu
+    Partial Private Class AttributeValuesSave
         ''' <summary>Values being saved.</summary>
-        Public od As List(Of AttributeValue)
+        Public Values As List(Of AttributeValue)
         ''' <summary>Module name.</summary>
-        Public oe As String
+        Public ModuleName As String
         ''' <summary>Table of the values (DL_Extensibility_Fields or the module's attribute table).</summary>
-        Public [of] As String
+        Public ValuesTableName As String
         ''' <summary>User id.</summary>
-        Public og As Integer
+        Public UserId As Integer
         ''' <summary>Values whose change goes to the history.</summary>
-        Public oh As New List(Of AttributeValue)
+        Public ChangedValues As New List(Of AttributeValue)
     End Class
 
     Partial Public Class Attribute
