@@ -226,18 +226,18 @@ Partial Public Class Extensibility
 
         Dim values As List(Of Extensibility.AttributeValue) = Nothing
 
-        Dim tmpCon As New SqlConnectionStringBuilder(connectionString)
-        tmpCon.PersistSecurityInfo = True
+        Dim connectionStringBuilder As New SqlConnectionStringBuilder(connectionString)
+        connectionStringBuilder.PersistSecurityInfo = True
 
         Dim tmpTrans As SqlTransaction = Nothing
-        Dim tmpCursor As SqlConnection = Nothing
+        Dim connection As SqlConnection = Nothing
         Try
 
-            tmpCursor = New SqlConnection(tmpCon.ConnectionString)
+            connection = New SqlConnection(connectionStringBuilder.ConnectionString)
 
-            tmpCursor.Open()
+            connection.Open()
 
-            tmpTrans = tmpCursor.BeginTransaction
+            tmpTrans = connection.BeginTransaction
 
             values = GetAttributesValues(tmpTrans, ModuleName, TableName, KeyField, Keys)
 
@@ -252,7 +252,7 @@ Partial Public Class Extensibility
             If tmpTrans IsNot Nothing Then tmpTrans.Rollback()
 
         Finally
-            tmpCursor.Close()
+            connection.Close()
             tmpTrans = Nothing
 
         End Try
@@ -285,18 +285,18 @@ Partial Public Class Extensibility
 
         Dim values As List(Of Extensibility.AttributeValue) = Nothing
 
-        Dim tmpCon As New SqlConnectionStringBuilder(connectionString)
-        tmpCon.PersistSecurityInfo = True
+        Dim connectionStringBuilder As New SqlConnectionStringBuilder(connectionString)
+        connectionStringBuilder.PersistSecurityInfo = True
 
         Dim tmpTrans As SqlTransaction = Nothing
-        Dim tmpCursor As SqlConnection = Nothing
+        Dim connection As SqlConnection = Nothing
         Try
 
-            tmpCursor = New SqlConnection(tmpCon.ConnectionString)
+            connection = New SqlConnection(connectionStringBuilder.ConnectionString)
 
-            tmpCursor.Open()
+            connection.Open()
 
-            tmpTrans = tmpCursor.BeginTransaction
+            tmpTrans = connection.BeginTransaction
 
             values = GetDefaultAttributesValues(tmpTrans, ModuleName, TableName, KeyField, Key, type, keyTypeField, KeyType)
 
@@ -309,7 +309,7 @@ Partial Public Class Extensibility
             If tmpTrans IsNot Nothing Then tmpTrans.Rollback()
 
         Finally
-            tmpCursor.Close()
+            connection.Close()
             tmpTrans = Nothing
 
         End Try
@@ -339,8 +339,7 @@ Partial Public Class Extensibility
     Public Shared Function GetDefaultAttributesValues(Transaction As SqlTransaction, ModuleName As String, TableName As String, KeyField As String, Key As String, type As enumAttributeType, keyTypeField As String, KeyType As String) As List(Of Extensibility.AttributeValue)
 
         Dim tableName_ = TableName
-        ' keyField_ holds the key value, not a column name; KeyField is the column.
-        Dim keyField_ = Key
+        Dim keyValue = Key
         Dim dSExtensibilityField = New DataSet()
 
         Dim fieldKey = "CodAtributo"
@@ -357,7 +356,7 @@ Partial Public Class Extensibility
         DBHelper.LimpaParametros(parameters)
         ' The parameters are named after the columns, so the @KeyField and @keyTypeField
         ' placeholders built below bind to them.
-        DBHelper.AdicionaParametros(parameters, KeyField, SqlDbType.VarChar, keyField_)
+        DBHelper.AdicionaParametros(parameters, KeyField, SqlDbType.VarChar, keyValue)
         DBHelper.AdicionaParametros(parameters, keyTypeField, SqlDbType.VarChar, KeyType)
         DBHelper.AdicionaParametros(parameters, "ModuleName", SqlDbType.VarChar, ModuleName)
 
@@ -397,7 +396,7 @@ Partial Public Class Extensibility
             query.Append(" WHERE")
 
             ' An empty or Nothing key matches the rows whose key column is NULL.
-            If String.IsNullOrEmpty(keyField_) = False Then
+            If String.IsNullOrEmpty(keyValue) = False Then
                 query.AppendFormat(" [{0}] = @{0} ", KeyField)
             Else
                 query.AppendFormat(" [{0}] is null ", KeyField)
@@ -472,21 +471,21 @@ Partial Public Class Extensibility
 
         Dim bError_ = New BError
 
-        Dim tmpCon As New SqlConnectionStringBuilder(connectionString)
+        Dim connectionStringBuilder As New SqlConnectionStringBuilder(connectionString)
         ' PersistSecurityInfo keeps the password in the opened connection's ConnectionString.
         ' The transaction overload reads Transaction.Connection.ConnectionString for its
         ' adapter and its fill, and that string needs the credentials.
-        tmpCon.PersistSecurityInfo = True
+        connectionStringBuilder.PersistSecurityInfo = True
 
         Dim tmpTrans As SqlTransaction = Nothing
-        Dim tmpCursor As SqlConnection = Nothing
+        Dim connection As SqlConnection = Nothing
         Try
 
-            tmpCursor = New SqlConnection(tmpCon.ConnectionString)
+            connection = New SqlConnection(connectionStringBuilder.ConnectionString)
 
-            tmpCursor.Open()
+            connection.Open()
 
-            tmpTrans = tmpCursor.BeginTransaction
+            tmpTrans = connection.BeginTransaction
 
             bError_.Merge(SetAttributesValues(tmpTrans,
                                               userId,
@@ -517,7 +516,7 @@ Partial Public Class Extensibility
             bError_.SetError(ex)
 
         Finally
-            tmpCursor.Close()
+            connection.Close()
             tmpTrans = Nothing
 
         End Try
@@ -696,18 +695,18 @@ Partial Public Class Extensibility
 
         Dim Berror_ As BError = New BError
 
-        Dim tmpCon As New SqlConnectionStringBuilder(connectionString)
-        tmpCon.PersistSecurityInfo = True
+        Dim connectionStringBuilder As New SqlConnectionStringBuilder(connectionString)
+        connectionStringBuilder.PersistSecurityInfo = True
 
         Dim tmpTrans As SqlTransaction = Nothing
-        Dim tmpCursor As SqlConnection = Nothing
+        Dim connection As SqlConnection = Nothing
         Try
 
-            tmpCursor = New SqlConnection(tmpCon.ConnectionString)
+            connection = New SqlConnection(connectionStringBuilder.ConnectionString)
 
-            tmpCursor.Open()
+            connection.Open()
 
-            tmpTrans = tmpCursor.BeginTransaction
+            tmpTrans = connection.BeginTransaction
 
             Berror_.Merge(SetAttributesValuesHistory(tmpTrans,
                                               UserId,
@@ -732,7 +731,7 @@ Partial Public Class Extensibility
             Berror_.SetError(ex)
 
         Finally
-            tmpCursor.Close()
+            connection.Close()
             tmpTrans = Nothing
 
         End Try

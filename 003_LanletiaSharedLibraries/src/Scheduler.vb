@@ -956,26 +956,26 @@ Public Class Scheduler
 
 
         ' Vai dataset e vai buscar os dados
-        Dim DsSeccionamento = New DataSet()
+        Dim DsAgenda = New DataSet()
         Dim AdaptadoresPorTabela As Dictionary(Of String, SqlDataAdapter) = Nothing
 
         'Os adaptadores tm de ser sempre criados, para obtermos os scripts de insert, update e delete
         AdaptadoresPorTabela = New Dictionary(Of String, SqlDataAdapter)
-        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsSeccionamento, "Schedule")
-        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsSeccionamento, "ScheduleResources")
-        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsSeccionamento, "ScheduleExternalResources")
+        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsAgenda, "Schedule")
+        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsAgenda, "ScheduleResources")
+        DBHelper.SetDataAdapter(Transaction.Connection.ConnectionString, AdaptadoresPorTabela, DsAgenda, "ScheduleExternalResources")
 
         ' Only active rows are loaded. Deleting an appointment that is already inactive changes
         ' nothing, but a delete notification can still be sent.
-        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from Schedule where Id=@Id and Activo=1", Params, DsSeccionamento, "Schedule")
-        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from ScheduleResources where ScheduleId=@Id and Activo=1", Params, DsSeccionamento, "ScheduleResources")
-        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from ScheduleExternalResources where ScheduleId=@Id and Activo=1", Params, DsSeccionamento, "ScheduleExternalResources")
+        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from Schedule where Id=@Id and Activo=1", Params, DsAgenda, "Schedule")
+        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from ScheduleResources where ScheduleId=@Id and Activo=1", Params, DsAgenda, "ScheduleResources")
+        DBHelper.FillDataSet(Transaction.Connection.ConnectionString, "select * from ScheduleExternalResources where ScheduleId=@Id and Activo=1", Params, DsAgenda, "ScheduleExternalResources")
 
         ' Apagar o registo
 
         Dim Tabela = "Schedule"
 
-        DsSeccionamento.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
+        DsAgenda.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
                                                                    currentRow("Activo") = False
                                                                    ' Clearing Sincronizado lets synchronization see the
                                                                    ' deletion as a pending change.
@@ -984,13 +984,13 @@ Public Class Scheduler
                                                                    currentRow("DataAlt") = Now
                                                                End Sub)
         Tabela = "ScheduleResources"
-        DsSeccionamento.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
+        DsAgenda.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
                                                                    currentRow("Activo") = False
                                                                    currentRow("UtAlt") = UserId
                                                                    currentRow("DataAlt") = Now
                                                                End Sub)
         Tabela = "ScheduleExternalResources"
-        DsSeccionamento.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
+        DsAgenda.Tables(Tabela).Select().ToList.ForEach(Sub(currentRow)
                                                                    currentRow("Activo") = False
                                                                    currentRow("UtAlt") = UserId
                                                                    currentRow("DataAlt") = Now
@@ -998,7 +998,7 @@ Public Class Scheduler
 
         AdaptadoresPorTabela.Keys.ToList.ForEach(Sub(k) DBHelper.SetDataAdapterTransaction(AdaptadoresPorTabela(k), Transaction))
 
-        Dim dsMudancas = DsSeccionamento.GetChanges()
+        Dim dsMudancas = DsAgenda.GetChanges()
         For Each k As String In AdaptadoresPorTabela.Keys
 
             AdaptadoresPorTabela(k).Update(dsMudancas)
@@ -1034,7 +1034,7 @@ Public Class Scheduler
 
     Public Shared Function GetAppointments(ConnectionString As String, EmployeeId As Integer, UserId As Integer, Filter As Filter) As List(Of Appointment)
 
-        Dim DsSeccionamento = New DataSet()
+        Dim DsAgenda = New DataSet()
 
         Try
 
@@ -1143,13 +1143,13 @@ Public Class Scheduler
             query.Append($"order by ")
             query.Append($"{vbTab}ID Asc ")
 
-            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsSeccionamento, "Schedule")
+            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsAgenda, "Schedule")
 
             ' "-1" keeps the IN list valid when nothing was found. Generated Ids start at 1, so it
             ' matches no rows.
             Dim idString = "-1"
-            If DsSeccionamento.Tables(0).Rows.Count > 0 Then
-                idString = String.Join(", ", DsSeccionamento.Tables(0).Select.Select(Function(r) CType(r("Id"), String)))
+            If DsAgenda.Tables(0).Rows.Count > 0 Then
+                idString = String.Join(", ", DsAgenda.Tables(0).Select.Select(Function(r) CType(r("Id"), String)))
 
             End If
 
@@ -1162,7 +1162,7 @@ Public Class Scheduler
             query.Append($"  Activo=1 ")
             query.Append($"{vbTab}and ScheduleId in ({idString})  ")
 
-            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsSeccionamento, "ScheduleResources")
+            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsAgenda, "ScheduleResources")
 
             query = New StringBuilder
             query.Append($"select ")
@@ -1173,11 +1173,11 @@ Public Class Scheduler
             query.Append($"  Activo=1 ")
             query.Append($"{vbTab}and ScheduleId in ({idString})  ")
 
-            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsSeccionamento, "ScheduleExternalResources")
+            DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsAgenda, "ScheduleExternalResources")
 
             '--------------------------------------------ScheduleExt---------------------------------------------
 
-            If (String.IsNullOrEmpty(Filter.Id) Or Filter.Id = "0") AndAlso Filter.Areas.Any OrElse DsSeccionamento.Tables(0).Rows.Count = 0 Then
+            If (String.IsNullOrEmpty(Filter.Id) Or Filter.Id = "0") AndAlso Filter.Areas.Any OrElse DsAgenda.Tables(0).Rows.Count = 0 Then
                 Dim params_areas = String.Join(", ", Filter.Areas.Select(Function(a) $"'{Replace(a, "'", "''")}'"))
                 query = New StringBuilder
                 query.Append($"select ")
@@ -1220,12 +1220,12 @@ Public Class Scheduler
 
                 End If
 
-                DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsSeccionamento, "ScheduleExt")
+                DBHelper.FillDataSet(ConnectionString, query.ToString, Params, DsAgenda, "ScheduleExt")
 
                 ' Local resources for ScheduleExt are loaded only when some external entry was
                 ' found.
-                If DsSeccionamento.Tables("ScheduleExt").Rows.Count > 0 Then
-                    Dim areas = DsSeccionamento.Tables("ScheduleExt").Select.
+                If DsAgenda.Tables("ScheduleExt").Rows.Count > 0 Then
+                    Dim areas = DsAgenda.Tables("ScheduleExt").Select.
                                                 Select(Function(r) BUtils.ACStr(r("Area"))).Distinct.
                                                 ToList()
 
@@ -1233,7 +1233,7 @@ Public Class Scheduler
                     ' resources of the master rows just returned are loaded.
                     Dim QueryScheduleResourcesExt = ObterQueryResources(Filter)
 
-                    DBHelper.FillDataSet(ConnectionString, QueryScheduleResourcesExt, Params, DsSeccionamento, "ScheduleResourcesExt")
+                    DBHelper.FillDataSet(ConnectionString, QueryScheduleResourcesExt, Params, DsAgenda, "ScheduleResourcesExt")
 
                 End If
 
@@ -1297,20 +1297,20 @@ Public Class Scheduler
 
                             ' Rows are appended to the same ScheduleExt table as the local ones. A
                             ' failing linked database is skipped and contributes no rows.
-                            DBHelper.FillDataSet(LabStation.ConnectionString, query.ToString, Params, DsSeccionamento, "ScheduleExt")
+                            DBHelper.FillDataSet(LabStation.ConnectionString, query.ToString, Params, DsAgenda, "ScheduleExt")
                         Catch ex As Exception
 
                         End Try
 
                     End If
 
-                    If DsSeccionamento.Tables("ScheduleExt").Rows.Count > 0 Then
+                    If DsAgenda.Tables("ScheduleExt").Rows.Count > 0 Then
 
                         ' Each condition pairs a prefixed area with a schedule Id. For example,
                         ' station 3 and a row with Area "3|Lab" and Id 7 give ('3|' + Area='3|Lab'
                         ' and ScheduleId='7'). Local rows and rows from other stations carry no
                         ' matching prefix, so they select nothing here.
-                        Dim textFilterResource = String.Join(" or ", DsSeccionamento.Tables("ScheduleExt").Select.Select(Function(r) $"('{LabStation.Id}|' + Area='{CStr(r("Area"))}' and ScheduleId='{CStr(r("Id"))}')"))
+                        Dim textFilterResource = String.Join(" or ", DsAgenda.Tables("ScheduleExt").Select.Select(Function(r) $"('{LabStation.Id}|' + Area='{CStr(r("Area"))}' and ScheduleId='{CStr(r("Id"))}')"))
 
                         query = New StringBuilder
                         query.Append($"select ")
@@ -1330,7 +1330,7 @@ Public Class Scheduler
 
                             Try
 
-                                DBHelper.FillDataSet(LabStation.ConnectionString, query.ToString, Params, DsSeccionamento, "ScheduleResourcesExt")
+                                DBHelper.FillDataSet(LabStation.ConnectionString, query.ToString, Params, DsAgenda, "ScheduleResourcesExt")
                             Catch ex As Exception
 
                             End Try
@@ -1345,7 +1345,7 @@ Public Class Scheduler
 
             ' Local rows use CStr, CInt and CDate, which throw on DBNull. Subject, Location,
             ' Description, ShowAs and the audit columns must be filled in Schedule.
-            Dim todos As List(Of Appointment) = DsSeccionamento.Tables("Schedule").Select.Select(
+            Dim todos As List(Of Appointment) = DsAgenda.Tables("Schedule").Select.Select(
                 Function(currentRow) New Appointment With {
                 .Id = CStr(currentRow("Id")),
                 .Area = CStr(currentRow("Area")),
@@ -1368,22 +1368,22 @@ Public Class Scheduler
                 ._Sincronizado = GetSincronizado(currentRow),
                 ._EventoId = GetEventoId(currentRow),
                 ._Editable = True,
-                .Resources = DsSeccionamento.Tables("ScheduleResources").Select($"ScheduleId={currentRow("Id")}").ToList.Select(
+                .Resources = DsAgenda.Tables("ScheduleResources").Select($"ScheduleId={currentRow("Id")}").ToList.Select(
                     Function(currentRow2) New Appointment.Resource With {
                         .ResourceId = BUtils.ACStr(currentRow2("ResourceId"))
                     }).ToList(),
-                .ExternalResources = DsSeccionamento.Tables("ScheduleExternalResources").Select($"ScheduleId={currentRow("Id")}").ToList.Select(
+                .ExternalResources = DsAgenda.Tables("ScheduleExternalResources").Select($"ScheduleId={currentRow("Id")}").ToList.Select(
                     Function(currentRow2) New Appointment.ExternalResource With {
                         .Email = BUtils.ACStr(currentRow2("Email"))
                     }).ToList()
                 }).ToList
 
-            If DsSeccionamento.Tables.Contains("ScheduleExt") Then
+            If DsAgenda.Tables.Contains("ScheduleExt") Then
 
                 ' External entries are read-only (Editable False). Their Id is "Area_Id", which
                 ' makes them unique across areas and lets GetAppointment find them again through
                 ' the ScheduleExt branch.
-                todos.AddRange(DsSeccionamento.Tables("ScheduleExt").Select.Select(
+                todos.AddRange(DsAgenda.Tables("ScheduleExt").Select.Select(
                     Function(currentRow) New Appointment With {
                     .Id = $"{currentRow("Area")}_{currentRow("Id")}",
                     .Area = BUtils.ACStr(currentRow("Area")),
@@ -1399,7 +1399,7 @@ Public Class Scheduler
                     .RecordId = GetRecordId(currentRow),
                     ._Editable = False,
                     .ExternalResources = New List(Of Appointment.ExternalResource),
-                    .Resources = DsSeccionamento.Tables("ScheduleResourcesExt").
+                    .Resources = DsAgenda.Tables("ScheduleResourcesExt").
                                                  Select($"Area='{BUtils.ACStr(currentRow("Area"))}' and ScheduleId='{currentRow("Id")}'").ToList.
                                                  Select(Function(currentRow2) New Appointment.Resource With {
                                                         .ResourceId = BUtils.ACStr(currentRow2("ResourceId"))}).ToList()

@@ -39,14 +39,14 @@ Namespace Authentication.GalveTor
                         iLoginMode = DBHelper.ExecuteScalar(Me.ConnectionString, "select isnull((select AuthenticationMode from Utilizadores where Login=@UserName), 1)", objParamLoginMode)
 
                         If iLoginMode = 1 Then
-                            Dim stbQuery1 As New StringBuilder
+                            Dim stbQuery As New StringBuilder
 
-                            stbQuery1.Append(" select Valor")
-                            stbQuery1.Append(" from AMS_Configuracoes_Modulo")
-                            stbQuery1.Append(" where Chave=@Key")
-                            stbQuery1.Append("  and Modulo='Global' ")
+                            stbQuery.Append(" select Valor")
+                            stbQuery.Append(" from AMS_Configuracoes_Modulo")
+                            stbQuery.Append(" where Chave=@Key")
+                            stbQuery.Append("  and Modulo='Global' ")
 
-                            _AuthenticationType = BUtils.ACInt(DBHelper.ExecuteScalar(Me.ConnectionString, stbQuery1.ToString(), objParamLoginMode))
+                            _AuthenticationType = BUtils.ACInt(DBHelper.ExecuteScalar(Me.ConnectionString, stbQuery.ToString(), objParamLoginMode))
                         ElseIf iLoginMode = 2 Then
                             _AuthenticationType = IProfile.enumAuthenticationType.Database
                         ElseIf iLoginMode = 3 Then

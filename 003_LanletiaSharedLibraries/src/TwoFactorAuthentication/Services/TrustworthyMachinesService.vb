@@ -55,10 +55,10 @@ Namespace TwoFactorAuthentication.Services
 			Dim ds As New DataSet
 
 			Try
-				Dim args1() As Object = Nothing
-				DBHelper.LimpaParametros(args1)
-				DBHelper.AdicionaParametros(args1, "@ID", SqlDbType.Int, BUtils.ACNullableInt(filter.ID))
-				DBHelper.AdicionaParametros(args1, "@UserID", SqlDbType.Int, userId)
+				Dim parameters() As Object = Nothing
+				DBHelper.LimpaParametros(parameters)
+				DBHelper.AdicionaParametros(parameters, "@ID", SqlDbType.Int, BUtils.ACNullableInt(filter.ID))
+				DBHelper.AdicionaParametros(parameters, "@UserID", SqlDbType.Int, userId)
 
 				Dim sCmd As New Text.StringBuilder
 				sCmd.Append("select ")
@@ -71,7 +71,7 @@ Namespace TwoFactorAuthentication.Services
 				sCmd.Append("	(ID=@ID or @ID is null or @ID = 0)")
 				sCmd.Append("	and UserID=@UserID")
 
-				DBHelper.FillDataSet(transaction, sCmd.ToString(), args1, ds, TableName)
+				DBHelper.FillDataSet(transaction, sCmd.ToString(), parameters, ds, TableName)
 
 				With ds.Tables(TableName)
 					Dim rows() As DataRow = .Select()
@@ -153,26 +153,26 @@ Namespace TwoFactorAuthentication.Services
 
 					DBHelper.SetDataAdapter(transaction.Connection.ConnectionString, daTrustworthyMachines, dsTrustworthyMachines, TableName)
 
-					Dim args1() As Object = Nothing
-					DBHelper.LimpaParametros(args1)
+					Dim parameters() As Object = Nothing
+					DBHelper.LimpaParametros(parameters)
 
-					DBHelper.FillDataSet(transaction.Connection.ConnectionString, $"select * from {TableName} where ID in ({String.Join(", ", ids)})", args1, dsTrustworthyMachines, TableName)
+					DBHelper.FillDataSet(transaction.Connection.ConnectionString, $"select * from {TableName} where ID in ({String.Join(", ", ids)})", parameters, dsTrustworthyMachines, TableName)
 
 					For Each machine In trustworthyMachines
 						'determinar se é updade ou insert
-						Dim bUpdate As Boolean =
+						Dim bInsert As Boolean =
 						machine.ID = 0 OrElse
 						dsTrustworthyMachines.Tables(0).Select(String.Format($"ID = {machine.ID}")).Count = 0
 
 						Dim currentRow As DataRow = Nothing
 
-						If bUpdate Then
+						If bInsert Then
 							currentRow = dsTrustworthyMachines.Tables(TableName).NewRow
 							If machine.ID = 0 Then
 								' A new ID is the highest numeric ID in the whole table plus one,
 								' so a maximum of 41 gives 42 and an empty table gives 1.
 								' Non-numeric IDs are ignored.
-								currentRow("ID") = CStr(DBHelper.ExecuteScalar(transaction, $"Select isnull(max(convert(numeric, ID)), 0)+1 from {TableName} where IsNumeric(ID)= 1", args1))
+								currentRow("ID") = CStr(DBHelper.ExecuteScalar(transaction, $"Select isnull(max(convert(numeric, ID)), 0)+1 from {TableName} where IsNumeric(ID)= 1", parameters))
 								' The generated ID is written back to the caller's object.
 								machine.ID = currentRow("ID")
 							Else
@@ -194,7 +194,7 @@ Namespace TwoFactorAuthentication.Services
 							currentRow("DataValidade") = BUtils.ACDate(.DataValidade)
 						End With
 
-						If bUpdate Then
+						If bInsert Then
 							dsTrustworthyMachines.Tables(TableName).Rows.Add(currentRow)
 						Else
 							dsTrustworthyMachines.Tables(TableName).Select(String.Format($"ID = {machine.ID}")).First().ItemArray = currentRow.ItemArray
@@ -205,7 +205,7 @@ Namespace TwoFactorAuthentication.Services
 						If trustworthyMachines IsNot Nothing AndAlso trustworthyMachines.Count = 1 Then
 							ret.SetID(machine.ID)
 
-							If bUpdate Then
+							If bInsert Then
 								ret.SetSuccess(BError.enumOperSuccess.CreatedRecord, CStr(machine.ID))
 							Else
 								ret.SetSuccess(BError.enumOperSuccess.EditedRecord, CStr(machine.ID))
@@ -277,36 +277,36 @@ Namespace TwoFactorAuthentication.Services
 		Public Shared Function DeleteTrustworthyMachine(transaction As SqlTransaction, userId As Integer, trustworthyMachine As TrustworthyMachine) As BError
 			Dim result As New BError
 
-			Dim objTransac() As Object = Nothing
-			DBHelper.LimpaParametros(objTransac)
-			DBHelper.AdicionaParametros(objTransac, "@ID", SqlDbType.Int, BUtils.ACInt(trustworthyMachine.ID))
-			DBHelper.AdicionaParametros(objTransac, "@UserID", SqlDbType.Int, userId)
+			Dim parameters() As Object = Nothing
+			DBHelper.LimpaParametros(parameters)
+			DBHelper.AdicionaParametros(parameters, "@ID", SqlDbType.Int, BUtils.ACInt(trustworthyMachine.ID))
+			DBHelper.AdicionaParametros(parameters, "@UserID", SqlDbType.Int, userId)
 
 			If result.HasNoErrors Then
-				Dim dsMovimentos As New DataSet
-				Dim daMovimentos As New Dictionary(Of String, SqlDataAdapter)
+				Dim dsTrustworthyMachines As New DataSet
+				Dim daTrustworthyMachines As New Dictionary(Of String, SqlDataAdapter)
 
-				DBHelper.SetDataAdapter(transaction.Connection.ConnectionString, daMovimentos, dsMovimentos, TableName)
+				DBHelper.SetDataAdapter(transaction.Connection.ConnectionString, daTrustworthyMachines, dsTrustworthyMachines, TableName)
 
-				DBHelper.FillDataSet(transaction.Connection.ConnectionString, $"select * from {TableName} where ID=@ID and UserID=@UserID", objTransac, dsMovimentos, TableName)
+				DBHelper.FillDataSet(transaction.Connection.ConnectionString, $"select * from {TableName} where ID=@ID and UserID=@UserID", parameters, dsTrustworthyMachines, TableName)
 
-				If dsMovimentos.Tables(TableName).Rows.Count Then
-					dsMovimentos.Tables(TableName).Rows(0).Delete()
+				If dsTrustworthyMachines.Tables(TableName).Rows.Count Then
+					dsTrustworthyMachines.Tables(TableName).Rows(0).Delete()
 					' Any other table registered in the adapter dictionary also has all its loaded
 					' rows deleted.
-					daMovimentos.Keys.ToList().ForEach(Sub(k)
+					daTrustworthyMachines.Keys.ToList().ForEach(Sub(k)
 														   If k <> TableName Then
-															   dsMovimentos.Tables(k).Select().ToList().ForEach(Sub(r) r.Delete())
+															   dsTrustworthyMachines.Tables(k).Select().ToList().ForEach(Sub(r) r.Delete())
 														   End If
 													   End Sub)
 				End If
 
-				daMovimentos.Keys.ToList().ForEach(Sub(k) DBHelper.SetDataAdapterTransaction(daMovimentos(k), transaction))
+				daTrustworthyMachines.Keys.ToList().ForEach(Sub(k) DBHelper.SetDataAdapterTransaction(daTrustworthyMachines(k), transaction))
 
-				Dim dsChanges As DataSet = dsMovimentos.GetChanges
+				Dim dsChanges As DataSet = dsTrustworthyMachines.GetChanges
 
-				For Each k As String In daMovimentos.Keys
-					daMovimentos(k).Update(dsChanges)
+				For Each k As String In daTrustworthyMachines.Keys
+					daTrustworthyMachines(k).Update(dsChanges)
 				Next
 
 				If result.HasErrors Then
