@@ -1241,11 +1241,9 @@ Public Class AuditLog
         Next
 
         ' Atualiza em bd a lista de audit tipo Notify
-        Dim bError = AuditLog.SetAudit(conexaoString, utilizadorId, auditLogConfig, auditList)
-
         ' All audits are saved in one transaction. With more than one, the returned BError carries
         ' no Id or success result.
-        Return bError
+        Return AuditLog.SetAudit(conexaoString, utilizadorId, auditLogConfig, auditList)
     End Function
 #End Region
 

@@ -124,7 +124,7 @@ Public Class Configurations
             Dim changedDataSet As DataSet = confDataSet.GetChanges
             If Not IsNothing(changedDataSet) Then
                 For Each k As String In adaptersDict.Keys
-                    DirectCast(adaptersDict(k), Data.Common.DbDataAdapter).Update(changedDataSet)
+                    adaptersDict(k).Update(changedDataSet)
                 Next
             End If
             retorno.SetSuccess(BError.enumOperSuccess.EditedRecord)

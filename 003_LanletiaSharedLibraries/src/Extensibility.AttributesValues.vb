@@ -639,7 +639,7 @@ Partial Public Class Extensibility
             ' For DL_Extensibility_Fields the rows are further limited to the given Module.
             If TableName = "DL_Extensibility_Fields" Then tmpSelect = String.Format("select * from {0} where [{1}]=@{1} and [Module]=@Module", TableName, KeyField)
 
-            DBHelper.FillDataSet(Transaction.Connection.ConnectionString, tmpSelect.ToArray, parameters, dSExtensibilityField, TableName)
+            DBHelper.FillDataSet(Transaction.Connection.ConnectionString, tmpSelect, parameters, dSExtensibilityField, TableName)
 
             ' Stored values of attributes no longer sent are deleted (with their image galleries)
             ' before the incoming values are written, so these two steps must keep this order.

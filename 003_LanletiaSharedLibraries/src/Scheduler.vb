@@ -510,9 +510,7 @@ Public Class Scheduler
 
         ' Reads the first Company row and falls back to 'GMT Standard Time' when TimeZone is null.
         ' The value is a Windows time zone id, as used by TimeZoneInfo.FindSystemTimeZoneById.
-        Dim Dado = DBHelper.ExecuteScalar(conexao, "Select top 1 isnull(TimeZone,'GMT Standard Time') from Company")
-
-        Return BUtils.ACStr(Dado)
+        Return BUtils.ACStr(DBHelper.ExecuteScalar(conexao, "Select top 1 isnull(TimeZone,'GMT Standard Time') from Company"))
 
     End Function
 
@@ -888,9 +886,7 @@ Public Class Scheduler
 
         DBHelper.ExecuteUpdate(Transaction, "Update Schedule SET Description = @Description, Sincronizado = 1, EventoId = @EventoId WHERE Id = @Id", Params)
 
-        Dim BError = New BError()
-
-        Return BError
+        Return New BError()
 
     End Function
 

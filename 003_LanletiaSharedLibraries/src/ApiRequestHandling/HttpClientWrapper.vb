@@ -265,8 +265,7 @@ Public Class HttpClientWrapper(Of T As Class)
             Case Else
                 ' The status name and body are joined with no separator, so NotFound with body
                 ' "{}" gives "NotFound{}".
-                Dim _err As New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = True, .Errors = httpResponse.StatusCode.ToString() & _msg}
-                _res_api.Errors = _err
+                _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = True, .Errors = httpResponse.StatusCode.ToString() & _msg}
         End Select
 
         Return _res_api

@@ -483,8 +483,7 @@ Namespace Common
                 ' constructor and must implement IList.
                 Dim lista As IList = Activator.CreateInstance(tipo)
                 For Each objeto As Object In (TryCast(valor, IEnumerable))
-                    Dim valorDestino As Object = objeto
-                    lista.Add(valorDestino)
+                    lista.Add(objeto)
                 Next
                 Return lista
             End If
