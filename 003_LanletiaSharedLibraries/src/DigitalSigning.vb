@@ -189,9 +189,9 @@ Public Class DigitalSigning
                         .X = Me.CertificateImage.X, .Y = Me.CertificateImage.Y,
                         .Height = Me.CertificateImage.Height, .Width = Me.CertificateImage.Width, .ImageContent = Me.CertificateImage.Image, .ImageEffect = PDFTools.Image.enumImageEffect.Normal,
                         .ImageType = PDFTools.Image.enumImageType.Signature}
-                        ' FirstPage maps to 0. Every other value, including an unset 0, maps
-                        ' to 1 in the PDFTools page option.
-                        pdftool.AddImage(New PDFTools.PDFOptions With {.ApplyToPage = CType(If(Me.CertificateImage.PageNumber = Global.Lanletia.Shared.Libraries.CertificateImage.Page.FirstPage, 0, 1), PDFTools.PDFOptions.enumApplyToPage)}, img)
+                        ' FirstPage maps to First. Every other value, including an unset 0, maps
+                        ' to Last in the PDFTools page option.
+                        pdftool.AddImage(New PDFTools.PDFOptions With {.ApplyToPage = If(Me.CertificateImage.PageNumber = Global.Lanletia.Shared.Libraries.CertificateImage.Page.FirstPage, PDFTools.PDFOptions.enumApplyToPage.First, PDFTools.PDFOptions.enumApplyToPage.Last)}, img)
                         ' From here on, signing works on the stamped document, not on the
                         ' caller's stream.
                         Document = pdftool.Document

@@ -9,8 +9,7 @@ Partial Public Class Extensibility
         Implements IChangeTracker
 
         ''' <summary>
-        ''' GetTipoAtributo matches on these numeric values, so renumbering a member changes its
-        ''' storage code.
+        ''' GetTipoAtributo maps each member to its storage code.
         ''' </summary>
         Public Enum enumType
             [Date] = 1
@@ -47,42 +46,41 @@ Partial Public Class Extensibility
         ''' treats as False, so the result is Nothing, as it is for any unmapped value.
         ''' </summary>
         Public Shared Function GetTipoAtributo(type As enumType?) As String
-            If type = 1 Then
+            If type = enumType.[Date] Then
                 Return "'D'"
-            ElseIf type = 2 Then
+            ElseIf type = enumType.Time Then
                 Return "'H'"
-            ElseIf type = 3 Then
+            ElseIf type = enumType.Text Then
                 Return "'T'"
-            ElseIf type = 4 Then
+            ElseIf type = enumType.Number Then
                 Return "'N'"
-            ElseIf type = 5 Then
+            ElseIf type = enumType.List Then
                 Return "'S', 'C'"
-            ElseIf type = 6 Then
+            ElseIf type = enumType.[Boolean] Then
                 Return "'B'"
-            ElseIf type = 7 Then
+            ElseIf type = enumType.File Then
                 Return "'F'"
-            ElseIf type = 8 Then
+            ElseIf type = enumType.Separator Then
                 Return "'X'"
-            ElseIf type = 3 Then
+            ElseIf type = enumType.Text Then
                 Return "'T'"
-            ElseIf type = 9 Then
+            ElseIf type = enumType.HTML Then
                 Return "'W'"
-            ElseIf type = 10 Then
+            ElseIf type = enumType.GDoc Then
                 Return "'G'"
-            ElseIf type = 11 Then
+            ElseIf type = enumType.Survey Then
                 Return "'I'"
-            ElseIf type = 12 Then
+            ElseIf type = enumType.ImageGallery Then
                 Return "'P'"
-            ElseIf type = 13 Then
+            ElseIf type = enumType.DataTable Then
                 Return "'M'"
-            ElseIf type = 14 Then
+            ElseIf type = enumType.Listagem Then
                 Return "'L'"
             Else
                 Return Nothing
             End If
         End Function
 
-        '2023.1.01
         Public Class Filter
             Property Id As Int32? = Nothing
             Property IDs As New List(Of Int32)
@@ -294,7 +292,6 @@ Partial Public Class Extensibility
             Property ValorDefaultRtf As String Implements ICampoAdicional.ValorDefaultRtf
         End Class
 
-        '2023.1.01 - Correção das interfaces
         Public Class Filter
             Property Id As Int32? = Nothing
             Property ModuleName As String = String.Empty

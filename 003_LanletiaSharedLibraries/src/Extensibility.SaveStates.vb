@@ -87,7 +87,7 @@ Partial Public Class Extensibility
 
         Friend Sub DeleteValueNotSent(r As DataRow)
             If Not Save.Values.Any(Function(a) a.CodAtributo = CInt(r(AttributeIdColumn))) Then
-                Dim res As Lanletia.GalveTor.[Shared].Libraries.BError = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", r(AttributeIdColumn), Save.ModuleName, Save.KeyValue))
+                Dim res As Lanletia.GalveTor.[Shared].Libraries.BError = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, ContextosMultimedia.Attributes, String.Format("{0}-{1}-{2}", r(AttributeIdColumn), Save.ModuleName, Save.KeyValue))
                 If res.HasErrors() Then
                     Save.Errors.Merge(res)
                 End If
@@ -150,9 +150,9 @@ Partial Public Class Extensibility
             If item.Type = Attribute.enumType.ImageGallery Then
                 Dim res As New Lanletia.GalveTor.[Shared].Libraries.BError()
                 If item.ValorObj Is Nothing Then
-                    res = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue))
+                    res = Controladores.ControladorMultimedia.ApagaMultimedias(Save.Transaction, ContextosMultimedia.Attributes, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue))
                 Else
-                    res = Controladores.ControladorMultimedia.SetMultimedias(Save.Transaction, 20074, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue), CType(item.ValorObj, List(Of Interfaces.Multimedia.IMultimedia)))
+                    res = Controladores.ControladorMultimedia.SetMultimedias(Save.Transaction, ContextosMultimedia.Attributes, String.Format("{0}-{1}-{2}", item.CodAtributo, Save.ModuleName, Save.KeyValue), CType(item.ValorObj, List(Of Interfaces.Multimedia.IMultimedia)))
                 End If
                 If res.HasErrors() Then
                     Save.Errors.Merge(res)

@@ -1612,8 +1612,8 @@ Public Class Scheduler
                     .Name = CStr(currentRow("Name")),
                     .EmployeeId = BUtils.ACStr(currentRow("Employee_Id")),
                     .Email = CStr(currentRow("Email")),
-                    .NameAndType = If(BUtils.ACInt(currentRow("Type")) = 20004, CStr(currentRow("Name")) & " (E)", CStr(currentRow("Name")) & " (P)"),
-                    .Type = If(IsDBNull(currentRow("Type")) OrElse CInt(currentRow("Type")) <> 20004, ResourceType.Employee, ResourceType.Equipment),
+                    .NameAndType = If(BUtils.ACInt(currentRow("Type")) = ResourceType.Equipment, CStr(currentRow("Name")) & " (E)", CStr(currentRow("Name")) & " (P)"),
+                    .Type = If(IsDBNull(currentRow("Type")) OrElse CInt(currentRow("Type")) <> ResourceType.Equipment, ResourceType.Employee, ResourceType.Equipment),
                     .Photo = BUtils.ACByteNullable(currentRow("Photo")),
                     .LanguageCode = BUtils.ACStrNullable(currentRow("LanguageCode"))
                 }).ToList()
@@ -1661,8 +1661,8 @@ Public Class Scheduler
                     .Name = BUtils.ACStr(currentRow("Name")),
                     .EmployeeId = BUtils.ACStr(currentRow("Employee_Id")),
                     .Email = BUtils.ACStr(currentRow("Email")),
-                    .NameAndType = If(BUtils.ACInt(currentRow("Type")) = 20004, $"{BUtils.ACStr(currentRow("Name"))} (E)", $"{BUtils.ACStr(currentRow("Name"))} (P)"),
-                    .Type = If(IsDBNull(currentRow("Type")) OrElse BUtils.ACInt(currentRow("Type")) <> 20004, ResourceType.Employee, ResourceType.Equipment),
+                    .NameAndType = If(BUtils.ACInt(currentRow("Type")) = ResourceType.Equipment, $"{BUtils.ACStr(currentRow("Name"))} (E)", $"{BUtils.ACStr(currentRow("Name"))} (P)"),
+                    .Type = If(IsDBNull(currentRow("Type")) OrElse BUtils.ACInt(currentRow("Type")) <> ResourceType.Equipment, ResourceType.Employee, ResourceType.Equipment),
                     .Photo = BUtils.ACByteNullable(currentRow("Photo")),
                     .LanguageCode = BUtils.ACStrNullable(currentRow("LanguageCode"))
                 }).ToList()
