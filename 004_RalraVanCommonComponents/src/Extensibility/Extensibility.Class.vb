@@ -66,8 +66,8 @@ Namespace Extensibility
         ''' </summary>
         Public Shared Sub DrawCellValorDefeito(ByVal attribute As Lanletia.Shared.Libraries.Extensibility.Attribute, ByVal sender As GridView, ByVal e As CustomRowCellEditEventArgs, ByVal [readOnly] As Boolean, ByVal allowHtmlEdit As Boolean, ByVal documentHelper As RalraVan.CommonComponents.Interfaces.IDocumentHelper, ByVal connectionString As String, ByVal userId As Integer, ByVal nomeModulo As String, ByVal nomeColunaRtf As String, ByVal parametrosSql As List(Of ItemFilter))
             If attribute Is Nothing Then Exit Sub
-            Dim escopo As New cr With {.obj_ClosingMemoria = [readOnly], .obj_Interacao = attribute, .CellView = sender, .e = e, .ColunaTexto = nomeColunaRtf,
-                                       .Documentos = documentHelper, .ViewID = connectionString, .ID_Aplica = userId, .LayoutName = nomeModulo}
+            Dim escopo As New DefaultValueEditorState With {.SoLeitura = [readOnly], .Atributo = attribute, .CellView = sender, .e = e, .NomeColunaRtf = nomeColunaRtf,
+                                       .Documentos = documentHelper, .Conexao = connectionString, .UtilizadorId = userId, .NomeModulo = nomeModulo}
 
             ' Runs before the Select so that list items are queried with the form's module, entry
             ' parameter and registry keys.

@@ -99,7 +99,7 @@ Namespace Extensibility
                                    connectionString As String, userId As Integer, nomeModulo As String, parametrosSql As List(Of Lanletia.Shared.Libraries.Extensibility.ItemFilter),
                                    formulasHelper As IFormulaHelper, atributosValores As List(Of Lanletia.Shared.Libraries.Extensibility.AttributeValue))
             If attribute Is Nothing Then Exit Sub
-            Dim escopo As New ci With {.ye = attribute, .yf = sender, .yl = documentHelper, .SoLeitura = [readOnly], .Conexao = connectionString, .UtilizadorId = userId,
+            Dim escopo As New CellEditorState With {.Atributo = attribute, .CellView = sender, .Documentos = documentHelper, .SoLeitura = [readOnly], .Conexao = connectionString, .UtilizadorId = userId,
                                        .NomeModulo = nomeModulo, .Inquerito = inqueritoHelper, .Formulas = formulasHelper, .Atributos = atributosValores}
 
             ' This runs before the type switch, so the list items below are read with these

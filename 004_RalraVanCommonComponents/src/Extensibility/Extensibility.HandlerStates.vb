@@ -15,59 +15,59 @@ Namespace Extensibility
 Partial Public Class Extensibility
     Inherits UserControl
 
-    Partial Friend NotInheritable Class cl
-        Public zk As List(Of String)
-        Public zl As cm
+    Partial Friend NotInheritable Class SelectedValuesCollector
+        Public Valores As List(Of String)
+        Public Escopo As ValueLookupView
 
         Friend Sub AddSelectedValue(ByVal row As Integer)
             ' Each selected row contributes the string in its SQLValueMember column.
-            zk.Add(CType(CType(zl.view.GetRow(row), DataRowView)(zl.parentScope.ye.SQLValueMember), String))
+            Valores.Add(CType(CType(Escopo.view.GetRow(row), DataRowView)(Escopo.parentScope.Atributo.SQLValueMember), String))
         End Sub
     End Class
 
-    Friend NotInheritable Class cm
+    Friend NotInheritable Class ValueLookupView
         Public view As DevExpress.XtraGrid.Views.Grid.GridView
-        Public parentScope As ci
+        Public parentScope As CellEditorState
     End Class
 
-    Friend NotInheritable Class cn
+    Friend NotInheritable Class ValueOfficeDocument
         Public filePath As String
-        Public parentScope As ci
+        Public parentScope As CellEditorState
 
         ''' <summary>
-        ''' Same round trip as cs.DocumentProcessExited, but it writes to AttributeValue.Valor and
+        ''' Same round trip as DefaultValueOfficeDocument.DocumentProcessExited, but it writes to AttributeValue.Valor and
         ''' the fixed "Valor" column.
         ''' </summary>
         Friend Sub DocumentProcessExited(ByVal ss As System.Diagnostics.Process, ByVal ee As EventArgs)
             WaitFormController.Instance.CloseWaitForm()
-            Dim stream As Integer? = parentScope.yl.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
-            With CType(parentScope.ye, Lanletia.Shared.Libraries.Extensibility.AttributeValue)
+            Dim stream As Integer? = parentScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
+            With CType(parentScope.Atributo, Lanletia.Shared.Libraries.Extensibility.AttributeValue)
                 If (stream.HasValue) Then
                     .Valor = CType(stream, String)
                 Else
                     .Valor = Nothing
                 End If
-                parentScope.yf.SetRowCellValue(parentScope.yf.FocusedRowHandle, "Valor", .Valor)
+                parentScope.CellView.SetRowCellValue(parentScope.CellView.FocusedRowHandle, "Valor", .Valor)
             End With
         End Sub
     End Class
 
-    Friend NotInheritable Class co
-        Public _WidthColluns As Dictionary(Of String, String)
+    Friend NotInheritable Class ColumnCaptions
+        Public _LegendasColunas As Dictionary(Of String, String)
 
         Friend Sub ApplyCaption(ByVal c As DevExpress.XtraGrid.Columns.GridColumn)
             ' The dictionary maps field names to captions; columns not listed keep their caption.
-            If _WidthColluns.ContainsKey(c.FieldName.ToString()) Then
-                c.Caption = _WidthColluns(c.FieldName.ToString())
+            If _LegendasColunas.ContainsKey(c.FieldName.ToString()) Then
+                c.Caption = _LegendasColunas(c.FieldName.ToString())
             End If
         End Sub
     End Class
 
-    Friend NotInheritable Class cp
+    Friend NotInheritable Class FilterCollector
         Public AllFilters As List(Of Lanletia.Shared.Libraries.Extensibility.ItemFilter)
 
         Friend Sub AddFilter(ByVal chave As Lanletia.GalveTor.Shared.Libraries.Key)
-            Dim filterScope As New cq
+            Dim filterScope As New SameNameFilter
             filterScope.chave = chave
             ' Filters are unique by name: the first key with a name wins, and later keys with the
             ' same name are ignored.
@@ -77,7 +77,7 @@ Partial Public Class Extensibility
         End Sub
     End Class
 
-    Friend NotInheritable Class cq
+    Friend NotInheritable Class SameNameFilter
         Public chave As Lanletia.GalveTor.Shared.Libraries.Key
 
         Friend Function HasSameName(ByVal p As Lanletia.Shared.Libraries.Extensibility.ItemFilter) As Boolean
@@ -85,36 +85,36 @@ Partial Public Class Extensibility
         End Function
     End Class
 
-    Friend NotInheritable Class cr
-        Public obj_ClosingMemoria As Boolean
-        Public obj_Interacao As Lanletia.Shared.Libraries.Extensibility.Attribute
+    Friend NotInheritable Class DefaultValueEditorState
+        Public SoLeitura As Boolean
+        Public Atributo As Lanletia.Shared.Libraries.Extensibility.Attribute
         Public CellView As DevExpress.XtraGrid.Views.Grid.GridView
         Public e As DevExpress.XtraGrid.Views.Grid.CustomRowCellEditEventArgs
-        Public ColunaTexto As String
+        Public NomeColunaRtf As String
         Public Documentos As IDocumentHelper
-        Public ViewID As String
-        Public ID_Aplica As Integer
-        Public LayoutName As String
+        Public Conexao As String
+        Public UtilizadorId As Integer
+        Public NomeModulo As String
 
         Friend Sub EditHtmlText(ByVal s2 As Object, ByVal e2 As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
-            ' When obj_ClosingMemoria is True the popup only shows the text.
-            Dim mytextbox As New MyRichTextEditor With {.Dock = DockStyle.Fill, .ReadOnly = obj_ClosingMemoria}
+            ' When SoLeitura is True the popup only shows the text.
+            Dim mytextbox As New MyRichTextEditor With {.Dock = DockStyle.Fill, .ReadOnly = SoLeitura}
 
-            mytextbox.HtmlText = obj_Interacao.ValorDefeito
+            mytextbox.HtmlText = Atributo.ValorDefeito
             FormatRitchEditor(mytextbox)
             AbrePopUpComTexto(mytextbox)
             ' The cell and the attribute take whatever the editor holds once the popup call
             ' returns.
             CellView.SetRowCellValue(e.RowHandle, e.Column.FieldName, mytextbox.HtmlText)
 
-            obj_Interacao.ValorDefeito = mytextbox.HtmlText
+            Atributo.ValorDefeito = mytextbox.HtmlText
             CellView.GridControl.FocusedView.PostEditor()
         End Sub
 
         Friend Sub EditRtfText(ByVal s2 As Object, ByVal e2 As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
-            Dim mytextbox As New MyRichTextEditor With {.Dock = DockStyle.Fill, .ReadOnly = obj_ClosingMemoria}
+            Dim mytextbox As New MyRichTextEditor With {.Dock = DockStyle.Fill, .ReadOnly = SoLeitura}
 
-            mytextbox.RtfText = obj_Interacao.ValorDefeitoRtf
+            mytextbox.RtfText = Atributo.ValorDefeitoRtf
             ' The cell's in-edit text replaces the editor content only when it differs from the
             ' stored RTF's text, so unchanged text keeps its formatting.
             If CellView.IsEditing Then
@@ -125,23 +125,23 @@ Partial Public Class Extensibility
             FormatRitchEditor(mytextbox)
             AbrePopUpComTexto(mytextbox)
 
-            ' The edited column gets plain text. The RTF goes to ColunaTexto only when one is
+            ' The edited column gets plain text. The RTF goes to NomeColunaRtf only when one is
             ' named, while the attribute keeps both.
             CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, mytextbox.Text)
-            If Not String.IsNullOrEmpty(ColunaTexto) Then CellView.SetRowCellValue(CellView.FocusedRowHandle, ColunaTexto, mytextbox.RtfText)
-            obj_Interacao.ValorDefeito = mytextbox.Text
-            obj_Interacao.ValorDefeitoRtf = mytextbox.RtfText
+            If Not String.IsNullOrEmpty(NomeColunaRtf) Then CellView.SetRowCellValue(CellView.FocusedRowHandle, NomeColunaRtf, mytextbox.RtfText)
+            Atributo.ValorDefeito = mytextbox.Text
+            Atributo.ValorDefeitoRtf = mytextbox.RtfText
             CellView.GridControl.FocusedView.PostEditor()
         End Sub
 
         Friend Sub OpenDocumentValue(ByVal s2 As Object, ByVal e2 As EventArgs)
-            If Not String.IsNullOrEmpty(obj_Interacao.ValorDefeito) Then
+            If Not String.IsNullOrEmpty(Atributo.ValorDefeito) Then
                 ' A numeric value is treated as a document id. Any other value, or a numeric one
                 ' with no Documentos, is passed to AbreDocumentoStorageService.
-                If IsNumeric(obj_Interacao.ValorDefeito) AndAlso Documentos IsNot Nothing Then
-                    Documentos.OpenDocument(CType(obj_Interacao.ValorDefeito, Integer))
+                If IsNumeric(Atributo.ValorDefeito) AndAlso Documentos IsNot Nothing Then
+                    Documentos.OpenDocument(CType(Atributo.ValorDefeito, Integer))
                 Else
-                    AbreDocumentoStorageService(s2, obj_Interacao.ValorDefeito)
+                    AbreDocumentoStorageService(s2, Atributo.ValorDefeito)
                 End If
 
             End If
@@ -156,35 +156,35 @@ Partial Public Class Extensibility
                         Dim id = Documentos.NewDocument()
                         ' No id clears both the attribute and the cell.
                         If id.HasValue Then
-                            obj_Interacao.ValorDefeito = CType(id, String)
+                            Atributo.ValorDefeito = CType(id, String)
                         Else
-                            obj_Interacao.ValorDefeito = Nothing
+                            Atributo.ValorDefeito = Nothing
                         End If
-                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, obj_Interacao.ValorDefeito)
+                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, Atributo.ValorDefeito)
                     End If
                 Case 2
                     If Documentos IsNot Nothing Then
                         Dim id = Documentos.AttachDocument()
                         If id.HasValue Then
-                            obj_Interacao.ValorDefeito = CType(id, String)
+                            Atributo.ValorDefeito = CType(id, String)
                         Else
-                            obj_Interacao.ValorDefeito = Nothing
+                            Atributo.ValorDefeito = Nothing
                         End If
-                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, obj_Interacao.ValorDefeito)
+                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, Atributo.ValorDefeito)
                     End If
                 Case 3
                     If MessageController.Instance.ShowMessage(My.Resources.Errors.DesejaApagarODocumento, MessageController.enumIcon.Question) = DialogResult.Yes Then
                         ' Only the attribute's reference is cleared here.
-                        obj_Interacao.ValorDefeito = Nothing
-                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, obj_Interacao.ValorDefeito)
+                        Atributo.ValorDefeito = Nothing
+                        CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, Atributo.ValorDefeito)
                     End If
                 Case 4
                     If Documentos Is Nothing Then Exit Sub
-                    Dim documentScope As New cs
-                    documentScope.cellEditEventArgs = Me
+                    Dim documentScope As New DefaultValueOfficeDocument
+                    documentScope.ownerScope = Me
                     ' An empty value converts to 0 here, and a non-numeric value throws
                     ' InvalidCastException.
-                    documentScope.filePath = Documentos.SaveDocumentTemp(CType(obj_Interacao.ValorDefeito, Integer))
+                    documentScope.filePath = Documentos.SaveDocumentTemp(CType(Atributo.ValorDefeito, Integer))
                     If Not String.IsNullOrEmpty(documentScope.filePath) Then
                         WaitFormController.Instance.ShowWaitForm()
                         Dim officeProcess As Process = CType(Lanletia.QuavaTia.OfficeTools.OfficeTools.AbreProcessoDocumentoOffice(documentScope.filePath), Process)
@@ -206,8 +206,8 @@ Partial Public Class Extensibility
         Friend Sub DocumentCustomDisplayText(ByVal s2 As Object, ByVal e2 As DevExpress.XtraEditors.Controls.CustomDisplayTextEventArgs)
             ' Only numeric ids with a helper get a looked-up display text; anything else keeps the
             ' default text.
-            If Documentos IsNot Nothing AndAlso obj_Interacao.ValorDefeito IsNot Nothing AndAlso IsNumeric(obj_Interacao.ValorDefeito) Then
-                e2.DisplayText = Documentos.LoadDocument(CType(obj_Interacao.ValorDefeito, Integer))
+            If Documentos IsNot Nothing AndAlso Atributo.ValorDefeito IsNot Nothing AndAlso IsNumeric(Atributo.ValorDefeito) Then
+                e2.DisplayText = Documentos.LoadDocument(CType(Atributo.ValorDefeito, Integer))
             End If
         End Sub
 
@@ -217,7 +217,7 @@ Partial Public Class Extensibility
                 .FieldName = c.ColumnName,
                 .ShowColumnHeaders = False,
                 .ShowAutoFilterRow = True,
-                .Width = CInt(400 / obj_Interacao.Items().Columns.Count)
+                .Width = CInt(400 / Atributo.Items().Columns.Count)
             }
         End Function
 
@@ -226,19 +226,19 @@ Partial Public Class Extensibility
         End Sub
 
         Friend Sub LookUpPopup(ByVal s2 As Object, ByVal e2 As EventArgs)
-            Dim viewScope As New ct
+            Dim viewScope As New DefaultValueLookupPopup
             viewScope.ownerScope = Me
             viewScope.grdvFind = CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View
             Dim layout As Lanletia.Shared.Libraries.LayoutManager.Layout
-            If obj_Interacao.Multiple Then
-                Dim selectScope As New cu
+            If Atributo.Multiple Then
+                Dim selectScope As New DefaultValueKeySelection
                 selectScope.viewScope = viewScope
                 selectScope.lookUpEdit = CType(s2, DevExpress.XtraEditors.SearchLookUpEdit)
                 selectScope.viewScope.grdvFind.OptionsSelection.MultiSelect = True
                 selectScope.viewScope.grdvFind.OptionsSelection.MultiSelectMode = DevExpress.XtraGrid.Views.Grid.GridMultiSelectMode.CheckBoxRowSelect
-                If obj_Interacao.ValoresDefeito IsNot Nothing AndAlso obj_Interacao.ValoresDefeito.Count > 0 Then
+                If Atributo.ValoresDefeito IsNot Nothing AndAlso Atributo.ValoresDefeito.Count > 0 Then
                     ' Rechecks the rows whose key values were saved at the last close.
-                    obj_Interacao.ValoresDefeito.ForEach(AddressOf selectScope.SelectKeyValue)
+                    Atributo.ValoresDefeito.ForEach(AddressOf selectScope.SelectKeyValue)
                 End If
 
                 ' Walks the popup's control tree to the layout item named "lciClear". First()
@@ -253,41 +253,41 @@ Partial Public Class Extensibility
 
             ' The saved column layout is reapplied on every open; LookUpCloseUp saves it on every
             ' close.
-            layout = GetLayout(ViewID, ID_Aplica, obj_Interacao, LayoutName)
+            layout = GetLayout(Conexao, UtilizadorId, Atributo, NomeModulo)
             If layout IsNot Nothing Then
                 AplicarLayoutColunaCombo(viewScope.grdvFind, layout)
             End If
         End Sub
 
         Friend Sub LookUpCloseUp(ByVal s2 As Object, ByVal e2 As DevExpress.XtraEditors.Controls.CloseUpEventArgs)
-            Dim viewScope As New cw
+            Dim viewScope As New DefaultValueLookupCloseUp
             viewScope.ownerScope = Me
             viewScope.grdvFind = CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View
 
             Dim layout As New MemoryStream
             viewScope.grdvFind.SaveLayoutToStream(layout)
-            SetLayout(obj_Interacao, LayoutName, layout)
-            If obj_Interacao.Multiple Then
-                Dim valuesScope As New cv
+            SetLayout(Atributo, NomeModulo, layout)
+            If Atributo.Multiple Then
+                Dim valuesScope As New DefaultSelectedValuesCollector
                 valuesScope.viewScope = viewScope
                 ' Selected row handles are turned into SQLValueMember values, and the list
                 ' replaces ValoresDefeito as a whole.
                 Dim keys As List(Of Integer) = valuesScope.viewScope.grdvFind.GetSelectedRows().ToList()
                 valuesScope.valores = New List(Of String)
                 keys.ForEach(AddressOf valuesScope.AddSelectedValue)
-                obj_Interacao.ValoresDefeito = valuesScope.valores
+                Atributo.ValoresDefeito = valuesScope.valores
             End If
         End Sub
 
         Friend Sub OpenDataTable(ByVal s2 As Object, ByVal e2 As EventArgs)
-            obj_Interacao.ValorDefeito = AbrirTabelaDados(ViewID, ID_Aplica, obj_ClosingMemoria, LayoutName, obj_Interacao, obj_Interacao.ValorDefeito)
-            CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, obj_Interacao.ValorDefeito)
+            Atributo.ValorDefeito = AbrirTabelaDados(Conexao, UtilizadorId, SoLeitura, NomeModulo, Atributo, Atributo.ValorDefeito)
+            CellView.SetRowCellValue(CellView.FocusedRowHandle, e.Column.FieldName, Atributo.ValorDefeito)
         End Sub
     End Class
 
-    Friend NotInheritable Class cs
+    Friend NotInheritable Class DefaultValueOfficeDocument
         Public filePath As String
-        Public cellEditEventArgs As cr
+        Public ownerScope As DefaultValueEditorState
 
         ''' <summary>
         ''' This runs after Office closes. The saved temp file is stored as a new document, and the
@@ -297,58 +297,58 @@ Partial Public Class Extensibility
         Friend Sub DocumentProcessExited(ByVal ss As System.Diagnostics.Process, ByVal ee As EventArgs)
             ' Closes the wait form that was shown before Office was launched.
             WaitFormController.Instance.CloseWaitForm()
-            Dim stream As Integer? = cellEditEventArgs.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
+            Dim stream As Integer? = ownerScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
             If (stream.HasValue) Then
-                cellEditEventArgs.obj_Interacao.ValorDefeito = CType(stream, String)
+                ownerScope.Atributo.ValorDefeito = CType(stream, String)
             Else
-                cellEditEventArgs.obj_Interacao.ValorDefeito = Nothing
+                ownerScope.Atributo.ValorDefeito = Nothing
             End If
-            cellEditEventArgs.CellView.SetRowCellValue(cellEditEventArgs.CellView.FocusedRowHandle, cellEditEventArgs.e.Column.FieldName, cellEditEventArgs.obj_Interacao.ValorDefeito)
+            ownerScope.CellView.SetRowCellValue(ownerScope.CellView.FocusedRowHandle, ownerScope.e.Column.FieldName, ownerScope.Atributo.ValorDefeito)
         End Sub
     End Class
 
-    Friend NotInheritable Class ct
+    Friend NotInheritable Class DefaultValueLookupPopup
         Public grdvFind As DevExpress.XtraGrid.Views.Grid.GridView
-        Public ownerScope As cr
+        Public ownerScope As DefaultValueEditorState
 
         Friend Sub ClearSelection()
             grdvFind.ClearSelection()
-            ownerScope.obj_Interacao.ValoresDefeito.Clear()
+            ownerScope.Atributo.ValoresDefeito.Clear()
         End Sub
     End Class
 
-    Friend NotInheritable Class cu
+    Friend NotInheritable Class DefaultValueKeySelection
         Public lookUpEdit As DevExpress.XtraEditors.SearchLookUpEdit
-        Public viewScope As ct
+        Public viewScope As DefaultValueLookupPopup
 
         Friend Sub SelectKeyValue(ByVal val As String)
             viewScope.grdvFind.SelectRow(lookUpEdit.Properties.GetIndexByKeyValue(val))
         End Sub
     End Class
 
-    Friend NotInheritable Class cv
+    Friend NotInheritable Class DefaultSelectedValuesCollector
         Public valores As List(Of String)
-        Public viewScope As cw
+        Public viewScope As DefaultValueLookupCloseUp
 
         Friend Sub AddSelectedValue(ByVal row As Integer)
-            valores.Add(CType(CType(viewScope.grdvFind.GetRow(row), Global.System.Data.DataRowView)(viewScope.ownerScope.obj_Interacao.SQLValueMember), String))
+            valores.Add(CType(CType(viewScope.grdvFind.GetRow(row), Global.System.Data.DataRowView)(viewScope.ownerScope.Atributo.SQLValueMember), String))
         End Sub
     End Class
 
-    Friend NotInheritable Class cw
+    Friend NotInheritable Class DefaultValueLookupCloseUp
         Public grdvFind As DevExpress.XtraGrid.Views.Grid.GridView
-        Public ownerScope As cr
+        Public ownerScope As DefaultValueEditorState
     End Class
 
-    Friend NotInheritable Class cx
-        Public obj_Interacao As Lanletia.Shared.Libraries.Extensibility.Attribute
+    Friend NotInheritable Class NewListValue
+        Public Atributo As Lanletia.Shared.Libraries.Extensibility.Attribute
 
         Friend Sub ProcessNewValue(ByVal s2 As Object, ByVal e2 As DevExpress.XtraEditors.Controls.ProcessNewValueEventArgs)
-            If obj_Interacao.Items() IsNot Nothing Then
-                Dim newRow As DataRow = obj_Interacao.Items().NewRow()
+            If Atributo.Items() IsNot Nothing Then
+                Dim newRow As DataRow = Atributo.Items().NewRow()
                 ' The typed text fills only the first column of the new item row.
                 newRow(0) = e2.DisplayValue
-                obj_Interacao.Items().Rows.Add(newRow)
+                Atributo.Items().Rows.Add(newRow)
             End If
             ' Marks the new value as accepted. EditValue is set even when Items() is Nothing, so
             ' the cell keeps the typed text.
@@ -357,7 +357,7 @@ Partial Public Class Extensibility
         End Sub
     End Class
 
-    Friend NotInheritable Class cy
+    Friend NotInheritable Class FormulaCalculation
         Public calculation As Lanletia.Shared.Libraries.Interfaces.IFormulaHelper
         Public interAttr As Lanletia.Shared.Libraries.Extensibility.Attribute
         Public interAttrValue As List(Of Lanletia.Shared.Libraries.Extensibility.AttributeValue)
@@ -378,10 +378,10 @@ Partial Public Class Extensibility
         End Sub
     End Class
 
-    Friend NotInheritable Class cz
+    Friend NotInheritable Class SequenceCounter
         Public sequence As Integer
 
-        Public Sub New(ByVal other As cz)
+        Public Sub New(ByVal other As SequenceCounter)
             If other IsNot Nothing Then
                 sequence = other.sequence
             End If
@@ -397,17 +397,17 @@ Partial Public Class Extensibility
         End Sub
     End Class
 
-    Friend NotInheritable Class da
-        Public firstDragDropRow As Boolean
+    Friend NotInheritable Class SequenceDragDrop
+        Public arrastoRecusado As Boolean
         Public view As DevExpress.XtraGrid.Views.Grid.GridView
         Public owner As Extensibility
 
         ''' <summary>
-        ''' Only firstDragDropRow and view are copied; owner must be set before EndDragDrop runs.
+        ''' Only arrastoRecusado and view are copied; owner must be set before EndDragDrop runs.
         ''' </summary>
-        Public Sub New(ByVal other As da)
+        Public Sub New(ByVal other As SequenceDragDrop)
             If other IsNot Nothing Then
-                firstDragDropRow = other.firstDragDropRow
+                arrastoRecusado = other.arrastoRecusado
                 view = other.view
             End If
         End Sub
@@ -415,7 +415,7 @@ Partial Public Class Extensibility
         Friend Sub EndDragDrop(ByVal sender As Object, ByVal e As DevExpress.Utils.DragDrop.EndDragDropEventArgs)
             ' The flag is set by BeginDragDrop, so renumbering happens only after a drag that was
             ' allowed.
-            If Not firstDragDropRow AndAlso owner.PermiteAlterarSequencia Then
+            If Not arrastoRecusado AndAlso owner.PermiteAlterarSequencia Then
                 Dim rowHandle As Integer
 
                 ' Every data row is renumbered from its on-screen position, 1-based. For example,
@@ -435,10 +435,10 @@ Partial Public Class Extensibility
             ' point, so dragging is refused. Setting the flag also stops EndDragDrop from
             ' renumbering.
             If view.SortedColumns.Any OrElse Not view.OptionsBehavior.Editable Then
-                firstDragDropRow = True
+                arrastoRecusado = True
                 CType(e, System.ComponentModel.CancelEventArgs).Cancel = True
             Else
-                firstDragDropRow = False
+                arrastoRecusado = False
             End If
 
         End Sub
@@ -460,9 +460,9 @@ Partial Public Class Extensibility
         End Sub
     End Class
 
-#Region "dc"
+#Region "GridDataRefresh"
 
-    Friend NotInheritable Class dc(Of T)
+    Friend NotInheritable Class GridDataRefresh(Of T)
         Public data As IList(Of T)
         Public owner As Extensibility
 
