@@ -84,7 +84,7 @@ Public Class AddContactsForm
         txtBCC.EditValue = BCCContacts
     End Sub
 
-    Private Sub FuncForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub AddContactsForm_Load(sender As Object, e As EventArgs) Handles Me.Load
         InitializeGrid()
         ' The three check buttons share GroupIndex 1, so only one is checked at a time; this makes
         ' To the target until another is picked.
@@ -119,7 +119,7 @@ Public Class AddContactsForm
     End Sub
 
 
-    Private Sub grdColabsView_DoubleClick(sender As Object, e As EventArgs) Handles grdContactView.DoubleClick
+    Private Sub grdContactView_DoubleClick(sender As Object, e As EventArgs) Handles grdContactView.DoubleClick
         Dim view As DevExpress.XtraGrid.Views.Grid.GridView = CType(sender, DevExpress.XtraGrid.Views.Grid.GridView)
         Dim point As System.Drawing.Point = view.GridControl.PointToClient(Control.MousePosition)
         Dim info As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = view.CalcHitInfo(point)

@@ -170,7 +170,7 @@ Partial Public Class AdicionarDestinatarioForm
         End Set
     End Property
 
-    Private Sub AdicionarElementoNotificacao_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub AdicionarDestinatarioForm_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
 
         TreeResponsabilidades.ImageList = ImageList1
 

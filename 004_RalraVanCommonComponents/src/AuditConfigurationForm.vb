@@ -119,7 +119,7 @@ Public Class AuditConfigurationForm
         If (Configuration IsNot Nothing) Then Configuration.LogAccesses = txtLogAccesses.EditValue
     End Sub
 
-    Private Sub txtIsReasonMandatory_EditValueChanged(sender As Object, e As EventArgs) Handles txtReasonInput.EditValueChanged
+    Private Sub txtReasonInput_EditValueChanged(sender As Object, e As EventArgs) Handles txtReasonInput.EditValueChanged
         If (Configuration IsNot Nothing) Then Configuration.ReasonInput = txtReasonInput.EditValue
     End Sub
 

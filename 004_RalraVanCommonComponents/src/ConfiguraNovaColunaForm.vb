@@ -19,7 +19,7 @@ Public Class ConfiguraNovaColunaForm
 
     End Sub
 
-    Private Sub IntegrarDiligenciaForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub ConfiguraNovaColunaForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         cbAbrirJanelaExpressao.Checked = True
 

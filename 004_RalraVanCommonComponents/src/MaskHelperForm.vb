@@ -447,7 +447,7 @@ Public Class MaskHelperForm
     ''' editEditMask.Text alone, so the item's own mask survives. The explicit call covers the
     ''' case where SelectedIndex did not change and raised no event.
     ''' </summary>
-    Private Sub EditMaskEditorForm_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+    Private Sub MaskHelperForm_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
         If Visible Then
             If RepositoryItem IsNot Nothing Then
                 Dim index As Integer = maskTypesArray.IndexOf(RepositoryItem.Mask.MaskType)
@@ -494,7 +494,7 @@ Public Class MaskHelperForm
     ''' Only OK writes back, and then the target item's mask is overwritten in full. Any other
     ''' close leaves RepositoryItem unchanged, so RepositoryItem must be set for an OK close.
     ''' </summary>
-    Private Sub EditMaskEditorForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
+    Private Sub MaskHelperForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
         If DialogResult = System.Windows.Forms.DialogResult.OK Then
             RepositoryItem.Mask.Assign(GetResultMask())
         End If

@@ -351,7 +351,7 @@ Public Class NotificationForm
         End If
     End Sub
 
-    Private Sub grdViewIssues_PopupMenuShowing(ByVal sender As Object, ByVal e As PopupMenuShowingEventArgs) Handles grdAttachmentsView.PopupMenuShowing
+    Private Sub grdAttachmentsView_PopupMenuShowing(ByVal sender As Object, ByVal e As PopupMenuShowingEventArgs) Handles grdAttachmentsView.PopupMenuShowing
         Dim view As GridView = CType(sender, GridView)
         Dim hitInfo As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = view.CalcHitInfo(e.Point)
         ' The delete menu is offered only when the click lands on a row.

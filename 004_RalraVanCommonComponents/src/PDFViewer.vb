@@ -134,7 +134,7 @@ Public Class PDFViewer
     End Sub
 
 
-    Private Sub BarListItem2_ItemClick(sender As Object, e As EventArgs) Handles BarButtonItem2.ItemClick
+    Private Sub BarButtonItem2_ItemClick(sender As Object, e As EventArgs) Handles BarButtonItem2.ItemClick
         AzureServices.Instance.CancelarSintese()
         AtualizaBotao()
     End Sub
@@ -168,7 +168,7 @@ Public Class PDFViewer
     End Function
 
     ' Ouvir todo o conteudo do PDF
-    Private Async Sub BarListItem1_ItemClick(sender As Object, e As EventArgs) Handles BarButtonItem1.ItemClick
+    Private Async Sub BarButtonItem1_ItemClick(sender As Object, e As EventArgs) Handles BarButtonItem1.ItemClick
 
         Dim text As String = HttpUtility.HtmlDecode(Lanletia.Shared.Libraries.PDFTools.extractTextFromPDF(Me.FileStream, Nothing))
         If Not VerificarTexto(text) Then Exit Sub

@@ -30,7 +30,7 @@ Public Class TranslateSingleFieldForm
         End If
     End Sub
 
-    Private Sub btnCancel_Click_1(sender As Object, e As EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
         Me.DialogResult = DialogResult.Cancel
     End Sub
 

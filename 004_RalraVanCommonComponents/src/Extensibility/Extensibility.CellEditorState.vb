@@ -164,7 +164,7 @@ Partial Public Class Extensibility
         End Sub
 
         ''' <summary>The data table of the attribute, edited in its dialog; its XML becomes the value.</summary>
-        Friend Sub btnOpen_Keydown(sender As Object, e As EventArgs)
+        Friend Sub btnOpen_Click(sender As Object, e As EventArgs)
             MudaValor(AbrirTabelaDados(Conexao, UtilizadorId, SoLeitura, NomeModulo, Atributo, Valor.Valor))
         End Sub
     End Class

@@ -282,7 +282,7 @@ Namespace Extensibility
                     btnOpen.ToolTip = DictionaryController.Instance.GetDictionaryValue("Abrir Tabela de Dados")
                     ' This handler is attached to the button's own Click event, not to the
                     ' editor's ButtonClick.
-                    AddHandler btnOpen.Click, AddressOf escopo.btnOpen_Keydown
+                    AddHandler btnOpen.Click, AddressOf escopo.btnOpen_Click
                     AddHandler repositoryItemButtonEditOpen.CustomDisplayText, Sub(s2, e2)
                                                                                    ' The stored value is never shown. Any non-empty
                                                                                    ' value displays the fixed "Tabela de Dados" label.

@@ -37,7 +37,7 @@ Public Class History
         End Select
     End Sub
 
-    Private Sub grdViewExtensibility_CustomRowCellEditForEditing(sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.CustomRowCellEditEventArgs) Handles grdViewExtensibility.CustomRowCellEdit
+    Private Sub grdViewExtensibility_CustomRowCellEdit(sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.CustomRowCellEditEventArgs) Handles grdViewExtensibility.CustomRowCellEdit
         If Controller Is Nothing Then Exit Sub
         Select Case e.Column.FieldName
             Case "Value"

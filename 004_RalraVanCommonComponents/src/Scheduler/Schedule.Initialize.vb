@@ -216,7 +216,7 @@ Partial Public Class Schedule
                                                                _SearchFilter = layout
                                                                UseFilterLayout()
                                                            End Sub
-            AddHandler _LayoutController.FillLayoutEvent, AddressOf md
+            AddHandler _LayoutController.FillLayoutEvent, AddressOf LayoutController_FillLayout
 
             _LayoutController.Initialize(True)
             ' Runs after the layout controller so _SearchFilter reflects the controls after any

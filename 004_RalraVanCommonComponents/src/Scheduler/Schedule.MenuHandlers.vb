@@ -2,7 +2,7 @@ Namespace Scheduler
 Partial Public Class Schedule
 
     ''' <summary>Saving a layout stores the filter the controls show now.</summary>
-    Private Sub md(ByRef layout As SearchFilter)
+    Private Sub LayoutController_FillLayout(ByRef layout As SearchFilter)
         BuildFilter()
         layout = _SearchFilter
     End Sub
@@ -27,7 +27,7 @@ Partial Public Class Schedule
     End Sub
 
     ''' <summary>The appointment's additional attributes, in their dialog.</summary>
-    Private Sub DetailsItem_Click_2(appt As Lanletia.Shared.Libraries.Scheduler.Appointment)
+    Private Sub AdditionalFieldsItem_Click(appt As Lanletia.Shared.Libraries.Scheduler.Appointment)
         formAdditionalFields = New AdditionalFieldsForm()
         formAdditionalFields.Initialize(extensibilityController, appt)
         formAdditionalFields.ShowDialog(Me)

@@ -516,7 +516,7 @@ Namespace Scheduler
 
 #Region " Filter "
 
-        Private Sub SimpleButton7_Click(sender As Object, e As EventArgs) Handles btnSaveFilter.Click
+        Private Sub btnSaveFilter_Click(sender As Object, e As EventArgs) Handles btnSaveFilter.Click
             Dim popupMenu As New DXPopupMenu()
             Dim button As SimpleButton = DirectCast(sender, SimpleButton)
             _LayoutController.SetMenu(popupMenu)

@@ -314,7 +314,7 @@ Partial Public Class Schedule
                     e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Detalhes"), Sub(s, a) DetailsItem_Click(createdBy, changedBy, appt)) With {.BeginGroup = True})
 
                     ' Adicione um outro item de menu
-                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), Sub(s, a) DetailsItem_Click_2(appt)) With {.BeginGroup = True})
+                    e.Menu.Items.Add(New SchedulerMenuItem(DictionaryController.Instance.GetDictionaryValue("Mais informação"), Sub(s, a) AdditionalFieldsItem_Click(appt)) With {.BeginGroup = True})
                 End If
             End If
             ' Equals is an exact, case-sensitive match, so Notify appears only for that exact
