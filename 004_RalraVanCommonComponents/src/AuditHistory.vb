@@ -316,22 +316,22 @@ Public Class AuditHistory
 
                     'Scroll horizontal ultil: 
                     'https://supportcenter.devexpress.com/ticket/details/a4749/grid-column-autowidth-issue
-                    AddHandler gridView.RowStyle, Sub(s2 As Object, s1 As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs)
+                    AddHandler gridView.RowStyle, Sub(s2 As Object, e2 As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs)
 
                                                       ' Negative handles are not data rows, so GetDataRow
                                                       ' is only called for real rows. Every row must have
                                                       ' a NodeKey column. PRE- rows get a green gradient
                                                       ' and POS- rows a yellow one.
-                                                      If s1.RowHandle >= 0 Then
-                                                          Dim row2 = gridView.GetDataRow(s1.RowHandle)
+                                                      If e2.RowHandle >= 0 Then
+                                                          Dim row2 = gridView.GetDataRow(e2.RowHandle)
 
                                                           If CStr(row2.Item("NodeKey")).StartsWith("PRE-") Then
-                                                              s1.Appearance.BackColor = Color.Transparent
-                                                              s1.Appearance.BackColor2 = ColorTranslator.FromHtml("#A0C680")
+                                                              e2.Appearance.BackColor = Color.Transparent
+                                                              e2.Appearance.BackColor2 = ColorTranslator.FromHtml("#A0C680")
 
                                                           ElseIf CStr(row2.Item("NodeKey")).StartsWith("POS-") Then
-                                                              s1.Appearance.BackColor = Color.Transparent
-                                                              s1.Appearance.BackColor2 = ColorTranslator.FromHtml("#F8D985")
+                                                              e2.Appearance.BackColor = Color.Transparent
+                                                              e2.Appearance.BackColor2 = ColorTranslator.FromHtml("#F8D985")
                                                           End If
 
                                                       End If

@@ -514,16 +514,16 @@ Public Class Dictionary
     Private Sub TranslateOperation(selectedRow() As Integer)
         If selectedRow.Any() Then
             For Each row In selectedRow
-                Dim ItemToDelete As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
+                Dim item As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
                 ' Rows without a language are skipped; the text sent for translation is the Key,
                 ' not the current Value.
-                If Not String.IsNullOrEmpty(ItemToDelete.CodeLang) Then
+                If Not String.IsNullOrEmpty(item.CodeLang) Then
                     ' The source language is always pt-PT and the target is the row's own
                     ' CodeLang; the row's Value is overwritten.
-                    ItemToDelete.Value = Lanletia.QuavaTia.Dictionary.Libraries.Translation.Translate(
+                    item.Value = Lanletia.QuavaTia.Dictionary.Libraries.Translation.Translate(
                                             "pt-PT",
-                                            Linguas.FirstOrDefault(Function(f) f.Identifier = ItemToDelete.CodeLang).Identifier,
-                                            ItemToDelete.Key
+                                            Linguas.FirstOrDefault(Function(f) f.Identifier = item.CodeLang).Identifier,
+                                            item.Key
                                             )
                 End If
             Next
@@ -537,8 +537,8 @@ Public Class Dictionary
 
             If selectedRow.Any() Then
                 For Each row In selectedRow
-                    Dim ItemToDelete As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
-                    ItemToDelete.CodeLang = myTag(1)
+                    Dim item As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
+                    item.CodeLang = myTag(1)
                 Next
             End If
             grdDictionaries.RefreshDataSource()

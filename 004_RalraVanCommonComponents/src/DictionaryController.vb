@@ -338,11 +338,11 @@ Public Class DictionaryController
 
     Private Sub Translate(ByRef control As Control)
 
-        Dim translatedControl = GetDictionaryValue(control.Text)
+        Dim translatedText = GetDictionaryValue(control.Text)
 
         ' Text is assigned only when a non-empty, different value comes back.
-        If Not String.IsNullOrEmpty(translatedControl) AndAlso translatedControl <> control.Text Then
-            control.Text = translatedControl
+        If Not String.IsNullOrEmpty(translatedText) AndAlso translatedText <> control.Text Then
+            control.Text = translatedText
         End If
 
     End Sub

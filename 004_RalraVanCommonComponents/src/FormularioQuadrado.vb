@@ -41,26 +41,26 @@ Public Class FormularioQuadrado
         If (m.Msg = WM_SIZING) Then
             Dim rect As FormularioQuadrado.RECT = DirectCast(Marshal.PtrToStructure(m.LParam, GetType(FormularioQuadrado.RECT)), FormularioQuadrado.RECT)
             ' Client size is the dragged frame minus the chrome offsets.
-            Dim num As Integer = ((rect.Right - rect.Left) - Me.chromeWidth)
-            Dim num2 As Integer = ((rect.Bottom - rect.Top) - Me.chromeHeight)
+            Dim larguraCliente As Integer = ((rect.Right - rect.Left) - Me.chromeWidth)
+            Dim alturaCliente As Integer = ((rect.Bottom - rect.Top) - Me.chromeHeight)
             ' Side edges set the height from the width, top and bottom edges set the width
             ' from the height, and corners follow the WMSZ codes. Example: 1:1, zero chrome,
             ' right edge dragged to 300 wide gives Bottom = Top + 300.
             Select Case m.WParam.ToInt32()
                 Case 1, 2
-                    rect.Bottom = (rect.Top + Me.chromeHeight) + CInt((Me.constantHeight * num) / Me.constantWidth)
+                    rect.Bottom = (rect.Top + Me.chromeHeight) + CInt((Me.constantHeight * larguraCliente) / Me.constantWidth)
                     Exit Select
                 Case 3, 6
-                    rect.Right = (rect.Left + Me.chromeWidth) + CInt((Me.constantWidth * num2) / Me.constantHeight)
+                    rect.Right = (rect.Left + Me.chromeWidth) + CInt((Me.constantWidth * alturaCliente) / Me.constantHeight)
                     Exit Select
                 Case 4, 7
-                    rect.Left = (rect.Right - Me.chromeWidth) - CInt((Me.constantWidth * num2) / Me.constantHeight)
+                    rect.Left = (rect.Right - Me.chromeWidth) - CInt((Me.constantWidth * alturaCliente) / Me.constantHeight)
                     Exit Select
                 Case 5
-                    rect.Top = (rect.Bottom - Me.chromeHeight) - CInt((Me.constantHeight * num) / Me.constantWidth)
+                    rect.Top = (rect.Bottom - Me.chromeHeight) - CInt((Me.constantHeight * larguraCliente) / Me.constantWidth)
                     Exit Select
                 Case 8
-                    rect.Bottom = (rect.Top + Me.chromeHeight) + CInt((Me.constantHeight * num) / Me.constantWidth)
+                    rect.Bottom = (rect.Top + Me.chromeHeight) + CInt((Me.constantHeight * larguraCliente) / Me.constantWidth)
                     Exit Select
             End Select
             ' Writing the rectangle back into LParam is what makes Windows use the adjusted

@@ -271,11 +271,11 @@ Public Class LayoutFormularioServico
   ''' </remarks>
   Private Sub LayoutControlBase_PopupMenuShowing(sender As Object, e As PopupMenuShowingEventArgs)
     ' True only for the first layout, so only the first apply item starts a menu group.
-    Dim flagFound As Boolean = True
+    Dim comecaGrupo As Boolean = True
 
     ' Adiciona uma opção que permite apagar, customizar ou aplicar um layout
     LayoutsEcra.ForEach(Sub(layout)
-                          Dim menuItem As DXMenuItem = CreateMenuItem(layout.Description, layout, Nothing, MenuColumnInfo.enumOperation.ApplyLayout, flagFound, DirectCast(sender, LayoutControl))
+                          Dim menuItem As DXMenuItem = CreateMenuItem(layout.Description, layout, Nothing, MenuColumnInfo.enumOperation.ApplyLayout, comecaGrupo, DirectCast(sender, LayoutControl))
                           ' The check image marks the layout currently on screen.
                           If layout.Id = Me.IdLayoutAtual Then
                             menuItem.Image = DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/actions/apply_16x16.png")
@@ -285,7 +285,7 @@ Public Class LayoutFormularioServico
                           If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(menuItem.Tag, MenuColumnInfo).Operation) Then
                             CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(menuItem)
                           End If
-                          flagFound = False
+                          comecaGrupo = False
                         End Sub)
 
     ' The ElseIf branch runs only when there are no saved layouts and the menu has at least two

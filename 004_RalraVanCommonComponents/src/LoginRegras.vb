@@ -54,7 +54,7 @@ Public Class LoginRegras
     End Function
 
     Public Function Login(ByVal nomeUtilizador As String, ByVal palavraPasse As String, ByVal baseDeDadosSelecionada As IProfileDatabase, godMode As Boolean, naoValidaLicenca As Boolean) As Boolean
-        Dim autenticacao As Boolean = True
+        Dim mostrandoEcraEspera As Boolean = True
         Dim erro As BError = Nothing
         Try
             RaiseEvent PleaseWaitScreenEvent(True, My.Resources.Errors.Login_Authentication)
@@ -74,7 +74,7 @@ Public Class LoginRegras
 
                 If (Me.Profile.IsAuthenticated) Then
                     RaiseEvent PleaseWaitScreenEvent(False, Nothing)
-                    autenticacao = False
+                    mostrandoEcraEspera = False
                     Return True
                 Else
                     If Me.Profile.RequiresTwoFactorAuthentication AndAlso Me.Profile.NotifyTwoFactorAuthentication() AndAlso ValidaAutenticacao2Fatores() Then
@@ -88,7 +88,7 @@ Public Class LoginRegras
             End If
 
             RaiseEvent PleaseWaitScreenEvent(False, Nothing)
-            autenticacao = False
+            mostrandoEcraEspera = False
 
             MessageController.Instance.ShowMessage(erro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
 
@@ -102,7 +102,7 @@ Public Class LoginRegras
             BError.LogSystemError(ex)
         End Try
 
-        If (autenticacao) Then
+        If (mostrandoEcraEspera) Then
             RaiseEvent PleaseWaitScreenEvent(False, Nothing)
         End If
 

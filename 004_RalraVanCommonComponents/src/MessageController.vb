@@ -413,15 +413,15 @@ Public Class MessageController
                 If butons <> enumButtons.AbortRetryIgnore Then
                     AddHandler DirectCast(winMessage, XtraMessageBoxArgs).Showing,
                     Sub(ss As Object, ee As XtraMessageShowingArgs)
-                        Dim PanelControl1 As DevExpress.XtraEditors.PanelControl = New DevExpress.XtraEditors.PanelControl()
-                        PanelControl1.BorderStyle = Controls.BorderStyles.NoBorder
-                        PanelControl1.Visible = False
-                        PanelControl1.Dock = System.Windows.Forms.DockStyle.Bottom
+                        Dim painelDetalhes As DevExpress.XtraEditors.PanelControl = New DevExpress.XtraEditors.PanelControl()
+                        painelDetalhes.BorderStyle = Controls.BorderStyles.NoBorder
+                        painelDetalhes.Visible = False
+                        painelDetalhes.Dock = System.Windows.Forms.DockStyle.Bottom
                         ' Line feeds become CRLF so the memo shows the details on separate
                         ' lines.
-                        Dim j As New DevExpress.XtraEditors.MemoEdit With {.Text = details.Replace(vbLf, vbCrLf), .Dock = DockStyle.Fill, .ReadOnly = True}
-                        PanelControl1.Controls.Add(j)
-                        ee.Form.Controls.Add(PanelControl1)
+                        Dim memoDetalhes As New DevExpress.XtraEditors.MemoEdit With {.Text = details.Replace(vbLf, vbCrLf), .Dock = DockStyle.Fill, .ReadOnly = True}
+                        painelDetalhes.Controls.Add(memoDetalhes)
+                        ee.Form.Controls.Add(painelDetalhes)
 
                         'Details har button --------------
                         If ee.Buttons(DialogResult.Ignore) IsNot Nothing Then
@@ -439,7 +439,7 @@ Public Class MessageController
                             AddHandler ee.Buttons(DialogResult.None).Click,
                                 Sub(ss2 As Object, ee2 As EventArgs)
                                     ee.Form.SuspendLayout()
-                                    PanelControl1.Visible = Not PanelControl1.Visible
+                                    painelDetalhes.Visible = Not painelDetalhes.Visible
 
                                     If Not top.HasValue Then
                                         For Each v As DialogResult In System.Enum.GetValues(GetType(DialogResult))
@@ -450,13 +450,13 @@ Public Class MessageController
                                         Next
                                     End If
 
-                                    If PanelControl1.Visible Then
+                                    If painelDetalhes.Visible Then
                                         ' The form grows by the memo height when the panel is
                                         ' shown and shrinks by the same amount when hidden, so
                                         ' repeated toggles return it to its starting size.
-                                        ee.Form.Size = New Drawing.Size(ee.Form.Size.Width, ee.Form.Size.Height + j.Height)
+                                        ee.Form.Size = New Drawing.Size(ee.Form.Size.Width, ee.Form.Size.Height + memoDetalhes.Height)
                                     Else
-                                        ee.Form.Size = New Drawing.Size(ee.Form.Size.Width, ee.Form.Size.Height - j.Height)
+                                        ee.Form.Size = New Drawing.Size(ee.Form.Size.Width, ee.Form.Size.Height - memoDetalhes.Height)
                                     End If
 
                                     ee.Form.ResumeLayout()

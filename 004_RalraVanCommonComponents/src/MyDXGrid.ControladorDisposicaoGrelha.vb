@@ -30,7 +30,7 @@ Partial Public Class MyDXGrid
         ''' Returns the row handle to select or focus, or Integer.MinValue when the key is not
         ''' found.
         ''' </summary>
-        Private Function CarregaLinhaAExpandir(ByVal informacaoLinha As InfoLinha) As Integer
+        Private Function CarregaLinhaASelecionar(ByVal informacaoLinha As InfoLinha) As Integer
             Dim linha As Integer = grelha.LocateByValue(0, grelha.Columns(Me.campoChave), informacaoLinha.id)
             'Line not found or not a grouped line no need for special treatment
             Dim linhaRetorno As Integer
@@ -52,14 +52,14 @@ Partial Public Class MyDXGrid
         End Function
 
         Private Sub SelecionaLinha(ByVal informacaoLinha As InfoLinha, ByVal linhaFocada As Boolean)
-            Dim linhaAExpandir As Integer = (CarregaLinhaAExpandir(informacaoLinha))
+            Dim linhaASelecionar As Integer = (CarregaLinhaASelecionar(informacaoLinha))
 
             'Focus the row
             If linhaFocada Then
-                Me.grelha.FocusedRowHandle = linhaAExpandir
+                Me.grelha.FocusedRowHandle = linhaASelecionar
                 'Select the row
             Else
-                Me.grelha.SelectRow(linhaAExpandir)
+                Me.grelha.SelectRow(linhaASelecionar)
             End If
         End Sub
 

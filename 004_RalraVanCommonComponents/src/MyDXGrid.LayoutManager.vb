@@ -304,10 +304,10 @@ Partial Public Class MyDXGrid
         If Not Me.ViewCollection.OfType(Of GridView).Any Then Exit Sub
         Try
             Dim LayoutComClasse As New List(Of myGridLayout)
-            Dim TxAuxPrimary As New PrintingSystemXml
-            Dim Temp As New XmlSerializer(LayoutComClasse.GetType)
+            Dim opcoesImpressaoGravadas As New PrintingSystemXml
+            Dim serializer As New XmlSerializer(LayoutComClasse.GetType)
             Using text As TextReader = New StringReader(New UTF8Encoding(False, True).GetString(Layout.BinaryValue))
-                LayoutComClasse = CType(Temp.Deserialize(text), List(Of myGridLayout))
+                LayoutComClasse = CType(serializer.Deserialize(text), List(Of myGridLayout))
             End Using
 
             If LayoutComClasse.Any Then
@@ -346,11 +346,11 @@ Partial Public Class MyDXGrid
                 Dim bfOpt As New BinaryFormatter()
 
                 Using [stOp] As New MemoryStream(Layout.ValorBinarioOpcoesImpressao)
-                    TxAuxPrimary = CType(bfOpt.Deserialize([stOp]), PrintingSystemXml)
+                    opcoesImpressaoGravadas = CType(bfOpt.Deserialize([stOp]), PrintingSystemXml)
                 End Using
 
-                If TxAuxPrimary IsNot Nothing Then
-                    Me.opcoesImpressao = TxAuxPrimary
+                If opcoesImpressaoGravadas IsNot Nothing Then
+                    Me.opcoesImpressao = opcoesImpressaoGravadas
                 End If
 
             End If

@@ -141,7 +141,7 @@ Partial Public Class MyDXGrid
     ''' </summary>
     Private Function GenerateLayout(ByRef layout As LayoutManager.Layout) As Boolean
 
-        Dim releaseLayout As Boolean = False
+        Dim createNew As Boolean = False
 
         If Not String.IsNullOrEmpty(Me.StConnection) Then
             ' Any exception below is logged and swallowed. The caller still goes on to save
@@ -158,7 +158,7 @@ Partial Public Class MyDXGrid
                                 ' The new layout is created on the first saved view only,
                                 ' because layout is no longer Nothing after that.
                                 If layout Is Nothing Then
-                                    releaseLayout = True
+                                    createNew = True
 
                                     ' New layouts are private to the user and marked as
                                     ' default. The current time as a string serves as the
@@ -199,7 +199,7 @@ Partial Public Class MyDXGrid
             End If
         End If
 
-        Return releaseLayout
+        Return createNew
 
     End Function
 

@@ -245,28 +245,28 @@ Public Class MyGanttControl
     Private Sub OnMenuClick(sender As Object, e As EventArgs)
         ' DirectCast throws if the Tag is not a MenuColumnInformacao. Only items built by
         ' AdicionarElementoMenu should be wired to this handler.
-        Dim _sender As MenuColumnInformacao = DirectCast(DirectCast(sender, DevExpress.Utils.Menu.DXMenuCheckItem).Tag, MenuColumnInformacao)
+        Dim info As MenuColumnInformacao = DirectCast(DirectCast(sender, DevExpress.Utils.Menu.DXMenuCheckItem).Tag, MenuColumnInformacao)
 
-        If _sender Is Nothing Then Return
+        If info Is Nothing Then Return
 
-        If _sender.Operacao = MenuColumnInformacao.EnumOperacao.ApagarLayout Then
-            ApagaLayout(_sender.Layout)
+        If info.Operacao = MenuColumnInformacao.EnumOperacao.ApagarLayout Then
+            ApagaLayout(info.Layout)
         Else
-            If _sender.Operacao = MenuColumnInformacao.EnumOperacao.GravarLayout Then
-                GuardarPesquisa(_sender.Layout)
+            If info.Operacao = MenuColumnInformacao.EnumOperacao.GravarLayout Then
+                GuardarPesquisa(info.Layout)
             Else
-                If _sender.Operacao = MenuColumnInformacao.EnumOperacao.EditarLayout Then
-                    EditarLayout(_sender.Layout, False)
+                If info.Operacao = MenuColumnInformacao.EnumOperacao.EditarLayout Then
+                    EditarLayout(info.Layout, False)
                 Else
-                    If _sender.Operacao = MenuColumnInformacao.EnumOperacao.AplicarLayout Then
-                        AplicarPesquisa(_sender.Layout)
+                    If info.Operacao = MenuColumnInformacao.EnumOperacao.AplicarLayout Then
+                        AplicarPesquisa(info.Layout)
                     Else
-                        If _sender.Operacao = MenuColumnInformacao.EnumOperacao.DefaultLayout Then
-                            PredefinirPesquisa(_sender.Layout)
+                        If info.Operacao = MenuColumnInformacao.EnumOperacao.DefaultLayout Then
+                            PredefinirPesquisa(info.Layout)
                         Else
-                            If _sender.Operacao = MenuColumnInformacao.EnumOperacao.GravarLayoutSupervisor Then
+                            If info.Operacao = MenuColumnInformacao.EnumOperacao.GravarLayoutSupervisor Then
                                 'Verifica se tem um layout seleccionado caso contario cria com base no modulo
-                                GuardarPesquisaDeSupervisor(_sender.Layout)
+                                GuardarPesquisaDeSupervisor(info.Layout)
                             End If
                         End If
                     End If

@@ -336,18 +336,18 @@ Public Class MyTreeList
     ''' Nothing.
     ''' </summary>
     Private Function GenerateLayout(ByRef layout As Layout) As Boolean
-        Dim growLayout As Boolean = False
+        Dim NovoLayout As Boolean = False
         If Not String.IsNullOrEmpty(StConnection) Then
             Using layoutStream As New MemoryStream
                 If layout Is Nothing Then
-                    growLayout = True
+                    NovoLayout = True
                     layout = New Layout With {.Description = Now, .ModuleName = EntradaId, .Property = _LayoutName, .IsDefault = False, .VisibleForAll = False}
                 End If
                 SaveLayoutToStream(layoutStream, OptionsLayoutBase.FullLayout)
                 layout.BinaryValue = layoutStream.ToArray()
             End Using
         End If
-        Return growLayout
+        Return NovoLayout
     End Function
 
     Private Sub PredefinirPesquisa(Layout As Layout)

@@ -333,10 +333,10 @@ Public Class NotificationForm
         ' Anything else keeps the current code.
         If Me.txtIDLingua.EditValue IsNot Nothing AndAlso Me.txtIDLingua.EditValue.GetType Is GetType(ImageComboBoxItem) AndAlso Me.IDLinguaIndex.Any(Function(w) w.Value = BUtils.ACInt(DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex)) Then
             Dim indexLingua As Integer = BUtils.ACInt(DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex)
-            Dim langCode As Integer = Me.IDLinguaIndex.Where(Function(w) w.Value = indexLingua).FirstOrDefault.Key
+            Dim idLingua As Integer = Me.IDLinguaIndex.Where(Function(w) w.Value = indexLingua).FirstOrDefault.Key
 
-            If Me.Linguas.Any(Function(w) w.ID = langCode) Then
-                Me.LanguageCode = Me.Linguas.Where(Function(w) w.ID = langCode).FirstOrDefault.Code
+            If Me.Linguas.Any(Function(w) w.ID = idLingua) Then
+                Me.LanguageCode = Me.Linguas.Where(Function(w) w.ID = idLingua).FirstOrDefault.Code
             End If
         End If
 
@@ -356,10 +356,10 @@ Public Class NotificationForm
         Dim hitInfo As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = view.CalcHitInfo(e.Point)
         ' The delete menu is offered only when the click lands on a row.
         If hitInfo.InRow Then
-            Dim column As Notifications.Notification.Attachment = CType(view.GetRow(view.FocusedRowHandle), Notifications.Notification.Attachment)
+            Dim anexo As Notifications.Notification.Attachment = CType(view.GetRow(view.FocusedRowHandle), Notifications.Notification.Attachment)
             Dim menu As DXSubMenuItem = CType(e.Menu, DXSubMenuItem)
             menu.Items.Clear()
-            menu.Items.Add(CreateCheckItem("Apagar", column, Me.txtImageCollection.Images(0)))
+            menu.Items.Add(CreateCheckItem("Apagar", anexo, Me.txtImageCollection.Images(0)))
         End If
     End Sub
 
@@ -369,11 +369,11 @@ Public Class NotificationForm
         Dim info As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = _grdView.CalcHitInfo(ea.Location)
 
         If info.InRow OrElse info.InRowCell Then
-            Dim column As Notifications.Notification.Attachment = CType(_grdView.GetRow(_grdView.FocusedRowHandle), Notifications.Notification.Attachment)
+            Dim anexo As Notifications.Notification.Attachment = CType(_grdView.GetRow(_grdView.FocusedRowHandle), Notifications.Notification.Attachment)
             ' A random temp name with the attachment's extension, lowercased, lets the shell open
             ' it with the associated program. For example "Report.PDF" becomes "k3j2a1bq.pdf".
-            Dim tempFile As String = Path.ChangeExtension(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()), Path.GetExtension(column.Name).ToLower)
-            My.Computer.FileSystem.WriteAllBytes(tempFile, column.File, True)
+            Dim tempFile As String = Path.ChangeExtension(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()), Path.GetExtension(anexo.Name).ToLower)
+            My.Computer.FileSystem.WriteAllBytes(tempFile, anexo.File, True)
             System.Diagnostics.Process.Start(tempFile)
         End If
     End Sub

@@ -236,15 +236,15 @@ Namespace ComponentesVisuais
                                       ' layout into memory. They reach the database only through
                                       ' SaveLayout.
                                       findFilterText = CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).FindFilterText()
-                                      stream1 = New MemoryStream
-                                      CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).SaveLayoutToStream(stream1)
+                                      layoutStream = New MemoryStream
+                                      CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).SaveLayoutToStream(layoutStream)
 
                                   End Sub
             AddHandler Me.Popup, Sub(ss, ee)
                                      ' stream1 starts as an empty MemoryStream, so nothing is
                                      ' restored until a layout has been loaded from the database
                                      ' or captured on a close.
-                                     If stream1.Length > 0 Then
+                                     If layoutStream.Length > 0 Then
                                          Dim dic As New Dictionary(Of String, String)
                                          CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).BeginUpdate()
                                          ' With no columns yet, no captions are kept and the
@@ -257,7 +257,7 @@ Namespace ComponentesVisuais
                                          ' are recorded first and put back afterwards, so captions
                                          ' set in code win over stored ones. Columns missing from
                                          ' the dictionary keep the restored caption.
-                                         CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).RestoreLayoutFromStream(New MemoryStream(stream1.ToArray()))
+                                         CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).RestoreLayoutFromStream(New MemoryStream(layoutStream.ToArray()))
                                          If dic.Any() Then
                                              CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).Columns.AsEnumerable.ToList.ForEach(Sub(c)
                                                                                                                                                                         If (dic.ContainsKey(c.FieldName.ToString())) Then
@@ -306,7 +306,7 @@ Namespace ComponentesVisuais
         Private _EntradaId As String
         Private _UtilizadorId As Integer = 0
 #Region "Layout Manager"
-        Dim stream1 As New MemoryStream
+        Dim layoutStream As New MemoryStream
         Private findFilterText As String
         Private Sub LoadLayout()
             Try
@@ -317,7 +317,7 @@ Namespace ComponentesVisuais
                 ' stream1 as it was.
                 Dim result As Byte() = DropDownLayoutManager.GetXMLGrid(StConnection, EntradaId, UtilizadorId, Me.Name)
                 If result IsNot Nothing Then
-                    stream1 = New MemoryStream(result)
+                    layoutStream = New MemoryStream(result)
                 End If
             Catch ex As Exception
                 ' Load errors are rethrown as BErrorException and reach the caller of
@@ -336,9 +336,9 @@ Namespace ComponentesVisuais
                 If String.IsNullOrEmpty(StConnection) Then Exit Sub
                 ' This saves the grid as it is now, not the last captured stream, and refreshes
                 ' stream1 with it.
-                stream1 = New MemoryStream()
-                Me.Properties.View.SaveLayoutToStream(stream1)
-                DropDownLayoutManager.Gravar_Layout(StConnection, EntradaId, UtilizadorId, Me.Name, stream1.ToArray(), "")
+                layoutStream = New MemoryStream()
+                Me.Properties.View.SaveLayoutToStream(layoutStream)
+                DropDownLayoutManager.Gravar_Layout(StConnection, EntradaId, UtilizadorId, Me.Name, layoutStream.ToArray(), "")
                 ' The success message appears only after the layout has been written.
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
             Catch ex As Exception
@@ -601,8 +601,8 @@ Namespace ComponentesVisuais
             ' The layout is captured here only when the view has an active filter. Otherwise
             ' stream1 keeps the last loaded or captured layout.
             If Not String.IsNullOrEmpty(CType(CType(Me.Properties, RepositoryItemGridLookUpEditBase).View, DevExpress.XtraGrid.Views.Grid.GridView).ActiveFilterString) Then
-                stream1 = New MemoryStream
-                CType(CType(Me.Properties, RepositoryItemGridLookUpEditBase).View, DevExpress.XtraGrid.Views.Grid.GridView).SaveLayoutToStream(stream1)
+                layoutStream = New MemoryStream
+                CType(CType(Me.Properties, RepositoryItemGridLookUpEditBase).View, DevExpress.XtraGrid.Views.Grid.GridView).SaveLayoutToStream(layoutStream)
             End If
             MyBase.ClosePopup(closeMode)
         End Sub

@@ -275,7 +275,7 @@ Public Class MyTileLayout
         End If
 
         Dim iTile As Integer = Me.Groups(iGroup).Items.IndexOf(TileItem_)
-        Dim iTile_ As DevExpress.XtraEditors.TileItem = Me.Groups(iGroup).Items.Item(iTile)
+        Dim tileNoGrupo As DevExpress.XtraEditors.TileItem = Me.Groups(iGroup).Items.Item(iTile)
         If Item_.AnimateTile Then
           AnimateThereAreTiles = True
 
@@ -326,10 +326,10 @@ Public Class MyTileLayout
         Else
 
           ' Clearing the frames stops a tile that animated on an earlier refresh.
-          iTile_.Frames.Clear() ' remove default frame
+          tileNoGrupo.Frames.Clear() ' remove default frame
           ' The size markup renders because AllowHtmlText was set when the tile was created.
-          iTile_.Text = "<size=+3>" & Item_.TextFrame1 & "</size>"
-          iTile_.Image = Item_.Icon
+          tileNoGrupo.Text = "<size=+3>" & Item_.TextFrame1 & "</size>"
+          tileNoGrupo.Image = Item_.Icon
           If Not String.IsNullOrEmpty(Item_.TextFrame2) Then
             Dim TileItemElement1_ As DevExpress.XtraEditors.TileItemElement
             ' Cria primeiro elemento que é o badge
@@ -338,13 +338,13 @@ Public Class MyTileLayout
             Else
               TileItemElement1_ = New DevExpress.XtraEditors.TileItemElement()
               ' adds element to the collection
-              iTile_.Elements.Add(TileItemElement1_)
+              tileNoGrupo.Elements.Add(TileItemElement1_)
             End If
             TileItemElement1_.Text = Item_.TextFrame2
             TileItemElement1_.TextAlignment = DevExpress.XtraEditors.TileItemContentAlignment.BottomRight
           End If
         End If
-        iTile_ = Nothing
+        tileNoGrupo = Nothing
         '*** Altera de acordo com o que é passado no Tile
         If iTile > 0 Then
           ' Reached only for tiles at index 1 or higher in their group, because the check above

@@ -13,9 +13,9 @@ Public Class AddAttributes : Inherits APopUpForm
     End Sub
 
     Private Sub txtGroup_EditValueChanged(sender As Object, e As EventArgs) Handles txtGroup.EditValueChanged
-        Dim GroupChecks As String = txtGroup.Properties.GetCheckedItems()
+        Dim checkedCodes As String = txtGroup.Properties.GetCheckedItems()
         ' Stays Nothing until the first check change, and keeps the order of Attributes.
-        SelectedAttributes = Attributes.Where(Function(report) ContainsItem(GroupChecks, report.CodAtributo.ToString)).ToList()
+        SelectedAttributes = Attributes.Where(Function(attr) ContainsItem(checkedCodes, attr.CodAtributo.ToString)).ToList()
     End Sub
 
     Private Function ContainsItem(CheckedItems As String, Item As String)

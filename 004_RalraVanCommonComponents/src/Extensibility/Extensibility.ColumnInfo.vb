@@ -54,14 +54,14 @@ Partial Public Class Extensibility
 
         ' This cast relies on the grid raising DoubleClick with DXMouseEventArgs.
         Dim mea As DevExpress.Utils.DXMouseEventArgs = e
-        Dim ev As GridView = sender
+        Dim view As GridView = sender
 
-        Dim hi As GridHitInfo = ev.CalcHitInfo(mea.Location)
+        Dim hi As GridHitInfo = view.CalcHitInfo(mea.Location)
         ' Clicks outside a row or cell are ignored. The row read below is the focused row, not the
         ' hit row.
         If hi.InRow = False AndAlso hi.InRowCell = False Then Exit Sub
 
-        Dim Attribute As Lanletia.Shared.Libraries.Extensibility.AttributeValue = ev.GetRow(ev.FocusedRowHandle)
+        Dim Attribute As Lanletia.Shared.Libraries.Extensibility.AttributeValue = view.GetRow(view.FocusedRowHandle)
 
         If Not Attribute Is Nothing Then
             If Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc OrElse Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc Then
@@ -77,7 +77,7 @@ Partial Public Class Extensibility
             ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey Then
                 If Not InqueritoHelper Is Nothing AndAlso Not String.IsNullOrEmpty(Attribute.Valor) Then
                     ' The survey opens with the grid's form as its owner.
-                    InqueritoHelper.AbrirInquerito(Attribute.Valor, CType(ev.GridControl, Control).FindForm)
+                    InqueritoHelper.AbrirInquerito(Attribute.Valor, CType(view.GridControl, Control).FindForm)
                 End If
             ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery Then
                 Dim galeria As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) = Attribute.ValorObj

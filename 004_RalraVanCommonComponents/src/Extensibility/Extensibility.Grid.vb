@@ -403,14 +403,14 @@ Partial Public Class Extensibility
             Case "Valor"
                 Select Case atributo.Type
                     Case Attribute.enumType.Html
-                        ' RichEditControl works as a converter here: the plain text goes in and
+                        ' ConversorRtf works as a converter here: the plain text goes in and
                         ' its RTF is written to both the row cell and the attribute.
-                        RichEditControl.Text = CStr(e.Value)
-                        grid.SetRowCellValue(grid.FocusedRowHandle, "ValorRTF", RichEditControl.RtfText)
-                        atributo.ValorRtf = RichEditControl.RtfText
+                        ConversorRtf.Text = CStr(e.Value)
+                        grid.SetRowCellValue(grid.FocusedRowHandle, "ValorRTF", ConversorRtf.RtfText)
+                        atributo.ValorRtf = ConversorRtf.RtfText
                     Case Else
                         'Quando se faz undo nao remove string
-                        RichEditControl.Text = CStr(e.Value)
+                        ConversorRtf.Text = CStr(e.Value)
                         grid.SetRowCellValue(grid.FocusedRowHandle, "ValorRTF", e.Value)
                 End Select
                 If [ReadOnly] Then Exit Sub

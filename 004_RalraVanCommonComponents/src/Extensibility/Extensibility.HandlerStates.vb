@@ -40,10 +40,10 @@ Partial Public Class Extensibility
         ''' </summary>
         Friend Sub DocumentProcessExited(ByVal ss As System.Diagnostics.Process, ByVal ee As EventArgs)
             WaitFormController.Instance.CloseWaitForm()
-            Dim stream As Integer? = parentScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
+            Dim novoDocumentoId As Integer? = parentScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
             With CType(parentScope.Atributo, Lanletia.Shared.Libraries.Extensibility.AttributeValue)
-                If (stream.HasValue) Then
-                    .Valor = CType(stream, String)
+                If (novoDocumentoId.HasValue) Then
+                    .Valor = CType(novoDocumentoId, String)
                 Else
                     .Valor = Nothing
                 End If
@@ -297,9 +297,9 @@ Partial Public Class Extensibility
         Friend Sub DocumentProcessExited(ByVal ss As System.Diagnostics.Process, ByVal ee As EventArgs)
             ' Closes the wait form that was shown before Office was launched.
             WaitFormController.Instance.CloseWaitForm()
-            Dim stream As Integer? = ownerScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
-            If (stream.HasValue) Then
-                ownerScope.Atributo.ValorDefeito = CType(stream, String)
+            Dim novoDocumentoId As Integer? = ownerScope.Documentos.NewDocumentWithFile(Path.GetFileName(filePath), File.ReadAllBytes(filePath))
+            If (novoDocumentoId.HasValue) Then
+                ownerScope.Atributo.ValorDefeito = CType(novoDocumentoId, String)
             Else
                 ownerScope.Atributo.ValorDefeito = Nothing
             End If

@@ -387,16 +387,16 @@ Namespace Extensibility
         ''' </summary>
         Private Sub grdViewExtensibility_RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles grdViewExtensibility.RowCellStyle
 
-            Dim hit As AttributeValue = DirectCast(Me.grdViewExtensibility.GetRow(e.RowHandle), AttributeValue)
+            Dim atributo As AttributeValue = DirectCast(Me.grdViewExtensibility.GetRow(e.RowHandle), AttributeValue)
 
-            If hit IsNot Nothing Then
-                If hit.Type = Attribute.enumType.Separator Then
+            If atributo IsNot Nothing Then
+                If atributo.Type = Attribute.enumType.Separator Then
                     e.Appearance.BackColor = Drawing.ColorTranslator.FromHtml("#E2EAFD")
 
                     If e.Column.FieldName = "Descricao" Then
                         e.Appearance.Font = New Drawing.Font(e.Appearance.Font.FontFamily, e.Appearance.Font.Size, FontStyle.Bold)
                     End If
-                ElseIf e.Column.FieldName = "Valor" AndAlso hit.HasError Then
+                ElseIf e.Column.FieldName = "Valor" AndAlso atributo.HasError Then
                     e.Appearance.BackColor = Color.Transparent
                     e.Appearance.BackColor2 = Drawing.ColorTranslator.FromHtml("#E3DAEB")
                 End If

@@ -162,7 +162,7 @@ Namespace Extensibility
         <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)>
         Public Property AllowHtmlEdit As Boolean = True
 
-        Dim RichEditControl As New DevExpress.XtraRichEdit.RichEditDocumentServer
+        Dim ConversorRtf As New DevExpress.XtraRichEdit.RichEditDocumentServer
         Private _InformacoesColunas As List(Of InformacaoColuna) = Nothing
         Private Property InformacoesColunas As List(Of InformacaoColuna)
             Get

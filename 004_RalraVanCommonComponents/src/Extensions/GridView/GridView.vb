@@ -229,9 +229,9 @@ Public Module GridView
     <System.Runtime.CompilerServices.Extension>
     Public Sub AtivarDragAndDrop(ByVal view As DevExpress.XtraGrid.Views.Grid.GridView, ByVal grid As GridControl, manager As BehaviorManager)
         Dim dragDropBehavior As DragDropBehavior = manager.GetBehavior(Of DragDropBehavior)(view)
-        Dim continueAsTab = False
+        Dim arrastoRecusado = False
         AddHandler dragDropBehavior.EndDragDrop, Sub(sender As Object, e As EndDragDropEventArgs)
-                                                     If continueAsTab Then Return
+                                                     If arrastoRecusado Then Return
                                                      ' Each row takes its position on screen plus one.
                                                      ' The row shown third gets Sequencia 3, whatever its
                                                      ' value was before.
@@ -250,11 +250,11 @@ Public Module GridView
                                                        ' EndDragDrop skip renumbering for the cancelled
                                                        ' drag.
                                                        If view.SortedColumns.Any() OrElse Not view.OptionsBehavior.Editable Then
-                                                           continueAsTab = True
+                                                           arrastoRecusado = True
                                                            e.Cancel = True
                                                            Return
                                                        End If
-                                                       continueAsTab = False
+                                                       arrastoRecusado = False
                                                    End Sub
         AddHandler dragDropBehavior.DragOver, Sub(sender As Object, e As DragOverEventArgs)
                                                   If Not view.OptionsBehavior.Editable Then Return
