@@ -196,7 +196,7 @@ Public Class AtributoValorTabelaDadosForm
 
         AddHandler metodoEditControl.Popup, Sub(s2, e2)
 
-                                                Dim searchView As DevExpress.XtraGrid.Views.Grid.GridView = CType(CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties, DevExpress.XtraEditors.Repository.RepositoryItemGridLookUpEditBase).View
+                                                Dim searchView As DevExpress.XtraGrid.Views.Grid.GridView = CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View
 
                                                 ' The lookup column layout is saved per user,
                                                 ' attribute and module, and is applied each time the
@@ -209,7 +209,7 @@ Public Class AtributoValorTabelaDadosForm
 
         AddHandler metodoEditControl.CloseUp, Sub(s2, e2)
 
-                                                  Dim searchView As DevExpress.XtraGrid.Views.Grid.GridView = CType(CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties, DevExpress.XtraEditors.Repository.RepositoryItemGridLookUpEditBase).View
+                                                  Dim searchView As DevExpress.XtraGrid.Views.Grid.GridView = CType(s2, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View
 
                                                   Dim memoryStream = New MemoryStream()
                                                   searchView.SaveLayoutToStream(memoryStream)

@@ -167,7 +167,7 @@ Public Class AuditHistory
 
         operationImageCombo.GlyphAlignment = DevExpress.Utils.HorzAlignment.Center
 
-        Me.grdAuditsView.Columns("Operation").ColumnEdit = DirectCast(operationImageCombo, DevExpress.XtraEditors.Repository.RepositoryItem)
+        Me.grdAuditsView.Columns("Operation").ColumnEdit = operationImageCombo
 
         Me.txtConfiguration.Properties.ValueMember = "Id"
         Me.txtConfiguration.Properties.DisplayMember = "Description"

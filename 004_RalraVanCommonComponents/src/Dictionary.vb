@@ -435,18 +435,18 @@ Public Class Dictionary
             ' Only the "Language.Description" column keeps the grid's own menu; every other column
             ' gets it cleared and rebuilt.
             If e.HitInfo.Column.FieldName <> "Language.Description" Then
-                CType(e.Menu, DXSubMenuItem).Items.Clear()
+                e.Menu.Items.Clear()
                 If view.IsNewItemRow(row) Then
                     ' On the new-item row the pending row is committed and the menu is left empty.
                     view.UpdateCurrentRow()
                     Exit Sub
                 End If
 
-                CType(e.Menu, DXSubMenuItem).Items.Add(CreateMenuItem(view,
+                e.Menu.Items.Add(CreateMenuItem(view,
                      My.Resources.Errors.Traduzir,
                      Lanletia.QuavaTia.Imagens.UtilidadesImagem.GetDevExpressIcone("Viewonweb"),
                      MenuColumnInfo.EnumOperation.Translate))
-                CType(e.Menu, DXSubMenuItem).Items.Add(CreateMenuItem(view,
+                e.Menu.Items.Add(CreateMenuItem(view,
                      My.Resources.Errors.LocalizarESubstituir,
                      Lanletia.QuavaTia.Imagens.UtilidadesImagem.GetDevExpressIcone("replace"),
                      MenuColumnInfo.EnumOperation.FindAndReplace))
@@ -465,9 +465,9 @@ Public Class Dictionary
                     replaceLanguagesMenu.Items.Add(menuitem)
                 Next
 
-                CType(e.Menu, DXSubMenuItem).Items.Add(replaceLanguagesMenu)
+                e.Menu.Items.Add(replaceLanguagesMenu)
                 If DictionaryModeServer Then
-                    CType(e.Menu, DXSubMenuItem).Items.Add(CreateMenuItem(view,
+                    e.Menu.Items.Add(CreateMenuItem(view,
                     "Excluir do dicionário",
                     Lanletia.QuavaTia.Imagens.UtilidadesImagem.GetDevExpressIcone("Delete"),
                     MenuColumnInfo.EnumOperation.ExcludeFromDictionary))

@@ -282,8 +282,8 @@ Public Class LayoutFormularioServico
                           End If
 
                           'Só adiciona se o menu não está já visível
-                          If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(menuItem.Tag, MenuColumnInfo).Operation) Then
-                            CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(menuItem)
+                          If Not e.Menu.Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(menuItem.Tag, MenuColumnInfo).Operation) Then
+                            e.Menu.Items.Add(menuItem)
                           End If
                           comecaGrupo = False
                         End Sub)
@@ -295,8 +295,8 @@ Public Class LayoutFormularioServico
       Dim menuLayouts As New DXSubMenuItem(DictionaryController.Instance.GetDictionaryValue("Layouts")) With {.BeginGroup = True}
 
       'Só adiciona se o menu não está já visível
-      If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) Not String.IsNullOrEmpty(item.Caption) AndAlso item.Caption = menuLayouts.Caption) Then
-        CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(menuLayouts)
+      If Not e.Menu.Items.Any(Function(item) Not String.IsNullOrEmpty(item.Caption) AndAlso item.Caption = menuLayouts.Caption) Then
+        e.Menu.Items.Add(menuLayouts)
       End If
 
       LayoutsEcra.ForEach(Sub(layout)
@@ -334,8 +334,8 @@ Public Class LayoutFormularioServico
                               subMenuLayout.Items.Add(apagar)
                             End If
                           End Sub)
-    ElseIf CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items IsNot Nothing AndAlso CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any AndAlso CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Count > 1 AndAlso CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items(1) IsNot Nothing Then
-      CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items(1).Enabled = False
+    ElseIf e.Menu.Items IsNot Nothing AndAlso e.Menu.Items.Any AndAlso e.Menu.Items.Count > 1 AndAlso e.Menu.Items(1) IsNot Nothing Then
+      e.Menu.Items(1).Enabled = False
     End If
 
     ' Adiciona uma opção para atualizar o layout atual
@@ -345,7 +345,7 @@ Public Class LayoutFormularioServico
       atualizar = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Atualizar Layout"), layoutAtual, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/save_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False, DirectCast(sender, LayoutControl))
       atualizar.Enabled = layoutAtual.AllowUpdate
       'Só adiciona se o menu não está já visível
-      If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(atualizar.Tag, MenuColumnInfo).Operation) Then CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(atualizar)
+      If Not e.Menu.Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(atualizar.Tag, MenuColumnInfo).Operation) Then e.Menu.Items.Add(atualizar)
     End If
 
     Dim descLayout As Layout = Nothing
@@ -354,14 +354,14 @@ Public Class LayoutFormularioServico
     Dim gravar As DXMenuItem = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Layout"), descLayout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, Not LayoutsEcra.Any, DirectCast(sender, LayoutControl))
     gravar.Enabled = UtilizadorPodeGravarNovoLayout
     'Só adiciona se o menu não está já visível
-    If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(gravar.Tag, MenuColumnInfo).Operation) Then CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(gravar)
+    If Not e.Menu.Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(gravar.Tag, MenuColumnInfo).Operation) Then e.Menu.Items.Add(gravar)
 
     ' Adiciona uma opção para gravar um novo layout para todos os utilizadores
     descLayout = Nothing
     Dim gravar_Admin As DXMenuItem = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Layout como Supervisor"), descLayout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayoutSupervisor, False, DirectCast(sender, LayoutControl))
     gravar_Admin.Enabled = UtilizadorPodeGravarLayoutAdmin
     'Só adiciona se o menu não está já visível
-    If Not CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(gravar_Admin.Tag, MenuColumnInfo).Operation) Then CType(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(gravar_Admin)
+    If Not e.Menu.Items.Any(Function(item) item.Tag IsNot Nothing AndAlso CType(item.Tag, MenuColumnInfo).Operation = CType(gravar_Admin.Tag, MenuColumnInfo).Operation) Then e.Menu.Items.Add(gravar_Admin)
 
   End Sub
 

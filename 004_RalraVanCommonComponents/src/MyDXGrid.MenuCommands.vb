@@ -346,7 +346,7 @@ Partial Public Class MyDXGrid
                     gridV.Columns(NovoBindingId).DisplayFormat.FormatType = CType(f.Formato, DevExpress.Utils.FormatType)
                 End If
                 If Not String.IsNullOrEmpty(f.Mascara) Then
-                    gridV.Columns(NovoBindingId).DisplayFormat.FormatString = CStr(f.Mascara)
+                    gridV.Columns(NovoBindingId).DisplayFormat.FormatString = f.Mascara
                 End If
                 ' The editor mode is set before the optional editor opens, so the first
                 ' opening already offers both visual and text editing.

@@ -136,21 +136,19 @@ Public Class MyMemoEdit : Inherits DevExpress.XtraEditors.MemoEdit : Implements 
     ''PROPs desta classe TextEdit
     Public Property MaxLength() As Integer
         Get
-            ' The cast relies on the memo's repository item deriving from RepositoryItemTextEdit,
-            ' which holds MaxLength.
-            Return CInt(CType(MyBase.Properties, DevExpress.XtraEditors.Repository.RepositoryItemTextEdit).MaxLength)
+            Return MyBase.Properties.MaxLength
         End Get
         Set(ByVal Value As Integer)
-            CType(MyBase.Properties, DevExpress.XtraEditors.Repository.RepositoryItemTextEdit).MaxLength = Value
+            MyBase.Properties.MaxLength = Value
         End Set
     End Property
 
     Public Property CharacterCasing() As System.Windows.Forms.CharacterCasing
         Get
-            Return CType(MyBase.Properties, DevExpress.XtraEditors.Repository.RepositoryItemTextEdit).CharacterCasing
+            Return MyBase.Properties.CharacterCasing
         End Get
         Set(ByVal Value As System.Windows.Forms.CharacterCasing)
-            CType(MyBase.Properties, DevExpress.XtraEditors.Repository.RepositoryItemTextEdit).CharacterCasing = Value
+            MyBase.Properties.CharacterCasing = Value
         End Set
     End Property
 

@@ -235,31 +235,31 @@ Namespace ComponentesVisuais
                                       ' Every close captures the current search text and grid
                                       ' layout into memory. They reach the database only through
                                       ' SaveLayout.
-                                      findFilterText = CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).FindFilterText()
+                                      findFilterText = TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.FindFilterText()
                                       layoutStream = New MemoryStream
-                                      CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).SaveLayoutToStream(layoutStream)
+                                      TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.SaveLayoutToStream(layoutStream)
 
                                   End Sub
             AddHandler Me.Popup, Sub(ss, ee)
-                                     ' stream1 starts as an empty MemoryStream, so nothing is
+                                     ' layoutStream starts as an empty MemoryStream, so nothing is
                                      ' restored until a layout has been loaded from the database
                                      ' or captured on a close.
                                      If layoutStream.Length > 0 Then
                                          Dim dic As New Dictionary(Of String, String)
-                                         CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).BeginUpdate()
+                                         TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.BeginUpdate()
                                          ' With no columns yet, no captions are kept and the
                                          ' restored ones stay.
-                                         If CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).Columns IsNot Nothing AndAlso CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).Columns.Any() Then
-                                             dic = CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).Columns.ToDictionary(Of String, String)(Function(c) c.FieldName.ToString(), Function(c) c.Caption)
+                                         If TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.Columns IsNot Nothing AndAlso TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.Columns.Any() Then
+                                             dic = TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.Columns.ToDictionary(Of String, String)(Function(c) c.FieldName.ToString(), Function(c) c.Caption)
                                          End If
                                          ' RestoreLayoutFromStream also restores the column
                                          ' captions that were saved with the layout. The captions
                                          ' are recorded first and put back afterwards, so captions
                                          ' set in code win over stored ones. Columns missing from
                                          ' the dictionary keep the restored caption.
-                                         CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).RestoreLayoutFromStream(New MemoryStream(layoutStream.ToArray()))
+                                         TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.RestoreLayoutFromStream(New MemoryStream(layoutStream.ToArray()))
                                          If dic.Any() Then
-                                             CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).Columns.AsEnumerable.ToList.ForEach(Sub(c)
+                                             TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.Columns.AsEnumerable.ToList.ForEach(Sub(c)
                                                                                                                                                                         If (dic.ContainsKey(c.FieldName.ToString())) Then
                                                                                                                                                                             c.Caption = dic.Item(c.FieldName.ToString())
                                                                                                                                                                         End If
@@ -271,7 +271,7 @@ Namespace ComponentesVisuais
                                          ' First throws if the popup has no control named
                                          ' "teFind".
                                          TryCast(TryCast(ss, DevExpress.Utils.Win.IPopupControl).PopupWindow.Controls.Find("teFind", True).First, TextEdit).Text = findFilterText
-                                         CType(TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View, GridView).EndUpdate()
+                                         TryCast(ss, DevExpress.XtraEditors.SearchLookUpEdit).Properties.View.EndUpdate()
                                      End If
                                  End Sub
             Me._Helper.HasLayoutManagerOption = True
@@ -314,7 +314,7 @@ Namespace ComponentesVisuais
                 If String.IsNullOrEmpty(StConnection) Then Exit Sub
                 ' Saved layouts are keyed by connection, entry id, user id and the control's Name,
                 ' so renaming the control leaves its saved layouts unused. A Nothing result leaves
-                ' stream1 as it was.
+                ' layoutStream as it was.
                 Dim result As Byte() = DropDownLayoutManager.GetXMLGrid(StConnection, EntradaId, UtilizadorId, Me.Name)
                 If result IsNot Nothing Then
                     layoutStream = New MemoryStream(result)
@@ -335,7 +335,7 @@ Namespace ComponentesVisuais
 
                 If String.IsNullOrEmpty(StConnection) Then Exit Sub
                 ' This saves the grid as it is now, not the last captured stream, and refreshes
-                ' stream1 with it.
+                ' layoutStream with it.
                 layoutStream = New MemoryStream()
                 Me.Properties.View.SaveLayoutToStream(layoutStream)
                 DropDownLayoutManager.Gravar_Layout(StConnection, EntradaId, UtilizadorId, Me.Name, layoutStream.ToArray(), "")
@@ -350,7 +350,7 @@ Namespace ComponentesVisuais
         Private Sub LimparLayoutToolStripMenuItem_Click()
             Try
                 If String.IsNullOrEmpty(StConnection) Then Exit Sub
-                ' Only the stored copy is removed. stream1 is left as it is, so the current layout
+                ' Only the stored copy is removed. layoutStream is left as it is, so the current layout
                 ' still applies to later popups in this session.
                 DropDownLayoutManager.Limpar_Layout(StConnection, UtilizadorId, EntradaId, Me.Name)
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgClearLayout, MessageController.enumIcon.Success)
@@ -599,10 +599,10 @@ Namespace ComponentesVisuais
 
         Protected Overrides Sub ClosePopup(closeMode As PopupCloseMode)
             ' The layout is captured here only when the view has an active filter. Otherwise
-            ' stream1 keeps the last loaded or captured layout.
-            If Not String.IsNullOrEmpty(CType(CType(Me.Properties, RepositoryItemGridLookUpEditBase).View, DevExpress.XtraGrid.Views.Grid.GridView).ActiveFilterString) Then
+            ' layoutStream keeps the last loaded or captured layout.
+            If Not String.IsNullOrEmpty(Me.Properties.View.ActiveFilterString) Then
                 layoutStream = New MemoryStream
-                CType(CType(Me.Properties, RepositoryItemGridLookUpEditBase).View, DevExpress.XtraGrid.Views.Grid.GridView).SaveLayoutToStream(layoutStream)
+                Me.Properties.View.SaveLayoutToStream(layoutStream)
             End If
             MyBase.ClosePopup(closeMode)
         End Sub

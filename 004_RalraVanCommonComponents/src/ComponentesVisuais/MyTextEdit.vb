@@ -136,7 +136,7 @@ Public Class MyTextEdit : Inherits DevExpress.XtraEditors.TextEdit : Implements 
         Get
             ' Passes straight through to the repository item, so a designer setting there and this
             ' property are the same value.
-            Return CInt(MyBase.Properties.MaxLength)
+            Return MyBase.Properties.MaxLength
         End Get
         Set(ByVal Value As Integer)
             MyBase.Properties.MaxLength = Value

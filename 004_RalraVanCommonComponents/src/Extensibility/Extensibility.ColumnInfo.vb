@@ -77,7 +77,7 @@ Partial Public Class Extensibility
             ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey Then
                 If Not InqueritoHelper Is Nothing AndAlso Not String.IsNullOrEmpty(Attribute.Valor) Then
                     ' The survey opens with the grid's form as its owner.
-                    InqueritoHelper.AbrirInquerito(Attribute.Valor, CType(view.GridControl, Control).FindForm)
+                    InqueritoHelper.AbrirInquerito(Attribute.Valor, view.GridControl.FindForm)
                 End If
             ElseIf Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery Then
                 Dim galeria As IEnumerable(Of Lanletia.Shared.Libraries.Interfaces.Multimedia.IMultimedia) = Attribute.ValorObj

@@ -57,8 +57,8 @@ Partial Public Class Extensibility
 
         Friend Sub ApplyCaption(ByVal c As DevExpress.XtraGrid.Columns.GridColumn)
             ' The dictionary maps field names to captions; columns not listed keep their caption.
-            If _LegendasColunas.ContainsKey(c.FieldName.ToString()) Then
-                c.Caption = _LegendasColunas(c.FieldName.ToString())
+            If _LegendasColunas.ContainsKey(c.FieldName) Then
+                c.Caption = _LegendasColunas(c.FieldName)
             End If
         End Sub
     End Class
@@ -436,7 +436,7 @@ Partial Public Class Extensibility
             ' renumbering.
             If view.SortedColumns.Any OrElse Not view.OptionsBehavior.Editable Then
                 arrastoRecusado = True
-                CType(e, System.ComponentModel.CancelEventArgs).Cancel = True
+                e.Cancel = True
             Else
                 arrastoRecusado = False
             End If

@@ -244,7 +244,7 @@ Namespace Extensibility
                                                                   ' is not read-only and sequence changes are allowed.
                                                                   ' Clicks on headers or empty space get the standard
                                                                   ' menu only.
-                                                                  If CType(grdViewExtensibility, GridView).CalcHitInfo(e.Point).InRow AndAlso CType(grdViewExtensibility, GridView).OptionsBehavior.Editable AndAlso Not _ReadOnly AndAlso PermiteAlterarSequencia Then
+                                                                  If grdViewExtensibility.CalcHitInfo(e.Point).InRow AndAlso grdViewExtensibility.OptionsBehavior.Editable AndAlso Not _ReadOnly AndAlso PermiteAlterarSequencia Then
 
                                                                       Dim SubirSequenciaItem As New DXMenuItem(DictionaryController.Instance.GetDictionaryValue("Subir (Sequência)"), Sub(s1 As Object, e1 As EventArgs) Extensions.GridView.GridView.SubirNaSequencia(grdViewExtensibility),
                                                                                                              Imagens.UtilidadesImagem.GetDevExpressIcone("moveup", DevExpress.Utils.Design.ImageType.Colored,
@@ -254,16 +254,13 @@ Namespace Extensibility
                                                                       ' Starts a new group so the sequence items sit apart
                                                                       ' from the menu items already present.
                                                                       SubirSequenciaItem.BeginGroup = True
-                                                                      ' e.Menu is cast with DirectCast, so a menu that is
-                                                                      ' not a DXSubMenuItem would throw here.
-                                                                      DirectCast(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(SubirSequenciaItem)
+                                                                      e.Menu.Items.Add(SubirSequenciaItem)
 
                                                                       Dim DescerSequenciaItem As New DXMenuItem(DictionaryController.Instance.GetDictionaryValue("Descer (Sequência)"), Sub(s1 As Object, e1 As EventArgs) Extensions.GridView.GridView.DescerNaSequencia(grdViewExtensibility),
                                                                                                              Imagens.UtilidadesImagem.GetDevExpressIcone("movedown", DevExpress.Utils.Design.ImageType.Colored,
                                                                                                                                                          DevExpress.Utils.Design.ImageSize.Small))
                                                                       DescerSequenciaItem.BeginGroup = False
-                                                                      Dim ItemBase As DXSubMenuItem = DirectCast(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem)
-                                                                      ItemBase.Items.Add(DescerSequenciaItem)
+                                                                      e.Menu.Items.Add(DescerSequenciaItem)
 
                                                                   End If
                                                               End Sub

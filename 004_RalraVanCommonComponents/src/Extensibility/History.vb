@@ -142,7 +142,7 @@ Public Class History
                 ' For other types, or an empty RTF value, the grid's default menu is left as it
                 ' is.
                 If Controller.Attribute.Type = Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML AndAlso Not String.IsNullOrEmpty(row.ValueRtf) Then
-                    With DirectCast(e.Menu, DXSubMenuItem)
+                    With e.Menu
                         ' Replaces the grid's own row menu, so only the RTF entry is offered on
                         ' rich values.
                         .Items.Clear()
