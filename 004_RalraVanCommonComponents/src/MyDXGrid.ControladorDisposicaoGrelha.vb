@@ -132,7 +132,7 @@ Partial Public Class MyDXGrid
             'Reset the list
             lista.Clear()
             'Has more than one view (View 0 is the master one)
-            If CType(Me.grelha.GridControl, GridControl).Views.Count = 1 Then
+            If Me.grelha.GridControl.Views.Count = 1 Then
                 Return
             End If
             Dim campoChaveGrelha As GridColumn = grelha.Columns(Me.campoChave)

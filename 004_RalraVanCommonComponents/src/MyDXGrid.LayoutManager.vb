@@ -317,7 +317,7 @@ Partial Public Class MyDXGrid
                                             If objPrimaryView IsNot Nothing Then
                                                 Dim ColumnsFieldDic As New Dictionary(Of String, String)
                                                 If objPrimaryView.Columns IsNot Nothing AndAlso objPrimaryView.Columns.Any Then
-                                                    ColumnsFieldDic = objPrimaryView.Columns.ToDictionary(Function(c) c.FieldName.ToString, Function(c) c.Caption)
+                                                    ColumnsFieldDic = objPrimaryView.Columns.ToDictionary(Function(c) c.FieldName, Function(c) c.Caption)
                                                 End If
 
                                                 Dim ops As DevExpress.Utils.OptionsLayoutGrid = New DevExpress.Utils.OptionsLayoutGrid()

@@ -209,7 +209,7 @@ Partial Public Class MyDXGrid
                 If menu IsNot Nothing Then
                     ' The item is inserted two places before the end. For example, with 8
                     ' items it goes in at index 6.
-                    menu.Items.Insert(CInt(If(menu Is Nothing, Nothing, New Integer?(menu.Items.Count - 2))), MainMenu)
+                    menu.Items.Insert(menu.Items.Count - 2, MainMenu)
                 End If
 
             Catch ex As Exception
@@ -250,32 +250,32 @@ Partial Public Class MyDXGrid
             If Not String.IsNullOrEmpty(StConnection) Then
                 'Adicionar nova coluna Unbounded
                 Dim miAddUnboundedColumn = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Adicionar coluna"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Add"), MenuColumnInfo.enumOperation.AddUnboundedColumn, True, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miAddUnboundedColumn)
+                currentMenu.Items.Add(miAddUnboundedColumn)
 
                 'Adicionar nova coluna Unbounded SQL
                 Dim miAddUnboundedSQLColumn = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Adicionar coluna SQL"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Add"), MenuColumnInfo.enumOperation.AdicionarColunaUnboundedSQL, True, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miAddUnboundedSQLColumn)
+                currentMenu.Items.Add(miAddUnboundedSQLColumn)
 
                 ' Refresh, alter and delete are offered only for SQL columns, which are
                 ' recognised by the "AmbSql" prefix.
                 If columnInfo.StartsWith("AmbSql") Then
                     'Recarregar Dados colunas Unbounded
                     Dim miRefreshUnboundedSQLColumn = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Recarregar dados da coluna"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Refresh"), MenuColumnInfo.enumOperation.RefrescarColunaSQL, False, columnInfo)
-                    CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miRefreshUnboundedSQLColumn)
+                    currentMenu.Items.Add(miRefreshUnboundedSQLColumn)
 
                     'Alterar colunas Unbounded SQL
                     Dim miAlterarUnboundedSQLColumn = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Alterar coluna SQL"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Edit"), MenuColumnInfo.enumOperation.AlterarColunaSQL, False, columnInfo)
-                    CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miAlterarUnboundedSQLColumn)
+                    currentMenu.Items.Add(miAlterarUnboundedSQLColumn)
 
                     'Remover coluna Unbounded SQL
                     Dim miRemoveUnboundedSQLColumn = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Eliminar coluna SQL"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Delete"), MenuColumnInfo.enumOperation.EliminarColunaSQL, False, columnInfo)
-                    CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miRemoveUnboundedSQLColumn)
+                    currentMenu.Items.Add(miRemoveUnboundedSQLColumn)
                 End If
             End If
 
             Dim miFixedColumnMenu As New DevExpress.Utils.Menu.DXSubMenuItem(DictionaryController.Instance.GetDictionaryValue("Fixar coluna")) With {.BeginGroup = True}
             miFixedColumnMenu.ImageOptions.Image = UtilidadesImagem.GetDevExpressIcone("list", ImageType.Colored)
-            CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miFixedColumnMenu)
+            currentMenu.Items.Add(miFixedColumnMenu)
 
             'Desafixar Coluna
             Dim miDesafixarColuna = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Nenhum"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("list", ImageType.Colored), MenuColumnInfo.enumOperation.DesafixarColuna, False, columnInfo)
@@ -302,29 +302,29 @@ Partial Public Class MyDXGrid
                 miAtivarLarguraAutomatica = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Ativar largura automática"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("gridcolumnwidth", ImageType.Colored), MenuColumnInfo.enumOperation.AtivarLarguraAutomatica, False, columnInfo)
             End If
 
-            CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miAtivarLarguraAutomatica)
+            currentMenu.Items.Add(miAtivarLarguraAutomatica)
 
             If OpcoesExpandirColapsar Then
                 Dim miExpandirLinhasSelecionadas = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Expandir Linhas Selecionadas"), Layoutnulo, Nothing, MenuColumnInfo.enumOperation.ExpandirLinhasSelecionadas, True, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miExpandirLinhasSelecionadas)
+                currentMenu.Items.Add(miExpandirLinhasSelecionadas)
 
                 Dim miColapsarLinhasSelecionadas = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Colapsar Linhas Selecionadas"), Layoutnulo, Nothing, MenuColumnInfo.enumOperation.ColapsarLinhasSelecionadas, False, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miColapsarLinhasSelecionadas)
+                currentMenu.Items.Add(miColapsarLinhasSelecionadas)
             End If
 
             If _MenuExportarParaExcel Then
                 'Exportar Grelha
                 Dim miExportarGrelha = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Exportar grelha"), Layoutnulo, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/export/exporttoxls_16x16.png"), MenuColumnInfo.enumOperation.ExportExcel, Not OpcoesExpandirColapsar, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miExportarGrelha)
+                currentMenu.Items.Add(miExportarGrelha)
 
                 'Exportar Grelha Expandida
                 Dim miExportarAvancado = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Exportar grelha expandida"), Layoutnulo, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/export/exporttoxls_16x16.png"), MenuColumnInfo.enumOperation.ExportaAvancado, False, columnInfo)
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miExportarAvancado)
+                currentMenu.Items.Add(miExportarAvancado)
             End If
 
             'Impressão Grelha
             Dim miImpressaoGrelha = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Imprimir grelha"), Layoutnulo, UtilidadesImagem.GetDevExpressIcone("Print"), MenuColumnInfo.enumOperation.PrintPreview, False, columnInfo)
-            CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miImpressaoGrelha)
+            currentMenu.Items.Add(miImpressaoGrelha)
 
             ' The field is a nullable Boolean, and a value of Nothing counts as False here.
             ' The layout options therefore appear only when the field is explicitly True.
@@ -337,7 +337,7 @@ Partial Public Class MyDXGrid
                         End Sub)
 
                     Dim miSubmenu As New DXSubMenuItem(DictionaryController.Instance.GetDictionaryValue("Layouts")) With {.BeginGroup = True}
-                    CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miSubmenu)
+                    currentMenu.Items.Add(miSubmenu)
                     GetCurrentLayouts.ForEach(
                             Sub(f)
                                 ' Each layout is applied from its own submenu; one the user may update can also be made the
@@ -360,18 +360,18 @@ Partial Public Class MyDXGrid
                     'Editar Layout
                     Dim miEditItem = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Atualizar Layout"), MenuLayout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/save_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False, columnInfo)
                     miEditItem.Enabled = MenuLayout.AllowUpdate
-                    CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miEditItem)
+                    currentMenu.Items.Add(miEditItem)
                 End If
 
                 'Gravar Novo Layout
                 Dim miGravarLayoutNovo = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Layout"), Layoutnulo, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False, columnInfo)
                 miGravarLayoutNovo.Enabled = Me.UtilizadorPodeGravarNovoLayout
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miGravarLayoutNovo)
+                currentMenu.Items.Add(miGravarLayoutNovo)
 
                 'Gravar Novo Layout Supervisor
                 Dim miGravarLayoutNovoSupervisor = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Layout como Supervisor"), Layoutnulo, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayoutSupervisor, False, columnInfo)
                 miGravarLayoutNovoSupervisor.Enabled = Me.UtilizadorPodeGravarLayoutAdmin
-                CType(currentMenu, DevExpress.Utils.Menu.DXSubMenuItem).Items.Add(miGravarLayoutNovoSupervisor)
+                currentMenu.Items.Add(miGravarLayoutNovoSupervisor)
 
             End If
 

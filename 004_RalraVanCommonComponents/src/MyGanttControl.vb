@@ -77,7 +77,7 @@ Public Class MyGanttControl
                 .BeginGroup = True
             }
             menuModo.BeginGroup = True
-            CType(Menu, DXSubMenuItem).Items.Add(menuModo)
+            Menu.Items.Add(menuModo)
             AdicionaModoVisualizacao(menuModo, "Ambos", DevExpress.XtraGantt.GanttPanelVisibility.Both)
             AdicionaModoVisualizacao(menuModo, "Apenas Grelha", DevExpress.XtraGantt.GanttPanelVisibility.TreeList)
             AdicionaModoVisualizacao(menuModo, "Apenas Gantt", DevExpress.XtraGantt.GanttPanelVisibility.Chart)
@@ -89,7 +89,7 @@ Public Class MyGanttControl
                         ' Items whose Tag equals this GridStringId value are enabled only when the
                         ' current layout lets this user select columns. If no layout is current,
                         ' they keep their default state.
-                        CType(e.Menu, DXSubMenuItem).Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(CType(39, DevExpress.XtraGrid.Localization.GridStringId))).ToList().ForEach(
+                        e.Menu.Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(CType(39, DevExpress.XtraGrid.Localization.GridStringId))).ToList().ForEach(
                             Sub(i) i.Enabled = linha.UtilizadorPodeSelecionarColunas(IdUtilizador))
                     End Sub)
                 ' True only for the first layout item, so one group separator sits above the whole
@@ -103,14 +103,14 @@ Public Class MyGanttControl
                         valor = AdicionarElementoMenu(linha.Description, linha, Nothing, MenuColumnInformacao.EnumOperacao.AplicarLayout, OpcaoLayout)
                         If linha.Id = LayoutAtualId Then valor.Image = IconAplicar
 
-                        CType(Menu, DXSubMenuItem).Items.Add(valor)
+                        Menu.Items.Add(valor)
                         OpcaoLayout = False
                     End Sub)
 
                 Dim menuLayouts = New DXSubMenuItem(DictionaryController.Instance.GetDictionaryValue("Layouts")) With {
                     .BeginGroup = True
                 }
-                CType(Menu, DXSubMenuItem).Items.Add(menuLayouts)
+                Menu.Items.Add(menuLayouts)
 
                 ListaLayouts.ForEach(
                     Sub(linha)
@@ -148,27 +148,27 @@ Public Class MyGanttControl
                 ' The current layout is always listed, but it can only be overwritten when it
                 ' allows updates.
                 menuSave.Enabled = layoutAtual.AllowUpdate
-                CType(Menu, DXSubMenuItem).Items.Add(menuSave)
+                Menu.Items.Add(menuSave)
             End If
 
             ' A Nothing layout sends GravarLayout down the "new layout" branch of GuardarPesquisa.
             ' "Update" and "save as" share one operation and differ only by this argument.
             Dim menuSaveAs = AdicionarElementoMenu(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Layout"), Nothing, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInformacao.EnumOperacao.GravarLayout, False)
             menuSaveAs.Enabled = PodeGravarNovoLayout
-            CType(Menu, DXSubMenuItem).Items.Add(menuSaveAs)
+            Menu.Items.Add(menuSaveAs)
 
             Dim menuSaveAsSupervisor = AdicionarElementoMenu("Gravar Novo Layout como Supervisor", Nothing, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInformacao.EnumOperacao.GravarLayoutSupervisor, False)
             menuSaveAsSupervisor.Enabled = PodeGravarLayoutAdmin
-            CType(Menu, DXSubMenuItem).Items.Add(menuSaveAsSupervisor)
+            Menu.Items.Add(menuSaveAsSupervisor)
 
             Dim menuPrintPreview = New RichEditMenuItem(DictionaryController.Instance.GetDictionaryValue("Previsualizar"), AddressOf Previsualizar, UtilidadesImagem.GetDevExpressIcone("zoom", DevExpress.Utils.Design.ImageType.Colored16x16)) With {.BeginGroup = True}
-            CType(e.Menu, DXSubMenuItem).Items.Add(menuPrintPreview)
+            e.Menu.Items.Add(menuPrintPreview)
 
             Dim menuExportExcel = New RichEditMenuItem(DictionaryController.Instance.GetDictionaryValue("Exportar para Excel"), AddressOf ExportarExcel, UtilidadesImagem.GetDevExpressIcone("exporttoxlsx", DevExpress.Utils.Design.ImageType.Colored16x16))
-            CType(e.Menu, DXSubMenuItem).Items.Add(menuExportExcel)
+            e.Menu.Items.Add(menuExportExcel)
 
             Dim menuExportWord = New RichEditMenuItem(DictionaryController.Instance.GetDictionaryValue("Exportar para Word"), AddressOf ExportarWord, UtilidadesImagem.GetDevExpressIcone("exporttodocx", DevExpress.Utils.Design.ImageType.Colored16x16))
-            CType(e.Menu, DXSubMenuItem).Items.Add(menuExportWord)
+            e.Menu.Items.Add(menuExportWord)
         End If
     End Sub
 

@@ -136,7 +136,7 @@ Public Class NotificationForm
         Dim defaultimage As Image = UtilidadesImagem.GetDevExpressIcone("Question", CType(3, DevExpress.Utils.Design.ImageType))
         For index As Integer = 0 To Me.Linguas.Count - 1
             Dim lang As Lingua = Me.Linguas(index)
-            Dim code As String = BUtils.ACStr(lang.Code)
+            Dim code As String = lang.Code
             If String.IsNullOrEmpty(code) = False Then
                 Dim flag As Image = IconController.Instance.GetIcon(code, IconController.enumIconSize.Medium)
                 ' A missing flag icon falls back to the question image.
@@ -148,8 +148,8 @@ Public Class NotificationForm
 
                 ' Maps the language ID to its position in Linguas. That position is also the item
                 ' value and its image index, and the language handlers look it up both ways.
-                Me.IDLinguaIndex.Add(BUtils.ACInt(lang.ID), index)
-                Me.txtIDLingua.Properties.Items.Add(DictionaryController.Instance.GetDictionaryValue(BUtils.ACStr(lang.Descr)), New ImageComboBoxItem(index), index)
+                Me.IDLinguaIndex.Add(lang.ID, index)
+                Me.txtIDLingua.Properties.Items.Add(DictionaryController.Instance.GetDictionaryValue(lang.Descr), New ImageComboBoxItem(index), index)
             End If
         Next
         Me.txtIDLingua.Properties.SmallImages = images
@@ -331,8 +331,8 @@ Public Class NotificationForm
     Private Sub txtIDLingua_EditValueChanged(sender As Object, e As EventArgs) Handles txtIDLingua.EditValueChanged
         ' Only ImageComboBoxItem values whose index is known in IDLinguaIndex change LanguageCode.
         ' Anything else keeps the current code.
-        If Me.txtIDLingua.EditValue IsNot Nothing AndAlso Me.txtIDLingua.EditValue.GetType Is GetType(ImageComboBoxItem) AndAlso Me.IDLinguaIndex.Any(Function(w) w.Value = BUtils.ACInt(DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex)) Then
-            Dim indexLingua As Integer = BUtils.ACInt(DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex)
+        If Me.txtIDLingua.EditValue IsNot Nothing AndAlso Me.txtIDLingua.EditValue.GetType Is GetType(ImageComboBoxItem) AndAlso Me.IDLinguaIndex.Any(Function(w) w.Value = DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex) Then
+            Dim indexLingua As Integer = DirectCast(Me.txtIDLingua.EditValue, ImageComboBoxItem).ImageIndex
             Dim idLingua As Integer = Me.IDLinguaIndex.Where(Function(w) w.Value = indexLingua).FirstOrDefault.Key
 
             If Me.Linguas.Any(Function(w) w.ID = idLingua) Then
@@ -357,7 +357,7 @@ Public Class NotificationForm
         ' The delete menu is offered only when the click lands on a row.
         If hitInfo.InRow Then
             Dim anexo As Notifications.Notification.Attachment = CType(view.GetRow(view.FocusedRowHandle), Notifications.Notification.Attachment)
-            Dim menu As DXSubMenuItem = CType(e.Menu, DXSubMenuItem)
+            Dim menu As DXSubMenuItem = e.Menu
             menu.Items.Clear()
             menu.Items.Add(CreateCheckItem("Apagar", anexo, Me.txtImageCollection.Images(0)))
         End If

@@ -61,10 +61,10 @@ Public Class PedeLogin
     Sub BtnPassword_Click(sender As Object, e As EventArgs) Handles editPassword.ButtonClick
         If palavraPassVisivel Then
             ' Same bullet mask the designer sets.
-            CType(Me.editPassword.Properties, RepositoryItemTextEdit).PasswordChar = "•"
+            Me.editPassword.Properties.PasswordChar = "•"
         Else
             ' Clearing the mask char shows the password as plain text.
-            CType(Me.editPassword.Properties, RepositoryItemTextEdit).PasswordChar = String.Empty
+            Me.editPassword.Properties.PasswordChar = String.Empty
         End If
         palavraPassVisivel = Not palavraPassVisivel
     End Sub

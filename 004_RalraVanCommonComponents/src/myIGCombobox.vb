@@ -161,20 +161,20 @@ DefaultValue("Texto")> _
         ' the value.
         Me.DisplayLayout.Override.CellClickAction = Infragistics.Win.UltraWinGrid.CellClickAction.EditAndSelectText
         Appearance3.BackColor = System.Drawing.SystemColors.InactiveCaptionText
-        Appearance3.BackColor2 = System.Drawing.Color.FromArgb(CType(CType(61, Byte), Integer), CType(CType(149, Byte), Integer), CType(CType(208, Byte), Integer))
+        Appearance3.BackColor2 = System.Drawing.Color.FromArgb(61, 149, 208)
         Appearance3.BackGradientStyle = Infragistics.Win.GradientStyle.Vertical
         Appearance3.ThemedElementAlpha = Infragistics.Win.Alpha.Transparent
         Me.DisplayLayout.Override.HeaderAppearance = Appearance3
         Me.DisplayLayout.Override.HeaderClickAction = Infragistics.Win.UltraWinGrid.HeaderClickAction.SortMulti
-        Appearance4.BorderColor = System.Drawing.Color.FromArgb(CType(CType(1, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(208, Byte), Integer))
+        Appearance4.BorderColor = System.Drawing.Color.FromArgb(1, 68, 208)
         Me.DisplayLayout.Override.RowAppearance = Appearance4
         Appearance5.BackColor = System.Drawing.SystemColors.InactiveCaptionText
-        Appearance5.BackColor2 = System.Drawing.Color.FromArgb(CType(CType(61, Byte), Integer), CType(CType(149, Byte), Integer), CType(CType(255, Byte), Integer))
+        Appearance5.BackColor2 = System.Drawing.Color.FromArgb(61, 149, 255)
         Appearance5.BackGradientStyle = Infragistics.Win.GradientStyle.Vertical
         Me.DisplayLayout.Override.RowSelectorAppearance = Appearance5
         Me.DisplayLayout.Override.RowSpacingAfter = 1
-        Appearance6.BackColor = System.Drawing.Color.FromArgb(CType(CType(129, Byte), Integer), CType(CType(169, Byte), Integer), CType(CType(226, Byte), Integer))
-        Appearance6.BackColor2 = System.Drawing.Color.FromArgb(CType(CType(221, Byte), Integer), CType(CType(235, Byte), Integer), CType(CType(254, Byte), Integer))
+        Appearance6.BackColor = System.Drawing.Color.FromArgb(129, 169, 226)
+        Appearance6.BackColor2 = System.Drawing.Color.FromArgb(221, 235, 254)
         Appearance6.BackGradientStyle = Infragistics.Win.GradientStyle.Vertical
         Appearance6.ForeColor = System.Drawing.Color.Black
         Me.DisplayLayout.Override.SelectedRowAppearance = Appearance6

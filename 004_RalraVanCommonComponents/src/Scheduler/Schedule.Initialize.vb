@@ -273,11 +273,11 @@ Partial Public Class Schedule
         _SearchFilter.View = (cbView.EditValue)
         _SearchFilter.Grouping = (cbGrouping.EditValue)
         _SearchFilter.Refresh = BUtils.ACStr(txtRefresh.EditValue)
-        _SearchFilter.LastFetchedIntervalStart = (lastFetchedInterval.Start).ACDate()
-        _SearchFilter.LastFetchedIntervalEnd = (lastFetchedInterval.End).ACDate()
+        _SearchFilter.LastFetchedIntervalStart = lastFetchedInterval.Start
+        _SearchFilter.LastFetchedIntervalEnd = lastFetchedInterval.End
         _SearchFilter.Description = BUtils.ACStr(txtDescription.EditValue)
         _SearchFilter.Subject = BUtils.ACStr(txtSubject.EditValue)
-        _SearchFilter.AutoRefresh = (txtAutoRefresh.Checked).ACBool
+        _SearchFilter.AutoRefresh = txtAutoRefresh.Checked
     End Sub
 
     Private Sub UseFilterLayout()

@@ -110,8 +110,8 @@ Namespace Scheduler
                 .AllDayEvent = DirectCast(e.Object, DevExpress.XtraScheduler.Appointment).AllDay,
                 .ShowAs = CInt(DirectCast(e.Object, DevExpress.XtraScheduler.Appointment).StatusKey),
                 .Description = DirectCast(e.Object, DevExpress.XtraScheduler.Appointment).Description,
-                .AlertaTipo = BUtils.ACIntNullable(tipoAlerta),
-                .AlertaValor = BUtils.ACIntNullable(valorAlerta)
+                .AlertaTipo = tipoAlerta,
+                .AlertaValor = valorAlerta
             }
 
             obj.Resources = resourceIds.Select(Function(r) New SharedScheduler.Appointment.Resource With {.ResourceId = r}).ToList
