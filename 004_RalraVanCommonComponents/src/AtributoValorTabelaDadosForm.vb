@@ -69,8 +69,7 @@ Public Class AtributoValorTabelaDadosForm
             ElseIf attr.TipoAtributo = "B" Then
                 ' The column is string-typed and saved as text, so the switch maps to the strings
                 ' "True" and "False".
-                Dim tsc = New RepositoryItemToggleSwitch() With {.ValueOn = "True", .ValueOff = "False"}
-                coluna.EditObj = tsc
+                coluna.EditObj = New RepositoryItemToggleSwitch() With {.ValueOn = "True", .ValueOff = "False"}
             ElseIf attr.TipoAtributo = "N" Then
                 Dim txtEdit = New RepositoryItemSpinEdit()
                 txtEdit.AllowNullInput = DefaultBoolean.True
@@ -93,8 +92,7 @@ Public Class AtributoValorTabelaDadosForm
         colunaIndexacao.FieldName = "Sequencia"
         colunaIndexacao.Caption = "Sequência"
         colunaIndexacao.Visible = False
-        Dim metodoEditControl = New RepositoryItemSpinEdit()
-        colunaIndexacao.EditObj = metodoEditControl
+        colunaIndexacao.EditObj = New RepositoryItemSpinEdit()
         grdTabelaDadosView.AddColumn(colunaIndexacao)
         todasColunas.Add("Sequencia")
 

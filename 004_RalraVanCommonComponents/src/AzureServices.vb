@@ -302,8 +302,7 @@ Public Class AzureServices
                     ' Dim param(3) gives four slots, 0 to 3; only slot 0 carries the sample
                     ' number.
                     Dim param(3) As Object
-                    Dim ultimoNumero = textoRecebido.Trim.Split(" "c).LastOrDefault()
-                    param(0) = BUtils.ACInt(ultimoNumero)
+                    param(0) = BUtils.ACInt(textoRecebido.Trim.Split(" "c).LastOrDefault())
                     RaiseEvent AbreModulo("ams_amostras.frmamostras", 2, param)
                     executouComando = True
                     Return

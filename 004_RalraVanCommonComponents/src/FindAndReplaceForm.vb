@@ -89,7 +89,6 @@ Public Class FindAndReplaceForm
                 ' The column is looked up by the field name "Value", which must exist in the bound
                 ' view.
                 Dim str As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value"))
-                Dim compStr As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value")).ToLower
 
                 ' In whole-value mode a row is handled only when the entire cell text equals the
                 ' search text.

@@ -220,13 +220,11 @@ Public Class LayoutController(Of T)
             ' The check above guarantees a match. Passing the current layout makes
             ' GuardaFiltro update it instead of creating a new one.
             Dim currentLayout = Layouts.First(Function(l) l.Id = CurretLayoutId)
-            Dim updateItem = Me.CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Atualizar Filtro"), currentLayout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/save_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False)
-            menu.Items.Add(updateItem)
+            menu.Items.Add(Me.CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Atualizar Filtro"), currentLayout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/save_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False))
         End If
         ' A Nothing layout makes GuardaFiltro create a new one, whose description is the
         ' current date and time.
-        Dim newtItem = Me.CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Filtro"), Nothing, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False)
-        menu.Items.Add(newtItem)
+        menu.Items.Add(Me.CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Gravar Novo Filtro"), Nothing, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/save/saveas_16x16.png"), MenuColumnInfo.enumOperation.SaveLayout, False))
     End Sub
 
     Private Function CreateMenuItem(ByVal Caption As String,

@@ -155,8 +155,7 @@ Public Class LayoutFormularioServico
     End If
 
     ' Configurar se pode fazer ou não alterações ao Layout do campo
-    Dim flagUtilizadorPodeEditar As Boolean = UtilizadorPodeGravarNovoLayout
-    layoutControlBase.AllowCustomization = flagUtilizadorPodeEditar
+    layoutControlBase.AllowCustomization = UtilizadorPodeGravarNovoLayout
 
     ' Registar este evento para construir o menu do layout
     AddHandler layoutControlBase.PopupMenuShowing, AddressOf LayoutControlBase_PopupMenuShowing

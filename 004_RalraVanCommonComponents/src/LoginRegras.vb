@@ -186,8 +186,7 @@ Public Class LoginRegras
 
     Private Function ValidaAutenticacao2Fatores() As Boolean
         Dim frm As New frmTwoFactorAuthentication(Me)
-        Dim result = frm.ShowDialog
-        Return result = DialogResult.OK
+        Return frm.ShowDialog = DialogResult.OK
     End Function
 
 #End Region

@@ -39,8 +39,7 @@ Public Class MyCheckedComboBoxEdit
     Public Function GetFilteredItems() As String
         ' Example: checked values "A,B" with separator "," give "'A','B'". With nothing checked,
         ' the result is two quotes.
-        Dim res As String = "'" + CStr(Me.Properties.GetCheckedItems).Replace(SepChar, "'" + SepChar + "'") + "'"
-        Return res
+        Return "'" + CStr(Me.Properties.GetCheckedItems).Replace(SepChar, "'" + SepChar + "'") + "'"
     End Function
 
     <Description("Devolve os items atuais separados para filtros de texto"), Category(PROP_CATEGORY)> _
@@ -81,9 +80,7 @@ Public Class MyCheckedComboBoxEdit
         ' An empty list leaves the current selection as it is. Otherwise {"1","2"} with separator
         ' "," becomes "1,2".
         If (values.Count > 0) Then
-            Dim items As String
-            items = values.Aggregate(Function(i, j) i + SepChar + j)
-            Me.SetEditValue(items)
+            Me.SetEditValue(values.Aggregate(Function(i, j) i + SepChar + j))
         End If
     End Sub
 End Class

@@ -135,8 +135,7 @@ Public Class MyLookUpEdit
 
     Private Sub EditorKeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Delete Then
-            Dim editor As DevExpress.XtraEditors.LookUpEdit = CType(sender, DevExpress.XtraEditors.LookUpEdit)
-            editor.EditValue = Nothing
+            CType(sender, DevExpress.XtraEditors.LookUpEdit).EditValue = Nothing
         End If
     End Sub
 

@@ -342,8 +342,7 @@ Namespace ComponentesVisuais
                 ' The success message appears only after the layout has been written.
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
             Catch ex As Exception
-                Dim _BError As New BError(ex)
-                MessageController.Instance.ShowMessage(_BError)
+                MessageController.Instance.ShowMessage(New BError(ex))
             End Try
         End Sub
 
@@ -355,8 +354,7 @@ Namespace ComponentesVisuais
                 DropDownLayoutManager.Limpar_Layout(StConnection, UtilizadorId, EntradaId, Me.Name)
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgClearLayout, MessageController.enumIcon.Success)
             Catch ex As Exception
-                Dim _BError As New BError(ex)
-                MessageController.Instance.ShowMessage(_BError)
+                MessageController.Instance.ShowMessage(New BError(ex))
             End Try
         End Sub
 

@@ -160,14 +160,12 @@ Namespace Extensibility
                     TrataAtributoTipoNumero(attribute, e, [readOnly], sender, formulasHelper, atributosValores)
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Formula
-                    Dim r As RepositoryItemHypertextLabel
                     Dim edit As New RepositoryItemHypertextLabel
                     ' Formula cells are display-only whatever readOnly says.
                     edit.ReadOnly = True
                     edit.TextEditStyle = TextEditStyles.DisableTextEditor
                     edit.UseReadOnlyAppearance = True
-                    r = edit
-                    e.RepositoryItem = r
+                    e.RepositoryItem = edit
 
                 Case Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.HTML
                     Dim r As Object
@@ -303,8 +301,7 @@ Namespace Extensibility
         Private Shared Function ObterFormulaHelper() As IFormulaHelper
             ' Created by class and assembly name, so AMS_Parametrizacoes is loaded at run time
             ' rather than referenced.
-            Dim fabricaFormHelper As New Factory(Of IFormulaHelper)() With {.Class = "AMS_Parametrizacoes.FormulaHelper", .Assembly = "AMS_Parametrizacoes"}
-            Return fabricaFormHelper.CreateIntance()
+            Return New Factory(Of IFormulaHelper)() With {.Class = "AMS_Parametrizacoes.FormulaHelper", .Assembly = "AMS_Parametrizacoes"}.CreateIntance()
         End Function
 
         ''' <summary>

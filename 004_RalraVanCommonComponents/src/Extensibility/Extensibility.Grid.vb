@@ -290,8 +290,7 @@ Partial Public Class Extensibility
                 MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgClearLayout, MessageController.enumIcon.Success)
             End If
         Catch ex As Exception
-            Dim b As New BError(ex)
-            MessageController.Instance.ShowMessage(b)
+            MessageController.Instance.ShowMessage(New BError(ex))
         End Try
     End Sub
 
@@ -309,8 +308,7 @@ Partial Public Class Extensibility
             LayoutManager.SetLayout(Controller.ConnectionString, Controller.UserId, Layouts.Item(layoutKey))
             MessageController.Instance.ShowMessage(My.Resources.Errors.LocalMsgSaveLayout, MessageController.enumIcon.Success)
         Catch ex As Exception
-            Dim b As New BError(ex)
-            MessageController.Instance.ShowMessage(b)
+            MessageController.Instance.ShowMessage(New BError(ex))
         End Try
     End Sub
 #End Region

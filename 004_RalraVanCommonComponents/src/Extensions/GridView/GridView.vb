@@ -237,8 +237,7 @@ Public Module GridView
                                                      ' value was before.
                                                      For i As Integer = 0 To view.DataRowCount - 1
                                                          Dim visibleIndex = view.GetVisibleIndex(i)
-                                                         Dim dataSource = DirectCast(view.GetRow(i), ISequencia)
-                                                         dataSource.Sequencia = visibleIndex + 1
+                                                         DirectCast(view.GetRow(i), ISequencia).Sequencia = visibleIndex + 1
                                                      Next
                                                      view.RefreshData()
                                                      Return

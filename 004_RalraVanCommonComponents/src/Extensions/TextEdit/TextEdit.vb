@@ -16,8 +16,7 @@ Public Module TextEdit
   <Extension()>
   Public Sub AtribuiCorPesquisa(edit As DevExpress.XtraEditors.TextEdit, conexao As String, utilizadorId As Integer)
     If Not corPesquisa.HasValue Then
-      Dim cor As Color = Color.FromArgb(BUtils.ACInt(Configurations.GetValorChave(conexao, "Global", "CorPesquisa", utilizadorId)))
-      corPesquisa = cor
+      corPesquisa = Color.FromArgb(BUtils.ACInt(Configurations.GetValorChave(conexao, "Global", "CorPesquisa", utilizadorId)))
     End If
 
     edit.BackColor = corPesquisa.Value
@@ -27,8 +26,7 @@ Public Module TextEdit
   <Extension()>
   Public Sub AtribuiCorConsulta(edit As DevExpress.XtraEditors.TextEdit, conexao As String, utilizadorId As Integer)
     If Not corConsulta.HasValue Then
-      Dim cor As Color = Color.FromArgb(BUtils.ACInt(Configurations.GetValorChave(conexao, "Global", "CorConsulta", utilizadorId)))
-      corConsulta = cor
+      corConsulta = Color.FromArgb(BUtils.ACInt(Configurations.GetValorChave(conexao, "Global", "CorConsulta", utilizadorId)))
     End If
 
     edit.BackColor = corConsulta.Value
