@@ -21,8 +21,7 @@ Partial Public Class MyDXGrid
 
     Private Sub AlterarColunaUnboundSQL(fieldName As String)
 
-        Dim view = Me.FocusedView
-        Dim gv = TryCast(view, GridView)
+        Dim gv = TryCast(Me.FocusedView, GridView)
 
         If gv IsNot Nothing Then
             Dim campos As List(Of StringHelper) = ObterCamposView(gv)
@@ -53,13 +52,10 @@ Partial Public Class MyDXGrid
         End If
     End Sub
     Private Sub EliminarColunaSQL(fieldName As String)
-        Dim view = Me.FocusedView
-        Dim gv = TryCast(view, GridView)
+        Dim gv = TryCast(Me.FocusedView, GridView)
 
         If gv IsNot Nothing Then
-            Dim result As DialogResult = MessageController.Instance.ShowMessage("De certeza que pretende eliminar esta coluna?", MessageController.enumIcon.Question, MessageController.enumButtons.YesNo)
-
-            If (result = DialogResult.Yes) Then
+            If MessageController.Instance.ShowMessage("De certeza que pretende eliminar esta coluna?", MessageController.enumIcon.Question, MessageController.enumButtons.YesNo) = DialogResult.Yes Then
                 gv.Columns.Remove(gv.Columns(fieldName))
                 Call MessageController.Instance.ShowMessage("Coluna removida com sucesso!", MessageController.enumIcon.Success)
             End If
@@ -297,8 +293,7 @@ Partial Public Class MyDXGrid
 #End Region
 
     Private Sub FixarColuna(fieldName As String, tipoFixar As FixedStyle)
-        Dim view = Me.FocusedView
-        Dim gv = TryCast(view, GridView)
+        Dim gv = TryCast(Me.FocusedView, GridView)
 
         If gv IsNot Nothing Then
             gv.Columns(fieldName).Fixed = tipoFixar

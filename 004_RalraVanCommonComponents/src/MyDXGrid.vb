@@ -101,8 +101,7 @@ Partial Public Class MyDXGrid
     Public Sub RecarregarColunasSQLAutomaticas(view As GridView)
         Dim ListaAAtualizar As New List(Of String)
         If view IsNot Nothing Then
-            Dim columns As GridColumnCollection = view.Columns
-            If columns.Any(Function(c) c.FieldName.StartsWith("AmbSql")) Then
+            If view.Columns.Any(Function(c) c.FieldName.StartsWith("AmbSql")) Then
 
                 For Each column As GridColumn In view.Columns
                     'verificar se é uma unboundColumn com sql (começa pela palavra AmbSql)

@@ -233,13 +233,10 @@ Public Class MyGanttControl
 
     ' Method to add menu items
     Public Function AdicionarElementoMenu(caption As String, ByRef layout As Lanletia.Shared.Libraries.LayoutManager.Layout, imagem As Image, operacao As MenuColumnInformacao.EnumOperacao, inicioGrupo As Boolean) As DevExpress.Utils.Menu.DXMenuCheckItem
-        Dim menuInfo As New MenuColumnInformacao(operacao, layout)
-        Dim menuItem As New DXMenuCheckItem(caption, False, imagem, AddressOf OnMenuClick) With {
-            .Tag = menuInfo,
+        Return New DXMenuCheckItem(caption, False, imagem, AddressOf OnMenuClick) With {
+            .Tag = New MenuColumnInformacao(operacao, layout),
             .BeginGroup = inicioGrupo
         }
-
-        Return menuItem
     End Function
 
     Private Sub OnMenuClick(sender As Object, e As EventArgs)
@@ -327,8 +324,7 @@ Public Class MyGanttControl
         ' restore, so a failed restore is logged and the previous layout stays marked as current.
         If (registo.BinaryValue IsNot Nothing) Then
             Try
-                Dim ms As MemoryStream = New MemoryStream(registo.BinaryValue)
-                Me.RestoreLayoutFromStream(ms, DevExpress.Utils.OptionsLayoutBase.FullLayout)
+                Me.RestoreLayoutFromStream(New MemoryStream(registo.BinaryValue), DevExpress.Utils.OptionsLayoutBase.FullLayout)
 
                 LayoutAtualId = registo.Id
 

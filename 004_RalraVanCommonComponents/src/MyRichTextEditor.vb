@@ -56,8 +56,7 @@ Partial Public Class MyRichTextEditor
             If dialog.ShowDialog() = DialogResult.OK AndAlso Not String.IsNullOrWhiteSpace(dialog.UrlImagem) Then
                 ' The image is inserted by reference. On export, CreateImageUri keeps a non-file
                 ' URI as it is, so it is not embedded.
-                Dim html As String = String.Format("<img src=""{0}"" alt="""" />", dialog.UrlImagem)
-                Me.txtEditText.Document.InsertHtmlText(Me.txtEditText.Document.CaretPosition, html)
+                Me.txtEditText.Document.InsertHtmlText(Me.txtEditText.Document.CaretPosition, String.Format("<img src=""{0}"" alt="""" />", dialog.UrlImagem))
             End If
         End Using
     End Sub

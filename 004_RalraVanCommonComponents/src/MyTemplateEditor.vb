@@ -65,8 +65,7 @@ Public Class MyTemplateEditor
                                                         t1.Result.ToList.ForEach(Sub(atributos)
                                                                                      ' Key is the text that a double-click inserts, and
                                                                                      ' Text is the label shown in the tree.
-                                                                                     Dim nd As New UltraTreeNode With {.Key = atributos.Key, .Text = atributos.Value.Key, .Tag = atributos}
-                                                                                     Tree.Nodes.Add(nd)
+                                                                                     Tree.Nodes.Add(New UltraTreeNode With {.Key = atributos.Key, .Text = atributos.Value.Key, .Tag = atributos})
                                                                                  End Sub)
                                                         ' With no fields, the tree column is collapsed so
                                                         ' the editor takes the full width.

@@ -293,8 +293,7 @@ Public Class MyTreeList
 
         ' The filter operation visits every node, and expanding afterwards makes matching
         ' children visible under their parents.
-        Dim fop = New FilterNodeOperation
-        NodesIterator.DoOperation(fop)
+        NodesIterator.DoOperation(New FilterNodeOperation)
         ExpandAll()
 
     End Sub

@@ -241,8 +241,7 @@ Public Class OkCancelOperation
         ElseIf Mode = BUtils.enumMode.Search AndAlso Not ConfirmOnCancel Then
             ' In search mode without confirmation, Cancel acts as Clear: it raises CancelEvent and
             ' leaves the dialog open.
-            Dim args As New OperationEventArgs
-            RaiseEvent CancelEvent(Me, args)
+            RaiseEvent CancelEvent(Me, New OperationEventArgs)
         Else
             ' Every other case closes the dialog without raising CancelEvent.
             ParentForm.DialogResult = System.Windows.Forms.DialogResult.Cancel
@@ -268,9 +267,8 @@ Public Class OkCancelOperation
     End Sub
 
     Private Sub btnSaveAndNew_Click(sender As Object, e As EventArgs) Handles btnSaveAndNew.Click
-        Dim args As New OperationEventArgs
         ' Save-and-new never closes the dialog, and Cancel on these args is not read here.
-        RaiseEvent SaveAndNewEvent(Me, args)
+        RaiseEvent SaveAndNewEvent(Me, New OperationEventArgs)
     End Sub
 
     Public Class OperationEventArgs

@@ -192,8 +192,7 @@ Public Class PDFViewer
 
     Private Async Sub docSelecion_ItemClick(sender As Object, e As EventArgs)
         ' Capturar o texto selecionado
-        Dim result As DevExpress.XtraPdfViewer.PdfSelectionContent = txtPdfViewer.GetSelectionContent()
-        Dim text As String = HttpUtility.HtmlDecode(result.Text)
+        Dim text As String = HttpUtility.HtmlDecode(txtPdfViewer.GetSelectionContent().Text)
         If Not VerificarTexto(text) Then Exit Sub
 
         AtivaBotaoCancelar()

@@ -17,8 +17,7 @@ Public Class SynchForm
 
         Try
             cbCalendarFolderPaths.Properties.Items.Clear()
-            Dim outlookCalendars = cbCalendarFolderPaths.Properties.Items
-            outlookCalendars.AddRange(OutlookCalendarPaths)
+            cbCalendarFolderPaths.Properties.Items.AddRange(OutlookCalendarPaths)
 
         Finally
             cbCalendarFolderPaths.Properties.EndUpdate()

@@ -46,12 +46,10 @@ Public Class TranslationBLL
                 DBHelper.FillDataSet(ConnectionString, String.Format("select CodLingua ID, Descricao Descr, Iniciais Code from AMS_Linguas"), ds_Linguagens, NomeDsLanguages)
         End Select
 
-        Dim Data = ds_Linguagens.Tables(NomeDsLanguages).Select().Select(Function(CurrentRow) New Language With {
+        Return ds_Linguagens.Tables(NomeDsLanguages).Select().Select(Function(CurrentRow) New Language With {
             .LanguageCode = CurrentRow("Code"),
             .LanguageDescr = CurrentRow("Descr")
         }).ToList
-
-        Return Data
     End Function
 
     Public Shared Function GetTranslatedField(ConnectionString As String, CodRegisto As String, Modulo As String, Atributo As String) As TranslateField

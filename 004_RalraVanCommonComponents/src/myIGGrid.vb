@@ -280,9 +280,8 @@ DefaultValue("False")> _
             ' Checked after the load, because the saved layout can turn row filtering on or off.
             If Me.DisplayLayout.Override.AllowRowFiltering = Infragistics.Win.DefaultableBoolean.True Then
                 If FiltrosAvancados Then
-                    Dim provider As New UltraGridFilterUIProvider()
                     ' Now, set the UltraGrid to use this provider:
-                    Me.DisplayLayout.Override.FilterUIProvider = provider
+                    Me.DisplayLayout.Override.FilterUIProvider = New UltraGridFilterUIProvider()
                     ' and show the row filters:
                     Me.DisplayLayout.Override.AllowRowFiltering = Infragistics.Win.DefaultableBoolean.True
                 End If
@@ -451,8 +450,7 @@ DefaultValue("")> _
         ' Each activation creates a new RichTextEditor instance for that column.
         If Activa = True Then
             ' Set the EmbeddableEditor property for the column to our custom editor. 
-            Dim EmbeddableEditor As New RichTextEditor()
-            richTextColumn.Editor = EmbeddableEditor
+            richTextColumn.Editor = New RichTextEditor()
         Else
             ' Nothing clears the custom editor from the column.
             richTextColumn.Editor = Nothing

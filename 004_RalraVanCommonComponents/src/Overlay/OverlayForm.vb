@@ -41,10 +41,9 @@ Namespace Overlay
             ' Calculate the location of the string: draw it at the center of the overlay form.
             Dim point = New PointF(bounds.Left + bounds.Width / 2 - textSize.Width / 2, bounds.Top + bounds.Height / 3)
 
-            Dim b = Brushes.Black
             context.DrawBackground()
             context.DrawImage()
-            g.DrawString(message, f, b, point)
+            g.DrawString(message, f, Brushes.Black, point)
         End Sub
     End Class
     Public Class OverlayForm

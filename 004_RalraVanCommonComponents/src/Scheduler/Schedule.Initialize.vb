@@ -49,8 +49,7 @@ Partial Public Class Schedule
                           End Sub)
 
             ' The initial filter includes every loaded area.
-            Dim auxFilter = New Lanletia.Shared.Libraries.Scheduler.Filter With {.Areas = Areas.Select(Function(a) a.Id).ToList()}
-            Filter = auxFilter
+            Filter = New Lanletia.Shared.Libraries.Scheduler.Filter With {.Areas = Areas.Select(Function(a) a.Id).ToList()}
 
             txtResponsabilities.BeginUpdate()
             txtResponsabilities.DataSource = Responsibilities
