@@ -79,7 +79,6 @@ Partial Public Class MyDXGrid
             ' Without one in the list, nothing runs and no wait form appears.
             If colunasACarregar.Any(Function(c) c.StartsWith("AmbSql")) Then
                 WaitFormController.Instance.ShowWaitForm("A carregar colunas", String.Empty)
-                Dim gridConnection As String = StConnection
                 Try
 
                     Dim tagsColunasASerRecarregadas = New Dictionary(Of String, TagColunaSQL)

@@ -67,7 +67,6 @@ Partial Public Class MyDXGrid
 
         Dim xmlSerializer As New XmlSerializer(o.GetType())
         Dim sw As New System.IO.StringWriter()
-        Dim textWriter As New XmlTextWriter(sw)
 
         Dim settings = New XmlWriterSettings()
         settings.Indent = True

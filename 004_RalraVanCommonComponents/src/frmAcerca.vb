@@ -124,8 +124,6 @@ Public Class frmAcerca
         strAssemblies.Add("Librarias.dll")
         strAssemblies.Add("Libraries.dll")
 
-        Dim i As Integer = 1
-
         For j As Integer = 1 To strAssemblies.Count - 1
 
             ' The folder of the executing assembly is where the component files are looked up.
@@ -134,9 +132,6 @@ Public Class frmAcerca
             If System.IO.File.Exists(Path.Combine(strCurrentDirectory, strAssemblies(j))) Then
 
                 'ASSEMBLY VERSION - the version number seen in the Add/Remove Programs dialog when the assembly is installed with Visual Studio Deployment.
-                Dim objAsmNameVersions As FileVersionInfo
-                objAsmNameVersions = FileVersionInfo.GetVersionInfo(Path.Combine(strCurrentDirectory, strAssemblies(j)))
-
                 Dim objAsmNameVers As FileVersionInfo
                 objAsmNameVers = FileVersionInfo.GetVersionInfo(Path.Combine(strCurrentDirectory, strAssemblies(j)))
                 ' Each entry is the internal name, then three spaces, a dash and three spaces,
@@ -144,8 +139,6 @@ Public Class frmAcerca
                 Me.ListBoxControl1.Items.Add(objAsmNameVers.InternalName + "   -   " + objAsmNameVers.FileVersion)
 
             End If
-
-            i += 1
 
         Next j
 

@@ -521,7 +521,6 @@ Namespace Scheduler
             Dim button As SimpleButton = DirectCast(sender, SimpleButton)
             _LayoutController.SetMenu(popupMenu)
             popupMenu.MenuViewType = MenuViewType.Menu
-            Dim lookAndFeel As DevExpress.LookAndFeel.UserLookAndFeel = DevExpress.LookAndFeel.UserLookAndFeel.Default
             Dim ownerControl As Control = DirectCast(sender, Control)
             ' The menu opens at the mouse position, relative to the button.
             MenuManagerHelper.StandardEx.ShowPopupMenu(popupMenu, ownerControl, ownerControl.PointToClient(Control.MousePosition))
