@@ -47,10 +47,10 @@ Public Class FormularioQuadrado
             ' from the height, and corners follow the WMSZ codes. Example: 1:1, zero chrome,
             ' right edge dragged to 300 wide gives Bottom = Top + 300.
             Select Case m.WParam.ToInt32()
-                Case 1, 2
+                Case WMSZ_LEFT, WMSZ_RIGHT
                     rect.Bottom = (rect.Top + Me.chromeHeight) + CInt((Me.constantHeight * larguraCliente) / Me.constantWidth)
                     Exit Select
-                Case 3, 6
+                Case WMSZ_TOP, WMSZ_BOTTOM
                     rect.Right = (rect.Left + Me.chromeWidth) + CInt((Me.constantWidth * alturaCliente) / Me.constantHeight)
                     Exit Select
                 Case 4, 7

@@ -527,7 +527,7 @@ Public Class MessageController
 
             If showCopyButton Then
                 'Usar para copiar o erro completoKeyCode
-                Dim copybutton As New DevExpress.XtraBars.Alerter.AlertButton(IconController.Instance.GetIcon("Copy", CType(1, DevExpress.Utils.Design.ImageType), CType(1, IconController.enumIconSize))) With {.Hint = DictionaryController.Instance.GetDictionaryValue("Copiar"),
+                Dim copybutton As New DevExpress.XtraBars.Alerter.AlertButton(IconController.Instance.GetIcon("Copy", CType(1, DevExpress.Utils.Design.ImageType), IconController.enumIconSize.Medium)) With {.Hint = DictionaryController.Instance.GetDictionaryValue("Copiar"),
                                                                                                                              .Name = copybtn}
                 AlertControl.Buttons.Add(copybutton)
             End If

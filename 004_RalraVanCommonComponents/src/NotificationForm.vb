@@ -218,7 +218,7 @@ Public Class NotificationForm
                 Me.DialogResult = DialogResult.OK
             Catch ex As Exception
                 _err.SetError(ex)
-                XtraMessageBox.Show(_err.GetErrorsAsString(CType(1, BError.enumErrorType)), My.Resources.Errors.EnvioDeNotificacao, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                XtraMessageBox.Show(_err.GetErrorsAsString(BError.enumErrorType.Validate), My.Resources.Errors.EnvioDeNotificacao, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
 
