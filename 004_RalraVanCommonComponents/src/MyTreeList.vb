@@ -9,7 +9,6 @@ Imports System.Threading.Tasks
 Imports Lanletia.GalveTor.Shared.Libraries
 Imports DevExpress.XtraGrid
 Imports Lanletia.Shared.Libraries.LayoutManager
-Imports A = Lanletia.Shared.Libraries.LayoutManager
 Imports Lanletia.Shared.Libraries
 
 Public Class MyTreeList
@@ -107,7 +106,7 @@ Public Class MyTreeList
     End Sub
 
     Private Sub LoadLayouts()
-        Layouts = A.GetLayouts(StConnection, UtilizadorId, New Layout.Filter() With {.Property = _LayoutName, .ModuleName = EntradaId})
+        Layouts = LayoutManager.GetLayouts(StConnection, UtilizadorId, New Layout.Filter() With {.Property = _LayoutName, .ModuleName = EntradaId})
 
     End Sub
 
@@ -162,7 +161,7 @@ Public Class MyTreeList
         lay.Layout = layout
         ' The editor asks for the user list on demand, and the handler answers with the users
         ' loaded from the database.
-        AddHandler lay.PedidoUtilizadoresVisivelParaTodos, Sub() lay.OnRecebidosUtilizadoresVisivelParaTodos(A.CarregarUtilizadoresParaLayoutVisivelParaTodos(StConnection))
+        AddHandler lay.PedidoUtilizadoresVisivelParaTodos, Sub() lay.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(StConnection))
 
         ' The layout is stored only when the dialog returns OK and the editor still holds a
         ' layout.
@@ -359,7 +358,7 @@ Public Class MyTreeList
     End Sub
 
     Private Sub SetLayout(Layout As Layout)
-        A.SetLayout(StConnection, UtilizadorId, Layout)
+        LayoutManager.SetLayout(StConnection, UtilizadorId, Layout)
 
         ForceRefreshLayouts()
     End Sub
@@ -367,7 +366,7 @@ Public Class MyTreeList
     Private Sub ApagarPesquisa(Layout As Layout)
 
         If Not String.IsNullOrEmpty(StConnection) Then
-            A.DeleteLayout(StConnection, UtilizadorId, Layout)
+            LayoutManager.DeleteLayout(StConnection, UtilizadorId, Layout)
             ' After a delete only the list is reloaded, and CurretLayoutId keeps the deleted
             ' layout's Id.
             LoadLayouts()
@@ -382,7 +381,7 @@ Public Class MyTreeList
         ApplyRecursiveFilter()
     End Sub
 
-    Private Sub GuardarPesquisaSupervisor(layout As A.Layout)
+    Private Sub GuardarPesquisaSupervisor(layout As LayoutManager.Layout)
         ' GenerateLayout may replace the local layout with a new one. The editor then receives
         ' that new layout, marked to be saved as supervisor.
         GenerateLayout(layout)
@@ -588,8 +587,8 @@ Public Class MyTreeList
         ' False.
         Dim tarefa As New Task(Sub()
 
-                                   _UtilizadorPodeGravarLayoutAdmin = A.UtilizadorEAdmin(StConnection, UtilizadorId)
-                                   _UtilizadorPodeGravarNovoLayout = A.UtilizadorPodeGravarNovoLayout(StConnection, UtilizadorId, New Layout.Filter() With {.ModuleName = EntradaId, .Property = _LayoutName})
+                                   _UtilizadorPodeGravarLayoutAdmin = LayoutManager.UtilizadorEAdmin(StConnection, UtilizadorId)
+                                   _UtilizadorPodeGravarNovoLayout = LayoutManager.UtilizadorPodeGravarNovoLayout(StConnection, UtilizadorId, New Layout.Filter() With {.ModuleName = EntradaId, .Property = _LayoutName})
 
 
                                End Sub)
