@@ -37,46 +37,46 @@ namespace DorlaTra
                 }
             }
 
-            string Mensagem_Permissoes = "", Erro = "", Inverno = "", Verao = "", Roncos = "", Baraco = "", Silva = "";
-            string Visao = "", Lacaio = "", Mendes = "";
+            string Mensagem_Permissoes = "", Erro = "", Mensagem_Framework = "", Mensagem_Memoria = "", Mensagem_Espaco = "", Mensagem_DbConfig = "", Mensagem_UpdateState = "";
+            string Mensagem_CrystalNaoInstalado = "", Mensagem_Continuar = "", Mensagem_Crystal32Bits = "";
             if (Ling == "pt")
             {
                 Mensagem_Permissoes = "Sem permissões para esta pasta, tente mudar a pasta de instalação ou contactar com o administrador";
                 Erro = "Erro";
-                Inverno = "Framework incompativel. Necessária: 4.8. Atual: ";
-                Verao = "Memória insuficiente. Necessária: 8GB. Atual: ";
-                Roncos = "Espaço insuficiente. Necessário: 20GB. Atual: ";
-                Baraco = "O ficheiro db.config não foi encontrado";
-                Silva = "O ficheiro Update State.xml não foi encontrado";
-                Visao = "O Crystal Reports não está instalado";
-                Lacaio = "Mesmo assim deseja continuar?";
-                Mendes = "Versão do Crystal Reports incompatível. Necessária: 64 bits. Atual : 32 bits";
+                Mensagem_Framework = "Framework incompativel. Necessária: 4.8. Atual: ";
+                Mensagem_Memoria = "Memória insuficiente. Necessária: 8GB. Atual: ";
+                Mensagem_Espaco = "Espaço insuficiente. Necessário: 20GB. Atual: ";
+                Mensagem_DbConfig = "O ficheiro db.config não foi encontrado";
+                Mensagem_UpdateState = "O ficheiro Update State.xml não foi encontrado";
+                Mensagem_CrystalNaoInstalado = "O Crystal Reports não está instalado";
+                Mensagem_Continuar = "Mesmo assim deseja continuar?";
+                Mensagem_Crystal32Bits = "Versão do Crystal Reports incompatível. Necessária: 64 bits. Atual : 32 bits";
             }
             else if (Ling == "es")
             {
                 Mensagem_Permissoes = "Sin permisos para esta carpeta, intente cambiar la carpeta de instalación o contactar al administrador";
                 Erro = "Error";
-                Inverno = "Framework incompatible. Requerido: 4.8. Actual: ";
-                Verao = "Memoria insuficiente. Requerido: 8 GB. Actual: ";
-                Roncos = "Espacio insuficiente. Requerido: 20 GB. Actual: ";
-                Baraco = "No se encontró el archivo db.config";
-                Silva = "No se encontró el archivo Update State.xml";
-                Visao = "Crystal Reports no está instalado";
-                Lacaio = "¿Todavía quieres continuar?";
-                Mendes = "Versión de Crystal Reports incompatible. Requerido: 64 bits. Actual : 32 bits";
+                Mensagem_Framework = "Framework incompatible. Requerido: 4.8. Actual: ";
+                Mensagem_Memoria = "Memoria insuficiente. Requerido: 8 GB. Actual: ";
+                Mensagem_Espaco = "Espacio insuficiente. Requerido: 20 GB. Actual: ";
+                Mensagem_DbConfig = "No se encontró el archivo db.config";
+                Mensagem_UpdateState = "No se encontró el archivo Update State.xml";
+                Mensagem_CrystalNaoInstalado = "Crystal Reports no está instalado";
+                Mensagem_Continuar = "¿Todavía quieres continuar?";
+                Mensagem_Crystal32Bits = "Versión de Crystal Reports incompatible. Requerido: 64 bits. Actual : 32 bits";
             }
             else
             {
                 Mensagem_Permissoes = "Without permissions for this folder, try changing the installation folder or contacting the administrator";
                 Erro = "Error";
-                Inverno = "Incompatible framework. Required: 4.8. Current: ";
-                Verao = "Insufficient memory. Required: 8GB. Current: ";
-                Roncos = "Insufficient space. Required: 20GB. Current: ";
-                Baraco = "The db.config file was not found";
-                Silva = "The Update State.xml file was not found";
-                Visao = "Crystal Reports is not installed";
-                Lacaio = "Do you still want to continue?";
-                Mendes = "Incompatible Crystal Reports version. Required: 64 bits. Current : 32 bits";
+                Mensagem_Framework = "Incompatible framework. Required: 4.8. Current: ";
+                Mensagem_Memoria = "Insufficient memory. Required: 8GB. Current: ";
+                Mensagem_Espaco = "Insufficient space. Required: 20GB. Current: ";
+                Mensagem_DbConfig = "The db.config file was not found";
+                Mensagem_UpdateState = "The Update State.xml file was not found";
+                Mensagem_CrystalNaoInstalado = "Crystal Reports is not installed";
+                Mensagem_Continuar = "Do you still want to continue?";
+                Mensagem_Crystal32Bits = "Incompatible Crystal Reports version. Required: 64 bits. Current : 32 bits";
             }
 
             string Framework = "";
@@ -139,23 +139,22 @@ namespace DorlaTra
             {
                 //Memória 
                 Microsoft.VisualBasic.Devices.ComputerInfo ci = new Microsoft.VisualBasic.Devices.ComputerInfo();
-                ulong mem = ci.TotalPhysicalMemory;
                 // Bytes to GiB: 8589934592 / 1024^3 = 8.
-                double d_mem = mem / Math.Pow(1024, 3);
+                double d_mem = ci.TotalPhysicalMemory / Math.Pow(1024, 3);
 
                 //Framework
-                string test = AppDomain.CurrentDomain.SetupInformation.TargetFrameworkName ?? ((System.Runtime.Versioning.TargetFrameworkAttribute)Attribute.GetCustomAttribute(System.Reflection.Assembly.GetEntryAssembly(), typeof(System.Runtime.Versioning.TargetFrameworkAttribute))).FrameworkName;
-                int index = test.IndexOf("Version=");
+                string targetFramework = AppDomain.CurrentDomain.SetupInformation.TargetFrameworkName ?? ((System.Runtime.Versioning.TargetFrameworkAttribute)Attribute.GetCustomAttribute(System.Reflection.Assembly.GetEntryAssembly(), typeof(System.Runtime.Versioning.TargetFrameworkAttribute))).FrameworkName;
+                int index = targetFramework.IndexOf("Version=");
                 if (index >= 0)
                 {
-                    int index_2 = test.IndexOf(',', index);
-                    if (index_2 == -1)
-                        index_2 = test.Length;
+                    int index_fim = targetFramework.IndexOf(',', index);
+                    if (index_fim == -1)
+                        index_fim = targetFramework.Length;
 
                     // TargetFrameworkName looks like ".NETFramework,Version=v4.8"; the +9 skips
                     // "Version=v" (9 characters), so this yields "4.8" and compares directly with
                     // the check below.
-                    Framework = test.Substring(index + 9, index_2 - index - 9);
+                    Framework = targetFramework.Substring(index + 9, index_fim - index - 9);
                 }
 
                 //Espaço livre
@@ -163,8 +162,7 @@ namespace DorlaTra
                 var device = new DriveInfo(AppDomain.CurrentDomain.BaseDirectory);
                 if (device.IsReady)
                 {
-                    long FreeSpace = device.TotalFreeSpace;
-                    d_Free_Space = FreeSpace / Math.Pow(1024, 3);
+                    d_Free_Space = device.TotalFreeSpace / Math.Pow(1024, 3);
                 }
 
                 //Crystal Reports
@@ -192,47 +190,47 @@ namespace DorlaTra
                 }
 
                 // ficheiros
-                bool Baraco_DB = System.IO.File.Exists(Path.Combine(System.Environment.CurrentDirectory, "db.config"));
+                bool Existe_DbConfig = System.IO.File.Exists(Path.Combine(System.Environment.CurrentDirectory, "db.config"));
                 // The message text names "Update State.xml" but the file checked is
                 // UpdateState.xml in the current directory.
-                bool Silva_DB = System.IO.File.Exists(Path.Combine(System.Environment.CurrentDirectory, "UpdateState.xml"));
+                bool Existe_UpdateState = System.IO.File.Exists(Path.Combine(System.Environment.CurrentDirectory, "UpdateState.xml"));
 
                 string MensagemErros = "";
                 // Checks only append to one message; none of them stops the install, the user
                 // decides at the end.
                 if (Framework != "4.8")
                 {
-                    MensagemErros += "\n" + Inverno + Framework;
+                    MensagemErros += "\n" + Mensagem_Framework + Framework;
                 }
                 // The threshold is 7 rather than the 8GB in the message, since TotalPhysicalMemory
                 // usually reports a little less than the installed amount; e.g. 7.8 GiB passes.
                 if (d_mem < 7)
                 {
-                    MensagemErros += "\n" + Verao + d_mem.ToString();
+                    MensagemErros += "\n" + Mensagem_Memoria + d_mem.ToString();
                 }
                 if (d_Free_Space < 20)
                 {
-                    MensagemErros += "\n" + Roncos + d_Free_Space.ToString();
+                    MensagemErros += "\n" + Mensagem_Espaco + d_Free_Space.ToString();
                 }
-                if (!Baraco_DB)
+                if (!Existe_DbConfig)
                 {
-                    MensagemErros += "\n" + Baraco;
+                    MensagemErros += "\n" + Mensagem_DbConfig;
                 }
-                if (!Silva_DB)
+                if (!Existe_UpdateState)
                 {
-                    MensagemErros += "\n" + Silva;
+                    MensagemErros += "\n" + Mensagem_UpdateState;
                 }
                 // The 32-bit warning is only added when some runtime folder was found, so a
                 // missing runtime is reported once as not installed.
                 if (!Direitos)
                 {
-                    MensagemErros += "\n" + Visao;
+                    MensagemErros += "\n" + Mensagem_CrystalNaoInstalado;
                 }
                 else
                 {
                     if (!Crystal_Report_64_Bits)
                     {
-                        MensagemErros += "\n" + Mendes;
+                        MensagemErros += "\n" + Mensagem_Crystal32Bits;
                     }
                 }
 
@@ -268,9 +266,8 @@ namespace DorlaTra
 
                 if (MensagemErros != "")
                 {
-                    MensagemErros += "\n" + Lacaio;
-                    DialogResult resultadosombra = MessageBox.Show(MensagemErros, "Inst", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
-                    if (resultadosombra == DialogResult.Yes)
+                    MensagemErros += "\n" + Mensagem_Continuar;
+                    if (MessageBox.Show(MensagemErros, "Inst", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
                     {
                         process.Start();
                     }
