@@ -77,14 +77,13 @@ Public Class DevExpressTools
         txtbox.ShapeFormat.TextBox.HeightRule = TextBoxSizeRule.Exact
         ' Centres the box on the page by subtracting half the box from half the page. Example:
         ' page width 1000 and box width 400 give an offset of 300.
-        txtbox.Offset = New PointF(CType(CType(Section.Page.Width, Long) \ 2 - CType(txtbox.Size.Width, Long) \ 2, Long), CType(CType(Section.Page.Height, Long) \ 2 - CType(txtbox.Size.Height, Long) \ 2, Long))
+        txtbox.Offset = New PointF(CType(Section.Page.Width, Long) \ 2 - CType(txtbox.Size.Width, Long) \ 2, CType(Section.Page.Height, Long) \ 2 - CType(txtbox.Size.Height, Long) \ 2)
 
     End Sub
 
     Public Overrides Function WordToPDF() As Byte()
         Try
             Dim doc As RichEditDocumentServer
-            Dim buffer As Byte()
             Dim ms As MemoryStream
             If AllowWordToPDF(FileName) Then
                 doc = CreateRichEditDocumentServer(File, FileName)
@@ -116,8 +115,7 @@ Public Class DevExpressTools
                 options.ExportEditingFieldsToAcroForms = True
                 ms = New MemoryStream()
                 doc.ExportToPdf(ms, options)
-                buffer = ms.ToArray()
-                Return buffer
+                Return ms.ToArray()
 
             End If
         Catch ex As Exception
@@ -130,7 +128,6 @@ Public Class DevExpressTools
     End Function
 
     Public Overrides Function WordToPDFWithWaterMark(WaterMark As String) As Byte()
-        Dim ret As Byte() = Nothing
         Try
             ' Returns Nothing when the file is not allowed or when any step throws.
             If AllowWordToPDF(FileName) Then
@@ -145,7 +142,7 @@ Public Class DevExpressTools
 
         End Try
 
-        Return ret
+        Return Nothing
     End Function
 
     Public Overrides Function ExcelWithWatermark(watermark As String) As Byte()

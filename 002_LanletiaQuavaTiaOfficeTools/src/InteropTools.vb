@@ -99,7 +99,7 @@ Public Class InteropTools
     ' ------------------------------------------------------------------------------------
     Private Overloads Function WordToPDFWithWaterMark(WaterMark As String, Size As Integer, Optional FontName As String = "Arial") As Byte()
         ' ------------------------------------------------------------------------------------
-        Dim Error1 As New BError
+        Dim myErr As New BError
         Dim Word As WordApi.Application = Nothing
 
         Try
@@ -145,7 +145,7 @@ Public Class InteropTools
             End If
         Catch ex As Exception
             ' Failures are recorded and Nothing is returned. Finally still quits Word.
-            Error1.SetError(ex)
+            myErr.SetError(ex)
         Finally
             If Word IsNot Nothing Then
                 Word.Quit()
@@ -156,7 +156,7 @@ Public Class InteropTools
     ' ------------------------------------------------------------------------------------
     Private Function Word2003WithWaterMark(WaterMark As String, fontName As String, fontSize As Integer) As Byte()
         ' ------------------------------------------------------------------------------------
-        Dim Error1 As New BError
+        Dim myErr As New BError
         Dim Word As WordApi.Application = Nothing
 
         ' Only this automation path falls back to Arial when no font is given.
@@ -179,7 +179,7 @@ Public Class InteropTools
                     ' Only the primary header of each section receives the shape, so pages
                     ' using a first-page or even-page header show none.
                     Dim shape As WordApi.Shape = sect.Headers(WordApi.Enums.WdHeaderFooterIndex.wdHeaderFooterPrimary) _
-                        .Shapes.AddTextEffect(OfficeApi.Enums.MsoPresetTextEffect.msoTextEffect1, WaterMark, fontName, 20, OfficeApi.Enums.MsoTriState.msoCTrue, OfficeApi.Enums.MsoTriState.msoFalse, 0, 0)
+                        .Shapes.AddTextEffect(OfficeApi.Enums.MsoPresetTextEffect.msoTextEffect1, WaterMark, fontName, fontSize, OfficeApi.Enums.MsoTriState.msoCTrue, OfficeApi.Enums.MsoTriState.msoFalse, 0, 0)
                     shape.TextFrame.AutoSize = True
                     shape.Fill.Visible = OfficeApi.Enums.MsoTriState.msoTrue
                     shape.Line.Visible = OfficeApi.Enums.MsoTriState.msoFalse
@@ -208,7 +208,7 @@ Public Class InteropTools
             End If
         Catch ex As Exception
             ' Failures are recorded and Nothing is returned, not the original bytes.
-            Error1.SetError(ex)
+            myErr.SetError(ex)
         Finally
             If Word IsNot Nothing Then
                 Word.Quit()
@@ -306,7 +306,7 @@ Public Class InteropTools
     End Sub
 
     Private Function Word2007WithWaterMark(WaterMark As String, fontName As String, fontSize As Integer) As Byte()
-        Dim Error1 As New BError
+        Dim myErr As New BError
 
         Try
             Dim uploadedFileStream As New IO.MemoryStream
@@ -404,7 +404,7 @@ Public Class InteropTools
             Word2007WithWaterMark = uploadedFileStream.ToArray()
 
         Catch ex As Exception
-            Error1.SetError(ex)
+            myErr.SetError(ex)
             ' On any failure the original bytes are returned, never a partly edited package.
             Word2007WithWaterMark = Me.File
         End Try
@@ -598,7 +598,7 @@ Public Class InteropTools
     ''' <returns>Byte array containing the document file</returns>
     ''' <remarks></remarks>
     Public Overrides Function ExcelToPDF() As Byte()
-        Dim Error1 As New BError
+        Dim myErr As New BError
 
         Try
 
@@ -611,11 +611,11 @@ Public Class InteropTools
                     IO.File.WriteAllBytes(excelFilename, Me.File)
 
                     Excel = New ExcelApi.Application()
-                    Dim ExcelSheet As ExcelApi.Workbook = Excel.Workbooks.Open(excelFilename)
+                    Dim excelWorkbook As ExcelApi.Workbook = Excel.Workbooks.Open(excelFilename)
                     Dim pdfFilename As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), "pdf")
-                    ExcelSheet.ExportAsFixedFormat(ExcelApi.Enums.XlFixedFormatType.xlTypePDF, pdfFilename)
+                    excelWorkbook.ExportAsFixedFormat(ExcelApi.Enums.XlFixedFormatType.xlTypePDF, pdfFilename)
                     Dim result() As Byte = IO.File.ReadAllBytes(pdfFilename)
-                    ExcelSheet.Close(False)
+                    excelWorkbook.Close(False)
 
                     IO.File.Delete(excelFilename)
                     IO.File.Delete(pdfFilename)
@@ -625,7 +625,7 @@ Public Class InteropTools
                 End If
 
             Catch ex As Exception
-                Error1.SetError(ex)
+                myErr.SetError(ex)
                 ' Inner failures return Nothing after Finally has quit Excel. The outer Try
                 ' only sees what escapes Finally.
                 Return Nothing
@@ -637,7 +637,7 @@ Public Class InteropTools
                 End If
             End Try
         Catch ex1 As Exception
-            Error1.SetError(ex1)
+            myErr.SetError(ex1)
             Return Nothing
         End Try
         Return Nothing
@@ -764,7 +764,7 @@ Public Class InteropTools
                                             propertyName As String, propertyValue As System.Object, propertyType As PropertyTypes) As Byte()
         Try
             Dim newProp As New DocumentFormat.OpenXml.CustomProperties.CustomDocumentProperty
-            Dim lpwstr As Boolean = False
+            Dim validValue As Boolean = False
             Select Case (propertyType)
                 Case PropertyTypes.DateTime
                     If TypeOf propertyValue Is DateTime Then
@@ -772,31 +772,31 @@ Public Class InteropTools
                         ' the Z is appended as literal text.
                         newProp.VTFileTime =
                         New DocumentFormat.OpenXml.VariantTypes.VTFileTime(String.Format("{0:s}Z", Convert.ToDateTime(propertyValue)))
-                        lpwstr = True
+                        validValue = True
                     End If
                     Exit Select
                 Case PropertyTypes.NumberInteger
                     If TypeOf propertyValue Is Integer Then
                         newProp.VTInt32 = New DocumentFormat.OpenXml.VariantTypes.VTInt32(propertyValue.ToString())
-                        lpwstr = True
+                        validValue = True
                     End If
                     Exit Select
                 Case PropertyTypes.NumberDouble
                     If TypeOf propertyValue Is Double Then
                         newProp.VTFloat = New DocumentFormat.OpenXml.VariantTypes.VTFloat(propertyValue.ToString())
-                        lpwstr = True
+                        validValue = True
                     End If
                     Exit Select
                 Case PropertyTypes.Text
                     ' Text accepts a value of any type. A Nothing value fails on ToString, and
                     ' the input bytes come back unchanged.
                     newProp.VTLPWSTR = New DocumentFormat.OpenXml.VariantTypes.VTLPWSTR(propertyValue.ToString())
-                    lpwstr = True
+                    validValue = True
                     Exit Select
                 Case PropertyTypes.YesNo
                     If TypeOf propertyValue Is Boolean Then
                         newProp.VTBool = New DocumentFormat.OpenXml.VariantTypes.VTBool(Convert.ToBoolean(propertyValue).ToString.ToLower())
-                        lpwstr = True
+                        validValue = True
                     End If
                     Exit Select
                 Case Else
@@ -808,7 +808,7 @@ Public Class InteropTools
             ' holding digits ends up here, as does an unknown type from Case Else. The
             ' exception is caught below and the original bytes are returned, so a mismatched
             ' property is skipped without any error reaching the caller.
-            If Not lpwstr Then
+            If Not validValue Then
                 Throw New System.IO.InvalidDataException("propertyValue")
             End If
 
@@ -837,7 +837,6 @@ Public Class InteropTools
                     Dim prop = props.FirstOrDefault(Function(p) CType(p, DocumentFormat.OpenXml.CustomProperties.CustomDocumentProperty).Name.Value = propertyName)
                     If prop IsNot Nothing Then
 
-                        Dim oldValue = prop.InnerText
                         prop.Remove()
                     End If
 

@@ -213,7 +213,6 @@ Public MustInherit Class OfficeTools
                     ' property per name. Any child that is not a CustomDocumentProperty makes
                     ' the cast throw and ends in the Catch.
                     If ExistingProperty IsNot Nothing Then
-                        Dim ExistingPropertyValue As String = ExistingProperty.InnerText
                         ExistingProperty.Remove()
                     End If
 
@@ -256,11 +255,11 @@ Public MustInherit Class OfficeTools
                 If oCpp IsNot Nothing Then
                     Dim customprops As DocumentFormat.OpenXml.CustomProperties.Properties = oCpp.Properties
                     If customprops IsNot Nothing Then
-                        Dim Company As OpenXmlElement = (From prop In customprops
+                        Dim ExistingProperty As OpenXmlElement = (From prop In customprops
                                                         Where DirectCast(prop, CustomDocumentProperty).Name.Value = propertyName
                                                         Select prop).FirstOrDefault
-                        If Company IsNot Nothing Then
-                            Retorno = Company.InnerText
+                        If ExistingProperty IsNot Nothing Then
+                            Retorno = ExistingProperty.InnerText
                         End If
                     End If
                 End If
@@ -285,11 +284,11 @@ Public MustInherit Class OfficeTools
                 If customFilePropertiesPart IsNot Nothing Then
                     Dim customprops As DocumentFormat.OpenXml.CustomProperties.Properties = customFilePropertiesPart.Properties
                     If customprops IsNot Nothing Then
-                        Dim Company As OpenXmlElement = (From prop In customprops
+                        Dim ExistingProperty As OpenXmlElement = (From prop In customprops
                                                         Where DirectCast(prop, CustomDocumentProperty).Name.Value = propertyName
                                                         Select prop).FirstOrDefault
-                        If Company IsNot Nothing Then
-                            Retorno = Company.InnerText
+                        If ExistingProperty IsNot Nothing Then
+                            Retorno = ExistingProperty.InnerText
                         End If
                     End If
                 End If
@@ -783,8 +782,7 @@ Public MustInherit Class OfficeTools
     End Function
 
     Public Shared Function AdicionaCustomXmlParts(report As Byte(), dataSourceSchema As String) As Byte()
-        Dim dataSource As DataSet = TransformaSchemaEmDataSet(dataSourceSchema)
-        Return FormataCustomXmlParts(report, dataSource)
+        Return FormataCustomXmlParts(report, TransformaSchemaEmDataSet(dataSourceSchema))
     End Function
 
     ''' <summary>
@@ -1035,9 +1033,7 @@ Public MustInherit Class OfficeTools
 
             ' Process.Start returns Nothing when no new process is started, for instance when
             ' the file goes to an instance that is already running.
-            Dim processo As Process = Process.Start(psi)
-
-            Return processo
+            Return Process.Start(psi)
         End If
 
         ' An empty or null path returns Nothing without starting anything.
