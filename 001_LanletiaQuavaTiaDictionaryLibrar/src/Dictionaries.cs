@@ -381,7 +381,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                 DBHelper.AdicionaParametros(ref myParams, "@CodeLang", SqlDbType.VarChar, BUtils.ACNullableStr(filter.CodeLang));
                 DBHelper.AdicionaParametros(ref myParams, "@DataAlteracao", SqlDbType.DateTime, BUtils.ACNullableDate(filter.ChangeDate));
                 DBHelper.AdicionaParametros(ref myParams, "@ListagemID", SqlDbType.Int, BUtils.ACNullableInt(filter.ListagemID));
-                DBHelper.AdicionaParametros(ref myParams, "@ListagemEspecifica", SqlDbType.Bit, BUtils.ACBool(filter.ListagemEspecifica));
+                DBHelper.AdicionaParametros(ref myParams, "@ListagemEspecifica", SqlDbType.Bit, filter.ListagemEspecifica);
 
                 StringBuilder sb = new StringBuilder();
                 sb.Append("SELECT ");
@@ -521,8 +521,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
         /// </summary>
         public static BError SetDictionariesManutencao(string ConnectionString, List<Dictionary> Dictionaries, List<int> ExistingIdsFromTransactionService)
         {
-            var myMode = GetDictionaryMode(ConnectionString);
-            return SetDictionaries(ConnectionString, Dictionaries, ExistingIdsFromTransactionService, myMode, false);
+            return SetDictionaries(ConnectionString, Dictionaries, ExistingIdsFromTransactionService, GetDictionaryMode(ConnectionString), false);
         }
 
         /// <summary>
@@ -694,7 +693,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         myRow["ListagemID"] = BUtils.ACNullableInt(p.ListagemID);
                         myRow["ListagemPath"] = BUtils.ACNullableStr(p.ListagemPath);
                         myRow["Origem"] = BUtils.ACNullableStr(p.Origem);
-                        myRow["Sampling"] = BUtils.ACBool(p.Sampling);
+                        myRow["Sampling"] = p.Sampling;
 
                         // DataAlteracao changes only when a setter changed the object. Unchanged
                         // rows keep their old date, so the next sync does not send them again.
@@ -850,7 +849,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                     DBHelper.AdicionaParametros(ref myParams, "@Key", SqlDbType.VarChar, BUtils.ACStr(Dictionary.ParseKey(dict.Key)));
                     DBHelper.AdicionaParametros(ref myParams, "@Origem", SqlDbType.VarChar, BUtils.ACNullableStr(dict.Origem));
                     DBHelper.AdicionaParametros(ref myParams, "@ListagemID", SqlDbType.Int, BUtils.ACNullableInt(dict.ListagemID));
-                    DBHelper.AdicionaParametros(ref myParams, "@Sampling", SqlDbType.Bit, BUtils.ACBool(dict.Sampling));
+                    DBHelper.AdicionaParametros(ref myParams, "@Sampling", SqlDbType.Bit, dict.Sampling);
 
                     // ler query
                     var mySql = new StringBuilder();
@@ -969,15 +968,15 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                     // query. Duplicates are removed first.
                     var ids = dicionarios.Select(s => string.Format("'{0}'", s.ID)).Distinct().ToList();
 
-                    DataSet dsEmpresa = new DataSet();
+                    DataSet dsDicionarios = new DataSet();
                     var dataAdapters = new Dictionary<string, SqlDataAdapter>();
-                    DBHelper.SetDataAdapter(transacao.Connection.ConnectionString, dataAdapters, dsEmpresa, NomeTabela);
+                    DBHelper.SetDataAdapter(transacao.Connection.ConnectionString, dataAdapters, dsDicionarios, NomeTabela);
 
                     object[] param = null;
                     DBHelper.LimpaParametros(ref param);
                     DBHelper.FillDataSet(transacao.Connection.ConnectionString,
                         string.Format("select * from {0} where ID in ({1})", NomeTabela, string.Join(", ", ids)),
-                         param, dsEmpresa, NomeTabela);
+                         param, dsDicionarios, NomeTabela);
 
                     // Highest existing ID in the mode's range, or 0 when there is none. It is
                     // incremented before each new row, so the first new client entry in an empty
@@ -991,12 +990,12 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         // A non-zero ID that is not in the table is inserted under that ID and
                         // still consumes a value of maxID.
                         bool novoDicionario = (entradaDicionario.ID == 0)
-                            || !dsEmpresa.Tables[0].Select(string.Format("ID = {0}", entradaDicionario.ID)).Any();
+                            || !dsDicionarios.Tables[0].Select(string.Format("ID = {0}", entradaDicionario.ID)).Any();
                         DataRow drDictionary = null;
                         if (novoDicionario)
                         {
                             maxID++;
-                            drDictionary = dsEmpresa.Tables[NomeTabela].NewRow();
+                            drDictionary = dsDicionarios.Tables[NomeTabela].NewRow();
 
                             if (entradaDicionario.ID == 0)
                             {
@@ -1009,9 +1008,9 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                             }
                         }
                         else
-                            drDictionary = dsEmpresa.Tables[NomeTabela].Select(string.Format("ID = {0}", entradaDicionario.ID)).First();
+                            drDictionary = dsDicionarios.Tables[NomeTabela].Select(string.Format("ID = {0}", entradaDicionario.ID)).First();
 
-                        drDictionary["ID"] = BUtils.ACInt(entradaDicionario.ID);
+                        drDictionary["ID"] = entradaDicionario.ID;
                         drDictionary["UnitID"] = BUtils.ACNullableStr(entradaDicionario.UnitID);
                         drDictionary["Key"] = BUtils.ACNullableStr(entradaDicionario.Key);
                         drDictionary["Value"] = BUtils.ACNullableStr(entradaDicionario.Value);
@@ -1022,15 +1021,15 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         drDictionary["ListagemPath"] = BUtils.ACNullableStr(entradaDicionario.ListagemPath);
                         drDictionary["DataAlteracao"] = BUtils.ACNullableDate(entradaDicionario.DataAlteracao);
                         drDictionary["Origem"] = BUtils.ACNullableStr(entradaDicionario.Origem);
-                        drDictionary["Sampling"] = BUtils.ACBool(entradaDicionario.Sampling);
+                        drDictionary["Sampling"] = entradaDicionario.Sampling;
                         
                         if (novoDicionario)
                         {
-                            dsEmpresa.Tables[NomeTabela].Rows.Add(drDictionary);
+                            dsDicionarios.Tables[NomeTabela].Rows.Add(drDictionary);
                         }
                         else
                         {
-                            dsEmpresa.Tables[NomeTabela]
+                            dsDicionarios.Tables[NomeTabela]
                                 .Select(string.Format("ID = {0}", entradaDicionario.ID)).First().ItemArray = drDictionary.ItemArray;
                         }
 
@@ -1064,7 +1063,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                         });
 
                         DataSet dsChanges;
-                        dsChanges = dsEmpresa.GetChanges();
+                        dsChanges = dsDicionarios.GetChanges();
                         // Each adapter updates only its own table in the change set, and
                         // GetChanges holds only this method's edits.
                         foreach (string chave in dataAdapters.Keys)

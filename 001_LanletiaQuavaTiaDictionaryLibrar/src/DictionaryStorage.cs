@@ -41,15 +41,10 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
 
         public DictionaryStorage(string connectionString, int? userId, string unitId, int? entId, string codeLang, List<string> keys, int? listagemId, bool listagemEspecifica)
         {
-            List<Dictionaries.Dictionary> dictionaries = null;
-
             // Obtain All sqldictionaries
-            dictionaries = Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.GetDictionariesToTranslate(connectionString, userId, BUtils.ACStr(unitId), entId, codeLang, keys, listagemId, listagemEspecifica);
-
             // Obtain all translations regarding Lang
-            Dictionaries = dictionaries.GroupBy(d => d.Key).ToDictionary(key => key.Key, listOfDictionaries => listOfDictionaries.ToList());
-
-            dictionaries = null;
+            Dictionaries = Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.GetDictionariesToTranslate(connectionString, userId, BUtils.ACStr(unitId), entId, codeLang, keys, listagemId, listagemEspecifica)
+                .GroupBy(d => d.Key).ToDictionary(key => key.Key, listOfDictionaries => listOfDictionaries.ToList());
         }
 
         public bool HasTranslation(string treatedkey)

@@ -35,8 +35,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
             this.AuthenticationToken = authenticationToken;
             // The two-argument constructor starts only the per-culture loop, so entries queued
             // with PushTranslation are never sent by this instance.
-            Task task = new Task(() => SendMissingTranslationsByCulture());
-            task.Start();
+            new Task(() => SendMissingTranslationsByCulture()).Start();
         }
 
         /// <summary>
@@ -54,8 +53,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
             // The three-argument constructor starts only the plain loop, which posts using the
             // culture fixed here; entries from PushTranslationByCulture are never sent by this
             // instance.
-            Task task = new Task(() => SendMissingTranslations());
-            task.Start();
+            new Task(() => SendMissingTranslations()).Start();
         }
 
         public void PushTranslation(string key)
