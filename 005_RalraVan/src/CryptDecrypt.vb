@@ -55,9 +55,7 @@ Public Class CryptDecrypt
         cipherTextBytes = memoryStream.ToArray
         memoryStream.Close()
         cryptoStream.Close()
-        Dim CipherText As String
-        CipherText = Convert.ToBase64String(cipherTextBytes)
-        Return CipherText
+        Return Convert.ToBase64String(cipherTextBytes)
     End Function
     'DECRIPTACAO
     Private Shared Function Decrypt(ByVal cipherText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal hashAlgorithm As String, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal keySize As Integer) As String
@@ -86,9 +84,7 @@ Public Class CryptDecrypt
         decryptedByteCount = cryptoStream.Read(plainTextBytes, 0, plainTextBytes.Length)
         memoryStream.Close()
         cryptoStream.Close()
-        Dim plainText As String
-        plainText = Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
-        Return plainText
+        Return Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
     End Function
     'Encriptação, Chamada desde fora da classe
     Public Function Cryptar(ByVal St As String) As String

@@ -15,8 +15,7 @@ Public Class UtilidadesEncriptacaoDbConfig
     End Function
 
     Private Shared Function DeriveKeyFromPassword(password As String, salt As Byte(), iterations As Integer, keySize As Integer) As Byte()
-        Dim kbe As New Rfc2898DeriveBytes(password, salt, iterations, HashAlgorithmName.SHA256)
-        Return kbe.GetBytes(keySize)
+        Return New Rfc2898DeriveBytes(password, salt, iterations, HashAlgorithmName.SHA256).GetBytes(keySize)
     End Function
 
     Public Shared Function Encriptar(plaintext As String, segredo As String) As String
@@ -44,8 +43,7 @@ Public Class UtilidadesEncriptacaoDbConfig
 
         Dim keyBytes As Byte() = DeriveKeyFromPassword(segredo, salt, 100000, 32)
 
-        Dim decryptedText As String = AES256GCM.Desencriptar(Convert.ToBase64String(encryptedTextBase64Bytes), keyBytes)
-        Return decryptedText
+        Return AES256GCM.Desencriptar(Convert.ToBase64String(encryptedTextBase64Bytes), keyBytes)
 
     End Function
 
