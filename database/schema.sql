@@ -699,7 +699,7 @@ GO
 CREATE TABLE AMS_DicionarioPalavras (Palavra nvarchar(200) NOT NULL PRIMARY KEY)
 GO
 
--------------------------------------------------------------------------------- Part 003: Extensibility (issue 7)
+-------------------------------------------------------------------------------- Part 003: Extensibility
 -- images of the multimedia galleries (Controladores.ControladorMultimedia), by module id and key
 CREATE TABLE AMS_Multimedia (
     ID int NOT NULL PRIMARY KEY,
@@ -714,5 +714,5 @@ CREATE TABLE AMS_Multimedia (
 )
 GO
 
--------------------------------------------------------------------------------- Part 003: audit log, configurations, layouts, scheduler, digest, integration (issue 6)
+-------------------------------------------------------------------------------- Part 003: audit log, configurations, layouts, scheduler, digest, integration
 -- Their tables, dbo.GetDataProxAlertasNotif and dbo.getSectoresByColab are in the 003 sections above; Colab.DefaultEmail is the bit the digest filters on.
