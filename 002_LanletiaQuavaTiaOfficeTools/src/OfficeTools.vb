@@ -141,12 +141,12 @@ Public MustInherit Class OfficeTools
             Dim validValue As Boolean = False
             Select Case propertyType
                 Case PropertyTypes.DateTime
-                    ' The value is written with the sortable pattern yyyy-MM-ddTHH:mm:ss, and
-                    ' a Z is appended without any time zone conversion. Fractional seconds are
+                    ' The value is converted to UTC and written with the sortable pattern
+                    ' yyyy-MM-ddTHH:mm:ss followed by a Z. Fractional seconds are
                     ' dropped.
                     If TypeOf propertyValue Is DateTime Then
                         ' Se a propriedade a adicionar for do tipo DateTime deverá ser utilizado o tipo VTFileTime, não sendo aceite outro formato que não o descrito
-                        docProperty.VTFileTime = New VTFileTime(String.Format("{0:s}Z", Convert.ToDateTime(propertyValue)))
+                        docProperty.VTFileTime = New VTFileTime(String.Format("{0:s}Z", Convert.ToDateTime(propertyValue).ToUniversalTime()))
                         validValue = True
                     End If
                 Case PropertyTypes.NumberInteger
@@ -159,7 +159,7 @@ Public MustInherit Class OfficeTools
                     End If
                 Case PropertyTypes.NumberDouble
                     If TypeOf propertyValue Is Double Then
-                        docProperty.VTFloat = New VTFloat(propertyValue.ToString())
+                        docProperty.VTFloat = New VTFloat(Convert.ToDouble(propertyValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         validValue = True
                     End If
                 ' Text takes any value through ToString. A Nothing value fails here and ends
@@ -328,8 +328,9 @@ Public MustInherit Class OfficeTools
     ''' </summary>
     Private Shared Sub SetWordContentControlValueByTag(ByRef mainPart As MainDocumentPart, tagName As String, value As String)
         Try
-            mainPart.Document.Body.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
+            mainPart.Document.Body.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties IsNot Nothing AndAlso r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
                                                                                                                                                                               Dim ContentRun As SdtContentRun = SdtRun.GetFirstChild(Of SdtContentRun)
+                                                                                                                                                                              If ContentRun.GetFirstChild(Of Run) Is Nothing Then ContentRun.AppendChild(New Run)
                                                                                                                                                                               ' Text is removed from every run of the control, but
                                                                                                                                                                               ' the runs and their properties stay. All new text
                                                                                                                                                                               ' goes into the first run, so its formatting applies
@@ -353,8 +354,9 @@ Public MustInherit Class OfficeTools
                                                                                                                                                                           End Sub)
             ' Headers and footers repeat the body steps one part at a time, so a change to
             ' that logic has to be made in all three places.
-            mainPart.HeaderParts.ToList().ForEach(Sub(header) header.Header.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
+            mainPart.HeaderParts.ToList().ForEach(Sub(header) header.Header.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties IsNot Nothing AndAlso r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
                                                                                                                                                                                                                               Dim ContentRun As SdtContentRun = SdtRun.GetFirstChild(Of SdtContentRun)
+                                                                                                                                                                                                                              If ContentRun.GetFirstChild(Of Run) Is Nothing Then ContentRun.AppendChild(New Run)
                                                                                                                                                                                                                               ContentRun.ChildElements.OfType(Of Run).ToList.ForEach(Sub(cRun) cRun.RemoveAllChildren(Of Text)())
                                                                                                                                                                                                                               Dim arrValue As String() = value.Split({ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
                                                                                                                                                                                                                               arrValue.ToList.ForEach(Sub(v)
@@ -364,8 +366,9 @@ Public MustInherit Class OfficeTools
                                                                                                                                                                                                                                                           End If
                                                                                                                                                                                                                                                       End Sub)
                                                                                                                                                                                                                           End Sub))
-            mainPart.FooterParts.ToList().ForEach(Sub(footer) footer.Footer.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
+            mainPart.FooterParts.ToList().ForEach(Sub(footer) footer.Footer.Descendants(Of SdtRun).Where(Function(r) r.SdtProperties IsNot Nothing AndAlso r.SdtProperties.ChildElements.OfType(Of Tag).Any(Function(t) t.Val = tagName)).ToList.ForEach(Sub(SdtRun)
                                                                                                                                                                                                                               Dim ContentRun As SdtContentRun = SdtRun.GetFirstChild(Of SdtContentRun)
+                                                                                                                                                                                                                              If ContentRun.GetFirstChild(Of Run) Is Nothing Then ContentRun.AppendChild(New Run)
                                                                                                                                                                                                                               ContentRun.ChildElements.OfType(Of Run).ToList.ForEach(Sub(cRun) cRun.RemoveAllChildren(Of Text)())
                                                                                                                                                                                                                               Dim arrValue As String() = value.Split({ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
                                                                                                                                                                                                                               arrValue.ToList.ForEach(Sub(v)

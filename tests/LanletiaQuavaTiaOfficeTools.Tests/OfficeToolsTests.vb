@@ -88,6 +88,19 @@ Public Class OfficeToolsTests
     End Sub
 
     <Fact>
+    Public Sub SetWordCustomProperty_UmNumeroEscreveSeComPontoEmQualquerCultura()
+        Dim anterior = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-PT")
+            Dim docx = OfficeTools.SetWordCustomProperty(Ficheiros.Docx(Paragrafo(Frase)), "Taxa", 1.5, OfficeTools.PropertyTypes.NumberDouble)
+
+            Assert.Equal("1.5", OfficeTools.GetWordCustomProperty(docx, "Taxa"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = anterior
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetWordComments_DevolveOTextoDeCadaComentario()
         Dim docx = ComComentarios(Ficheiros.Docx(Paragrafo(Frase)), "Rever a data", "Confirmar o valor")
 
