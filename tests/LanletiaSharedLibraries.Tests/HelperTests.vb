@@ -162,6 +162,11 @@ Public Class HelperTests
             Assert.True(resposta.Errors.HasErrors)
             Assert.Equal("NotFound{""erro"":""inexistente""}", resposta.Errors.Errors)
         End Using
+        ' An error body that is not JSON is given as text with the status.
+        Using servidor As New HttpStandIn(Function(uri) "Erro interno") With {.Estado = HttpStatusCode.InternalServerError}
+            Dim resposta = New HttpClientWrapper(Of Amostra)($"http://127.0.0.1:{servidor.Porta}/api/", "Bearer t0k3n").Get("amostras/9")
+            Assert.Equal("InternalServerErrorErro interno", resposta.Errors.Errors)
+        End Using
     End Sub
 
     <Fact>

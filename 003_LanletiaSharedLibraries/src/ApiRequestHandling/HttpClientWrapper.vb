@@ -78,9 +78,13 @@ Public Class HttpClientWrapper(Of T As Class)
                     _res_api.Data = JsonConvert.DeserializeObject(Of T)(_msg)
                     _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = False}
                 Else
-                    ' The error body must be JSON, or parsing throws; an empty body leaves Errors
-                    ' as Nothing.
-                    _res_api.Errors = JsonConvert.DeserializeObject(Of GalveTor.Shared.Libraries.BError.ErrorMessage)(_msg)
+                    ' A body that is not JSON is kept as text with the status; an empty body
+                    ' leaves Errors as Nothing.
+                    Try
+                        _res_api.Errors = JsonConvert.DeserializeObject(Of GalveTor.Shared.Libraries.BError.ErrorMessage)(_msg)
+                    Catch ex As JsonException
+                        _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = True, .Errors = _response.StatusCode.ToString() & _msg}
+                    End Try
                 End If
 
             End If
@@ -262,6 +266,8 @@ Public Class HttpClientWrapper(Of T As Class)
             Case HttpStatusCode.OK, HttpStatusCode.Created,
                 HttpStatusCode.BadRequest
                 _res_api.Errors = JsonConvert.DeserializeObject(Of GalveTor.Shared.Libraries.BError.ErrorMessage)(_msg)
+            Case HttpStatusCode.NoContent, HttpStatusCode.Accepted
+                _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = False}
             Case Else
                 ' The status name and body are joined with no separator, so NotFound with body
                 ' "{}" gives "NotFound{}".
