@@ -31,7 +31,8 @@ Public Class AuditLog
 
             transaction.Rollback()
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
+            Throw
         Finally
             connection.Close()
             transaction = Nothing
@@ -194,7 +195,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -825,7 +826,8 @@ Public Class AuditLog
 
             transaction.Rollback()
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
+            Throw
         Finally
             connection.Close()
             transaction = Nothing
@@ -1009,7 +1011,7 @@ Public Class AuditLog
             connection.Open()
             transaction = connection.BeginTransaction
 
-            bError.Merge(SetAudit(transaction, UserId, Audits))
+            bError.Merge(SetAudit(transaction, UserId, Audits, Configuration))
 
             If Not bError.HasErrors Then
                 transaction.Commit()
