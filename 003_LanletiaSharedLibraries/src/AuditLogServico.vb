@@ -75,10 +75,9 @@ Public Class AuditLogServico
         'aqui podemos adicionar não somente ISnert/ Update / Delete, mas também atividades não relacionadas diretamente
         'com o CRUD (são algumas atividades ligadas a fluxos).
         If TemAuditoriaAtiva Then
-            ' A key set matches when any one of its keys equals any key in chave on Value,
-            ' Name and Type. The first match wins, so a partial overlap can select an earlier
-            ' set. With no match, nothing is recorded.
-            Dim key As List(Of AuditLog.Configuration.Key) = dicionarioAuditorias.Keys.Where(Function(k) k.Any(Function(kk) chave.Any(Function(cc) cc.Value = kk.Value AndAlso cc.Name = kk.Name AndAlso cc.Type = kk.Type))).FirstOrDefault
+            ' A key set matches when every one of its keys equals some key in chave on Value,
+            ' Name and Type. The first match wins. With no match, nothing is recorded.
+            Dim key As List(Of AuditLog.Configuration.Key) = dicionarioAuditorias.Keys.Where(Function(k) k.All(Function(kk) chave.Any(Function(cc) cc.Value = kk.Value AndAlso cc.Name = kk.Name AndAlso cc.Type = kk.Type))).FirstOrDefault
             If key IsNot Nothing Then
                 dicionarioAuditorias(key).Operation = tipoOperacao
                 dicionarioAuditorias(key) = AuditLog.GetPreAudit(transacao, utilizadorId, configuracaoAuditoria, dicionarioAuditorias(key))
@@ -108,7 +107,7 @@ Public Class AuditLogServico
 
         ' Returns an empty BError when auditing is inactive or no key set matches.
         If TemAuditoriaAtiva Then
-            Dim key As List(Of AuditLog.Configuration.Key) = dicionarioAuditorias.Keys.Where(Function(k) k.Any(Function(kk) chave.Any(Function(cc) cc.Value = kk.Value AndAlso cc.Name = kk.Name AndAlso cc.Type = kk.Type))).FirstOrDefault
+            Dim key As List(Of AuditLog.Configuration.Key) = dicionarioAuditorias.Keys.Where(Function(k) k.All(Function(kk) chave.Any(Function(cc) cc.Value = kk.Value AndAlso cc.Name = kk.Name AndAlso cc.Type = kk.Type))).FirstOrDefault
 
             If Not key Is Nothing Then
                 If auditoriaDetalhe IsNot Nothing Then
