@@ -53,6 +53,7 @@ namespace System.DirectoryServices.AccountManagement
         public string Name { get; set; }
         public string SamAccountName { get; set; }
         public string DisplayName { get; set; }
+        public Guid? Guid { get; set; }
     }
 
     public class GroupPrincipal : Principal { }
@@ -85,6 +86,7 @@ namespace System.DirectoryServices.AccountManagement
             if (a == null) return null;
             return new UserPrincipal(context, a[1], null, true)
             {
+                Guid = new Guid(Security.Cryptography.MD5.Create().ComputeHash(Text.Encoding.UTF8.GetBytes(a[0] + "\\" + a[1]))),
                 DisplayName = a.Length > 3 ? a[3] : null,
                 EmailAddress = a.Length > 4 ? a[4] : null,
                 groups = a.Length > 5 ? a[5].Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries) : new string[0]

@@ -176,6 +176,10 @@ Public Class SignInTests
         Configura("Global", "AUTHTYPE", "2")
         Dim novo = Db.Perfil().SetLogin("t_ad_novo", "Ad#Novo")
         Assert.True(novo.HasNoErrors, novo.GetErrorsAsString())
+
+        ' With the login inferred, a user that the directory does not hold is not found.
+        Configura("Global", "AUTHTYPE", "1")
+        Assert.Contains("não foi encontrado", Db.Perfil().SetLogin("t_ad_fora", "Ad#Fora").GetErrorsAsString())
         Executa("delete from AMS_Configuracoes_Modulo where Modulo='Global' and Chave='AUTHTYPE'")
     End Sub
 

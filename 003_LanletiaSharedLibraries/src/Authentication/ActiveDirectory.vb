@@ -248,6 +248,7 @@ Namespace Authentication
                 ' Negotiate lets the check use Kerberos or NTLM.
                 validado = contextoDominio.ValidateCredentials(username, password, ContextOptions.Negotiate)
                 If Not validado Then
+                    contextoDominio.Dispose()
                     Throw New Exceptions.BErrorException(New BError("Nome de utilizador ou palavra-passe inválidos."))
                 End If
             Else
@@ -272,6 +273,7 @@ Namespace Authentication
                     Try
                         ' This attempt covers a domain context that cannot read the account but
                         ' the signing-in user can.
+                        contextoDominio.Dispose()
                         contextoDominio = New PrincipalContext(ContextType.Domain, domainName, username, password)
                         utilizadorAD = UserPrincipal.FindByIdentity(contextoDominio, username)
                         If utilizadorAD Is Nothing Then
@@ -280,13 +282,13 @@ Namespace Authentication
                     Catch ex1 As Exception
                         Try
                             utilizadorAD = New UserPrincipal(contextoDominio)
-                            If utilizadorAD Is Nothing Then
+                            If utilizadorAD Is Nothing OrElse utilizadorAD.Guid Is Nothing Then
                                 Throw New Exceptions.BErrorException(New BError("Erro ao carregar o utilizador, ou este não foi encontrado."))
                             End If
                         Catch ex2 As Exception
                             Try
                                 utilizadorAD = New UserPrincipal(contextoDominio, username, password, True)
-                                If utilizadorAD Is Nothing Then
+                                If utilizadorAD Is Nothing OrElse utilizadorAD.Guid Is Nothing Then
                                     Throw New Exceptions.BErrorException(New BError("Erro ao carregar o utilizador, ou este não foi encontrado."))
                                 End If
                             Catch ex3 As Exception
@@ -296,6 +298,7 @@ Namespace Authentication
                                 BError.LogSystemError(ex1)
                                 BError.LogSystemError(ex2)
                                 BError.LogSystemError(ex3)
+                                contextoDominio.Dispose()
                                 Throw New Exceptions.BErrorException(New BError("Erro ao carregar o utilizador, ou este não foi encontrado."))
                             End Try
                         End Try
