@@ -378,21 +378,29 @@ Namespace Authentication.GalveTor
                     DBHelper.FillDataSet(Me.ConnectionString, "SELECT email FROM Colab WHERE id IN (SELECT colabId FROM RespColab WHERE RespID=@RespId) ", sqlParams, ds, "table")
 
                     Dim objSqlTran As SqlTransaction = DBHelper.CreateTransactedConnection(Me.ConnectionString)
+                    Dim objSqlConn As SqlConnection = objSqlTran.Connection
+                    Try
+                        Dim myProfileNotification As New ProfileNotification
+                        myProfileNotification.Username = username
 
-                    Dim myProfileNotification As New ProfileNotification
-                    myProfileNotification.Username = username
+                        For Each dr As DataRow In ds.Tables(0).Rows
+                            If dr("email") IsNot Nothing AndAlso
+                                dr("email") IsNot DBNull.Value Then
 
-                    For Each dr As DataRow In ds.Tables(0).Rows
-                        If dr("email") IsNot Nothing AndAlso
-                            dr("email") IsNot DBNull.Value Then
+                                myProfileNotification.DestinatariesEmail.Add(dr("email"))
+                            End If
+                        Next
 
-                            myProfileNotification.DestinatariesEmail.Add(dr("email"))
-                        End If
-                    Next
+                        ProfileNotification.NotifyMaxFailedLogin(objSqlTran, myProfileNotification)
 
-                    ProfileNotification.NotifyMaxFailedLogin(objSqlTran, myProfileNotification)
-
-                    objSqlTran.Commit()
+                        objSqlTran.Commit()
+                    Catch
+                        objSqlTran.Rollback()
+                        Throw
+                    Finally
+                        objSqlTran.Dispose()
+                        If objSqlConn IsNot Nothing Then objSqlConn.Dispose()
+                    End Try
                 End If
             Catch ex As Exception
                 BError.LogSystemError(ex)
