@@ -10,6 +10,7 @@ Public Class ProfileDatabase
     End Sub
     Public Sub New(ByVal applicationType As IProfile.enumApplicationType, ByVal descricao As String, ByVal connectionString As String)
         Me.New(descricao, connectionString)
+        Me.ApplicationType = applicationType
     End Sub
     Protected Overrides Function GetApplicationType() As IProfile.enumApplicationType
         Return _Application.AppType
