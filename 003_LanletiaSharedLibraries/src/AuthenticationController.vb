@@ -88,7 +88,7 @@ Public Class AuthenticationController
 
         ' The new login screen is on only when both the database key and the app setting agree. If
         ' the app setting is absent, the database key alone decides.
-        Me._UsaNovoEcraLogin = Configurations.GetValorChave(profile.Database.ConnectionString, "Auth", "EcraLogin") AndAlso UtilizaNovoEcraLogin
+        Me._UsaNovoEcraLogin = BUtils.ACBool(Configurations.GetValorChave(profile.Database.ConnectionString, "Auth", "EcraLogin")) AndAlso UtilizaNovoEcraLogin
         Me._UsaSistemaLayoutsEcra = BUtils.ACBool(Configurations.GetValorChave(profile.Database.ConnectionString, "Global", "SistemaLayoutsEcra"))
 
 
