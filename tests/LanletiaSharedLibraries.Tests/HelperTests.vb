@@ -87,6 +87,11 @@ Public Class HelperTests
         Assert.Equal(enumModo.Consultar, regras.ModoAtual)
 
         regras.ExecutaOperacao(EnumOperacao.Pesquisar, 0)
+        ' A new search starts again from its first record.
+        regras.MudaPosicao(EnumPosicao.Ultimo)
+        regras.ExecutaOperacao(EnumOperacao.Pesquisar, 0)
+        regras.MudaPosicao(EnumPosicao.Seguinte)
+        Assert.Equal(2, regras.RegistoAtual.Codigo)
         regras.ExecutaOperacao(EnumOperacao.Alterar, 2)
         Assert.Equal(enumModo.Alterar, regras.ModoAtual)
         regras.RegistoAtual.Descricao = "Cloro livre"

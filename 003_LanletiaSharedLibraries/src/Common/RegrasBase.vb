@@ -72,6 +72,7 @@ Namespace Common
             If Registos.Count > 0 Then
                 ModoAtual = enumModo.Consultar
                 Me.RegistoAtual = Registos.Item(0)
+                PosicaoAtual = 0
             Else
                 retorno.SetError("Não foram encontrados registos.", BError.enumErrorType.Warning)
                 ModoAtual = enumModo.Nulo
@@ -379,9 +380,9 @@ Namespace Common
             End Get
             Set(value As Boolean)
                 If value Then
-                    _ACarregar += 1
+                    System.Threading.Interlocked.Increment(_ACarregar)
                 Else
-                    _ACarregar -= 1
+                    System.Threading.Interlocked.Decrement(_ACarregar)
                 End If
                 NotificaPropriedadeAlterada("ACarregar")
             End Set
