@@ -19,10 +19,10 @@ Public Class Configurations
     Private Const NomeTabela As String = "AMS_Configuracoes_Modulo"
 
     ''' <summary>
-    ''' Filter text of the most recent key lookup, shared by all callers. GetConfiguration puts it
+    ''' Filter text of the most recent key lookup on the current thread. GetConfiguration puts it
     ''' in its error message to name the key that was being read.
     ''' </summary>
-    Private Shared Property LastGetKey As String
+    <ThreadStatic> Private Shared LastGetKey As String
 
     ''' <param name="configuracoes">Dataset de configurações</param>
     ''' <remarks>Para existir correcta actualização de configurações, é necessário respeitar o factor de concorrência do datarow na tabela 'AMS_Configuracoes_Modulo'</remarks>
@@ -47,7 +47,7 @@ Public Class Configurations
                 Transaction.Rollback()
             End If
         Catch ex As System.Exception
-            Transaction.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
             retorno.SetError(ex)
         Finally
             Connection.Close()
@@ -564,8 +564,8 @@ Public Class Configurations
     End Function
 
     ''' <summary>
-    ''' Read-only helper: the transaction is rolled back after the read. On failure it returns
-    ''' Nothing.
+    ''' Read-only helper: the transaction is rolled back after the read. On failure the exception
+    ''' is passed on to the caller.
     ''' </summary>
     Private Shared Function GetConfigDataSet(ByVal conexao As String, ByVal tabela As String, ByVal campo As String, ByVal where As String) As DataSet
         Dim dsRetorno As DataSet = Nothing
@@ -580,7 +580,8 @@ Public Class Configurations
             Transaction.Rollback()
 
         Catch ex As System.Exception
-            Transaction.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
+            Throw
 
         Finally
             Connection.Close()
@@ -814,12 +815,16 @@ Public Class Configurations
                 Transaction.Rollback()
             End If
         Catch ex As System.Exception
-            Transaction.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
             retorno.SetError(ex)
+            Throw
         Finally
             Connection.Close()
             Transaction = Nothing
         End Try
+        If retorno.HasErrors Then
+            Throw New Exceptions.BErrorException(retorno)
+        End If
 
     End Sub
 
@@ -1192,7 +1197,7 @@ Public Class Configurations
                 Get
                     ' "S" in any case reads as True, and every other value reads as False. The
                     ' setter writes either "S" or "N".
-                    Select Case _DistribuiPorRececionar.ToUpper
+                    Select Case If(_DistribuiPorRececionar, String.Empty).ToUpper
                         Case "S"
                             Return True
                         Case Else
