@@ -87,20 +87,23 @@ Namespace DigitalSigningOld
             rCertificateFindType = DigitalSigning.FindType.SerialID
             ' The lookup always uses the serial number, trying CurrentUser and then LocalMachine.
             ' CertID is read as a hex serial with its byte pairs in reverse order.
-            rFindValue = StringInverter(svars.CertID)
-
             If IsNothing(svars.SerialID) = False Then
 
                 ' When SerialID is given it takes precedence over CertID and is only filtered, not
                 ' reversed.
                 rFindValue = SafeHexString(svars.SerialID)
+            Else
+                rFindValue = StringInverter(svars.CertID)
             End If
 
             Dim dignsig As New DigitalSigning With {.CertificateFindLocation = rCertificateFindLocation, .CertificateFindType = rCertificateFindType, .CertificateFindValue = rFindValue, .ContactInfo = sigsetup.iContactInfo, .Reason = sigsetup.iReason, .Location = sigsetup.iLocation}
 
             If sigsetup.iImage IsNot Nothing Then
-                ' RawFormat keeps the image in its own encoding instead of converting it.
-                sigsetup.iImage.Save(MSImage, sigsetup.iImage.RawFormat)
+                ' RawFormat keeps the image in its own encoding instead of converting it; in-memory
+                ' bitmaps have no encoder of their own and are saved as PNG.
+                Dim saveFormat As ImageFormat = sigsetup.iImage.RawFormat
+                If saveFormat.Guid = ImageFormat.MemoryBmp.Guid Then saveFormat = ImageFormat.Png
+                sigsetup.iImage.Save(MSImage, saveFormat)
                 dignsig.CertificateImage = New CertificateImage With {.Height = sigsetup.posH, .Width = sigsetup.posW, .X = sigsetup.posX, .Y = sigsetup.posY, .Image = MSImage, .PageNumber = CertificateImage.Page.FirstPage}
             End If
 
