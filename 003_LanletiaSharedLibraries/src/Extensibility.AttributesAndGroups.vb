@@ -328,9 +328,11 @@ Partial Public Class Extensibility
 
                 ' GetChanges returns Nothing when no row in either table changed.
                 Dim changes = ds.GetChanges()
-                For Each key In da.Keys
-                    da(key).Update(changes)
-                Next
+                If changes IsNot Nothing Then
+                    For Each key In da.Keys
+                        da(key).Update(changes)
+                    Next
+                End If
 
                 ' The id and the success state are set even when no rows matched the id.
                 result.SetID(CStr(Id))
@@ -413,7 +415,7 @@ Partial Public Class Extensibility
         ' attribute list is read only to name the offending attributes in the message.
         If Group.Attributes.Any(Function(f) Not moduleAttributes.Any(Function(m) m.Id = f.CodAtributo)) Then
             Dim attributes = Extensibility.GetAttributes(Transaction.Connection.ConnectionString, New Extensibility.Attribute.Filter())
-            result.SetError($"Os atributos {String.Join(", ", Group.Attributes.Where(Function(f) Not moduleAttributes.Any(Function(m) m.Id = f.CodAtributo)).Select(Function(m) attributes.First(Function(a) a.Id = m.CodAtributo).Descricao))} não pertencem ao tipo seleccionado.", BError.enumErrorType.Warning)
+            result.SetError($"Os atributos {String.Join(", ", Group.Attributes.Where(Function(f) Not moduleAttributes.Any(Function(m) m.Id = f.CodAtributo)).Select(Function(m) If(attributes.FirstOrDefault(Function(a) a.Id = m.CodAtributo)?.Descricao, CStr(m.CodAtributo))))} não pertencem ao tipo seleccionado.", BError.enumErrorType.Warning)
         End If
 
         If Not (result.HasErrors OrElse result.HasErrors(BError.enumErrorType.Warning)) Then
