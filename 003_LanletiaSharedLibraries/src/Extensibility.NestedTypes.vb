@@ -234,9 +234,9 @@ Partial Public Class Extensibility
                     Return Items()
                 Catch ex As Exception
                     BError.LogSystemError(ex)
-                    ' On failure the previous cache, possibly from other filters, or Nothing is
-                    ' returned.
-                    Return _Items
+                    ' On failure the cache is cleared and Nothing is returned.
+                    _Items = Nothing
+                    Return Nothing
                 End Try
             Else
                 Return Items()
