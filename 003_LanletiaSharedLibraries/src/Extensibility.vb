@@ -120,7 +120,7 @@ Partial Public Class Extensibility
             strSql.AppendLine("		(@FromId is null and @ToId is null) ")
             strSql.AppendLine("		or (CodAtributo>=@FromId and @ToId is null) ")
             strSql.AppendLine("		or (CodAtributo<=@ToId and @FromId is null) ")
-            strSql.AppendLine("		or (CodAtributo between @ToId and @FromId) ")
+            strSql.AppendLine("		or (CodAtributo between @FromId and @ToId) ")
             strSql.AppendLine("	) ")
             If (Filter.Type IsNot Nothing) Then
                 strSql.AppendFormat("	and (TipoAtributo in ({0})) ", Filter.TipoAtributo)
@@ -298,7 +298,7 @@ Partial Public Class Extensibility
             strSql.Append("		(@FromId is null and @ToId is null) ")
             strSql.Append("		or (IDGrupo>=@FromId and @ToId is null) ")
             strSql.Append("		or (IDGrupo<=@ToId and @FromId is null) ")
-            strSql.Append("		or (IDGrupo between @ToId and @FromId) ")
+            strSql.Append("		or (IDGrupo between @FromId and @ToId) ")
             strSql.Append("	) ")
             ' A null @CodAtributo keeps every group. Otherwise only groups containing that
             ' attribute are kept.

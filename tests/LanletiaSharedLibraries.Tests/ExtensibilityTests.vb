@@ -39,12 +39,14 @@ Public Class ExtensibilityTests
         Assert.Equal(("T_DEF", CType(3, Integer?)), (lido.Modules.Single().CodModulo, lido.Modules.Single().Order))
         Executa("delete from AMS_Descricao_Lingua where CodRegisto=@p0; insert into AMS_Descricao_Lingua (CodRegisto, Atributo, Modulo, CodLingua, DescricaoTxt) values (@p0, 'Descricao', 'ManuAtributos', 'en', 't_def colour')", CStr(lido.Id))
         Assert.Equal("t_def colour", Extensibility.GetAttributes(Conexao, New Extensibility.Attribute.Filter With {.ModuleName = "T_DEF", .Cultura = "en"}).Single().Descricao)
+        Assert.Equal(lido.Id, Extensibility.GetAttributes(Conexao, New Extensibility.Attribute.Filter With {.ModuleName = "T_DEF", .FromId = lido.Id - 1, .ToId = lido.Id + 1}).Single().Id)
 
         Dim grupo As New Extensibility.Group With {.Descricao = "t_def grupo", .TipoGrupo = "T_DEF"}
         grupo.Attributes.Add(New Extensibility.Group.Attribute With {.CodAtributo = lido.Id, .Descricao = lido.Descricao, .ValorDefault = "T_DEF"})
         SemErros(Extensibility.SetGroup(Conexao, 1, 1, grupo))
         Dim lidoGrupo = Extensibility.GetGroups(Conexao, New Extensibility.Group.Filter With {.ModuleName = "T_DEF"}).Single()
         Assert.Equal(("t_def grupo", "T_DEF", lido.Id, "T_DEF"), (lidoGrupo.Descricao, lidoGrupo.TipoGrupo, lidoGrupo.Attributes.Single().CodAtributo, lidoGrupo.Attributes.Single().ValorDefault))
+        Assert.Equal(lidoGrupo.IDGrupo, Extensibility.GetGroups(Conexao, New Extensibility.Group.Filter With {.ModuleName = "T_DEF", .FromId = lidoGrupo.IDGrupo, .ToId = lidoGrupo.IDGrupo + 1}).Single().IDGrupo)
     End Sub
 
     <Fact>
