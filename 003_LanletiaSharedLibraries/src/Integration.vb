@@ -54,8 +54,9 @@ Public Class Integration
             ' Nothing is written, so the transaction is rolled back once the read is done.
             oTransaction.Rollback()
         Catch ex As Exception
-            ' Any error is swallowed here, so the caller gets Nothing instead of an exception.
+            ' Any error is passed on to the caller once the transaction is rolled back.
             If oTransaction IsNot Nothing Then oTransaction.Rollback()
+            Throw
         Finally
             oConnection.Close()
             oTransaction = Nothing
