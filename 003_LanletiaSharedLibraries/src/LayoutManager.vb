@@ -546,7 +546,7 @@ Public Class LayoutManager
                     ' The new Id is the current maximum plus one, read inside the transaction. For
                     ' example, existing Ids 3 and 7 give 8, and an empty table gives 1. It
                     ' replaces any nonzero Id the caller passed when no row was found for it.
-                    Layout._Id = CInt(DBHelper.ExecuteScalar(Transaction, String.Format("select isnull(max(Id), 0)+1 from {0}", TableName)))
+                    Layout._Id = CInt(DBHelper.ExecuteScalar(Transaction, String.Format("select isnull(max(Id), 0)+1 from {0} with (updlock, holdlock)", TableName)))
                 Else
                     row = ds.Tables(TableName).Rows(0)
                 End If
@@ -562,11 +562,12 @@ Public Class LayoutManager
                 row("Property") = BUtils.ACStr(Left(Layout.Property, 200))
                 row("Value") = Layout.Value
                 ' On an edit, a Nothing byte array leaves the stored column unchanged, while an
-                ' empty array overwrites it.
+                ' empty array overwrites it. The print options are only overwritten on an edit
+                ' when not empty, since loaded layouts carry an empty array for them.
                 If (Not Layout.BinaryValue Is Nothing) Then
                     row("BinaryValue") = Layout.BinaryValue
                 End If
-                If (Not Layout.ValorBinarioOpcoesImpressao Is Nothing) Then
+                If (Not Layout.ValorBinarioOpcoesImpressao Is Nothing AndAlso (newLayout OrElse Layout.ValorBinarioOpcoesImpressao.Length > 0)) Then
                     row("ValorBinarioOpcoesImpressao") = Layout.ValorBinarioOpcoesImpressao
                 End If
                 row("VisibleForAll") = Layout.VisibleForAll
@@ -729,10 +730,12 @@ Public Class LayoutManager
 
             Dim changes = ds.GetChanges()
 
-            For Each key In dataAdapters.Keys
-                changes.EnforceConstraints = False
-                dataAdapters(key).Update(changes)
-            Next
+            If (Not changes Is Nothing) Then
+                For Each key In dataAdapters.Keys
+                    changes.EnforceConstraints = False
+                    dataAdapters(key).Update(changes)
+                Next
+            End If
 
             e.SetID(CStr(Layout.Id))
             e.SetSuccess(BError.enumOperSuccess.DeletedRecord, Layout.Id)

@@ -20,6 +20,12 @@ Public Class LayoutTests
         Assert.Equal({partilhado.Id, proprio.Id}.OrderBy(Function(i) i), visiveis.Select(Function(l) l.Id).OrderBy(Function(i) i))
         Assert.Equal(New Byte() {1, 2, 3}, visiveis.Single(Function(l) l.Id = proprio.Id).BinaryValue)
 
+        ' A layout read from the list carries no print options; saving it again keeps the stored ones.
+        proprio.ValorBinarioOpcoesImpressao = New Byte() {9}
+        Assert.True(LayoutManager.SetLayout(Conexao, 6201, proprio).HasNoErrors)
+        Assert.True(LayoutManager.SetLayout(Conexao, 6201, visiveis.Single(Function(l) l.Id = proprio.Id)).HasNoErrors)
+        Assert.Equal(New Byte() {9}, LayoutManager.GetValorBinarioOpcoesImpressaoLayouts(Conexao, 6201, New LayoutManager.Layout.Filter With {.Id = proprio.Id}))
+
         Assert.True(LayoutManager.DefinirLayoutPrefedinido(Conexao, 6201, proprio.Id, True).HasNoErrors)
         Dim primeiro = LayoutManager.GetLayouts(Conexao, 6201, filtro).First()
         Assert.Equal(proprio.Id, primeiro.Id)
