@@ -62,8 +62,13 @@ Public Class PDFTools
                     Dim pdfPage As PdfPage = processor.Document.Pages.Last()
                     DrawImage(pdfGraphics, pdfPage, imagem)
                 Case PDFOptions.enumApplyToPage.All
+                    ' Each page reads the image again from where the first page began reading it.
+                    Dim inicioImagem As Long = If(imagem.ImageContent.CanSeek, imagem.ImageContent.Position, 0)
                     For Each pdfPage As PdfPage In processor.Document.Pages
+                        If pdfGraphics Is Nothing Then pdfGraphics = processor.CreateGraphics()
+                        If imagem.ImageContent.CanSeek Then imagem.ImageContent.Position = inicioImagem
                         DrawImage(pdfGraphics, pdfPage, imagem)
+                        pdfGraphics = Nothing
                     Next
             End Select
             ' The result goes to Document and never back into the source stream.
