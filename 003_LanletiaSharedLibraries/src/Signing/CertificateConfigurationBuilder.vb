@@ -100,8 +100,8 @@ Public Class CertificateConfigurationBuilder
 
         If ImagePath IsNot Nothing Then
             Try
-                Dim imageData As Byte() = File.ReadAllBytes(ImagePath)
-                ' An empty file triggers a second read relative to the application base directory.
+                Dim imageData As Byte() = If(File.Exists(ImagePath), File.ReadAllBytes(ImagePath), Nothing)
+                ' A missing or empty file triggers a second read relative to the application base directory.
                 If imageData Is Nothing OrElse imageData.Length = 0 Then
                     ' Tenta localmente relativo ao executável
                     Dim alt = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ImagePath)
