@@ -49,6 +49,7 @@ Namespace Signing
 
             Catch ex As Exception
                 BError.LogInfo(ex.Message)
+                myError.SetError(ex)
             End Try
 
             Return myError
@@ -241,6 +242,7 @@ Namespace Signing
             Catch ex As Exception
                 BError.LogSystemError("Erro ao certificar documento")
                 BError.LogSystemError(ex)
+                myError.SetError(ex)
             Finally
                 ' Both stores are closed whether or not the loop failed.
                 If store IsNot Nothing Then
@@ -257,7 +259,7 @@ Namespace Signing
         ''' <summary>
         ''' The first attempt loads the key into the machine key set and calls BuildPdfSignature to
         ''' test that the key can be used; that result is discarded. On any failure, the certificate
-        ''' is loaded again with UserKeySet added. An exception from the second attempt propagates
+        ''' is loaded again with UserKeySet in place of MachineKeySet. An exception from the second attempt propagates
         ''' to the caller.
         ''' </summary>
         Private Function ObterCertificadoPorBD(binarioCertificado As Byte(), passwordCertificadoDesencriptada As String, configuracaoCertificado As CertificateConfigurationBuilder) As X509Certificate2
@@ -269,7 +271,7 @@ Namespace Signing
                 configuracaoCertificado.BuildPdfSignature(x509)
             Catch ex As Exception
                 BError.LogInfo("Falhou sem UserKeySet, a tentar com")
-                x509 = New X509Certificate2(binarioCertificado, passwordCertificadoDesencriptada, X509KeyStorageFlags.UserKeySet Or X509KeyStorageFlags.MachineKeySet Or X509KeyStorageFlags.Exportable)
+                x509 = New X509Certificate2(binarioCertificado, passwordCertificadoDesencriptada, X509KeyStorageFlags.UserKeySet Or X509KeyStorageFlags.Exportable)
 
                 BError.LogInfo("Construiu certificado com UserKeySet")
             End Try
