@@ -195,7 +195,7 @@ Public Class APopUpForm
     End Sub
 
     Private Sub AtualizaServicoAzure()
-        If AzureServices.Instance.isTranscricaoIniciada Then
+        If AzureServices.Instance IsNot Nothing AndAlso AzureServices.Instance.isTranscricaoIniciada Then
 
             If AzureServices.Instance.transcricaoPorVozAtiva Then
 
@@ -213,22 +213,33 @@ Public Class APopUpForm
     End Sub
 
     Private Sub AtivaTranscricaoVisual()
+        EfeitoBordaOriginal = Me.FormBorderEffect
+        CorGlowAtivaOriginal = Me.ActiveGlowColor
+        CorGlowInativaOriginal = Me.InactiveGlowColor
         Me.FormBorderEffect = DevExpress.XtraEditors.FormBorderEffect.Glow
         Me.ActiveGlowColor = Color.Red
         Me.InactiveGlowColor = Color.Red
 
         ' The title is saved before the listening suffix is appended, so it can be restored later.
-        ' DesativaTranscricaoVisual restores only the title, not the glow.
+        ' DesativaTranscricaoVisual restores the title and the saved border effect.
         TextoOriginal = Me.Text
 
         Me.Text = $"{Me.Text} ({DictionaryController.Instance.GetDictionaryValue("A ouvir ...")}🎙️🔊)"
     End Sub
 
     Private TextoOriginal As String = String.Empty
+    Private EfeitoBordaOriginal As DevExpress.XtraEditors.FormBorderEffect?
+    Private CorGlowAtivaOriginal As Color
+    Private CorGlowInativaOriginal As Color
 
     Private Sub DesativaTranscricaoVisual()
         ' An empty saved title means no listening suffix was added, so the current title is kept.
         If Not String.IsNullOrEmpty(TextoOriginal) Then Me.Text = TextoOriginal
+        If EfeitoBordaOriginal.HasValue Then
+            Me.FormBorderEffect = EfeitoBordaOriginal.Value
+            Me.ActiveGlowColor = CorGlowAtivaOriginal
+            Me.InactiveGlowColor = CorGlowInativaOriginal
+        End If
     End Sub
 
     ''' <summary>
@@ -246,8 +257,10 @@ Public Class APopUpForm
                     If (AzureServices.Instance.CampoValido(ctrl) AndAlso AzureServices.Instance.Configurado) Then
 
                         ' Entering or leaving the dictated field stops a hotkey transcription, so
-                        ' dictation ends as soon as focus moves. These handlers are attached each
-                        ' time dictation starts on that field.
+                        ' dictation ends as soon as focus moves. These handlers are attached only
+                        ' once to that field.
+                        RemoveHandler ctrl.Enter, AddressOf ActiveControl_GotFocus
+                        RemoveHandler ctrl.Leave, AddressOf ActiveControl_LostFocus
                         AddHandler ctrl.Enter, AddressOf ActiveControl_GotFocus
                         AddHandler ctrl.Leave, AddressOf ActiveControl_LostFocus
 
@@ -272,12 +285,14 @@ Public Class APopUpForm
 
         If (AzureServices.Instance IsNot Nothing AndAlso AzureServices.Instance.isTranscricaoIniciada AndAlso AzureServices.Instance.TipoTranscricao = AzureServices.EnumTipoTranscricao.IniciarComAF9) Then
             Await AzureServices.Instance.PararTranscricao()
+            Me.DesativaTranscricaoVisual()
         End If
     End Sub
 
     Private Async Sub ActiveControl_LostFocus(sender As Object, e As EventArgs)
         If (AzureServices.Instance IsNot Nothing AndAlso AzureServices.Instance.isTranscricaoIniciada AndAlso AzureServices.Instance.TipoTranscricao = AzureServices.EnumTipoTranscricao.IniciarComAF9) Then
             Await AzureServices.Instance.PararTranscricao()
+            Me.DesativaTranscricaoVisual()
         End If
     End Sub
 
