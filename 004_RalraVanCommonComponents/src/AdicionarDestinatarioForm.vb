@@ -84,7 +84,7 @@ Partial Public Class AdicionarDestinatarioForm
                 If MostraEmail Then
                     _SqlUtilizadores = "Select id,Nome, email from Utilizadores where Activo = 1"
                 Else
-                    _SqlUtilizadores = "Select id,Nome from Utilizadores"
+                    _SqlUtilizadores = "Select id,Nome from Utilizadores where Activo = 1"
                 End If
             End If
             Return _SqlUtilizadores
@@ -328,6 +328,7 @@ Partial Public Class AdicionarDestinatarioForm
             Dim Err As New BError
             Err.SetError(ex)
             MessageController.Instance.ShowMessage(Err)
+            Exit Function
         End Try
 
         ColabGrid1.ClearAllColabs()
