@@ -7,6 +7,7 @@ Public Class AdicionarImagemDeUrlForm
     Inherits APopUpForm
     Public Sub New()
         InitializeComponent()
+        editHiperligacao.Properties.EditValueChangedFiringMode = DevExpress.XtraEditors.Controls.EditValueChangedFiringMode.Buffered
     End Sub
     ''' <summary>
     ''' Set only when Save succeeds; otherwise stays Nothing.
@@ -23,7 +24,7 @@ Public Class AdicionarImagemDeUrlForm
     End Sub
 
     Private Sub editHiperligacao_EditValueChanged(sender As Object, e As EventArgs) Handles editHiperligacao.EditValueChanged
-        ' Every edit starts a new download.
+        ' Each edit, once typing pauses, starts a new download.
         If Not String.IsNullOrWhiteSpace(editHiperligacao.EditValue) Then
             Try
                 Dim request As WebRequest = WebRequest.Create(editHiperligacao.EditValue)
@@ -35,7 +36,7 @@ Public Class AdicionarImagemDeUrlForm
                     If Not validContentTypes.Contains(contentType) Then
                         ' Clearing the preview on every failure keeps Save from accepting a link
                         ' whose image never loaded.
-                        PictureEdit1.Image = Nothing
+                        SetPreviewImage(Nothing)
                         Dim errorService As BError = New BError()
                         Dim errorIndex As Integer = errorService.SetError("O tipo de imagem não é suportado. Utilize JPEG, PNG, BMP, GIF ou TIFF. Tipo recebido: {0}", BError.enumErrorType.Validate)
                         errorService.SetArgs(errorIndex, contentType, BError.enumArgType.Value)
@@ -43,17 +44,28 @@ Public Class AdicionarImagemDeUrlForm
                         Return
                     End If
                     Using responseStream As IO.Stream = response.GetResponseStream()
-                        PictureEdit1.Image = Image.FromStream(responseStream)
+                        Dim imageStream As New IO.MemoryStream()
+                        responseStream.CopyTo(imageStream)
+                        imageStream.Position = 0
+                        SetPreviewImage(Image.FromStream(imageStream))
                     End Using
                 End Using
             Catch ex As Exception
-                PictureEdit1.Image = Nothing
+                SetPreviewImage(Nothing)
                 Dim errorService As BError = New BError("Não foi possível carregar a imagem na hiperligação especificada. Tente outra imagem por favor.")
                 errorService.SetError(ex.Message, BError.enumErrorType.Validate)
                 MessageController.Instance.ShowMessage(errorService)
             End Try
         Else
-            PictureEdit1.Image = Nothing
+            SetPreviewImage(Nothing)
+        End If
+    End Sub
+
+    Private Sub SetPreviewImage(newImage As Image)
+        Dim oldImage As Image = PictureEdit1.Image
+        PictureEdit1.Image = newImage
+        If oldImage IsNot Nothing AndAlso oldImage IsNot newImage Then
+            oldImage.Dispose()
         End If
     End Sub
 End Class
