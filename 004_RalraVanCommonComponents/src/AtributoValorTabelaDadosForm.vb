@@ -257,6 +257,9 @@ Public Class AtributoValorTabelaDadosForm
 
                 If attr IsNot Nothing Then
                     row(col.ColumnName) = attr.InnerText
+                ElseIf col.DataType Is GetType(Integer) Then
+                    ' A row saved without Sequencia takes its position in the XML.
+                    row(col.ColumnName) = dataTable.Rows.Count + 1
                 Else
                     row(col.ColumnName) = String.Empty
                 End If
