@@ -202,7 +202,9 @@ Public Class ColabGrid
         ' bound from sources other than AddColab.
         If e.Row.Cells("Foto").Value Is Nothing OrElse e.Row.Cells("Foto").Value Is DBNull.Value Then
             Dim MemStreamImagem As New IO.MemoryStream
-            My.Resources.User.Save(MemStreamImagem, Imaging.ImageFormat.Png)
+            Using imgUser As Bitmap = My.Resources.User
+                imgUser.Save(MemStreamImagem, Imaging.ImageFormat.Png)
+            End Using
 
             e.Row.Cells("Foto").Value = BUtils.ResizeFoto(MemStreamImagem.ToArray, 50, 50)
         End If
@@ -223,7 +225,8 @@ Public Class ColabGrid
             ' The key comparison is case-insensitive. The tooltip shows the row's Nome when
             ' hovering over its photo.
             If cell.Column.Key.ToLower = "foto" Then
-                Dim t As New ToolTip()
+                If TipFoto Is Nothing Then TipFoto = New ToolTip()
+                Dim t As ToolTip = TipFoto
 
                 t.SetToolTip(sender, cell.Row.Cells("Nome").Value)
                 t.UseFading = True
@@ -231,6 +234,12 @@ Public Class ColabGrid
                 t.InitialDelay = 1000
             End If
         End If
+    End Sub
+
+    Dim TipFoto As ToolTip
+
+    Private Sub ColabGrid_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If TipFoto IsNot Nothing Then TipFoto.Dispose()
     End Sub
 
     Private Sub grid_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles grid.MouseLeave
@@ -270,7 +279,7 @@ Public Class ColabGrid
         ' Salva imagem no MemoryStream
         bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
         ' Coloca imagem em array de bytes
-        Dim byteImage As Byte() = ms.GetBuffer()
+        Dim byteImage As Byte() = ms.ToArray()
         ' Libera recursos
         bmp.Dispose()
         ms.Close()
@@ -427,7 +436,6 @@ Public Class ColabGrid
     <System.ComponentModel.Description("Controla o estado do componente (activo/inactivo)."), System.ComponentModel.Category(PROP_CATEGORY)> _
     Public Property estadoCampo() As Boolean
         Get
-            ROnly = True
             Return ROnly
         End Get
 
