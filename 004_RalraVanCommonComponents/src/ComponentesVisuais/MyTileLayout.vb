@@ -184,6 +184,15 @@ Public Class MyTileLayout
     Return Nothing
   End Function
 
+  Private Function ExistsTileInGroup(Group As DevExpress.XtraEditors.TileGroup, Name As String) As DevExpress.XtraEditors.TileItem
+    For Each TileItemAux As DevExpress.XtraEditors.TileItem In Group.Items
+      If TileItemAux.Name = Name Then
+        Return TileItemAux
+      End If
+    Next
+    Return Nothing
+  End Function
+
   Public Function ExistsGroupList(Name As String) As MyTileGroup
     Dim Group As MyTileGroup
     For Each Group In Items
@@ -266,12 +275,12 @@ Public Class MyTileLayout
         '*** Se não existir o item cria-o
         Dim iGroup As Integer = Me.Groups.IndexOf(TileGroupChild_)
 
-        ' ExistsTile searches every group, so an existing tile with this name is reused wherever
-        ' it is.
-        If Me.ExistsTile(TileItem_.Name) Is Nothing Then
+        ' Only the current group is searched, so an existing tile with this name is reused when it
+        ' is in this group.
+        If ExistsTileInGroup(Me.Groups.Item(iGroup), TileItem_.Name) Is Nothing Then
           Me.Groups.Item(iGroup).Items.Add(TileItem_)
         Else
-          TileItem_ = Me.ExistsTile(TileItem_.Name)
+          TileItem_ = ExistsTileInGroup(Me.Groups.Item(iGroup), TileItem_.Name)
         End If
 
         Dim iTile As Integer = Me.Groups(iGroup).Items.IndexOf(TileItem_)
@@ -304,6 +313,7 @@ Public Class MyTileLayout
             End If
           End If
 
+          TileItem_.Frames.Clear()
           TileItem_.Frames.Add(Frame1)
           '*** Todos os Frames do Tile
           If Item_.AnimateTile Then
@@ -346,9 +356,8 @@ Public Class MyTileLayout
         End If
         tileNoGrupo = Nothing
         '*** Altera de acordo com o que é passado no Tile
-        If iTile > 0 Then
-          ' Reached only for tiles at index 1 or higher in their group, because the check above
-          ' skips index 0.
+        If iTile >= 0 Then
+          ' Reached for every tile found in its group, including index 0.
           If Item_.Color IsNot Nothing Then
             Me.Groups(iGroup).Items(iTile).AppearanceItem.Normal.BackColor = Item_.Color.Value
             Me.Groups(iGroup).Items(iTile).AppearanceItem.Normal.BorderColor = Color.Transparent
@@ -381,12 +390,13 @@ Public Class MyTileLayout
         Next
       End If
     Next
-    ' The animation suspended at the start resumes only when at least one tile animates.
+    ' Item content animation starts only when at least one tile animates; the animation suspended
+    ' at the start always resumes.
     If AnimateThereAreTiles Then
       Me.StartItemContentAnimation()
-      Me.ResumeAnimation()
-      Me.ResumeAnimationCore()
     End If
+    Me.ResumeAnimation()
+    Me.ResumeAnimationCore()
     Me.ResumeLayout()
   End Sub
 
@@ -395,10 +405,11 @@ Public Class MyTileLayout
     Me.SelectedItem = e.Item
   End Sub
 
+  Private Shared SharedGenerator As Random = New Random()
+
   Public Shared Function RandomRGBColor() As Color
-    ' Random() is seeded from the system clock, so calls in quick succession can return the same
-    ' colour.
-    Dim generator As Random = New Random()
+    ' One generator is shared by all calls, so calls in quick succession give different colours.
+    Dim generator As Random = SharedGenerator
     ' The upper bound of Next is exclusive, so each channel falls in 0 to 254.
     Return Color.FromArgb(255, generator.Next(0, 255), generator.Next(0, 255), generator.Next(0, 255))
   End Function
