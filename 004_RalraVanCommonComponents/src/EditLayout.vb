@@ -44,7 +44,9 @@ Public Class EditLayout
 
         ' BindingList wraps Layout.Users rather than copying it, so grid adds and deletes change
         ' Layout.Users directly.
-        grdUsers.DataSource = New BindingList(Of LayoutManager.Layout.User)(Layout.Users)
+        If Not IsNothing(Layout) Then
+            grdUsers.DataSource = New BindingList(Of LayoutManager.Layout.User)(Layout.Users)
+        End If
 
         grdUsersView.Columns("IsDefault").OptionsColumn.AllowEdit = False
 
