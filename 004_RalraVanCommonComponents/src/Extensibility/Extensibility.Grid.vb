@@ -171,6 +171,9 @@ Partial Public Class Extensibility
 
 
     Public Overloads Sub Initialize(controller As ExtensibilityController, informacoesColunas As List(Of InformacaoColuna))
+        If Me.Controller IsNot Nothing Then
+            RemoveHandler Me.Controller.PropertyChanged, AddressOf OnPropertyChanged
+        End If
         Me.Controller = controller
         Me.InformacoesColunas = informacoesColunas
 
@@ -183,14 +186,22 @@ Partial Public Class Extensibility
         ' subscription.
         ConfiguraController(Me.Controller)
 
-        ' All three helpers are created by class and assembly name inside one Try. If the first
-        ' creation throws, the later ones are never attempted. Any helper that fails stays Nothing
-        ' and its Initialize call below is skipped.
+        ' Each helper is created by class and assembly name inside its own Try, so one failure
+        ' does not stop the others. Any helper that fails stays Nothing and its Initialize call
+        ' below is skipped.
         Try
             DocumentHelper = New Lanletia.GalveTor.Shared.Libraries.Factory(Of IDocumentHelper) With {.Class = "Lanletia.QuavaTia.Documents.Modules.DocumentHelper",
                                         .Assembly = "Lanletia.QuavaTia.Documents.Modules"}.CreateIntance()
+        Catch ex As Exception
+            'Modulo não encontrado
+        End Try
+        Try
             InqueritoHelper = New Lanletia.GalveTor.Shared.Libraries.Factory(Of IInqueritoHelper) With {.Class = "Lanletia.GalveTor.QMS.Modules.InqueritoHelper",
                                         .Assembly = "Lanletia.GalveTor.QMS.Modules"}.CreateIntance()
+        Catch ex As Exception
+            'Modulo não encontrado
+        End Try
+        Try
             Me.FormulaHelper = ObterFormulaHelper()
         Catch ex As Exception
             'Modulo não encontrado
@@ -273,6 +284,7 @@ Partial Public Class Extensibility
 #Region "Layouts"
 
     Private Sub ClearLayoutAttribute(atributo As AttributeValue)
+        If atributo Is Nothing Then Exit Sub
         ClearLayoutAttribute(atributo, atributo.ModuleName)
     End Sub
 
@@ -296,6 +308,7 @@ Partial Public Class Extensibility
 
 
     Private Sub SaveLayoutAttribute(atributo As AttributeValue)
+        If atributo Is Nothing Then Exit Sub
         SaveLayoutAttribute(atributo, atributo.ModuleName)
     End Sub
 
@@ -466,7 +479,7 @@ Partial Public Class Extensibility
                     End Try
                     e.CellValue = b
                 Case Attribute.enumType.HTML
-                    If IsNothing(e.CellValue) AndAlso String.IsNullOrEmpty(e.CellValue) Then
+                    If IsNothing(e.CellValue) OrElse String.IsNullOrEmpty(e.CellValue) Then
                         e.DisplayText = String.Empty
                     Else
                         e.DisplayText = "..."
@@ -518,7 +531,7 @@ Partial Public Class Extensibility
             End If
         ElseIf attribute.Type = Attribute.enumType.HTML Then
             ' User-control fields show "..." when they hold a value and stay blank otherwise.
-            If e.DisplayText = String.Empty AndAlso e.Value <> String.Empty Then
+            If e.DisplayText <> String.Empty OrElse e.Value <> String.Empty Then
                 e.DisplayText = "..."
             Else
                 e.DisplayText = String.Empty
@@ -531,7 +544,7 @@ Partial Public Class Extensibility
         'Remove os zeros a mais do numero. exemplo 100,00 passa 100
         If (Not e.Value Is Nothing) AndAlso String.IsNullOrEmpty(atributo.FormatoResultado) AndAlso
                     Decimal.TryParse(e.Value.ToString.Replace(".", Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator), valorNumerico) Then
-            e.DisplayText = valorNumerico
+            e.DisplayText = valorNumerico.ToString("0.############################")
         End If
     End Sub
 
