@@ -350,14 +350,16 @@ Namespace Extensibility
         ''' Shows the editor in a modal 880×660 popup and returns when the popup closes.
         ''' </summary>
         Private Shared Sub AbrePopUpComTexto(textEditor As MyRichTextEditor)
-            Dim form = New APopUpForm With {
+            Using form As New APopUpForm With {
                     .Text = My.Resources.Errors.TextEditor,
                     .Width = 880,
                     .Height = 660
                 }
 
-            form.Controls.Add(textEditor)
-            form.ShowDialog()
+                form.Controls.Add(textEditor)
+                form.ShowDialog()
+                form.Controls.Remove(textEditor)
+            End Using
         End Sub
 
     End Class
