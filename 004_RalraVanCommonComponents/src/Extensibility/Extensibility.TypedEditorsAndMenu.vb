@@ -59,6 +59,7 @@ Namespace Extensibility
                 }
                 ' Assign copies the mask type and edit mask together.
                 repItem.Mask.Assign(tmpMask)
+                repItem.Mask.UseMaskAsDisplayFormat = True
             Else
                 repItem.Mask.EditMask = "F20"
                 repItem.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
