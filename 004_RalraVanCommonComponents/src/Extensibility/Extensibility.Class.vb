@@ -254,7 +254,7 @@ Namespace Extensibility
                                                        ' Single quotes are doubled for the DataTable filter
                                                        ' syntax. For example, typing it's produces the
                                                        ' filter "... LIKE '%it''s%'".
-                                                       Dim textoProcura = Convert.ToString(e2.DisplayValue).Replace("'", "''")
+                                                       Dim textoProcura = System.Text.RegularExpressions.Regex.Replace(Convert.ToString(e2.DisplayValue), "[\[\]*%]", "[$0]").Replace("'", "''")
                                                        ' Only the first row whose display text contains the
                                                        ' input is compared. The value is marked handled
                                                        ' only when that row matches the input exactly.
