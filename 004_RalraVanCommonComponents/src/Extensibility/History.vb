@@ -87,10 +87,11 @@ Public Class History
                 ' document's first section.
                 Rc.Document.Sections(0).Page.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A5
                 Rc.Document.Sections(0).Page.Landscape = True
-                Dim PopUp As New APopUpForm With {.Text = My.Resources.Errors.TextEditor, .Width = 880, .Height = 660}
-                PopUp.Controls.Add(Editor)
-                ' Modal: this handler returns only when the viewer window is closed.
-                PopUp.ShowDialog()
+                Using PopUp As New APopUpForm With {.Text = My.Resources.Errors.TextEditor, .Width = 880, .Height = 660}
+                    PopUp.Controls.Add(Editor)
+                    ' Modal: this handler returns only when the viewer window is closed.
+                    PopUp.ShowDialog()
+                End Using
         End Select
     End Sub
 
