@@ -101,7 +101,7 @@ Public Class ExtensibilitySQL
             Dim ds As New DataSet
             Dim parametrosSql() As Object = GetParametrosSql(select_text, True)
 
-            Dim _BError As BError = ConfiguraComboValorDescricao(parametrosSql)
+            Dim _BError As BError = ConfiguraComboValorDescricao(If(String.IsNullOrWhiteSpace(txtSQL.SelectedText), parametrosSql, GetParametrosSql(ACStr(txtSQL.EditValue), False)))
 
             If _BError.HasNoErrors Then
                 WaitFormController.Instance.ShowWaitForm()
