@@ -128,7 +128,7 @@ Public Module GridView
 
     Public Sub AtivaSequenciaAutomatica(ByVal view As DevExpress.XtraGrid.Views.Grid.GridView)
         AddHandler view.RowDeleted, Sub(s As Object, e As DevExpress.Data.RowDeletedEventArgs)
-                                        If TypeOf (DirectCast(s, DevExpress.XtraGrid.Views.Grid.GridView).GetRow(e.RowHandle)) Is ISequencia Then
+                                        If TypeOf e.Row Is ISequencia Then
                                             ' The type check is on the row, but this cast requires
                                             ' the whole DataSource to be an IEnumerable(Of
                                             ' ISequencia).
