@@ -92,6 +92,7 @@ Public Module RepositoryItemButtonEdit
         ' Both columns are written back after the dialog closes, whatever way it was closed.
         view.SetFocusedRowCellValue(nomeCampoTxt, editor.Descricao)
         view.SetFocusedRowCellValue(nomeCampoRtf, editor.DescricaoRtf)
+        editor.Dispose()
     End Sub
 
     <Extension()>
@@ -155,6 +156,7 @@ Public Module RepositoryItemButtonEdit
 
         view.SetFocusedRowCellValue(nomeCampoTxt, editor.Descricao)
         view.SetFocusedRowCellValue(nomeCampoHtml, editor.DescricaoHtml)
+        editor.Dispose()
     End Sub
 
     <Extension()>
@@ -331,6 +333,7 @@ Public Module RepositoryItemButtonEdit
         editor.ShowDialog()
 
         view.SetFocusedRowCellValue(nomeCampoTxt, editor.Descricao)
+        editor.Dispose()
 
     End Sub
 
