@@ -139,7 +139,7 @@ Public Class InteligenciaArtificialServico
         If an.Name.Contains(".resources") Then
             If an.Name.Contains("AIIntegration") Then
                 ' Resources are language-specific
-                strTempAssmbPath = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, Threading.Thread.CurrentThread.CurrentCulture.TwoLetterISOLanguageName, $"{an.Name}.dll")
+                strTempAssmbPath = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName, $"{an.Name}.dll")
                 If System.IO.File.Exists(strTempAssmbPath) Then
                     objExecutingAssemblies = Reflection.Assembly.LoadFrom(strTempAssmbPath)
                 Else
@@ -151,6 +151,9 @@ Public Class InteligenciaArtificialServico
         Else
             ' All other files are in root
             strTempAssmbPath = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, $"{an.Name}.dll")
+            If Not System.IO.File.Exists(strTempAssmbPath) Then
+                Return Nothing
+            End If
             objExecutingAssemblies = Reflection.Assembly.LoadFrom(strTempAssmbPath)
         End If
         Return objExecutingAssemblies
