@@ -515,10 +515,8 @@ Public Class MessageController
             End If
 
             'solução para garantir que o texto não é branco caso tema preto
-            AddHandler AlertControl.BeforeFormShow,
-                Sub(sender As Object, e As AlertFormEventArgs)
-                    e.AlertForm.OpacityLevel = 0.9
-                End Sub
+            RemoveHandler AlertControl.BeforeFormShow, AddressOf AlertControl_SetOpacity
+            AddHandler AlertControl.BeforeFormShow, AddressOf AlertControl_SetOpacity
 
             AlertControl.FormLocation = DefineAlertControlLocation(icon)
             ' Cleared for each message so the copy button appears only when this call asks for
@@ -538,11 +536,12 @@ Public Class MessageController
                 If ParentForm.InvokeRequired Then
                     ParentForm.BeginInvoke(Sub()
                                                AlertControl.Show(ParentForm, info)
+                                               AlertControl.AutoFormDelay = 4000
                                            End Sub)
                 Else
                     AlertControl.Show(ParentForm, info)
+                    AlertControl.AutoFormDelay = 4000
                 End If
-                AlertControl.AutoFormDelay = 4000
             Catch ex As Exception
                 ' A failure to show the alert is logged and the method still returns OK.
                 BError.LogSystemError(ex)
@@ -813,6 +812,10 @@ Public Class MessageController
                                                                                          .Name = CType(e.AlertForm.Info.Tag, String),
                                                                                          .Hint = My.Resources.Errors.MoreDetails})
         End If
+    End Sub
+
+    Private Sub AlertControl_SetOpacity(sender As Object, e As AlertFormEventArgs)
+        e.AlertForm.OpacityLevel = 0.9
     End Sub
 
     Private Sub AlertControl_ButtonClick(ByVal sender As Object, ByVal e As AlertButtonClickEventArgs) Handles AlertControl.ButtonClick
