@@ -217,6 +217,10 @@ Partial Public Class MyDXGrid
         ' closed, so the settings are captured even when the user prints nothing.
         AddHandler f.FormClosed, AddressOf PrevisualizarImpressaoForm_FormClosed
         f.ShowDialog()
+        Dim ps = link.PrintingSystem
+        f.Dispose()
+        link.Dispose()
+        ps.Dispose()
     End Sub
 
     ''' <summary>
@@ -357,6 +361,7 @@ Partial Public Class MyDXGrid
                 ' Filtering compares the computed values rather than their display text.
                 gridV.Columns(NovoBindingId).FilterMode = ColumnFilterMode.Value
             End If
+            f.Dispose()
         End If
     End Sub
 
@@ -390,6 +395,7 @@ Partial Public Class MyDXGrid
                 End If
                 MessageController.Instance.ShowMessage("Coluna validada e adicionada com sucesso!", MessageController.enumIcon.Success)
             End If
+            f.Dispose()
         End If
     End Sub
 #End Region
