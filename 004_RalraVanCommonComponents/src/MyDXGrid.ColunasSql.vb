@@ -201,10 +201,10 @@ Partial Public Class MyDXGrid
         tabelaGrelha.Columns.Add("RowHandle", GetType(Integer))
         For Each tag As TagColunaSQL In colunasSqlTags
             ' A parameter only becomes a table column when a view column's FieldName equals it
-            ' exactly.
+            ' exactly, or equals it once '#' is read as '.'.
             For Each param As Match In New Regex("@([\w.$#]+)", RegexOptions.None, TimeSpan.FromSeconds(5)).Matches(tag.Query)
                 Dim lambdaParam As String = param.Value.Substring(1)
-                If (view.Columns.Any(Function(c) c.FieldName.Equals(lambdaParam))) Then
+                If (view.Columns.Any(Function(c) c.FieldName.Equals(lambdaParam) OrElse c.FieldName.Equals(lambdaParam.Replace("#", ".")))) Then
                     If (Not tabelaGrelha.Columns.Contains(lambdaParam)) Then
                         tabelaGrelha.Columns.Add(lambdaParam, GetType(String))
                     End If
@@ -352,7 +352,7 @@ Partial Public Class MyDXGrid
             ' columns exist before they are indexed below. Both members must exist in the data
             ' source.
             .PopulateColumns()
-            .Columns(ValueMember).Width = 50
+            .Columns(ValueMember).Width = Width
             .Columns(ValueMember).Caption = CaptionValueMember
             .Columns(DisplayMember).Caption = CaptionDisplayMember
             .AllowNullInput = DefaultBoolean.True
