@@ -36,7 +36,7 @@ Partial Public Class MyDXGrid
                 Try
                     WaitFormController.Instance.ShowWaitForm()
 
-                    Dim xlSistema As DevExpress.Spreadsheet.Workbook = New DevExpress.Spreadsheet.Workbook()
+                    Using xlSistema As DevExpress.Spreadsheet.Workbook = New DevExpress.Spreadsheet.Workbook()
                     Dim xlEstilo As TableStyle = xlSistema.TableStyles.Item(BuiltInTableStyleId.TableStyleMedium8)
 
                     For i As Integer = 0 To Ds.Tables.Count - 1
@@ -61,7 +61,7 @@ Partial Public Class MyDXGrid
                         End If
                     Next
                     xlSistema.SaveDocument(saveFiledialog.FileName, DocumentFormat.Xlsx)
-                    xlSistema.Dispose()
+                    End Using
                     MessageController.Instance.ShowMessage("Ficheiro exportado com sucesso.", MessageController.enumIcon.Success)
                 Catch ex As Exception
                     Lanletia.GalveTor.Shared.Libraries.BError.LogSystemError(ex)
