@@ -38,14 +38,17 @@ Partial Public Class MyDXGrid
 
     ''' <summary>
     ''' Opens the editor for the current updatable layout. When there is none, it is saved first
-    ''' so that the First call below finds the newly created layout through CurretLayoutId.
+    ''' so that the lookup below finds the newly created layout through CurretLayoutId.
     ''' </summary>
     Public Sub EditLayout()
         If GetCurrentLayouts() IsNot Nothing Then
             If Not GetCurrentLayouts.Any(Function(l) l.Id = CurretLayoutId AndAlso l.AllowUpdate) Then
                 SaveLayout()
             End If
-            EditarPesquisa(GetCurrentLayouts.First(Function(l) l.Id = CurretLayoutId AndAlso l.AllowUpdate))
+            Dim currentLayout As LayoutManager.Layout = GetCurrentLayouts.FirstOrDefault(Function(l) l.Id = CurretLayoutId AndAlso l.AllowUpdate)
+            If currentLayout IsNot Nothing Then
+                EditarPesquisa(currentLayout)
+            End If
         End If
     End Sub
 
@@ -248,6 +251,7 @@ Partial Public Class MyDXGrid
 
         Try
             If String.IsNullOrEmpty(Me.StConnection) Then
+                WaitFormController.Instance.CloseWaitForm()
                 Exit Sub
             End If
 
