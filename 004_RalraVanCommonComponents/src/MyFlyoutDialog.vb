@@ -11,8 +11,12 @@ Public Class MyFlyoutDialog
     End Sub
 
     Public Shared Shadows Function Show(owner As Form, action As FlyoutAction, control As Control) As DialogResult
-        Dim dialog As New MyFlyoutDialog(owner, action, control)
-        Return dialog.ShowDialog()
+        ' The caller's control is taken out before the dialog is disposed, so it outlives the show.
+        Using dialog As New MyFlyoutDialog(owner, action, control)
+            Dim resultado As DialogResult = dialog.ShowDialog()
+            If control IsNot Nothing Then control.Parent = Nothing
+            Return resultado
+        End Using
     End Function
 
     Public Overridable Sub FormTranslation()
