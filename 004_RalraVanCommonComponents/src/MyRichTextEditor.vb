@@ -107,10 +107,10 @@ Partial Public Class MyRichTextEditor
             ' In Break mode the keys swap: plain Enter inserts a line break and Shift+Enter starts
             ' a new paragraph. Both keys are reassigned on every set, so the last value wins.
             If Me.EnterMode = enumEnterMode.Break Then
-                txtEditText.AssignShortcutKeyToCommand(Keys.Shift, Keys.Enter, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertParagraph)
+                txtEditText.AssignShortcutKeyToCommand(Keys.Enter, Keys.Shift, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertParagraph)
                 txtEditText.AssignShortcutKeyToCommand(Keys.Enter, Keys.None, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertLineBreak)
             Else
-                txtEditText.AssignShortcutKeyToCommand(Keys.Shift, Keys.Enter, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertLineBreak)
+                txtEditText.AssignShortcutKeyToCommand(Keys.Enter, Keys.Shift, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertLineBreak)
                 txtEditText.AssignShortcutKeyToCommand(Keys.Enter, Keys.None, DevExpress.XtraRichEdit.Commands.RichEditCommandId.InsertParagraph)
             End If
         End Set
@@ -461,6 +461,8 @@ Partial Public Class MyRichTextEditor
 
 #Region " Propriedades Devolvidas "
 
+    Private _customUriProvider As CustomUriProvider
+
     Private Sub txtEditText_DocumentLoaded(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ' The provider is registered after every document load, so HTML export embeds local images
@@ -468,7 +470,9 @@ Partial Public Class MyRichTextEditor
         Dim uriService As IUriProviderService = txtEditText.GetService(Of IUriProviderService)()
 
         If uriService IsNot Nothing Then
-            uriService.RegisterProvider(New CustomUriProvider())
+            If Me._customUriProvider IsNot Nothing Then uriService.UnregisterProvider(Me._customUriProvider)
+            Me._customUriProvider = New CustomUriProvider()
+            uriService.RegisterProvider(Me._customUriProvider)
         End If
 
         ' A newly loaded document brings its own defaults, so the configured font is applied

@@ -31,5 +31,6 @@ namespace DevExpress.Office.Services
     public interface IUriProviderService
     {
         void RegisterProvider(IUriProvider provider);
+        void UnregisterProvider(IUriProvider provider);
     }
 }

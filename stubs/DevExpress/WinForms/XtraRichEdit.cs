@@ -145,6 +145,7 @@ namespace DevExpress.XtraRichEdit
         {
             internal readonly List<IUriProvider> Providers = new List<IUriProvider>();
             public void RegisterProvider(IUriProvider provider) => Providers.Insert(0, provider);
+            public void UnregisterProvider(IUriProvider provider) => Providers.Remove(provider);
         }
     }
 }
