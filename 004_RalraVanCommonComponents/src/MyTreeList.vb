@@ -30,7 +30,8 @@ Public Class MyTreeList
             Return _State
         End Get
         Set(ByVal value As Boolean)
-            ShowIndicator = State
+            _State = value
+            ShowIndicator = value
         End Set
     End Property
 
@@ -53,7 +54,7 @@ Public Class MyTreeList
     <DefaultValue(False), Browsable(False)>
     ReadOnly Property MenuLayoutManager As Boolean
         Get
-            Return _MenuLayoutManager
+            Return _MenuLayoutManager.GetValueOrDefault()
         End Get
     End Property
 #End Region
@@ -153,7 +154,7 @@ Public Class MyTreeList
     End Sub
 
     Private Sub EditLayout(layout As Layout, ByVal gravarComoSupervisor As Boolean)
-        Dim lay As New EditLayout()
+        Using lay As New EditLayout()
         lay.ConnectionString = StConnection
         lay.UserId = UtilizadorId
 
@@ -170,6 +171,7 @@ Public Class MyTreeList
                 SetLayout(layout)
             End If
         End If
+        End Using
     End Sub
 
     Public Sub ClearLayout()
@@ -400,10 +402,10 @@ Public Class MyTreeList
                 If Layouts.Any() Then
 
                     Layouts.Where(Function(l) l.Id = CurretLayoutId)?.ToList.ForEach(Sub(l As Layout)
-                                                                                         ' Menu items tagged with this GridStringId value are
+                                                                                         ' Menu items tagged with this TreeListStringId value are
                                                                                          ' enabled only when the current layout lets this
                                                                                          ' user select columns.
-                                                                                         e.Menu.Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(CType(39, DevExpress.XtraGrid.Localization.GridStringId)))?.ToList.ForEach(Sub(i) i.Enabled = l.UtilizadorPodeSelecionarColunas(UtilizadorId))
+                                                                                         e.Menu.Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(DevExpress.XtraTreeList.Localization.TreeListStringId.MenuColumnColumnCustomization))?.ToList.ForEach(Sub(i) i.Enabled = l.UtilizadorPodeSelecionarColunas(UtilizadorId))
                                                                                      End Sub)
 
                     If Layouts.Count > 0 Then
@@ -438,9 +440,9 @@ Public Class MyTreeList
 
 
                                         ' The default action is offered only for layouts that
-                                        ' DefaultParaUtilizador already reports as default for
+                                        ' DefaultParaUtilizador does not yet report as default for
                                         ' this user.
-                                        If Layout.DefaultParaUtilizador(UtilizadorId) Then
+                                        If Not Layout.DefaultParaUtilizador(UtilizadorId) Then
                                             itemApply = CreateMenuItem(DictionaryController.Instance.GetDictionaryValue("Predefinir"), Layout, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/actions/apply_16x16.png"), MenuColumnInfo.enumOperation.IsDefaultLayout, False)
                                         End If
 

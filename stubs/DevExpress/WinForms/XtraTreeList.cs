@@ -477,3 +477,8 @@ namespace DevExpress.XtraGantt
     }
     public delegate void GanttTaskPopupMenuShowingEventHandler(object sender, GanttTaskPopupMenuShowingEventArgs e);
 }
+
+namespace DevExpress.XtraTreeList.Localization
+{
+    public enum TreeListStringId { MenuColumnColumnCustomization }
+}
