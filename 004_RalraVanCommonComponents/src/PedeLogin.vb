@@ -42,7 +42,7 @@ Public Class PedeLogin
         ' The user name is prefilled for Windows, LDAP and AuthId profiles and in password-only
         ' mode. Set apenasPassword before the panel loads.
         If profile?.AuthenticationType = IProfile.enumAuthenticationType.InfereLogin OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.PedeLogin OrElse profile?.AuthenticationType = IProfile.enumAuthenticationType.PedeLoginComPath OrElse apenasPassword Then
-            Me.editUtilizador.EditValue = profile.UserName
+            Me.editUtilizador.EditValue = profile?.UserName
         End If
         If apenasPassword Then
             ' The user name is locked only when one is known, so the user can still type it if it
