@@ -52,10 +52,11 @@ Namespace Reporting
                                                                ByVal ImageFormat As ImageFormat) As Byte()
 
 
-            Dim img As Drawing.Image = CreateQRCodeBarCodeAsImage(Text, Width, Height, ShowText)
-            Dim Ms As New MemoryStream()
-            img.Save(Ms, ImageFormat)
-            Return Ms.ToArray()
+            Using img As Drawing.Image = CreateQRCodeBarCodeAsImage(Text, Width, Height, ShowText)
+                Dim Ms As New MemoryStream()
+                img.Save(Ms, ImageFormat)
+                Return Ms.ToArray()
+            End Using
 
         End Function
 
@@ -72,7 +73,7 @@ Namespace Reporting
                 Case GetType(Integer)
                     Return Data.SqlDbType.Int
                 Case GetType(Short)
-                    Return Data.SqlDbType.TinyInt
+                    Return Data.SqlDbType.SmallInt
                 Case GetType(DateTime)
                     Return Data.SqlDbType.DateTime
                 Case GetType(Boolean)
