@@ -163,7 +163,7 @@ Partial Public Class Schedule
 
                                                                   ' Setting Cancel to True skips this appointment in
                                                                   ' the export.
-                                                                  ee.Cancel = IsUserSelected(ee.Appointment.ResourceIds)
+                                                                  If ee.Appointment IsNot Nothing Then ee.Cancel = IsUserSelected(ee.Appointment.ResourceIds)
                                                               End Sub
 
             AddHandler synchronizer.AppointmentSynchronized, Sub(ss As Object, ee As AppointmentSynchronizedEventArgs)
@@ -243,11 +243,12 @@ Partial Public Class Schedule
             If Not String.IsNullOrEmpty(e.Appointment.Description) Then
                 ' Descriptions are stored as HTML and shown as plain text. If the conversion
                 ' yields no HTML, the original description is kept.
-                Dim rich As RichEditDocumentServer = New RichEditDocumentServer()
-                rich.HtmlText = e.Appointment.Description
-                If (Not String.IsNullOrEmpty(rich.HtmlText)) Then
-                    e.Description = rich.Text
-                End If
+                Using rich As RichEditDocumentServer = New RichEditDocumentServer()
+                    rich.HtmlText = e.Appointment.Description
+                    If (Not String.IsNullOrEmpty(rich.HtmlText)) Then
+                        e.Description = rich.Text
+                    End If
+                End Using
             End If
 
             Dim contactInfo As String = String.Empty
