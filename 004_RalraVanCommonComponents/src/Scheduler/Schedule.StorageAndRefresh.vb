@@ -85,6 +85,9 @@ Namespace Scheduler
             ' Otherwise a new one is built, so external resources and alert values come from this
             ' appointment.
             If Me.AppointmentForm Is Nothing OrElse BUtils.ACInt(DirectCast(e.Object, DevExpress.XtraScheduler.Appointment).Id) <> Me.AppointmentForm.AppointmentId Then
+                If Me.AppointmentForm IsNot Nothing Then
+                    Me.AppointmentForm.Dispose()
+                End If
                 Me.AppointmentForm = New AppointmentForm(schedulerControl, DirectCast(e.Object, DevExpress.XtraScheduler.Appointment), EmployeeId, StConnection)
             End If
 
@@ -296,7 +299,7 @@ Namespace Scheduler
             Dim _labelLista As New AppointmentLabelCollection
 
             Try
-                _labelLista = Me.schedulerControl.Storage.Appointments.Labels
+                _labelLista.AddRange(Me.schedulerControl.Storage.Appointments.Labels)
                 Dim dsLabels As DataSet =
                 DBHelper.ExecuteDataSet(StConnection, "select * from ScheduleLabels")
 
@@ -313,6 +316,7 @@ Namespace Scheduler
 
 
             Catch ex As Exception
+                Me.schedulerControl.Storage.Appointments.Labels.Clear()
                 Me.schedulerControl.Storage.Appointments.Labels.AddRange(_labelLista)
 
                 ' The error is returned, not raised, so the caller must check it.
