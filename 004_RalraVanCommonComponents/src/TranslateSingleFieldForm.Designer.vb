@@ -34,7 +34,7 @@ Partial Class TranslateSingleFieldForm
         'btnSave
         '
         resources.ApplyResources(Me.btnSave, "btnSave")
-        Me.btnSave.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnSave.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnSave.ImageOptions.Image = CType(resources.GetObject("btnSave.ImageOptions.Image"), System.Drawing.Image)
         Me.btnSave.Name = "btnSave"
         '
