@@ -56,9 +56,9 @@ Public Class TranslateSingleFieldForm
 
         End If
 
-        ' Fills gaps only when the counts differ: each configured language with no saved entry
+        ' Fills gaps only when some configured language has no saved entry: each such language
         ' gets one empty entry, matched by LanguageCode.
-        If CurrentLog.Translations.Count <> Languages.Count Then
+        If Languages.Exists(Function(l) CurrentLog.Translations.Exists(Function(k) k.LanguageCode = l.LanguageCode) = False) Then
             For Each al As TranslationBLL.Language In Languages
                 If CurrentLog.Translations.Exists(Function(k) k.LanguageCode = al.LanguageCode) = False Then
                     CurrentLog.Translations.Add(New TranslationBLL.TranslatedValues() With {.LanguageCode = al.LanguageCode, .LanguageDescr = al.LanguageDescr, .Text = String.Empty})
