@@ -44,6 +44,7 @@ Public Class VerificacaoOrtograficaServico
                     spellChecker.Dictionaries.Add(dict)
                 End If
             Next
+            RemoveHandler spellChecker.UnhandledException, AddressOf SpellChecker_UnhandledException
             AddHandler spellChecker.UnhandledException, AddressOf SpellChecker_UnhandledException
 
             Dim caminhoDicionario As String = GeraDicionarioCustomizadoTemp(AuthenticationController.Instance.Profile.Database.ConnectionString)
@@ -61,6 +62,8 @@ Public Class VerificacaoOrtograficaServico
             spellChecker.ParentContainer = parent
             spellChecker.CheckAsYouTypeOptions.CheckControlsInParentContainer = True
 
+            RemoveHandler spellChecker.WordAdded, AddressOf SpellChecker_WordAdded
+            RemoveHandler spellChecker.OptionsFormShowing, AddressOf SpellChecker_OptionsFormShowing
             AddHandler spellChecker.WordAdded, AddressOf SpellChecker_WordAdded
             AddHandler spellChecker.OptionsFormShowing, AddressOf SpellChecker_OptionsFormShowing
         End If
