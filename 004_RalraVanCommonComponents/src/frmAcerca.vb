@@ -21,6 +21,7 @@ Public Class frmAcerca
 
         ' Chooses the logo from the edition. MES and LIMS share one image, and any other type
         ' keeps the image the designer set.
+        If Not IsNothing(_prof.Database) Then
         Select Case _prof.Database.ApplicationType
 
             Case IProfile.enumApplicationType.LabWayLIMS
@@ -36,6 +37,7 @@ Public Class frmAcerca
                 imgLogo = GetImageFromResources("logo_innovwa.png")
 
         End Select
+        End If
 
         ' A missing or undecodable resource gives Nothing, so the picture box keeps its designer
         ' image instead of being cleared.
@@ -124,7 +126,7 @@ Public Class frmAcerca
         strAssemblies.Add("Librarias.dll")
         strAssemblies.Add("Libraries.dll")
 
-        For j As Integer = 1 To strAssemblies.Count - 1
+        For j As Integer = 0 To strAssemblies.Count - 1
 
             ' The folder of the executing assembly is where the component files are looked up.
             strCurrentDirectory = New FileInfo(System.Reflection.Assembly.GetExecutingAssembly().Location).Directory.FullName
