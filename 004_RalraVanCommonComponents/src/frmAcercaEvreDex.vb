@@ -51,7 +51,7 @@ Public Class frmAcercaEvreDex
 
     End Sub
 
-    Private Sub lblASOFT_Click(sender As Object, e As EventArgs) Handles lblAssemblyVersion.Click
+    Private Sub lblASOFT_Click(sender As Object, e As EventArgs) Handles lblASOFT.Click
 
         System.Diagnostics.Process.Start("https://www.assoft.org/pt/artigos/38/diretorio-de-associados-e-utentes/")
 
