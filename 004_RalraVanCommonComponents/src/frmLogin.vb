@@ -76,7 +76,6 @@ Public Class frmLogin
             Else
                 Me.labelDownloadCrystal.Text = String.Format("<href=http://support.lanletia.com/downloads/ActualizaCrystalReport/ActualizaCrystalReport.msi>{0}</href>", DictionaryController.Instance.GetDictionaryValue("Atualizar versão Crystal Report"))
             End If
-            Me.labelDownloadCrystal.Text = String.Format("<href=http://support.lanletia.com/downloads/ActualizaCrystalReport/ActualizaCrystalReport.msi>{0}</href>", DictionaryController.Instance.GetDictionaryValue("Atualizar versão Crystal Report"))
             Me.labelDownloadCrystal.AllowHtmlString = True
             Me.labelDownloadCrystal.Appearance.TextOptions.WordWrap = WordWrap.NoWrap
             Me.labelDownloadCrystal.Appearance.Options.UseTextOptions = True
@@ -111,8 +110,8 @@ Public Class frmLogin
             Dim logo = BUtils.ACByteNullable(DBHelper.ExecuteScalar(Me.LoginController.SelectedDatabase.ConnectionString, "select top 1 LogoCaixaLogin from Company"))
             If logo IsNot Nothing AndAlso logo.Length > 0 Then
 
-                Dim ms As New MemoryStream(logo)
-                Dim bmp As New Bitmap(ms)
+                Using ms As New MemoryStream(logo)
+                Using bmp As New Bitmap(ms)
 
                 Using _memoryStream As New MemoryStream()
 
@@ -123,6 +122,8 @@ Public Class frmLogin
                     ' MemoryStream is left open.
                     Me.picCustomerLogo.Image = Image.FromStream(New MemoryStream(BUtils.ResizeFoto(_memoryStream.ToArray, picCustomerLogo.Width, Me.picCustomerLogo.Height)))
                     Me.picCustomerLogo.Padding = New Padding(picCustomerLogo.Width - picCustomerLogo.Image.Width, 0, 0, 0)
+                End Using
+                End Using
                 End Using
 
 
@@ -337,11 +338,14 @@ Public Class frmLogin
     Private Function GetImageFromResources(ByVal imgName As String) As Image
         Dim retVal As Image = Nothing
         Try
-            Dim PicStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("RalraVan.CommonComponents." & imgName)
+            Using PicStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("RalraVan.CommonComponents." & imgName)
 
-            If Not IsNothing(PicStream) Then
-                retVal = Image.FromStream(PicStream)
-            End If
+                If Not IsNothing(PicStream) Then
+                    Using resImage = Image.FromStream(PicStream)
+                        retVal = New Bitmap(resImage)
+                    End Using
+                End If
+            End Using
 
         Catch ex As Exception
 
@@ -390,8 +394,11 @@ Public Class frmLogin
                 img.Save(_memoryStream, Imaging.ImageFormat.Png)
 
 
+                Dim oldAppLogo As Image = picAppLogo.Image
                 picAppLogo.Image = Image.FromStream(New IO.MemoryStream(BUtils.ResizeFoto(_memoryStream.ToArray, Me.picAppLogo.Width, Me.picAppLogo.Height)))
+                If oldAppLogo IsNot Nothing Then oldAppLogo.Dispose()
             End Using
+            img.Dispose()
         End If
 
 
