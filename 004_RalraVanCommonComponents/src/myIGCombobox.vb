@@ -189,6 +189,8 @@ DefaultValue("Texto")> _
         Me.TabIndex = 0
         ' SuggestAppend both lists matching items and completes the typed text inline.
         Me.AutoCompleteMode = Infragistics.Win.AutoCompleteMode.SuggestAppend
+        CType(Me, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
 
     End Sub
 
