@@ -51,14 +51,10 @@ DefaultValue("False")> _
         End Get
         Set(ByVal value As Boolean)
 
-            ' The original MaxLength is captured once, the first time this runs after Name is set.
-            ' If it runs before Name is set, leaving search mode sets MaxLength to
-            ' Integer.MaxValue.
-            If Name <> "" Then
-
-                If maxLenOriginal = Integer.MaxValue Then
-                    maxLenOriginal = MaxLength
-                End If
+            ' The original MaxLength is captured on entering search mode, so leaving search
+            ' mode restores it.
+            If value AndAlso Not m_pesquisa Then
+                maxLenOriginal = MaxLength
             End If
 
             If value = True Then
@@ -69,7 +65,7 @@ DefaultValue("False")> _
                 Me.MaxLength = Integer.MaxValue
             Else
                 Me.BackColor = AMS_MyBaseControls.CorNormal
-                Me.MaxLength = maxLenOriginal
+                If m_pesquisa Then Me.MaxLength = maxLenOriginal
             End If
 
             m_pesquisa = value

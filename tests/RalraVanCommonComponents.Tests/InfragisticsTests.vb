@@ -90,11 +90,14 @@ Public Class InfragisticsTests
             t.EmConsulta = True
             Assert.True(t.ReadOnly)
             Assert.Equal(Color.Gainsboro, t.BackColor)
+            ' Search lifts the length limit, and leaving it gives the limit back.
+            t.MaxLength = 10
             t.EmPesquisa = True
             Assert.False(t.ReadOnly)
             Assert.Equal(Color.LightYellow, t.BackColor)
             t.EmPesquisa = False
             Assert.Equal(Color.White, t.BackColor)
+            Assert.Equal(10, t.MaxLength)
             c.EmPesquisa = True
             Assert.Equal(Color.LightYellow, c.Appearance.BackColor)
         End Using
