@@ -128,7 +128,9 @@ Public Class uclFoto
                 Else
                     ' The thumbnail is always 128×128, so an 800×600 photo comes out stretched to
                     ' a square.
-                    img.GetThumbnailImage(128, 128, Nothing, Nothing).Save(ms, System.Drawing.Imaging.ImageFormat.Png)
+                    Using thumb As Image = img.GetThumbnailImage(128, 128, Nothing, Nothing)
+                        thumb.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
+                    End Using
                 End If
             Catch exc As Exception
             End Try
@@ -226,7 +228,7 @@ Public Class uclFoto
         nfrm = New System.Windows.Forms.Form
 
         nfrm.AutoScaleDimensions = New System.Drawing.SizeF(img.Width, img.Height)
-        nfrm.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        nfrm.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         nfrm.Name = "Foto"
 
         nfrm.ClientSize = New System.Drawing.Size(img.Width, img.Height)
