@@ -73,11 +73,11 @@ Public Class BCulture
     Public Shared Function GetPrice(ByVal Price As Object) As String
         If Price IsNot System.DBNull.Value AndAlso IsNumeric(Price) Then
             If Not System.Globalization.CultureInfo.CurrentUICulture.IsNeutralCulture Then
-                ' Dots become the UI culture's decimal separator before CDec. Under a comma
+                ' Dots become the current culture's decimal separator before CDec. Under a comma
                 ' culture, 1234.5 then shows as 1.234,50 €, with a literal euro sign.
-                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator)), "#,0.00 €")
+                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)), "#,0.00 €")
             Else
-                Return Format(CDec(Price.ToString.Replace(".", ",")), "#,0.00 €")
+                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)), "#,0.00 €")
             End If
         Else
             Return Nothing
@@ -89,9 +89,9 @@ Public Class BCulture
     Public Shared Function GetRoundPrice(ByVal Price As Object) As String
         If Price IsNot System.DBNull.Value AndAlso IsNumeric(Price) Then
             If Not System.Globalization.CultureInfo.CurrentUICulture.IsNeutralCulture Then
-                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator)), "#,0 €")
+                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)), "#,0 €")
             Else
-                Return Format(CDec(Price.ToString.Replace(".", ",")), "#,0 €")
+                Return Format(CDec(Price.ToString.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)), "#,0 €")
             End If
         Else
             Return Nothing

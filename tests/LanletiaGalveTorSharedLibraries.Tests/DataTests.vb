@@ -41,6 +41,11 @@ Public Class DataTests
             Assert.Equal("31/12/2026", BCulture.GetDate(New Date(2026, 12, 31, 10, 30, 0)))
             Assert.Null(BCulture.GetDate(New Date(1900, 1, 1)))
             Assert.Equal(BCulture.GetPercent(0.15), BCulture.GetPercent(15))
+
+            ' A number is read with the culture that formats it, whatever the interface language.
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+            Assert.Equal("1,234.50 €", BCulture.GetPrice(1234.5D))
+            Assert.Equal("1,234 €", BCulture.GetRoundPrice(1234.4D))
         Finally
             Thread.CurrentThread.CurrentCulture = anterior
             Thread.CurrentThread.CurrentUICulture = anteriorUI
