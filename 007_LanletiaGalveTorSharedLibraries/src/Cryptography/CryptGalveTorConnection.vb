@@ -8,6 +8,8 @@ Public Class CryptGalveTorConnection
 
     Const key As String = "CHAVE_PLACEHOLDER"
 
+    Private Shared ReadOnly keyFileLock As New Object()
+
     Private Sub CreateKeys()
 
         Dim ProtectedKeysFileName As String
@@ -29,10 +31,14 @@ Public Class CryptGalveTorConnection
 
     Public Function Encripta(texto As Object) As String
 
-        CreateKeys()
-        Encripta = Cryptographer.EncryptSymmetric("RC2CryptoServiceProvider", texto)
-
-        RemoveCryptKeyFile()
+        SyncLock keyFileLock
+            Try
+                CreateKeys()
+                Encripta = Cryptographer.EncryptSymmetric("RC2CryptoServiceProvider", texto)
+            Finally
+                RemoveCryptKeyFile()
+            End Try
+        End SyncLock
 
     End Function
 
@@ -40,10 +46,14 @@ Public Class CryptGalveTorConnection
 
         Try
 
-            CreateKeys()
-            DesEncripta = Cryptographer.DecryptSymmetric("RC2CryptoServiceProvider", texto)
-
-            RemoveCryptKeyFile()
+            SyncLock keyFileLock
+                Try
+                    CreateKeys()
+                    DesEncripta = Cryptographer.DecryptSymmetric("RC2CryptoServiceProvider", texto)
+                Finally
+                    RemoveCryptKeyFile()
+                End Try
+            End SyncLock
 
         Catch ex As Exception
             BError.LogSystemError(ex)
