@@ -457,10 +457,11 @@ Public Class DBHelper
     End Sub
 
     Public Shared Function ExecuteReader(ByVal conexao As String, ByVal sql As String, parametrosSQL() As Object, Optional timout As Integer = -1) As SqlDataReader
+        Dim connection As SqlConnection = Nothing
         Try
             Dim monitor As New SQLMonitor(Instance, LogAllQueries, LogToPerformanceAPI)
 
-            Dim connection As SqlConnection = CreateOpenConnection(conexao)
+            connection = CreateOpenConnection(conexao)
             sql = HandleTransactionIsolationLevel(sql)
             Dim cmd As New SqlCommand(sql, connection)
 
@@ -472,6 +473,7 @@ Public Class DBHelper
             monitor.StopAndLog(sql, parametrosSQL)
             Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            If connection IsNot Nothing Then connection.Dispose()
             LogError(ex, sql, parametrosSQL)
             Return Nothing
         End Try
@@ -517,7 +519,7 @@ Public Class DBHelper
 
             HandleObjectParameters(cmd, parametrosSQL)
             monitor.StopAndLog(sql, parametrosSQL)
-            Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            Return cmd.ExecuteReader()
         Catch ex As Exception
             LogError(ex, sql, parametrosSQL)
             Return Nothing
@@ -594,12 +596,16 @@ Public Class DBHelper
             Dim monitor As New SQLMonitor(Instance, LogAllQueries, LogToPerformanceAPI)
 
             Dim cn As SqlConnection = CreateOpenConnection(conexao)
-            sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" + sql
-            Dim cmd As New SqlCommand(sql, cn)
-            HandleObjectParameters(cmd, parametrosSQL)
-            Dim ret As Object = cmd.ExecuteScalar()
-            If cn.State <> ConnectionState.Closed Then cn.Close()
-            cn.Dispose()
+            Dim ret As Object
+            Try
+                sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" + sql
+                Dim cmd As New SqlCommand(sql, cn)
+                HandleObjectParameters(cmd, parametrosSQL)
+                ret = cmd.ExecuteScalar()
+            Finally
+                If cn.State <> ConnectionState.Closed Then cn.Close()
+                cn.Dispose()
+            End Try
             monitor.StopAndLog(sql, parametrosSQL)
             Return ret
         Catch ex As Exception
@@ -707,7 +713,7 @@ Public Class DBHelper
             Dim cmd As New SqlCommand(cmdText, transacao.Connection)
             cmd.Transaction = transacao
             For Each p As SqlParameter In parametrosSQL
-                cmd.Parameters.Add(p)
+                cmd.Parameters.Add(CType(CType(p, ICloneable).Clone(), SqlParameter))
             Next
             monitor.StopAndLog(cmdText, Nothing)
             Return cmd.ExecuteNonQuery
@@ -821,10 +827,13 @@ Public Class DBHelper
     Public Shared Function InsertAndGetID(ByVal conexao As String, ByVal cmd As String, ByVal parametrosSQL() As Object) As Integer
 
         Dim cn As SqlConnection = CreateOpenConnection(conexao)
-        Dim retorno As Integer = InsertAndGetID(cn, cmd, parametrosSQL, Nothing)
-        If cn.State <> ConnectionState.Closed Then cn.Close()
-        cn.Dispose()
-        Return retorno
+        Try
+            Dim retorno As Integer = InsertAndGetID(cn, cmd, parametrosSQL, Nothing)
+            Return retorno
+        Finally
+            If cn.State <> ConnectionState.Closed Then cn.Close()
+            cn.Dispose()
+        End Try
 
     End Function
 
@@ -1354,7 +1363,7 @@ Public Class DBHelper
                 Return SqlDbType.Int
 
             Case GetType(Short)
-                Return SqlDbType.TinyInt
+                Return SqlDbType.SmallInt
 
             Case GetType(DateTime)
                 Return SqlDbType.DateTime

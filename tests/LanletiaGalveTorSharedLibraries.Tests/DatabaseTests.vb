@@ -49,6 +49,15 @@ Public Class DatabaseTests
             End While
         End Using
         Assert.Equal({"en"}, codigos.ToArray())
+
+        ' Closing a reader read in a transaction leaves the transaction's connection open for its commit.
+        Dim transacao = DBHelper.CreateTransactedConnection(Ligacao)
+        Using ligacaoDaTransacao = transacao.Connection
+            Using leitor = DBHelper.ExecuteReader(transacao, "select LanguageCode from WNotifTemplateLanguages where TemplateId = @TemplateId", ParametroTemplate(templateId))
+                Assert.True(leitor.Read())
+            End Using
+            transacao.Commit()
+        End Using
     End Sub
 
     <Fact>
