@@ -7,6 +7,7 @@ Public Module Extensions
     <Extension()>
     Sub DeleteRows(dataTable As DataTable, keysToKeep As List(Of Integer), key As String)
         Dim rowsToDelete = dataTable.AsEnumerable().
+                Where(Function(row) row.RowState <> DataRowState.Deleted).
                 ToDictionary(Function(row) row.Field(Of Integer)(key), Function(row) row)
         Dim keysToDelete = rowsToDelete.Keys.Except(keysToKeep)
         keysToDelete.ToList().ForEach(Sub(id) rowsToDelete(id).Delete())
@@ -15,6 +16,7 @@ Public Module Extensions
     <Extension()>
     Sub DeleteRows(dataTable As DataTable, keysToKeep As List(Of String), key As String)
         Dim rowsToDelete = dataTable.AsEnumerable().
+                Where(Function(row) row.RowState <> DataRowState.Deleted).
                 ToDictionary(Function(row) row.Field(Of String)(key), Function(row) row)
         Dim keysToDelete = rowsToDelete.Keys.Except(keysToKeep)
         keysToDelete.ToList().ForEach(Sub(id) rowsToDelete(id).Delete())
