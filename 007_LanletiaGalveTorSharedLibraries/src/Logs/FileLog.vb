@@ -7,10 +7,17 @@ Namespace Logs
 Public Class FileLog
     Implements ILog
     Private ReadOnly logger As log4net.ILog = Nothing
+    Private Shared ReadOnly setupLock As New Object()
+    Private Shared isConfigured As Boolean = False
 
     Sub New()
         logger = LogManager.GetLogger("Lanletia")
-        Setup()
+        SyncLock setupLock
+            If Not isConfigured Then
+                Setup()
+                isConfigured = True
+            End If
+        End SyncLock
     End Sub
 
     Private Sub Setup()
