@@ -362,10 +362,9 @@ Public Class Notifications
                             notificationLingua.Subject = BUtils.ACStr(templateLingua.Subject)
                         End If
 
-                        ' This is the overload without a template. Report bodies (Tipo 3),
-                        ' detail expansion and QueryVariaveis are not applied on this path;
-                        ' only property and dictionary tags are filled.
-                        ParseNotification(notificationLingua)
+                        ' The template is passed, so report bodies (Tipo 3), detail expansion
+                        ' and QueryVariaveis are applied along with property and dictionary tags.
+                        ParseNotification(notificationLingua, languageId, template, Transaction.Connection.ConnectionString)
                         ' The subject is cut to 250 characters. retorno ends up holding only
                         ' the result of the last language inserted, so the caller sees the
                         ' last insert's value.
@@ -413,7 +412,7 @@ Public Class Notifications
             End If
         Catch ex As Exception
             BError.LogSystemError(ex)
-            transaction.Rollback()
+            transaction?.Rollback()
             retorno = False
         Finally
             connection.Close()
@@ -746,8 +745,8 @@ Public Class Notifications
     End Function
 
     ''' <summary>
-    ''' On any failure this rolls back and returns an empty list. The exception is neither
-    ''' logged nor rethrown.
+    ''' On any failure this logs, rolls back and returns an empty list. The exception is not
+    ''' rethrown.
     ''' </summary>
     Public Shared Function GetTemplates(ByVal connectionString As String, ByVal filter As Template.Filter) As List(Of Template)
         Dim templates As New List(Of Template)
@@ -765,6 +764,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
+            BError.LogSystemError(ex)
             transaction.Rollback()
         Finally
             conn.Close()
@@ -790,6 +790,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
+            BError.LogSystemError(ex)
             transaction.Rollback()
         Finally
             conn.Close()
@@ -839,12 +840,13 @@ Public Class Notifications
         ' The default-per-type check reads on a separate connection, so it does not see
         ' uncommitted changes in this transaction.
         Dim templates = GetTemplatesDefaultPorTipo(transaction.Connection.ConnectionString, template.Type)
+        If String.IsNullOrEmpty(template.Type) Then templates = templates?.Where(Function(templateDefault) String.IsNullOrEmpty(templateDefault.Type)).ToList
         ' At most one default template may exist per Type. Other defaults block saving, with a
         ' singular or plural message.
         If templates IsNot Nothing AndAlso templates.Any(Function(templateDefault) templateDefault.Id <> template.Id) AndAlso template.TemplateDefault Then
             Dim itens = templates.Where(Function(templateDefault) templateDefault.Id <> template.Id).ToList
             If itens.Count = 1 Then
-                ret.SetArgs(ret.SetError("O template com identificador: {0} já está definido como default para o tipo selecionado.", BError.enumErrorType.Validate), templates.FirstOrDefault.Id, BError.enumArgType.Value)
+                ret.SetArgs(ret.SetError("O template com identificador: {0} já está definido como default para o tipo selecionado.", BError.enumErrorType.Validate), itens(0).Id, BError.enumArgType.Value)
             Else
                 ret.SetArgs(ret.SetError("Os templates com identificadores: {0} já estão definidos como default para o tipo selecionado.", BError.enumErrorType.Validate), String.Join(",", itens.Select(Function(templateDefault) templateDefault.Id)), BError.enumArgType.Value)
             End If
@@ -1217,6 +1219,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
+            BError.LogSystemError(ex)
             transaction.Rollback()
         Finally
             conn.Close()
