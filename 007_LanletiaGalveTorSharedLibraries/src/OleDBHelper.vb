@@ -26,8 +26,12 @@ Public Class OleDBHelper
         ByVal sql As String, Optional ByVal timout As Integer = -1) As DataSet
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        ExecuteDataSet = ExecuteDataSet(cnn, sql, Nothing, Nothing, Nothing, timout)
-        cnn.Close()
+        Try
+            ExecuteDataSet = ExecuteDataSet(cnn, sql, Nothing, Nothing, Nothing, timout)
+        Finally
+            cnn.Close()
+            cnn.Dispose()
+        End Try
 
     End Function
 
@@ -35,8 +39,12 @@ Public Class OleDBHelper
         ByVal sql As String, ByVal parametrosSQL() As Object, Optional ByVal timout As Integer = -1) As DataSet
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        ExecuteDataSet = ExecuteDataSet(cnn, sql, parametrosSQL, Nothing, Nothing, timout)
-        cnn.Close()
+        Try
+            ExecuteDataSet = ExecuteDataSet(cnn, sql, parametrosSQL, Nothing, Nothing, timout)
+        Finally
+            cnn.Close()
+            cnn.Dispose()
+        End Try
 
     End Function
 
@@ -223,6 +231,9 @@ Public Class OleDBHelper
 
         Dim da As OleDbDataAdapter = New OleDbDataAdapter(sql, conexao)
         da.SelectCommand.Transaction = transacao
+        If timout <> -1 Then
+            da.SelectCommand.CommandTimeout = timout
+        End If
 
         HandleObjectParameters(da.SelectCommand, parametrosSQL)
         ' Only table structure such as columns and keys is loaded into nomeTabela, with no rows.
@@ -235,10 +246,13 @@ Public Class OleDBHelper
             ByVal sql As String, Optional ByVal timout As Integer = -1) As Object
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim retorno As Object = ExecuteScalar(cnn, sql, timout)
-
-        If cnn.State <> ConnectionState.Closed Then cnn.Close()
-        cnn.Dispose()
+        Dim retorno As Object = Nothing
+        Try
+            retorno = ExecuteScalar(cnn, sql, timout)
+        Finally
+            If cnn.State <> ConnectionState.Closed Then cnn.Close()
+            cnn.Dispose()
+        End Try
 
         Return retorno
 
@@ -266,9 +280,10 @@ Public Class OleDBHelper
     Public Shared Function ExecuteScalar(ByVal transacao As OleDbTransaction, _
         ByVal sql As String, Optional ByVal timout As Integer = -1) As Object
 
-        ' This overload adds the isolation prefix for every provider, without the
-        ' connection-string test.
-        sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" & sql
+        ' This overload adds the isolation prefix only when the connection-string test allows it.
+        If PodeUsarTransactionLevel(transacao.Connection) Then
+            sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" & sql
+        End If
 
         Dim cmd As OleDbCommand = New OleDbCommand(sql, transacao.Connection)
         cmd.Transaction = transacao
@@ -295,12 +310,15 @@ Public Class OleDBHelper
             cmd.CommandTimeout = timout
         End If
 
-        HandleObjectParameters(cmd, parametrosSQL)
+        Dim retorno As Object = Nothing
+        Try
+            HandleObjectParameters(cmd, parametrosSQL)
 
-        Dim retorno As Object = cmd.ExecuteScalar
-
-        If cnn.State <> ConnectionState.Closed Then cnn.Close()
-        cnn.Dispose()
+            retorno = cmd.ExecuteScalar
+        Finally
+            If cnn.State <> ConnectionState.Closed Then cnn.Close()
+            cnn.Dispose()
+        End Try
 
         Return retorno
 
@@ -310,10 +328,13 @@ Public Class OleDBHelper
             ByVal cmd As String, Optional ByVal timout As Integer = -1) As Integer
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim afectados As Integer = ExecuteUpdate(cnn, cmd, timout)
-
-        If cnn.State <> ConnectionState.Closed Then cnn.Close()
-        cnn.Dispose()
+        Dim afectados As Integer
+        Try
+            afectados = ExecuteUpdate(cnn, cmd, timout)
+        Finally
+            If cnn.State <> ConnectionState.Closed Then cnn.Close()
+            cnn.Dispose()
+        End Try
 
         Return afectados
 
@@ -380,10 +401,13 @@ Public Class OleDBHelper
         ByVal parametrosSQL() As Object, Optional ByVal timout As Integer = -1) As Integer
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim afectados As Integer = ExecuteUpdate(cnn, cmdText, parametrosSQL, timout)
-
-        If cnn.State <> ConnectionState.Closed Then cnn.Close()
-        cnn.Dispose()
+        Dim afectados As Integer
+        Try
+            afectados = ExecuteUpdate(cnn, cmdText, parametrosSQL, timout)
+        Finally
+            If cnn.State <> ConnectionState.Closed Then cnn.Close()
+            cnn.Dispose()
+        End Try
 
         Return afectados
 
@@ -471,7 +495,9 @@ Public Class OleDBHelper
     Public Shared Sub AdicionaParametros(ByRef parmsFiltro() As Object, ByVal nomeCampo As String, ByVal tipoDados As DbType, ByVal valor As Object)
         Array.Resize(parmsFiltro, parmsFiltro.Length + 3)
         parmsFiltro.SetValue(nomeCampo, parmsFiltro.Length - 3)
-        parmsFiltro.SetValue(tipoDados, parmsFiltro.Length - 2)
+        Dim conversor As New OleDbParameter()
+        conversor.DbType = tipoDados
+        parmsFiltro.SetValue(conversor.OleDbType, parmsFiltro.Length - 2)
         parmsFiltro.SetValue(valor, parmsFiltro.Length - 1)
     End Sub
 
