@@ -86,10 +86,10 @@ Public Class MyGanttControl
             If ListaLayouts.Any Then
                 ListaLayouts.Where(Function(l) l.Id = LayoutAtualId).ToList().ForEach(
                     Sub(linha)
-                        ' Items whose Tag equals this GridStringId value are enabled only when the
+                        ' Items whose Tag equals this TreeListStringId value are enabled only when the
                         ' current layout lets this user select columns. If no layout is current,
                         ' they keep their default state.
-                        e.Menu.Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(CType(39, DevExpress.XtraGrid.Localization.GridStringId))).ToList().ForEach(
+                        e.Menu.Items.Where(Function(i) i.Tag IsNot Nothing AndAlso i.Tag.Equals(DevExpress.XtraTreeList.Localization.TreeListStringId.MenuColumnColumnCustomization)).ToList().ForEach(
                             Sub(i) i.Enabled = linha.UtilizadorPodeSelecionarColunas(IdUtilizador))
                     End Sub)
                 ' True only for the first layout item, so one group separator sits above the whole
@@ -125,9 +125,9 @@ Public Class MyGanttControl
                         Dim menueditar As DXMenuItem = Nothing
                         Dim menuapagar As DXMenuItem = Nothing
 
-                        ' The set-default entry is offered only when DefaultParaUtilizador is true
-                        ' for this user.
-                        If linha.DefaultParaUtilizador(IdUtilizador) Then menupredefinir = AdicionarElementoMenu(DictionaryController.Instance.GetDictionaryValue("Predefinir"), linha, IconAplicar, MenuColumnInformacao.EnumOperacao.DefaultLayout, False)
+                        ' The set-default entry is offered only when DefaultParaUtilizador is not yet
+                        ' true for this user.
+                        If Not linha.DefaultParaUtilizador(IdUtilizador) Then menupredefinir = AdicionarElementoMenu(DictionaryController.Instance.GetDictionaryValue("Predefinir"), linha, IconAplicar, MenuColumnInformacao.EnumOperacao.DefaultLayout, False)
                         ' Edit and delete are offered only for layouts that allow updates.
                         If linha.AllowUpdate Then
                             menueditar = AdicionarElementoMenu(DictionaryController.Instance.GetDictionaryValue("Editar"), linha, DevExpress.Images.ImageResourceCache.Default.GetImage("office2013/edit/edit_16x16.png"), MenuColumnInformacao.EnumOperacao.EditarLayout, False)
@@ -342,9 +342,7 @@ Public Class MyGanttControl
     End Sub
 
     Private Sub EditarLayout(registo As Layout, gravarComoSupervisor As Boolean)
-        Dim formulario As EditLayout
-
-        formulario = New EditLayout
+        Using formulario As New EditLayout
         formulario.ConnectionString = Conexao
         formulario.UserId = Me.IdUtilizador
         formulario.GravarComoSupervisor = gravarComoSupervisor
@@ -360,6 +358,7 @@ Public Class MyGanttControl
                 SaveLayout(registo)
             End If
         End If
+        End Using
     End Sub
 
     Private Sub GuardarPesquisa(registo As Layout)
