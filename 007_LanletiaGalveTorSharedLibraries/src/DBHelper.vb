@@ -639,15 +639,19 @@ Public Class DBHelper
             Dim monitor As New SQLMonitor(Instance, LogAllQueries, LogToPerformanceAPI)
             Dim cn As SqlConnection = CreateOpenConnection(conexao)
 
-            sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" + sql
-            Dim cmd As New SqlCommand(sql, cn)
-            If timout <> -1 Then
-                cmd.CommandTimeout = timout
-            End If
-            HandleObjectParameters(cmd, parametrosSQL)
-            Dim ret As Object = cmd.ExecuteScalar()
-            If cn.State <> ConnectionState.Closed Then cn.Close()
-            cn.Dispose()
+            Dim ret As Object
+            Try
+                sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED;" + sql
+                Dim cmd As New SqlCommand(sql, cn)
+                If timout <> -1 Then
+                    cmd.CommandTimeout = timout
+                End If
+                HandleObjectParameters(cmd, parametrosSQL)
+                ret = cmd.ExecuteScalar()
+            Finally
+                If cn.State <> ConnectionState.Closed Then cn.Close()
+                cn.Dispose()
+            End Try
 
             monitor.StopAndLog(sql, parametrosSQL)
             Return ret
@@ -840,10 +844,13 @@ Public Class DBHelper
     Public Shared Function InsertAndGetID(ByVal conexao As String, ByVal cmd As String) As Integer
 
         Dim cn As SqlConnection = CreateOpenConnection(conexao)
-        Dim retorno As Integer = InsertAndGetID(cn, cmd, Nothing, Nothing)
-        If cn.State <> ConnectionState.Closed Then cn.Close()
-        cn.Dispose()
-        Return retorno
+        Try
+            Dim retorno As Integer = InsertAndGetID(cn, cmd, Nothing, Nothing)
+            Return retorno
+        Finally
+            If cn.State <> ConnectionState.Closed Then cn.Close()
+            cn.Dispose()
+        End Try
 
     End Function
 
