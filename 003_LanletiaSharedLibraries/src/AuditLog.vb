@@ -464,7 +464,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -514,7 +514,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -542,7 +542,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -579,7 +579,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -691,7 +691,7 @@ Public Class AuditLog
 
             transaction.Rollback()
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             BError.LogSystemError(exc)
         Finally
             connection.Close()
@@ -912,7 +912,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
@@ -1019,7 +1019,7 @@ Public Class AuditLog
                 transaction.Rollback()
             End If
         Catch exc As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             bError.SetError(exc)
         Finally
             connection.Close()
