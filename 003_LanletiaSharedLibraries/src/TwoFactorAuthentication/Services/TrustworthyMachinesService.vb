@@ -43,7 +43,7 @@ Namespace TwoFactorAuthentication.Services
 				' Any error leaves the result as Nothing.
 				transaction.Rollback()
 			Catch ex As Exception
-				transaction.Rollback()
+				transaction?.Rollback()
 			Finally
 				cn.Close()
 				transaction = Nothing
@@ -128,7 +128,7 @@ Namespace TwoFactorAuthentication.Services
 				End If
 
 			Catch ex As Exception
-				transaction.Rollback()
+				transaction?.Rollback()
 				result.SetError(ex)
 			Finally
 				cn.Close()
@@ -261,7 +261,7 @@ Namespace TwoFactorAuthentication.Services
 					transaction.Rollback()
 				End If
 			Catch ex As Exception
-				transaction.Rollback()
+				transaction?.Rollback()
 				result.SetError(ex)
 			Finally
 				cn.Close()
