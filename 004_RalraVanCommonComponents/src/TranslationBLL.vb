@@ -216,7 +216,7 @@ Public Class TranslationBLL
                 SqlTran.Rollback()
             End If
         Catch ex As Exception
-            SqlTran.Rollback()
+            SqlTran?.Rollback()
             Result.SetError(ex)
         Finally
             objConexao.Close()
@@ -285,7 +285,7 @@ Public Class TranslationBLL
                 End If
             End If
         Catch ex As Exception
-            If SQlTransaction Is Nothing Then SqlTran.Rollback()
+            If SQlTransaction Is Nothing Then SqlTran?.Rollback()
             Result.SetError(ex)
         Finally
             ' A caller's connection stays open. Only the connection opened by this method is
