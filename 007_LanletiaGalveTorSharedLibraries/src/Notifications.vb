@@ -765,7 +765,7 @@ Public Class Notifications
             transaction.Commit()
         Catch ex As Exception
             BError.LogSystemError(ex)
-            transaction.Rollback()
+            transaction?.Rollback()
         Finally
             conn.Close()
             transaction = Nothing
@@ -791,7 +791,7 @@ Public Class Notifications
             transaction.Commit()
         Catch ex As Exception
             BError.LogSystemError(ex)
-            transaction.Rollback()
+            transaction?.Rollback()
         Finally
             conn.Close()
             transaction = Nothing
@@ -1053,7 +1053,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             ret.SetError(ex)
         Finally
             conn.Close()
@@ -1136,7 +1136,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             ret.SetError(ex)
         Finally
             conn.Close()
@@ -1220,7 +1220,7 @@ Public Class Notifications
             transaction.Commit()
         Catch ex As Exception
             BError.LogSystemError(ex)
-            transaction.Rollback()
+            transaction?.Rollback()
         Finally
             conn.Close()
             transaction = Nothing
@@ -1355,7 +1355,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             ret.SetError(ex)
         Finally
             conn.Close()
@@ -1422,7 +1422,7 @@ Public Class Notifications
 
             transaction.Commit()
         Catch ex As Exception
-            transaction.Rollback()
+            transaction?.Rollback()
             ret.SetError(ex)
         Finally
             conn.Close()
