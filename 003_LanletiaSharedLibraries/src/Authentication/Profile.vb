@@ -389,6 +389,8 @@ Namespace Authentication
             _CodigoDoisFatores = New TwoFactorAuthentication.Models.TwoFactorAuthentication With {.UserID = _UserId, .Email = _Email, .Nome = _Name,
                 .Codigo = (BitConverter.ToUInt32(numero, 0) Mod 1000000UI).ToString("000000"), .DataLimite = Now.AddMinutes(MinutosValidadeCodigo)}
             Dim tran As Microsoft.Data.SqlClient.SqlTransaction = DBHelper.CreateTransactedConnection(New Microsoft.Data.SqlClient.SqlConnectionStringBuilder(ConnectionString) With {.PersistSecurityInfo = True}.ConnectionString)
+            ' The connection is kept here, since a committed or rolled back transaction no longer holds it.
+            Dim conn = tran.Connection
             Try
                 TwoFactorAuthentication.Notifications.TwoFactorAuthentication.NotifyTwoFactorAuthentication(tran, New TwoFactorAuthentication.Notifications.TwoFactorAuthentication(_CodigoDoisFatores))
                 tran.Commit()
@@ -398,7 +400,7 @@ Namespace Authentication
                 tran.Rollback()
                 Return False
             Finally
-                tran.Connection?.Close()
+                conn.Close()
             End Try
         End Function
 
