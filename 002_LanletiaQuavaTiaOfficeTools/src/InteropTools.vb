@@ -768,10 +768,10 @@ Public Class InteropTools
             Select Case (propertyType)
                 Case PropertyTypes.DateTime
                     If TypeOf propertyValue Is DateTime Then
-                        ' The "s" format gives the sortable pattern yyyy-MM-ddTHH:mm:ss, and
-                        ' the Z is appended as literal text.
+                        ' The value is converted to UTC; the "s" format gives the sortable pattern
+                        ' yyyy-MM-ddTHH:mm:ss, and the Z is appended as literal text.
                         newProp.VTFileTime =
-                        New DocumentFormat.OpenXml.VariantTypes.VTFileTime(String.Format("{0:s}Z", Convert.ToDateTime(propertyValue)))
+                        New DocumentFormat.OpenXml.VariantTypes.VTFileTime(String.Format("{0:s}Z", Convert.ToDateTime(propertyValue).ToUniversalTime()))
                         validValue = True
                     End If
                     Exit Select
@@ -783,7 +783,7 @@ Public Class InteropTools
                     Exit Select
                 Case PropertyTypes.NumberDouble
                     If TypeOf propertyValue Is Double Then
-                        newProp.VTFloat = New DocumentFormat.OpenXml.VariantTypes.VTFloat(propertyValue.ToString())
+                        newProp.VTFloat = New DocumentFormat.OpenXml.VariantTypes.VTFloat(Convert.ToDouble(propertyValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         validValue = True
                     End If
                     Exit Select
