@@ -265,7 +265,12 @@ Public Class HttpClientWrapper(Of T As Class)
             ' as an error message and Data stays Nothing for Post, Put, Patch and Delete.
             Case HttpStatusCode.OK, HttpStatusCode.Created,
                 HttpStatusCode.BadRequest
-                _res_api.Errors = JsonConvert.DeserializeObject(Of GalveTor.Shared.Libraries.BError.ErrorMessage)(_msg)
+                ' A body that is not JSON is kept as text with the status, as in Get.
+                Try
+                    _res_api.Errors = JsonConvert.DeserializeObject(Of GalveTor.Shared.Libraries.BError.ErrorMessage)(_msg)
+                Catch ex As JsonException
+                    _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = Not httpResponse.IsSuccessStatusCode, .Errors = httpResponse.StatusCode.ToString() & _msg}
+                End Try
             Case HttpStatusCode.NoContent, HttpStatusCode.Accepted
                 _res_api.Errors = New GalveTor.Shared.Libraries.BError.ErrorMessage With {.HasErrors = False}
             Case Else
