@@ -995,11 +995,13 @@ Public Class Scheduler
         AdaptadoresPorTabela.Keys.ToList.ForEach(Sub(k) DBHelper.SetDataAdapterTransaction(AdaptadoresPorTabela(k), Transaction))
 
         Dim dsMudancas = DsAgenda.GetChanges()
-        For Each k As String In AdaptadoresPorTabela.Keys
+        If dsMudancas IsNot Nothing Then
+            For Each k As String In AdaptadoresPorTabela.Keys
 
-            AdaptadoresPorTabela(k).Update(dsMudancas)
+                AdaptadoresPorTabela(k).Update(dsMudancas)
 
-        Next
+            Next
+        End If
 
         ' The notification uses the Appointment passed in, not the rows just deactivated. Its
         ' Resources and ExternalResources must be filled and not Nothing.
