@@ -21,7 +21,7 @@ Partial Public Class Extensibility
         ' Returns Nothing when no attribute has this id.
         Return GetAttributes(ConnectionString, New Extensibility.Attribute.Filter With {
                                      .Id = Id
-                                     }).FirstOrDefault
+                                     })?.FirstOrDefault
     End Function
 
     ''' <summary>

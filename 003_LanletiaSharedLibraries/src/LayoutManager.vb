@@ -142,7 +142,7 @@ Public Class LayoutManager
 #Region "Sync [DL_Layouts] and [DL_LayoutUsers]"
 
     Public Shared Function GetLayout(ConnectionString As String, UserId As Integer, Id As Integer) As Layout
-        Return GetLayouts(ConnectionString, UserId, New Layout.Filter() With {.Id = Id}).FirstOrDefault()
+        Return GetLayouts(ConnectionString, UserId, New Layout.Filter() With {.Id = Id})?.FirstOrDefault()
     End Function
 
     Public Shared Function GetLayout(Transaction As SqlTransaction, UserId As Integer, Id As Integer) As Layout
