@@ -130,7 +130,7 @@ Public Class PDFViewer
 
     Private Sub Form_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         ' Stops the speech so audio does not continue after the viewer closes.
-        AzureServices.Instance.CancelarSintese()
+        AzureServices.Instance?.CancelarSintese()
     End Sub
 
 
