@@ -205,9 +205,8 @@ Public Class LoginRegras
         If (Not String.IsNullOrEmpty(conexao)) Then
             logoByte = BUtils.ACByteNullable(DBHelper.ExecuteScalar(conexao, "select top 1 LogoCaixaLogin from Company"))
             If (logoByte IsNot Nothing AndAlso logoByte.Length > 0) Then
-                Using ms As New MemoryStream(logoByte)
-                    Return Image.FromStream(ms)
-                End Using
+                ' The stream stays open with the image, as GDI+ reads from it while the image lives.
+                Return Image.FromStream(New MemoryStream(logoByte))
             End If
         End If
         Return Nothing
