@@ -101,6 +101,7 @@ Namespace Extensibility
                         mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
                         mask.EditMask = attribute.FormatoResultado
                         repBut.Mask.Assign(mask)
+                        repBut.Mask.UseMaskAsDisplayFormat = True
                     Else
                         repBut.Mask.EditMask = "F" & "20"
                         repBut.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
