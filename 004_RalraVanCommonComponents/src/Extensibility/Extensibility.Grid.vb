@@ -218,17 +218,21 @@ Partial Public Class Extensibility
             FormulaHelper.Initialize(controller.ConnectionString, controller.UserId, controller.SeparadorDecimal, controller.FuncaoObterElementosFormulasAdicionais, controller.FuncaoObterParametrosAmbSql)
         End If
 
-        ' Toolbar operations act on the focused row.
-        AddHandler _Helper.ItemClickEvent, Sub(operation)
-                                               Select Case operation
-                                                   Case MenuHelper.enumOperation.SaveLayout
-                                                       SaveLayoutAttribute(GetSelectedAttribute)
-                                                   Case MenuHelper.enumOperation.ClearLayout
-                                                       ClearLayoutAttribute(GetSelectedAttribute)
-                                                   Case MenuHelper.enumOperation.Refresh
-                                                       RefreshAttributeDataSource(GetSelectedAttribute)
-                                               End Select
-                                           End Sub
+        ' Toolbar operations act on the focused row. The handler is attached once, however often
+        ' Initialize runs.
+        RemoveHandler _Helper.ItemClickEvent, AddressOf OnHelperItemClick
+        AddHandler _Helper.ItemClickEvent, AddressOf OnHelperItemClick
+    End Sub
+
+    Private Sub OnHelperItemClick(operation As MenuHelper.enumOperation)
+        Select Case operation
+            Case MenuHelper.enumOperation.SaveLayout
+                SaveLayoutAttribute(GetSelectedAttribute)
+            Case MenuHelper.enumOperation.ClearLayout
+                ClearLayoutAttribute(GetSelectedAttribute)
+            Case MenuHelper.enumOperation.Refresh
+                RefreshAttributeDataSource(GetSelectedAttribute)
+        End Select
     End Sub
 
     Public Sub MostrarLoadingGrelha()
@@ -279,6 +283,7 @@ Partial Public Class Extensibility
 #Region "Toolbar"
 
     Private Sub RefreshAttributeDataSource(atributo As AttributeValue)
+        If atributo Is Nothing Then Exit Sub
         Call atributo.ReloadItems()
     End Sub
 #Region "Layouts"
