@@ -92,7 +92,7 @@ Public Class LayoutController(Of T)
     End Sub
 
     Private Sub EditarFiltro(ByVal Layout As LayoutManager.Layout)
-        Dim EditLayoutForm = New EditLayout With {
+        Using EditLayoutForm As New EditLayout With {
             .ConnectionString = Me.ConnectionString,
             .UserId = Me.UserId,
             .Layout = Layout}
@@ -103,6 +103,7 @@ Public Class LayoutController(Of T)
         If EditLayoutForm.ShowDialog() = DialogResult.OK AndAlso EditLayoutForm.Layout IsNot Nothing Then
             SetLayout(Layout)
         End If
+        End Using
     End Sub
 
     Private Sub GuardaFiltro(ByVal Layout As LayoutManager.Layout)

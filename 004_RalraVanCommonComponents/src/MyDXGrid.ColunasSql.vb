@@ -33,7 +33,7 @@ Partial Public Class MyDXGrid
             Dim queryColuna As String = tag.Query
             Dim recarregarSQLAuto As Boolean = tag.RecarregarDadosAutomatico
 
-            Dim adicionarColunaSQLForm As New AdicionarColunaSQLForm(Me.StConnection, campos, queryColuna, caption, recarregarSQLAuto)
+            Using adicionarColunaSQLForm As New AdicionarColunaSQLForm(Me.StConnection, campos, queryColuna, caption, recarregarSQLAuto)
 
             If adicionarColunaSQLForm.ShowDialog() = DialogResult.OK Then
                 gv.Columns(fieldName).Caption = adicionarColunaSQLForm.NomeColuna
@@ -49,6 +49,7 @@ Partial Public Class MyDXGrid
 
                 Call MessageController.Instance.ShowMessage("Coluna validada e alterada com sucesso!", MessageController.enumIcon.Success)
             End If
+            End Using
         End If
     End Sub
     Private Sub EliminarColunaSQL(fieldName As String)

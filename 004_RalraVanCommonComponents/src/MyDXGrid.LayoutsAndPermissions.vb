@@ -716,7 +716,7 @@ Partial Public Class MyDXGrid
     ''' grid.
     ''' </summary>
     Private Sub EditarPesquisa(layout As LayoutManager.Layout, gravarComoSupervisor As Boolean)
-        Dim frmGE As New EditLayout
+        Using frmGE As New EditLayout
         With frmGE
             .ConnectionString = Me.StConnection
             .UserId = UtilizadorId
@@ -733,6 +733,7 @@ Partial Public Class MyDXGrid
             GuardarPesquisa(layout)
 
         End If
+        End Using
     End Sub
 
     Private Property _UtilizadorPodeGravarLayoutAdmin As Boolean

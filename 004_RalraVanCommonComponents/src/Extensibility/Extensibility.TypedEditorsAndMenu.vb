@@ -304,7 +304,7 @@ Namespace Extensibility
             If info IsNot Nothing Then
                 Select Case info.Operation
                     Case ExtensibilityMenuColumnInfo.enumOperation.AddAttribute
-                        Dim frm As New AddAttributes() With {
+                        Using frm As New AddAttributes() With {
                             .Attributes = Controller.AttributesForAdd
                         }
                         ' The controller changes only on OK with a non-null selection.
@@ -314,8 +314,9 @@ Namespace Extensibility
                                     Controller.AddAttributes(frm.SelectedAttributes)
                                 End If
                         End Select
+                        End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.AddGroup
-                        Dim frm As New AddGroup() With {
+                        Using frm As New AddGroup() With {
                             .Groups = Controller.Groups
                         }
                         Select Case frm.ShowDialog()
@@ -324,13 +325,15 @@ Namespace Extensibility
                                     Controller.AddGroup(frm.Group)
                                 End If
                         End Select
+                        End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.History
-                        Dim frmHistory As New History()
+                        Using frmHistory As New History()
                         ' History is loaded into the controller before Initialize, so the form
                         ' reads the loaded entries.
                         Controller.LoadHistory(info.Attribute.CodAtributo, DirectCast(info.Attribute, AttributeValue).Key)
                         frmHistory.Initialize(Controller)
                         frmHistory.ShowDialog()
+                        End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.ViewRtf
                         ' The attribute must be an AttributeValue; the ViewRtf item is only built
                         ' for rows that have rich text.

@@ -28,6 +28,7 @@ Partial Public Class Schedule
 
     ''' <summary>The appointment's additional attributes, in their dialog.</summary>
     Private Sub AdditionalFieldsItem_Click(appt As Lanletia.Shared.Libraries.Scheduler.Appointment)
+        formAdditionalFields?.Dispose()
         formAdditionalFields = New AdditionalFieldsForm()
         formAdditionalFields.Initialize(extensibilityController, appt)
         formAdditionalFields.ShowDialog(Me)

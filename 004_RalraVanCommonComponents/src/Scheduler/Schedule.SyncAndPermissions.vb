@@ -114,7 +114,7 @@ Partial Public Class Schedule
     End Sub
 
     Private Sub btnSynchronize_Click(sender As Object, e As EventArgs) Handles btnSynchronize.Click
-        Dim frm As New SynchForm()
+        Using frm As New SynchForm()
         If frm.ShowDialog() = system.Windows.Forms.DialogResult.OK Then
             ' Crie sincronizador...
 
@@ -185,6 +185,7 @@ Partial Public Class Schedule
             txtSynchProgress.Properties.Maximum = 100
             txtSynchProgress.Position = 0
         End If
+        End Using
     End Sub
 
     Private Function IsUserSelected(ByVal appointmentResourceIdCollection As AppointmentResourceIdCollection) As Boolean
