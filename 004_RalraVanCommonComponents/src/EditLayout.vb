@@ -62,6 +62,7 @@ Public Class EditLayout
 
     Private Sub txtOkCancelOperation_SaveEvent(sender As Object, e As OkCancelOperation.OperationEventArgs) Handles txtOkCancelOperation.SaveEvent
         ' Only these fields are copied back here; Users already changed live through the binding.
+        If IsNothing(Layout) Then Return
         Layout.Description = txtDescription.EditValue
         Layout.IsDefault = editPredefinido.EditValue
         Layout.VisibleForAll = editPartilharComTodos.EditValue
@@ -118,7 +119,7 @@ Public Class EditLayout
     End Sub
 
     Public Sub OnRecebidosUtilizadoresVisivelParaTodos(utilizadores As IEnumerable(Of Integer))
-        If utilizadores IsNot Nothing Then
+        If utilizadores IsNot Nothing AndAlso Not IsNothing(Layout) Then
             ' Posts the work to the UI thread, since the grid and wait form are touched, and
             ' returns at once.
             Me.BeginInvoke(Sub()
