@@ -219,9 +219,9 @@ Namespace Extensibility
             Me.grdViewExtensibility.Columns("Order").OptionsColumn.AllowEdit = False
             ' After a delete, renumbers every remaining row from 1 in ascending Sequencia order,
             ' which closes any gaps: 1, 2, 4, 5 becomes 1, 2, 3, 4. It runs only when the row at
-            ' the deleted handle is an ISequencia and PermiteAlterarSequencia is set.
+            ' the deleted row is an ISequencia and PermiteAlterarSequencia is set.
             AddHandler grdViewExtensibility.RowDeleted, Sub(s As Object, e As DevExpress.Data.RowDeletedEventArgs)
-                                                            If TypeOf DirectCast(s, GridView).GetRow(e.RowHandle) Is ISequencia Then
+                                                            If TypeOf e.Row Is ISequencia Then
                                                                 If PermiteAlterarSequencia Then
                                                                     Dim sequencia As Integer = 1
                                                                     ' The DataSource must be an IEnumerable(Of
