@@ -151,7 +151,7 @@ Public Class DevExpressTools
         If Not String.IsNullOrEmpty(Me.FileName) Then
             ext = GetExcelDocumentFormat(IO.Path.GetExtension(Me.FileName).ToLower)
         End If
-        Dim workbook As Workbook = New Workbook()
+        Using workbook As Workbook = New Workbook()
         workbook.LoadDocument(Me.File, ext)
         ' Only the first worksheet receives the footer.
         Dim headFoot As WorksheetHeaderFooterOptions = workbook.Worksheets(0).HeaderFooterOptions
@@ -167,6 +167,7 @@ Public Class DevExpressTools
         headFoot.OddFooter.Center = sb.ToString()
 
         Return workbook.SaveDocument(ext)
+        End Using
     End Function
 
     Public Overrides Function PDFWithWatermark(watermark As String) As Byte()
@@ -240,12 +241,13 @@ Public Class DevExpressTools
     Public Overrides Function ExcelToPDF() As Byte()
         Dim ret As Byte() = Nothing
         If Me.AllowExcelToPDF(Me.FileName) Then
-            Dim wb As New Workbook
+            Using wb As New Workbook
             ' No fallback here, so an unrecognised extension yields Undefined.
             wb.LoadDocument(Me.File, GetExcelDocumentFormat)
             Dim ms As New IO.MemoryStream
             wb.ExportToPdf(ms)
             ret = ms.ToArray()
+            End Using
         End If
         Return ret
 
@@ -350,7 +352,7 @@ Public Class DevExpressTools
     End Function
 
     Public Overrides Function SetExcelCustomProperties(propriedades As List(Of CustomProperty)) As Byte()
-        Dim workbook As Workbook = New Workbook()
+        Using workbook As Workbook = New Workbook()
         ' The OpenXml fallback is used for both load and save, so unknown extensions still
         ' round-trip.
         workbook.LoadDocument(Me.File, GetExcelDocumentFormat(True))
@@ -362,6 +364,7 @@ Public Class DevExpressTools
             End Sub
         )
         Return workbook.SaveDocument(GetExcelDocumentFormat(True))
+        End Using
     End Function
     ''' <summary>
     ''' Strips markup by loading the HTML and reading back the plain text. Null or empty input is
