@@ -85,7 +85,8 @@ Public Class InteligenciaArtificialServico
 
         If configTipoChatIA IsNot Nothing Then
             ' Registered before GetChatClient so the provider assemblies it loads can be found by
-            ' CurrentDomain_AssemblyResolve.
+            ' CurrentDomain_AssemblyResolve, once however often Inicia runs.
+            RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf CurrentDomain_AssemblyResolve
             AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf CurrentDomain_AssemblyResolve
 
             Dim chatClient = GetChatClient(configTipoChatIA)
