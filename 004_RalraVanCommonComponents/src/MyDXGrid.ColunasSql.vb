@@ -374,7 +374,7 @@ Partial Public Class MyDXGrid
     <DefaultValue(False)>
     Public ReadOnly Property MenuLayoutManager As Boolean
         Get
-            Return _MenuLayoutManager
+            Return _MenuLayoutManager.GetValueOrDefault()
         End Get
     End Property
 
