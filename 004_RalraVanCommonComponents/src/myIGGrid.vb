@@ -255,6 +255,7 @@ DefaultValue("False")> _
         Me.Text = ""
         ' Copying cells also copies the column headers.
         Me.DisplayLayout.Override.AllowMultiCellOperations = Infragistics.Win.UltraWinGrid.AllowMultiCellOperation.CopyWithHeaders
+        Me.ResumeLayout(False)
 
     End Sub
 
