@@ -27,17 +27,21 @@ Public Class DBOdbcHelper
     ' filling dataset
     Public Shared Function ExecuteDataSet(ByVal conexao As String, ByVal sql As String, Optional timout As Integer = -1) As DataSet
         Dim cn As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As DataSet = ExecuteDataSet(cn, sql, Nothing, Nothing, Nothing, timout)
-        cn.Close()
-        Return retorno
+        Try
+            Return ExecuteDataSet(cn, sql, Nothing, Nothing, Nothing, timout)
+        Finally
+            cn.Close()
+        End Try
     End Function
 
 
     Public Shared Function ExecuteDataSet(ByVal conexao As String, ByVal sql As String, ByVal parametrosSQL() As Object, Optional timout As Integer = -1) As DataSet
         Dim cn As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As DataSet = ExecuteDataSet(cn, sql, parametrosSQL, Nothing, Nothing, timout)
-        cn.Close()
-        Return retorno
+        Try
+            Return ExecuteDataSet(cn, sql, parametrosSQL, Nothing, Nothing, timout)
+        Finally
+            cn.Close()
+        End Try
     End Function
     Public Shared Function ExecuteDataSet(ByVal conexao As OdbcConnection, ByVal sql As String, Optional timout As Integer = -1) As DataSet
         Return ExecuteDataSet(conexao, sql, Nothing, Nothing, Nothing, timout)
@@ -195,6 +199,9 @@ Public Class DBOdbcHelper
 
         dataAdapter = New OdbcDataAdapter(sql, conexao)
         dataAdapter.SelectCommand.Transaction = transacao
+        If timout <> -1 Then
+            dataAdapter.SelectCommand.CommandTimeout = timout
+        End If
         HandleObjectParameters(dataAdapter.SelectCommand, parametrosSQL)
 
         ' Only columns and keys are added to the table; no rows are read.
@@ -225,12 +232,14 @@ Public Class DBOdbcHelper
 #Region "[ executa um scalar ]"
     Public Shared Function ExecuteScalar(ByVal conexao As String, ByVal sql As String, Optional timout As Integer = -1) As Object
         Dim cn As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As Object = ExecuteScalar(cn, sql, timout)
-        If cn.State <> ConnectionState.Closed Then
-            cn.Close()
-        End If
-        cn.Dispose()
-        Return retorno
+        Try
+            Return ExecuteScalar(cn, sql, timout)
+        Finally
+            If cn.State <> ConnectionState.Closed Then
+                cn.Close()
+            End If
+            cn.Dispose()
+        End Try
     End Function
 
     ''' <summary>
@@ -278,13 +287,15 @@ Public Class DBOdbcHelper
         End If
 
 
-        HandleObjectParameters(cmd, parametrosSQL)
-        Dim retorno As Object = cmd.ExecuteScalar()
-        If cn.State <> ConnectionState.Closed Then
-            cn.Close()
-        End If
-        cn.Dispose()
-        Return retorno
+        Try
+            HandleObjectParameters(cmd, parametrosSQL)
+            Return cmd.ExecuteScalar()
+        Finally
+            If cn.State <> ConnectionState.Closed Then
+                cn.Close()
+            End If
+            cn.Dispose()
+        End Try
 
     End Function
 
@@ -294,12 +305,14 @@ Public Class DBOdbcHelper
 
     Public Shared Function ExecuteUpdate(ByVal conexao As String, ByVal cmd As String, Optional timout As Integer = -1) As Integer
         Dim cn As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As Integer = ExecuteUpdate(cn, cmd, timout)
-        If cn.State <> ConnectionState.Closed Then
-            cn.Close()
-        End If
-        cn.Dispose()
-        Return retorno
+        Try
+            Return ExecuteUpdate(cn, cmd, timout)
+        Finally
+            If cn.State <> ConnectionState.Closed Then
+                cn.Close()
+            End If
+            cn.Dispose()
+        End Try
     End Function
 
     Public Shared Function ExecuteUpdate(ByVal conexao As OdbcConnection, ByVal cmdText As String, Optional timout As Integer = -1) As Integer
@@ -353,12 +366,14 @@ Public Class DBOdbcHelper
         ' This overload owns its connection: it opens it, runs the update and disposes it before
         ' returning the row count.
         Dim cn As OdbcConnection = CreateOpenConnection(conexao)
-        Dim retorno As Integer = ExecuteUpdate(cn, cmdText, parametrosSQL, timout)
-        If cn.State <> ConnectionState.Closed Then
-            cn.Close()
-        End If
-        cn.Dispose()
-        Return retorno
+        Try
+            Return ExecuteUpdate(cn, cmdText, parametrosSQL, timout)
+        Finally
+            If cn.State <> ConnectionState.Closed Then
+                cn.Close()
+            End If
+            cn.Dispose()
+        End Try
     End Function
 
     Public Shared Function ExecuteUpdate(ByVal conexao As OdbcConnection, ByVal cmdText As String, ByVal parametrosSQL() As Object, Optional timout As Integer = -1) As Integer
