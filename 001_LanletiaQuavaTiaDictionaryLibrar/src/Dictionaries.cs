@@ -647,7 +647,7 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries
                 // gives 4212. It is computed once and increments per new entry within this batch.
                 int maxID = BUtils.ACInt(DBHelper.ExecuteScalar(
                     Transaction,
-                    String.Format("select isnull(max(ID), 0)+1 from " + myTableName + " where " + GetDictionaryModeFilter(dictionaryEditMode)),
+                    String.Format("select isnull(max(ID), 0)+1 from " + myTableName + " with (updlock, holdlock) where " + GetDictionaryModeFilter(dictionaryEditMode)),
                     myParams));
 
                 // Database clock, so every row changed in one batch gets the same timestamp

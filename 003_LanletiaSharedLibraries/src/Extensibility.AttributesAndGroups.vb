@@ -447,7 +447,7 @@ Partial Public Class Extensibility
                 row = ds.Tables(TableName_Groups).NewRow()
                 ' The next id is the current maximum plus one. A maximum of 12 gives 13, and an
                 ' empty table gives 1. It runs on the transaction.
-                Group._IDGrupo = DBHelper.ExecuteScalar(Transaction, $"select isnull(max(IDGrupo), 0)+1 from {TableName_Groups}")
+                Group._IDGrupo = DBHelper.ExecuteScalar(Transaction, $"select isnull(max(IDGrupo), 0)+1 from {TableName_Groups} with (updlock, holdlock)")
 
             Else
                 row = ds.Tables(TableName_Groups).Rows(0)

@@ -306,9 +306,9 @@ Partial Public Class Extensibility
                         ' are 10000000 and up, and the first is 10000001. Otherwise they are below
                         ' 10000000, and the first is 1. Example: a current max of 10000041 gives
                         ' 10000042.
-                        Attribute._CodAtributo = CInt(DBHelper.ExecuteScalar(Transaction, $"select isnull(max(CodAtributo), 10000000)+1 from {TableName} WHERE CodAtributo >= 10000000"))
+                        Attribute._CodAtributo = CInt(DBHelper.ExecuteScalar(Transaction, $"select isnull(max(CodAtributo), 10000000)+1 from {TableName} with (updlock, holdlock) WHERE CodAtributo >= 10000000"))
                     Else
-                        Attribute._CodAtributo = CInt(DBHelper.ExecuteScalar(Transaction, $"select isnull(max(CodAtributo), 0)+1 from {TableName} WHERE CodAtributo < 10000000"))
+                        Attribute._CodAtributo = CInt(DBHelper.ExecuteScalar(Transaction, $"select isnull(max(CodAtributo), 0)+1 from {TableName} with (updlock, holdlock) WHERE CodAtributo < 10000000"))
                     End If
                 End If
                 editRow("UtCriacao") = UserId

@@ -629,7 +629,7 @@ Public Class Scheduler
 
             ' The new Id is max(Id)+1 over all rows, inactive ones included. For example, Ids 1, 2
             ' and 7 give 8, and an empty table gives 1.
-            Appointment.Id = DBHelper.ExecuteScalar(Transaction, "select isnull(max(Id), 0)+1 from Schedule")
+            Appointment.Id = DBHelper.ExecuteScalar(Transaction, "select isnull(max(Id), 0)+1 from Schedule with (updlock, holdlock)")
         Else
             currentRow = DsAgenda.Tables(TabelaAgenda).Rows(0)
 

@@ -892,7 +892,7 @@ Public Class Notifications
                     ' A new Id is issued only when Id is 0, as the highest Id below 8999 plus
                     ' one. Example: existing 1..12 and 9000 give 13. A non-zero Id not in the
                     ' table is inserted as given.
-                    template.Id = DBHelper.ExecuteScalar(transaction, $"SELECT ISNULL(MAX(Id), 0) + 1 FROM {TableName_Template} WHERE Id < 8999")
+                    template.Id = DBHelper.ExecuteScalar(transaction, $"SELECT ISNULL(MAX(Id), 0) + 1 FROM {TableName_Template} WITH (UPDLOCK, HOLDLOCK) WHERE Id < 8999")
                 End If
                 row("UtCriacao") = userId
                 row("DataCriacao") = now
@@ -1286,7 +1286,7 @@ Public Class Notifications
 
                 If insert_mode Then
                     ' A new account gets the highest Id plus one across all accounts.
-                    account.ID = DBHelper.ExecuteScalar(transaction, $"SELECT ISNULL(MAX(Id), 0) + 1 FROM {TableName_Account}")
+                    account.ID = DBHelper.ExecuteScalar(transaction, $"SELECT ISNULL(MAX(Id), 0) + 1 FROM {TableName_Account} WITH (UPDLOCK, HOLDLOCK)")
                 End If
 
                 row("ID") = account.ID

@@ -31,7 +31,7 @@ Namespace Controladores
                 DBHelper.LimpaParametros(existe)
                 DBHelper.AdicionaParametros(existe, "ID", SqlDbType.Int, m.ID)
                 Dim novo = m.ID = 0 OrElse BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select count(1) from AMS_Multimedia where ID=@ID", existe)) = 0
-                If m.ID = 0 Then m.ID = BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select isnull(max(ID), 0) + 1 from AMS_Multimedia"))
+                If m.ID = 0 Then m.ID = BUtils.ACInt(DBHelper.ExecuteScalar(transacao, "select isnull(max(ID), 0) + 1 from AMS_Multimedia with (updlock, holdlock)"))
                 m.ModuloID = moduloId : m.Key = chave
                 Dim p = Parametros(moduloId, chave)
                 DBHelper.AdicionaParametros(p, "ID", SqlDbType.Int, m.ID)

@@ -172,7 +172,7 @@ Namespace TwoFactorAuthentication.Services
 								' A new ID is the highest numeric ID in the whole table plus one,
 								' so a maximum of 41 gives 42 and an empty table gives 1.
 								' Non-numeric IDs are ignored.
-								currentRow("ID") = CStr(DBHelper.ExecuteScalar(transaction, $"Select isnull(max(convert(numeric, ID)), 0)+1 from {TableName} where IsNumeric(ID)= 1", parameters))
+								currentRow("ID") = CStr(DBHelper.ExecuteScalar(transaction, $"Select isnull(max(convert(numeric, ID)), 0)+1 from {TableName} with (updlock, holdlock) where IsNumeric(ID)= 1", parameters))
 								' The generated ID is written back to the caller's object.
 								machine.ID = currentRow("ID")
 							Else
