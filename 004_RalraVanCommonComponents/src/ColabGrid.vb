@@ -226,12 +226,11 @@ Public Class ColabGrid
             ' hovering over its photo.
             If cell.Column.Key.ToLower = "foto" Then
                 If TipFoto Is Nothing Then TipFoto = New ToolTip()
-                Dim t As ToolTip = TipFoto
 
-                t.SetToolTip(sender, cell.Row.Cells("Nome").Value)
-                t.UseFading = True
-                t.IsBalloon = True
-                t.InitialDelay = 1000
+                TipFoto.SetToolTip(sender, cell.Row.Cells("Nome").Value)
+                TipFoto.UseFading = True
+                TipFoto.IsBalloon = True
+                TipFoto.InitialDelay = 1000
             End If
         End If
     End Sub
