@@ -409,9 +409,8 @@ Public Class MyTileLayout
 
   Public Shared Function RandomRGBColor() As Color
     ' One generator is shared by all calls, so calls in quick succession give different colours.
-    Dim generator As Random = SharedGenerator
     ' The upper bound of Next is exclusive, so each channel falls in 0 to 254.
-    Return Color.FromArgb(255, generator.Next(0, 255), generator.Next(0, 255), generator.Next(0, 255))
+    Return Color.FromArgb(255, SharedGenerator.Next(0, 255), SharedGenerator.Next(0, 255), SharedGenerator.Next(0, 255))
   End Function
 End Class
 End Namespace
