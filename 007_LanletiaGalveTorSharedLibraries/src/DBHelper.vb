@@ -832,8 +832,7 @@ Public Class DBHelper
 
         Dim cn As SqlConnection = CreateOpenConnection(conexao)
         Try
-            Dim retorno As Integer = InsertAndGetID(cn, cmd, parametrosSQL, Nothing)
-            Return retorno
+            Return InsertAndGetID(cn, cmd, parametrosSQL, Nothing)
         Finally
             If cn.State <> ConnectionState.Closed Then cn.Close()
             cn.Dispose()
@@ -845,8 +844,7 @@ Public Class DBHelper
 
         Dim cn As SqlConnection = CreateOpenConnection(conexao)
         Try
-            Dim retorno As Integer = InsertAndGetID(cn, cmd, Nothing, Nothing)
-            Return retorno
+            Return InsertAndGetID(cn, cmd, Nothing, Nothing)
         Finally
             If cn.State <> ConnectionState.Closed Then cn.Close()
             cn.Dispose()

@@ -246,15 +246,12 @@ Public Class OleDBHelper
             ByVal sql As String, Optional ByVal timout As Integer = -1) As Object
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim retorno As Object = Nothing
         Try
-            retorno = ExecuteScalar(cnn, sql, timout)
+            Return ExecuteScalar(cnn, sql, timout)
         Finally
             If cnn.State <> ConnectionState.Closed Then cnn.Close()
             cnn.Dispose()
         End Try
-
-        Return retorno
 
     End Function
 
@@ -310,17 +307,14 @@ Public Class OleDBHelper
             cmd.CommandTimeout = timout
         End If
 
-        Dim retorno As Object = Nothing
         Try
             HandleObjectParameters(cmd, parametrosSQL)
 
-            retorno = cmd.ExecuteScalar
+            Return cmd.ExecuteScalar
         Finally
             If cnn.State <> ConnectionState.Closed Then cnn.Close()
             cnn.Dispose()
         End Try
-
-        Return retorno
 
     End Function
 
@@ -328,15 +322,12 @@ Public Class OleDBHelper
             ByVal cmd As String, Optional ByVal timout As Integer = -1) As Integer
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim afectados As Integer
         Try
-            afectados = ExecuteUpdate(cnn, cmd, timout)
+            Return ExecuteUpdate(cnn, cmd, timout)
         Finally
             If cnn.State <> ConnectionState.Closed Then cnn.Close()
             cnn.Dispose()
         End Try
-
-        Return afectados
 
     End Function
 
@@ -401,15 +392,12 @@ Public Class OleDBHelper
         ByVal parametrosSQL() As Object, Optional ByVal timout As Integer = -1) As Integer
 
         Dim cnn As OleDbConnection = CreateOpenConnection(conexao)
-        Dim afectados As Integer
         Try
-            afectados = ExecuteUpdate(cnn, cmdText, parametrosSQL, timout)
+            Return ExecuteUpdate(cnn, cmdText, parametrosSQL, timout)
         Finally
             If cnn.State <> ConnectionState.Closed Then cnn.Close()
             cnn.Dispose()
         End Try
-
-        Return afectados
 
     End Function
 
