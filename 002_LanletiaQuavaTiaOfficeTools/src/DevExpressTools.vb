@@ -152,21 +152,21 @@ Public Class DevExpressTools
             ext = GetExcelDocumentFormat(IO.Path.GetExtension(Me.FileName).ToLower)
         End If
         Using workbook As Workbook = New Workbook()
-        workbook.LoadDocument(Me.File, ext)
-        ' Only the first worksheet receives the footer.
-        Dim headFoot As WorksheetHeaderFooterOptions = workbook.Worksheets(0).HeaderFooterOptions
-        ' Both switches are cleared so the odd footer applies to every printed page.
-        headFoot.DifferentFirst = False
-        headFoot.DifferentOddEven = False
-        Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder()
-        ' Formatting codes must come before the text they style.
-        sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.FontColor(System.Drawing.Color.Black))
-        sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.FontSize(10))
-        sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.Font("Gill Sans MT", DevExpress.Spreadsheet.SpreadsheetFontStyle.Bold))
-        sb.Append(watermark)
-        headFoot.OddFooter.Center = sb.ToString()
+            workbook.LoadDocument(Me.File, ext)
+            ' Only the first worksheet receives the footer.
+            Dim headFoot As WorksheetHeaderFooterOptions = workbook.Worksheets(0).HeaderFooterOptions
+            ' Both switches are cleared so the odd footer applies to every printed page.
+            headFoot.DifferentFirst = False
+            headFoot.DifferentOddEven = False
+            Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder()
+            ' Formatting codes must come before the text they style.
+            sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.FontColor(System.Drawing.Color.Black))
+            sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.FontSize(10))
+            sb.Append(DevExpress.Spreadsheet.HeaderFooterCode.Font("Gill Sans MT", DevExpress.Spreadsheet.SpreadsheetFontStyle.Bold))
+            sb.Append(watermark)
+            headFoot.OddFooter.Center = sb.ToString()
 
-        Return workbook.SaveDocument(ext)
+            Return workbook.SaveDocument(ext)
         End Using
     End Function
 
@@ -242,11 +242,11 @@ Public Class DevExpressTools
         Dim ret As Byte() = Nothing
         If Me.AllowExcelToPDF(Me.FileName) Then
             Using wb As New Workbook
-            ' No fallback here, so an unrecognised extension yields Undefined.
-            wb.LoadDocument(Me.File, GetExcelDocumentFormat)
-            Dim ms As New IO.MemoryStream
-            wb.ExportToPdf(ms)
-            ret = ms.ToArray()
+                ' No fallback here, so an unrecognised extension yields Undefined.
+                wb.LoadDocument(Me.File, GetExcelDocumentFormat)
+                Dim ms As New IO.MemoryStream
+                wb.ExportToPdf(ms)
+                ret = ms.ToArray()
             End Using
         End If
         Return ret
@@ -353,17 +353,17 @@ Public Class DevExpressTools
 
     Public Overrides Function SetExcelCustomProperties(propriedades As List(Of CustomProperty)) As Byte()
         Using workbook As Workbook = New Workbook()
-        ' The OpenXml fallback is used for both load and save, so unknown extensions still
-        ' round-trip.
-        workbook.LoadDocument(Me.File, GetExcelDocumentFormat(True))
-        propriedades.ForEach(
-            Sub(prop)
-                ' The indexer overwrites an existing property. For duplicate names, the last value
-                ' wins.
-                workbook.DocumentProperties.Custom(prop.PropertyName) = BUtils.ACStr(prop.PropertyValue)
-            End Sub
-        )
-        Return workbook.SaveDocument(GetExcelDocumentFormat(True))
+            ' The OpenXml fallback is used for both load and save, so unknown extensions still
+            ' round-trip.
+            workbook.LoadDocument(Me.File, GetExcelDocumentFormat(True))
+            propriedades.ForEach(
+                Sub(prop)
+                    ' The indexer overwrites an existing property. For duplicate names, the last value
+                    ' wins.
+                    workbook.DocumentProperties.Custom(prop.PropertyName) = BUtils.ACStr(prop.PropertyValue)
+                End Sub
+            )
+            Return workbook.SaveDocument(GetExcelDocumentFormat(True))
         End Using
     End Function
     ''' <summary>

@@ -93,16 +93,16 @@ Public Class LayoutController(Of T)
 
     Private Sub EditarFiltro(ByVal Layout As LayoutManager.Layout)
         Using EditLayoutForm As New EditLayout With {
-            .ConnectionString = Me.ConnectionString,
-            .UserId = Me.UserId,
-            .Layout = Layout}
-        ' The user list is loaded only when the edit form asks for it.
-        AddHandler EditLayoutForm.PedidoUtilizadoresVisivelParaTodos, Sub() EditLayoutForm.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Me.ConnectionString))
+                .ConnectionString = Me.ConnectionString,
+                .UserId = Me.UserId,
+                .Layout = Layout}
+            ' The user list is loaded only when the edit form asks for it.
+            AddHandler EditLayoutForm.PedidoUtilizadoresVisivelParaTodos, Sub() EditLayoutForm.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Me.ConnectionString))
 
-        ' The layout is saved only when the dialog returns OK and its Layout is still set.
-        If EditLayoutForm.ShowDialog() = DialogResult.OK AndAlso EditLayoutForm.Layout IsNot Nothing Then
-            SetLayout(Layout)
-        End If
+            ' The layout is saved only when the dialog returns OK and its Layout is still set.
+            If EditLayoutForm.ShowDialog() = DialogResult.OK AndAlso EditLayoutForm.Layout IsNot Nothing Then
+                SetLayout(Layout)
+            End If
         End Using
     End Sub
 

@@ -35,20 +35,20 @@ Partial Public Class MyDXGrid
 
             Using adicionarColunaSQLForm As New AdicionarColunaSQLForm(Me.StConnection, campos, queryColuna, caption, recarregarSQLAuto)
 
-            If adicionarColunaSQLForm.ShowDialog() = DialogResult.OK Then
-                gv.Columns(fieldName).Caption = adicionarColunaSQLForm.NomeColuna
-                gv.Columns(fieldName).Tag = JsonConvert.SerializeObject(New TagColunaSQL With {
-                    .Query = adicionarColunaSQLForm.Query,
-                    .RecarregarDadosAutomatico = adicionarColunaSQLForm.RecarregarAutomaticamente
-                })
-                ' Without auto-reload, the edited query only takes effect on the next explicit
-                ' reload.
-                If (adicionarColunaSQLForm.RecarregarAutomaticamente) Then
-                    RecarregarColunasSQL(gv, New List(Of String) From {fieldName})
-                End If
+                If adicionarColunaSQLForm.ShowDialog() = DialogResult.OK Then
+                    gv.Columns(fieldName).Caption = adicionarColunaSQLForm.NomeColuna
+                    gv.Columns(fieldName).Tag = JsonConvert.SerializeObject(New TagColunaSQL With {
+                        .Query = adicionarColunaSQLForm.Query,
+                        .RecarregarDadosAutomatico = adicionarColunaSQLForm.RecarregarAutomaticamente
+                    })
+                    ' Without auto-reload, the edited query only takes effect on the next explicit
+                    ' reload.
+                    If (adicionarColunaSQLForm.RecarregarAutomaticamente) Then
+                        RecarregarColunasSQL(gv, New List(Of String) From {fieldName})
+                    End If
 
-                Call MessageController.Instance.ShowMessage("Coluna validada e alterada com sucesso!", MessageController.enumIcon.Success)
-            End If
+                    Call MessageController.Instance.ShowMessage("Coluna validada e alterada com sucesso!", MessageController.enumIcon.Success)
+                End If
             End Using
         End If
     End Sub

@@ -37,30 +37,30 @@ Partial Public Class MyDXGrid
                     WaitFormController.Instance.ShowWaitForm()
 
                     Using xlSistema As DevExpress.Spreadsheet.Workbook = New DevExpress.Spreadsheet.Workbook()
-                    Dim xlEstilo As TableStyle = xlSistema.TableStyles.Item(BuiltInTableStyleId.TableStyleMedium8)
+                        Dim xlEstilo As TableStyle = xlSistema.TableStyles.Item(BuiltInTableStyleId.TableStyleMedium8)
 
-                    For i As Integer = 0 To Ds.Tables.Count - 1
-                        If Ds.Tables(i).Rows.Count > 0 Then
-                            Dim currSheet As Worksheet
+                        For i As Integer = 0 To Ds.Tables.Count - 1
+                            If Ds.Tables(i).Rows.Count > 0 Then
+                                Dim currSheet As Worksheet
 
-                            If i = 0 Then
-                                currSheet = CType(xlSistema.Sheets.Item(i), Worksheet)
-                            Else
-                                currSheet = xlSistema.Worksheets.Add()
+                                If i = 0 Then
+                                    currSheet = CType(xlSistema.Sheets.Item(i), Worksheet)
+                                Else
+                                    currSheet = xlSistema.Worksheets.Add()
+                                End If
+
+                                If i <= CType(xlSistema.Sheets, ICollection).Count Then
+                                    currSheet.Name = Ds.Tables(i).TableName
+                                    WorksheetExtensions.Import(currSheet, Ds.Tables(i), True, 0, 0)
+
+                                    Dim currTable As Table = currSheet.Tables.Add(currSheet.GetUsedRange, True)
+
+                                    currTable.Name = "tbl" & currSheet.Name()
+                                    currTable.Style = xlEstilo
+                                End If
                             End If
-
-                            If i <= CType(xlSistema.Sheets, ICollection).Count Then
-                                currSheet.Name = Ds.Tables(i).TableName
-                                WorksheetExtensions.Import(currSheet, Ds.Tables(i), True, 0, 0)
-
-                                Dim currTable As Table = currSheet.Tables.Add(currSheet.GetUsedRange, True)
-
-                                currTable.Name = "tbl" & currSheet.Name()
-                                currTable.Style = xlEstilo
-                            End If
-                        End If
-                    Next
-                    xlSistema.SaveDocument(saveFiledialog.FileName, DocumentFormat.Xlsx)
+                        Next
+                        xlSistema.SaveDocument(saveFiledialog.FileName, DocumentFormat.Xlsx)
                     End Using
                     MessageController.Instance.ShowMessage("Ficheiro exportado com sucesso.", MessageController.enumIcon.Success)
                 Catch ex As Exception

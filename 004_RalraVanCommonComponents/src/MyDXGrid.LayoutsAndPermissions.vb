@@ -717,22 +717,22 @@ Partial Public Class MyDXGrid
     ''' </summary>
     Private Sub EditarPesquisa(layout As LayoutManager.Layout, gravarComoSupervisor As Boolean)
         Using frmGE As New EditLayout
-        With frmGE
-            .ConnectionString = Me.StConnection
-            .UserId = UtilizadorId
+            With frmGE
+                .ConnectionString = Me.StConnection
+                .UserId = UtilizadorId
 
-            .GravarComoSupervisor = gravarComoSupervisor
-        End With
+                .GravarComoSupervisor = gravarComoSupervisor
+            End With
 
-        frmGE.Layout = layout
-        AddHandler frmGE.PedidoUtilizadoresVisivelParaTodos, Sub() frmGE.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Me.StConnection))
+            frmGE.Layout = layout
+            AddHandler frmGE.PedidoUtilizadoresVisivelParaTodos, Sub() frmGE.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Me.StConnection))
 
-        ' The layout is saved only when the dialog returns OK and still holds a layout.
-        If frmGE.ShowDialog() = DialogResult.OK AndAlso frmGE.Layout IsNot Nothing Then
+            ' The layout is saved only when the dialog returns OK and still holds a layout.
+            If frmGE.ShowDialog() = DialogResult.OK AndAlso frmGE.Layout IsNot Nothing Then
 
-            GuardarPesquisa(layout)
+                GuardarPesquisa(layout)
 
-        End If
+            End If
         End Using
     End Sub
 

@@ -343,21 +343,21 @@ Public Class MyGanttControl
 
     Private Sub EditarLayout(registo As Layout, gravarComoSupervisor As Boolean)
         Using formulario As New EditLayout
-        formulario.ConnectionString = Conexao
-        formulario.UserId = Me.IdUtilizador
-        formulario.GravarComoSupervisor = gravarComoSupervisor
+            formulario.ConnectionString = Conexao
+            formulario.UserId = Me.IdUtilizador
+            formulario.GravarComoSupervisor = gravarComoSupervisor
 
-        formulario.Layout = registo
-        ' The list of users for "visible to all" is only loaded from the database when the form
-        ' asks for it.
-        AddHandler formulario.PedidoUtilizadoresVisivelParaTodos, Sub() formulario.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Conexao))
+            formulario.Layout = registo
+            ' The list of users for "visible to all" is only loaded from the database when the form
+            ' asks for it.
+            AddHandler formulario.PedidoUtilizadoresVisivelParaTodos, Sub() formulario.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(Conexao))
 
-        ' Saving happens only on OK with a layout still set; cancelling discards the edits.
-        If formulario.ShowDialog() = DialogResult.OK Then
-            If formulario.Layout IsNot Nothing Then
-                SaveLayout(registo)
+            ' Saving happens only on OK with a layout still set; cancelling discards the edits.
+            If formulario.ShowDialog() = DialogResult.OK Then
+                If formulario.Layout IsNot Nothing Then
+                    SaveLayout(registo)
+                End If
             End If
-        End If
         End Using
     End Sub
 

@@ -155,22 +155,22 @@ Public Class MyTreeList
 
     Private Sub EditLayout(layout As Layout, ByVal gravarComoSupervisor As Boolean)
         Using lay As New EditLayout()
-        lay.ConnectionString = StConnection
-        lay.UserId = UtilizadorId
+            lay.ConnectionString = StConnection
+            lay.UserId = UtilizadorId
 
-        lay.GravarComoSupervisor = gravarComoSupervisor
-        lay.Layout = layout
-        ' The editor asks for the user list on demand, and the handler answers with the users
-        ' loaded from the database.
-        AddHandler lay.PedidoUtilizadoresVisivelParaTodos, Sub() lay.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(StConnection))
+            lay.GravarComoSupervisor = gravarComoSupervisor
+            lay.Layout = layout
+            ' The editor asks for the user list on demand, and the handler answers with the users
+            ' loaded from the database.
+            AddHandler lay.PedidoUtilizadoresVisivelParaTodos, Sub() lay.OnRecebidosUtilizadoresVisivelParaTodos(LayoutManager.CarregarUtilizadoresParaLayoutVisivelParaTodos(StConnection))
 
-        ' The layout is stored only when the dialog returns OK and the editor still holds a
-        ' layout.
-        If lay.ShowDialog = DialogResult.OK Then
-            If lay.Layout IsNot Nothing Then
-                SetLayout(layout)
+            ' The layout is stored only when the dialog returns OK and the editor still holds a
+            ' layout.
+            If lay.ShowDialog = DialogResult.OK Then
+                If lay.Layout IsNot Nothing Then
+                    SetLayout(layout)
+                End If
             End If
-        End If
         End Using
     End Sub
 

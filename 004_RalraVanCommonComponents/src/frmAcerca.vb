@@ -22,21 +22,21 @@ Public Class frmAcerca
         ' Chooses the logo from the edition. MES and LIMS share one image, and any other type
         ' keeps the image the designer set.
         If Not IsNothing(_prof.Database) Then
-        Select Case _prof.Database.ApplicationType
+            Select Case _prof.Database.ApplicationType
 
-            Case IProfile.enumApplicationType.LabWayLIMS
-                imgLogo = GetImageFromResources("logo_labway_lims.png")
+                Case IProfile.enumApplicationType.LabWayLIMS
+                    imgLogo = GetImageFromResources("logo_labway_lims.png")
 
-            Case IProfile.enumApplicationType.LabWayLIMS
-                imgLogo = GetImageFromResources("logo_labway_lims.png")
+                Case IProfile.enumApplicationType.LabWayLIMS
+                    imgLogo = GetImageFromResources("logo_labway_lims.png")
 
-            Case IProfile.enumApplicationType.LabWayAqua
-                imgLogo = GetImageFromResources("logo_labway_aqua.png")
+                Case IProfile.enumApplicationType.LabWayAqua
+                    imgLogo = GetImageFromResources("logo_labway_aqua.png")
 
-            Case IProfile.enumApplicationType.GalveTor
-                imgLogo = GetImageFromResources("logo_innovwa.png")
+                Case IProfile.enumApplicationType.GalveTor
+                    imgLogo = GetImageFromResources("logo_innovwa.png")
 
-        End Select
+            End Select
         End If
 
         ' A missing or undecodable resource gives Nothing, so the picture box keeps its designer

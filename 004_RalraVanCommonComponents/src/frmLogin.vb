@@ -110,20 +110,18 @@ Public Class frmLogin
             Dim logo = BUtils.ACByteNullable(DBHelper.ExecuteScalar(Me.LoginController.SelectedDatabase.ConnectionString, "select top 1 LogoCaixaLogin from Company"))
             If logo IsNot Nothing AndAlso logo.Length > 0 Then
 
-                Using ms As New MemoryStream(logo)
-                Using bmp As New Bitmap(ms)
+                Using ms As New MemoryStream(logo), bmp As New Bitmap(ms)
 
-                Using _memoryStream As New MemoryStream()
+                    Using _memoryStream As New MemoryStream()
 
-                    ' JPEG has no alpha channel, so any transparency in the stored logo is lost
-                    ' here.
-                    bmp.Save(_memoryStream, ImageFormat.Jpeg)
-                    ' Image.FromStream needs its stream for the life of the image, so this
-                    ' MemoryStream is left open.
-                    Me.picCustomerLogo.Image = Image.FromStream(New MemoryStream(BUtils.ResizeFoto(_memoryStream.ToArray, picCustomerLogo.Width, Me.picCustomerLogo.Height)))
-                    Me.picCustomerLogo.Padding = New Padding(picCustomerLogo.Width - picCustomerLogo.Image.Width, 0, 0, 0)
-                End Using
-                End Using
+                        ' JPEG has no alpha channel, so any transparency in the stored logo is lost
+                        ' here.
+                        bmp.Save(_memoryStream, ImageFormat.Jpeg)
+                        ' Image.FromStream needs its stream for the life of the image, so this
+                        ' MemoryStream is left open.
+                        Me.picCustomerLogo.Image = Image.FromStream(New MemoryStream(BUtils.ResizeFoto(_memoryStream.ToArray, picCustomerLogo.Width, Me.picCustomerLogo.Height)))
+                        Me.picCustomerLogo.Padding = New Padding(picCustomerLogo.Width - picCustomerLogo.Image.Width, 0, 0, 0)
+                    End Using
                 End Using
 
 

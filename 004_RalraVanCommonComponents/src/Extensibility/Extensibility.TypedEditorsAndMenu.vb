@@ -305,34 +305,34 @@ Namespace Extensibility
                 Select Case info.Operation
                     Case ExtensibilityMenuColumnInfo.enumOperation.AddAttribute
                         Using frm As New AddAttributes() With {
-                            .Attributes = Controller.AttributesForAdd
-                        }
-                        ' The controller changes only on OK with a non-null selection.
-                        Select Case frm.ShowDialog()
-                            Case Windows.Forms.DialogResult.OK
-                                If Not frm.SelectedAttributes Is Nothing Then
-                                    Controller.AddAttributes(frm.SelectedAttributes)
-                                End If
-                        End Select
+                                .Attributes = Controller.AttributesForAdd
+                            }
+                            ' The controller changes only on OK with a non-null selection.
+                            Select Case frm.ShowDialog()
+                                Case Windows.Forms.DialogResult.OK
+                                    If Not frm.SelectedAttributes Is Nothing Then
+                                        Controller.AddAttributes(frm.SelectedAttributes)
+                                    End If
+                            End Select
                         End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.AddGroup
                         Using frm As New AddGroup() With {
-                            .Groups = Controller.Groups
-                        }
-                        Select Case frm.ShowDialog()
-                            Case Windows.Forms.DialogResult.OK
-                                If Not frm.Group Is Nothing Then
-                                    Controller.AddGroup(frm.Group)
-                                End If
-                        End Select
+                                .Groups = Controller.Groups
+                            }
+                            Select Case frm.ShowDialog()
+                                Case Windows.Forms.DialogResult.OK
+                                    If Not frm.Group Is Nothing Then
+                                        Controller.AddGroup(frm.Group)
+                                    End If
+                            End Select
                         End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.History
                         Using frmHistory As New History()
-                        ' History is loaded into the controller before Initialize, so the form
-                        ' reads the loaded entries.
-                        Controller.LoadHistory(info.Attribute.CodAtributo, DirectCast(info.Attribute, AttributeValue).Key)
-                        frmHistory.Initialize(Controller)
-                        frmHistory.ShowDialog()
+                            ' History is loaded into the controller before Initialize, so the form
+                            ' reads the loaded entries.
+                            Controller.LoadHistory(info.Attribute.CodAtributo, DirectCast(info.Attribute, AttributeValue).Key)
+                            frmHistory.Initialize(Controller)
+                            frmHistory.ShowDialog()
                         End Using
                     Case ExtensibilityMenuColumnInfo.enumOperation.ViewRtf
                         ' The attribute must be an AttributeValue; the ViewRtf item is only built

@@ -115,76 +115,76 @@ Partial Public Class Schedule
 
     Private Sub btnSynchronize_Click(sender As Object, e As EventArgs) Handles btnSynchronize.Click
         Using frm As New SynchForm()
-        If frm.ShowDialog() = system.Windows.Forms.DialogResult.OK Then
-            ' Crie sincronizador...
+            If frm.ShowDialog() = system.Windows.Forms.DialogResult.OK Then
+                ' Crie sincronizador...
 
-            Dim synchronizer As AppointmentExportSynchronizer = Me.schedulerStorage.CreateOutlookExportSynchronizer()
-            ' Assumes the Outlook synchronizer implements ISupportCalendarFolders; if TryCast
-            ' returned Nothing, this assignment would throw NullReferenceException.
-            TryCast(synchronizer, ISupportCalendarFolders).CalendarFolderName = frm.CalendarName
-            ' The Outlook id of each exported item is kept in the custom field named EntryId,
-            ' which is how the synchronizer pairs appointments with items already in the mail
-            ' calendar.
-            synchronizer.ForeignIdFieldName = "EntryId"
+                Dim synchronizer As AppointmentExportSynchronizer = Me.schedulerStorage.CreateOutlookExportSynchronizer()
+                ' Assumes the Outlook synchronizer implements ISupportCalendarFolders; if TryCast
+                ' returned Nothing, this assignment would throw NullReferenceException.
+                TryCast(synchronizer, ISupportCalendarFolders).CalendarFolderName = frm.CalendarName
+                ' The Outlook id of each exported item is kept in the custom field named EntryId,
+                ' which is how the synchronizer pairs appointments with items already in the mail
+                ' calendar.
+                synchronizer.ForeignIdFieldName = "EntryId"
 
-            AddHandler synchronizer.GetAppointmentForeignId, Sub(ss As Object, ee As ExchangeAppointmentEventArgs)
-                                                             End Sub
+                AddHandler synchronizer.GetAppointmentForeignId, Sub(ss As Object, ee As ExchangeAppointmentEventArgs)
+                                                                 End Sub
 
-            txtSynchProgress.Position = 0
-            ' One step per source appointment, so 40 appointments give 40 steps of the bar.
-            txtSynchProgress.Properties.Maximum = synchronizer.SourceObjectCount
+                txtSynchProgress.Position = 0
+                ' One step per source appointment, so 40 appointments give 40 steps of the bar.
+                txtSynchProgress.Properties.Maximum = synchronizer.SourceObjectCount
 
-            AddHandler synchronizer.AppointmentSynchronizing, Sub(ss As Object, ee As AppointmentSynchronizingEventArgs)
-                                                                  txtSynchProgress.Position += 1
-                                                                  ' Synchronize runs on the UI thread, so the bar only
-                                                                  ' repaints when Update is called.
-                                                                  txtSynchProgress.Update()
+                AddHandler synchronizer.AppointmentSynchronizing, Sub(ss As Object, ee As AppointmentSynchronizingEventArgs)
+                                                                      txtSynchProgress.Position += 1
+                                                                      ' Synchronize runs on the UI thread, so the bar only
+                                                                      ' repaints when Update is called.
+                                                                      txtSynchProgress.Update()
 
-                                                                  If (ee.Appointment IsNot Nothing) Then
-                                                                      ' The cast assumes an Outlook export synchronizer
-                                                                      ' always raises Outlook-specific arguments; any
-                                                                      ' other argument type throws InvalidCastException.
-                                                                      Dim outlookEventArgs As OutlookAppointmentSynchronizingEventArgs = CType(ee, OutlookAppointmentSynchronizingEventArgs)
+                                                                      If (ee.Appointment IsNot Nothing) Then
+                                                                          ' The cast assumes an Outlook export synchronizer
+                                                                          ' always raises Outlook-specific arguments; any
+                                                                          ' other argument type throws InvalidCastException.
+                                                                          Dim outlookEventArgs As OutlookAppointmentSynchronizingEventArgs = CType(ee, OutlookAppointmentSynchronizingEventArgs)
 
-                                                                      Dim contactInfo As String = String.Empty
-                                                                      Dim namesInfo As String = String.Empty
+                                                                          Dim contactInfo As String = String.Empty
+                                                                          Dim namesInfo As String = String.Empty
 
-                                                                      If Resources.Where(Function(r) r.Id = ee.Appointment.ResourceId).Any Then
-                                                                          ' The Resources field prefers the email and falls
-                                                                          ' back to the name, while namesInfo prefers the name
-                                                                          ' and falls back to the email. For example, a
-                                                                          ' resource with name N and no email gives N in both.
-                                                                          contactInfo = String.Join("; ", Resources.Where(Function(r) r.Id = ee.Appointment.ResourceId).Select(Function(r) $"{IIf(String.IsNullOrEmpty(r.Email), r.Name, r.Email)}").ToArray())
-                                                                          namesInfo = String.Join("; ", Resources.Where(Function(r) r.Id.ToString() = ee.Appointment.ResourceId).Select(Function(r) $"{IIf(String.IsNullOrEmpty(r.Name), r.Email, r.Name)}").ToArray())
+                                                                          If Resources.Where(Function(r) r.Id = ee.Appointment.ResourceId).Any Then
+                                                                              ' The Resources field prefers the email and falls
+                                                                              ' back to the name, while namesInfo prefers the name
+                                                                              ' and falls back to the email. For example, a
+                                                                              ' resource with name N and no email gives N in both.
+                                                                              contactInfo = String.Join("; ", Resources.Where(Function(r) r.Id = ee.Appointment.ResourceId).Select(Function(r) $"{IIf(String.IsNullOrEmpty(r.Email), r.Name, r.Email)}").ToArray())
+                                                                              namesInfo = String.Join("; ", Resources.Where(Function(r) r.Id.ToString() = ee.Appointment.ResourceId).Select(Function(r) $"{IIf(String.IsNullOrEmpty(r.Name), r.Email, r.Name)}").ToArray())
+                                                                          End If
+
+                                                                          SetOutlookAppointmentContactInfo(outlookEventArgs.OutlookAppointment, contactInfo, namesInfo)
                                                                       End If
 
-                                                                      SetOutlookAppointmentContactInfo(outlookEventArgs.OutlookAppointment, contactInfo, namesInfo)
-                                                                  End If
+                                                                      ' Setting Cancel to True skips this appointment in
+                                                                      ' the export.
+                                                                      If ee.Appointment IsNot Nothing Then ee.Cancel = IsUserSelected(ee.Appointment.ResourceIds)
+                                                                  End Sub
 
-                                                                  ' Setting Cancel to True skips this appointment in
-                                                                  ' the export.
-                                                                  If ee.Appointment IsNot Nothing Then ee.Cancel = IsUserSelected(ee.Appointment.ResourceIds)
-                                                              End Sub
+                AddHandler synchronizer.AppointmentSynchronized, Sub(ss As Object, ee As AppointmentSynchronizedEventArgs)
+                                                                 End Sub
+                AddHandler synchronizer.OnException, Sub(ss As Object, ee As ExchangeExceptionEventArgs)
+                                                     End Sub
 
-            AddHandler synchronizer.AppointmentSynchronized, Sub(ss As Object, ee As AppointmentSynchronizedEventArgs)
-                                                             End Sub
-            AddHandler synchronizer.OnException, Sub(ss As Object, ee As ExchangeExceptionEventArgs)
-                                                 End Sub
+                ' ... e sincronize-o
+                Dim current As Cursor = Cursor.Current
+                ' The previous cursor is restored in Finally even if Synchronize throws.
+                Cursor.Current = Cursors.WaitCursor
+                Try
+                    synchronizer.Synchronize()
+                Finally
+                    Cursor.Current = current
+                End Try
 
-            ' ... e sincronize-o
-            Dim current As Cursor = Cursor.Current
-            ' The previous cursor is restored in Finally even if Synchronize throws.
-            Cursor.Current = Cursors.WaitCursor
-            Try
-                synchronizer.Synchronize()
-            Finally
-                Cursor.Current = current
-            End Try
-
-            ' Resets the bar to an empty 0 of 100 once the export ends.
-            txtSynchProgress.Properties.Maximum = 100
-            txtSynchProgress.Position = 0
-        End If
+                ' Resets the bar to an empty 0 of 100 once the export ends.
+                txtSynchProgress.Properties.Maximum = 100
+                txtSynchProgress.Position = 0
+            End If
         End Using
     End Sub
 
