@@ -225,13 +225,16 @@ Partial Public Class Extensibility
     End Sub
 
     Private Sub OnHelperItemClick(operation As MenuHelper.enumOperation)
+        ' With no row focused there is no attribute to act on.
+        Dim atributo As AttributeValue = GetSelectedAttribute
+        If atributo Is Nothing Then Exit Sub
         Select Case operation
             Case MenuHelper.enumOperation.SaveLayout
-                SaveLayoutAttribute(GetSelectedAttribute)
+                SaveLayoutAttribute(atributo)
             Case MenuHelper.enumOperation.ClearLayout
-                ClearLayoutAttribute(GetSelectedAttribute)
+                ClearLayoutAttribute(atributo)
             Case MenuHelper.enumOperation.Refresh
-                RefreshAttributeDataSource(GetSelectedAttribute)
+                RefreshAttributeDataSource(atributo)
         End Select
     End Sub
 
@@ -283,13 +286,11 @@ Partial Public Class Extensibility
 #Region "Toolbar"
 
     Private Sub RefreshAttributeDataSource(atributo As AttributeValue)
-        If atributo Is Nothing Then Exit Sub
         Call atributo.ReloadItems()
     End Sub
 #Region "Layouts"
 
     Private Sub ClearLayoutAttribute(atributo As AttributeValue)
-        If atributo Is Nothing Then Exit Sub
         ClearLayoutAttribute(atributo, atributo.ModuleName)
     End Sub
 
@@ -313,7 +314,6 @@ Partial Public Class Extensibility
 
 
     Private Sub SaveLayoutAttribute(atributo As AttributeValue)
-        If atributo Is Nothing Then Exit Sub
         SaveLayoutAttribute(atributo, atributo.ModuleName)
     End Sub
 
