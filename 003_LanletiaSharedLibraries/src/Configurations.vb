@@ -654,7 +654,7 @@ Public Class Configurations
             retorno = GetValorChave(Transaction, modulo, chave, utilizadorId)
             Transaction.Rollback()
         Catch ex As System.Exception
-            Transaction?.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
         Finally
             Connection.Close()
             Transaction = Nothing

@@ -483,9 +483,8 @@ Public Class OleDBHelper
     Public Shared Sub AdicionaParametros(ByRef parmsFiltro() As Object, ByVal nomeCampo As String, ByVal tipoDados As DbType, ByVal valor As Object)
         Array.Resize(parmsFiltro, parmsFiltro.Length + 3)
         parmsFiltro.SetValue(nomeCampo, parmsFiltro.Length - 3)
-        Dim conversor As New OleDbParameter()
-        conversor.DbType = tipoDados
-        parmsFiltro.SetValue(conversor.OleDbType, parmsFiltro.Length - 2)
+        ' An OleDbParameter maps the DbType to its OleDbType.
+        parmsFiltro.SetValue((New OleDbParameter With {.DbType = tipoDados}).OleDbType, parmsFiltro.Length - 2)
         parmsFiltro.SetValue(valor, parmsFiltro.Length - 1)
     End Sub
 
