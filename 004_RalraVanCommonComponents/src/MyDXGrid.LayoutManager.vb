@@ -6,7 +6,6 @@ Imports RalraVan.CommonInterfaces
 Imports DevExpress.Spreadsheet
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Grid
-Imports System.Runtime.Serialization.Formatters.Binary
 
 Partial Public Class MyDXGrid
     Inherits DevExpress.XtraGrid.GridControl
@@ -343,10 +342,10 @@ Partial Public Class MyDXGrid
             End If
 
             If Layout.ValorBinarioOpcoesImpressao IsNot Nothing AndAlso Layout.ValorBinarioOpcoesImpressao.Length > 0 Then
-                Dim bfOpt As New BinaryFormatter()
-
-                Using [stOp] As New MemoryStream(Layout.ValorBinarioOpcoesImpressao)
-                    opcoesImpressaoGravadas = CType(bfOpt.Deserialize([stOp]), PrintingSystemXml)
+                ' The stored bytes are the JSON text that SaveLayout writes, read as PrintPreview
+                ' reads them, so only a PrintingSystemXml is ever built.
+                Using [stOp] As New StreamReader(New MemoryStream(Layout.ValorBinarioOpcoesImpressao))
+                    opcoesImpressaoGravadas = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintingSystemXml)([stOp].ReadToEnd(), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.None})
                 End Using
 
                 If opcoesImpressaoGravadas IsNot Nothing Then
