@@ -18,7 +18,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
         private readonly string Culture;
         /// <summary>
         /// Stacks make the most recently pushed key go out first; they are filled by callers and
-        /// drained by the background loop on another thread.
+        /// drained by the background loop on another thread, so each is only touched under its
+        /// own lock.
         /// </summary>
         private Stack<StringHelper> missingTranslations { get; set; } = new Stack<StringHelper>();
         private Stack<TraducaoHelper> missingTranslationsByCulture { get; set; } = new Stack<TraducaoHelper>();
@@ -63,7 +64,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
 
         public void PushTranslation(string key, string origem)
         {
-            missingTranslations.Push(new StringHelper(origem, key));
+            lock (missingTranslations)
+                missingTranslations.Push(new StringHelper(origem, key));
         }
 
         public void PushTranslationByCulture(string key, string cultura)
@@ -73,7 +75,8 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
 
         public void PushTranslationByCulture(string key, string origem, string cultura)
         {
-            missingTranslationsByCulture.Push(new TraducaoHelper(origem, key, cultura));
+            lock (missingTranslationsByCulture)
+                missingTranslationsByCulture.Push(new TraducaoHelper(origem, key, cultura));
         }
 
         private void SendMissingTranslations()
@@ -82,12 +85,13 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
             {
                 // When the stack is empty the loop sleeps 30 seconds; when it holds items it keeps
                 // popping without sleeping until it is empty again.
-                if (missingTranslations.Count > 0 && missingTranslations.Peek() != null)
+                StringHelper key = null;
+                lock (missingTranslations)
+                    if (missingTranslations.Count > 0 && missingTranslations.Peek() != null)
+                        key = missingTranslations.Pop();
+
+                if (key != null)
                 {
-                    StringHelper key = null;
-
-                    key = missingTranslations.Pop();
-
                     // Entries with an empty Description are dropped without being posted.
                     if (string.IsNullOrEmpty(key.Description))
                         continue;
@@ -114,12 +118,13 @@ namespace Lanletia.QuavaTia.Dictionary.Libraries.Services
             {
                 // Same loop as above, except each entry carries its own culture instead of the
                 // service-wide one.
-                if (missingTranslationsByCulture.Count > 0 && missingTranslationsByCulture.Peek() != null)
+                TraducaoHelper key = null;
+                lock (missingTranslationsByCulture)
+                    if (missingTranslationsByCulture.Count > 0 && missingTranslationsByCulture.Peek() != null)
+                        key = missingTranslationsByCulture.Pop();
+
+                if (key != null)
                 {
-                    TraducaoHelper key = null;
-
-                    key = missingTranslationsByCulture.Pop();
-
                     if (string.IsNullOrEmpty(key.Description))
                         continue;
 
