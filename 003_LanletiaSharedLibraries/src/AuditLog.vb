@@ -6,10 +6,10 @@ Imports System.Text
 
 Public Class AuditLog
     Public Shared Function GetAudit(ConnectionString As String, UserId As Integer, Id As Integer) As Audit
-        Return GetAudits(ConnectionString, UserId, New Audit.Filter() With {.Id = Id}).FirstOrDefault
+        Return GetAudits(ConnectionString, UserId, New Audit.Filter() With {.Id = Id})?.FirstOrDefault
     End Function
     Public Shared Function GetAudit(Transaction As SqlTransaction, UserId As Integer, Id As Integer) As Audit
-        Return GetAudits(Transaction, UserId, New Audit.Filter() With {.Id = Id}).FirstOrDefault
+        Return GetAudits(Transaction, UserId, New Audit.Filter() With {.Id = Id})?.FirstOrDefault
     End Function
 
     ''' <summary>
@@ -621,9 +621,12 @@ Public Class AuditLog
                                                                DBHelper.SetDataAdapterTransaction(dataAdaptersDictionary(k), Transaction)
                                                            End Sub)
                 Dim changes As DataSet = ds.GetChanges
-                For Each v As String In dataAdaptersDictionary.Keys
-                    dataAdaptersDictionary(v).Update(changes)
-                Next
+                ' GetChanges gives Nothing when no row has the Id, and then there is nothing to send.
+                If changes IsNot Nothing Then
+                    For Each v As String In dataAdaptersDictionary.Keys
+                        dataAdaptersDictionary(v).Update(changes)
+                    Next
+                End If
 
                 bError.SetID(AuditId)
                 bError.SetSuccess(BError.enumOperSuccess.DeletedRecord, AuditId)

@@ -65,6 +65,10 @@ Public Class AuditLogTests
         Dim audit = AuditLog.GetAudit(Conexao, 1, id)
         Assert.Contains("Antes", audit.PreData)
         Assert.Contains("Depois", audit.PosData)
+        ' Deleted once; deleting it again matches no row, which is still a success.
+        Assert.True(AuditLog.DeleteAudit(Conexao, 1, id).HasNoErrors)
+        Assert.True(AuditLog.DeleteAudit(Conexao, 1, id).HasNoErrors)
+        Assert.Null(AuditLog.GetAudit(Conexao, 1, id))
     End Sub
 
     <Fact>

@@ -86,6 +86,10 @@ Public Class SignInTests
         Dim seguinte = Db.Perfil()
         seguinte.SetLogin("t_2fa", "Segredo#4")
         Assert.True(seguinte.IsAuthenticated)
+        ' Deleted once; deleting it again matches no row, which is still a success.
+        Assert.True(TrustworthyMachinesService.DeleteTrustworthyMachine(Conexao, id, maquina).HasNoErrors)
+        Assert.True(TrustworthyMachinesService.DeleteTrustworthyMachine(Conexao, id, maquina).HasNoErrors)
+        Assert.Empty(TrustworthyMachinesService.GetTrustworthyMachines(Conexao, id, New TrustworthyMachinesService.Filter))
     End Sub
 
     <Fact>

@@ -305,9 +305,12 @@ Namespace TwoFactorAuthentication.Services
 
 				Dim dsChanges As DataSet = dsTrustworthyMachines.GetChanges
 
-				For Each k As String In daTrustworthyMachines.Keys
-					daTrustworthyMachines(k).Update(dsChanges)
-				Next
+				' GetChanges gives Nothing when no row matched, and then there is nothing to send.
+				If dsChanges IsNot Nothing Then
+					For Each k As String In daTrustworthyMachines.Keys
+						daTrustworthyMachines(k).Update(dsChanges)
+					Next
+				End If
 
 				If result.HasErrors Then
 					Return result
