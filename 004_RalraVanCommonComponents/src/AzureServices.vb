@@ -178,6 +178,8 @@ Public Class AzureServices
             configuracao.EnableDictation()
 
             ' Define a textoRecebido do temporizador
+            ' The mode is read here, so the check below sees the configured one.
+            _tipoTranscricao = BUtils.ACInt(Configurations.GetValorChave(ConnectionString, "Azure", "TipoTranscricao"))
             If TipoTranscricao = EnumTipoTranscricao.AtivarPorVoz Then
                 temporizador = New Timer(temporizadorTempo)
                 AddHandler temporizador.Elapsed, Sub(source As Object, e As Timers.ElapsedEventArgs)
@@ -198,7 +200,6 @@ Public Class AzureServices
         End Try
 
         ' Inicia a trancrição caso esteja parametrizado por voz
-        _tipoTranscricao = BUtils.ACInt(Configurations.GetValorChave(ConnectionString, "Azure", "TipoTranscricao"))
         If TipoTranscricao = EnumTipoTranscricao.AtivarPorVoz Then
             ' Unlike Add, indexer assignment replaces an existing entry.
             Comandos(EnumComando.ParaAtivar) = {DictionaryController.Instance.GetDictionaryValue(BUtils.ACStr(Configurations.GetValorChave(ConnectionString, "Azure", "TextoParaAtivar")))}.ToList
@@ -449,8 +450,9 @@ Public Class AzureServices
         ' Despoleta alteração de estado da Transcrição por Voz
         If Not TranscricaoPorVozAtiva Then
             ' Só inicia o contador para ver se o serviço é automaticamente desligado
-            temporizador = New Timer(temporizadorTempo)
-            temporizador.Start()
+            ' The count starts again on the timer that voice mode set up with its handler.
+            temporizador?.Stop()
+            temporizador?.Start()
             transcricaoPorVozAtiva = True
         End If
 

@@ -80,6 +80,12 @@ Public Class SpeechTests
             Application.DoEvents()
             Assert.Equal("texto ditado", campo.Text)
             Assert.False(AzureServices.Instance.transcricaoPorVozAtiva)
+            ' Turned on again, dictation goes off by itself when the idle time (shortened here) runs out.
+            AzureServices.Instance.IniciaTranscricaoVoz()
+            Assert.True(AzureServices.Instance.transcricaoPorVozAtiva)
+            DirectCast(Membro16(AzureServices.Instance, "temporizador"), Timers.Timer).Interval = 50
+            EsperaAte(Function() Not AzureServices.Instance.transcricaoPorVozAtiva)
+            Assert.False(AzureServices.Instance.transcricaoPorVozAtiva)
         End Using
     End Sub
 
