@@ -327,6 +327,8 @@ Public Class Dictionary
                 Return
             End If
             WaitFormController.Instance.ShowWaitForm()
+            ' Each save starts with no errors, so those of an earlier save are not reported again.
+            auxBerror = New Lanletia.GalveTor.Shared.Libraries.BError
             Dim DictionariesToSave As New List(Of Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary)
             If IdsParaGravar.Any Then
                 ' Every item whose ID is in the queue is saved, so items that share an ID are
@@ -519,12 +521,13 @@ Public Class Dictionary
                 ' not the current Value.
                 If Not String.IsNullOrEmpty(item.CodeLang) Then
                     ' The source language is always pt-PT and the target is the row's own
-                    ' CodeLang; the row's Value is overwritten.
-                    item.Value = Lanletia.QuavaTia.Dictionary.Libraries.Translation.Translate(
+                    ' CodeLang; the row's Value is overwritten through the grid, so the row is
+                    ' queued for the save.
+                    grdDictionariesView.SetRowCellValue(row, "Value", Lanletia.QuavaTia.Dictionary.Libraries.Translation.Translate(
                                             "pt-PT",
                                             Linguas.FirstOrDefault(Function(f) f.Identifier = item.CodeLang).Identifier,
                                             item.Key
-                                            )
+                                            ))
                 End If
             Next
         End If
@@ -538,7 +541,8 @@ Public Class Dictionary
             If selectedRow.Any() Then
                 For Each row In selectedRow
                     Dim item As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
-                    item.CodeLang = myTag(1)
+                    ' Set through the grid, so the row is queued for the save.
+                    grdDictionariesView.SetRowCellValue(row, "CodeLang", myTag(1))
                 Next
             End If
             grdDictionaries.RefreshDataSource()

@@ -61,6 +61,7 @@ Public Class DictionaryJobTests
     Public Sub DictionaryControl_ListsAddsAndEditsEntries_AndFindsAndReplacesFromTheRowMenu()
         Executa("delete from Dictionaries where [Key] like 'T14 %'")
         Executa("if not exists (select 1 from WLanguages where Code='en-US') insert into WLanguages (ID, Descr, Code) values (9141, 'English (US)', 'en-US')")
+        Executa("if not exists (select 1 from WLanguages where Code='en-GB') insert into WLanguages (ID, Descr, Code) values (9131, 'English', 'en-GB')")
         ' The client's dictionary: IDs below 10,000,000. The dates are literals, as database/example.sql writes them.
         Configura("Dictionary", "DictionaryMode", "C")
         Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries where ID < 10000000"))
@@ -114,6 +115,18 @@ Public Class DictionaryJobTests
             Assert.Equal("Exit T14y", CStr(Executa("select Value from Dictionaries where ID=@p0", id + 1)))
             Assert.Equal("Open", CStr(Executa("select Value from Dictionaries where [Key]='T14 Abrir' and CodeLang='en-US'")))
             Assert.Contains("T14 Abrir", Enumerable.Range(0, vista.RowCount).Select(Function(h) CStr(vista.GetRowCellValue(h, "Key"))))
+
+            ' The row chosen, its menu, "Substituir língua", English (en-GB); then Gravar saves the new language.
+            linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
+            vista.ClearSelection()
+            vista.SelectRow(linha)
+            celula = tabela.GetCellDisplayRectangle(tabela.Columns("Value").Index, linha, False)
+            Chama16(tabela, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, celula.X + 3, celula.Y + 3, 0))
+            Dim linguas = DirectCast(menu.Items.Single(Function(i) Dictionary.MenuColumnInfo.EnumOperation.ReplaceLanguage.Equals(i.Tag)), DevExpress.Utils.Menu.DXSubMenuItem)
+            linguas.Items.Single(Function(i) CStr(i.Tag).EndsWith("|en-GB")).GenerateClickEvent()
+            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
+            Assert.Equal("en-GB", CStr(Executa("select CodeLang from Dictionaries where ID=@p0", id)))
         End Using
     End Sub
 
