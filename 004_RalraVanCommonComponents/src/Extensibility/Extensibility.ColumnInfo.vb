@@ -98,11 +98,12 @@ Partial Public Class Extensibility
         Dim attr As Lanletia.Shared.Libraries.Extensibility.AttributeValue = dxGrid.GetRow(dxGrid.FocusedRowHandle)
 
         ' In read-only mode every type except Multimedia, Inquerito and UserMultiDocument is
-        ' cancelled here. Those three fall through, so their own IsReadOnly flag still decides.
+        ' cancelled here, and so is a row with no attribute. Those three fall through, so their
+        ' own IsReadOnly flag still decides.
         If Me._ReadOnly Then
-            If attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery AndAlso
+            If attr Is Nothing OrElse (attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.ImageGallery AndAlso
                 attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.Survey AndAlso
-                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc Then
+                attr.Type <> Lanletia.Shared.Libraries.Extensibility.Attribute.enumType.GDoc) Then
                 e.Cancel = True
                 Exit Sub
             End If

@@ -313,7 +313,7 @@ Partial Public Class Extensibility
 
         Friend Sub ClearSelection()
             grdvFind.ClearSelection()
-            ownerScope.Atributo.ValoresDefeito.Clear()
+            ownerScope.Atributo.ValoresDefeito?.Clear()
         End Sub
     End Class
 
