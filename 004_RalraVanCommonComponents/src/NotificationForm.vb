@@ -305,7 +305,7 @@ Public Class NotificationForm
         Me.Notification.Subject = Me.Templates.FirstOrDefault(Function(t) t.Id = CInt(Me.txtTemplateID.EditValue))?.GetSubject(Me.LanguageCode)
         Me.Notification.Message = Me.Templates.FirstOrDefault(Function(t) t.Id = CInt(Me.txtTemplateID.EditValue))?.GetTemplate(Me.LanguageCode)
 
-        If Me.AtributosNotificacao.Count > 0 Then
+        If Me.AtributosNotificacao.Count > 0 AndAlso Me.Notification.Message IsNot Nothing Then
             Me.AtributosNotificacao.ToList.ForEach(
                 Sub(atributo)
                     Dim value As String = BUtils.ACStr(atributo.Value)

@@ -20,6 +20,10 @@ Public Class NotificationFormTests
             Using form As New NotificationForm With {.ConnectionString = Conexao, .TemplateType = modelo.Type, .LanguageCode = "en-GB", .Notification = New Lanletia.GalveTor.Shared.Libraries.Notifications.Notification()}
                 Mostra16(form)
                 Assert.Equal("Order ready", Membro16(form, "txtSubject").EditValue)
+                ' With no template chosen the attributes have no message to go into.
+                form.AtributosNotificacao("Cliente") = "Ana"
+                Membro16(form, "txtTemplateID").EditValue = Nothing
+                Membro16(form, "txtTemplateID").EditValue = modelo.Id
                 Membro16(form, "txtTo").EditValue = "cliente@example.test"
                 Membro16(form, "txtCC").EditValue = "gestor@example.test"
                 Dim mensagens = Respondendo16(Sub() Membro16(form, "btnSave").PerformClick())
