@@ -97,6 +97,8 @@ Public Class PDFViewer
                         Exit Sub
                     End If
                     txtPdfViewer.LoadDocument(Me.FileName)
+                    ' The read-aloud items take their text from FileStream, so it holds the file too.
+                    Me.FileStream = New MemoryStream(File.ReadAllBytes(Me.FileName))
             End Select
 
             Me.Text = Path.GetFileName(Me.FileName)

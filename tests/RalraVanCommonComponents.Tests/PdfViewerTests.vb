@@ -32,6 +32,8 @@ Public Class PdfViewerTests
             Assert.Contains("Relatório de ensaio 16", visor.GetSelectionContent().Text)
             visor.CurrentPageNumber = 2
             Assert.Contains("Anexo de medições", visor.GetSelectionContent().Text)
+            ' The read-aloud takes the page's text from the file too.
+            Assert.Contains("Anexo de medições", PDFTools.extractTextFromPDF(form.FileStream, 2))
             Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Always, Membro16(form, "PdfFileSaveAsBarItem1").Visibility)
             Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Never, Membro16(form, "PdfFilePrintBarItem1").Visibility)
             ' Save As writes the open document under the name given in the save dialog.
