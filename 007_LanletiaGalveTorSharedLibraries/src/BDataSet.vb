@@ -306,9 +306,10 @@ Public Class BDataSet
     Public Shared Function RemoveOrderBy(ByVal SQL As String) As String
 
 
-        ' Matches "order by" plus one word, with a single space or newline as each separator.
-        ' For example, "select * from T order by Nome" becomes "select * from T ".
-        Dim reg As New Regex("[O|o][R|r][D|d][E|e][R|r][ \n][B|b][Y|y][ \n]\w+")
+        ' Matches "order by" plus its list of columns, each with an optional asc or desc, with a
+        ' single space or newline after "order" and "by". For example,
+        ' "select * from T order by Nome, t.Data desc" becomes "select * from T ".
+        Dim reg As New Regex("[O|o][R|r][D|d][E|e][R|r][ \n][B|b][Y|y][ \n][\w.]+(\s+(?i:asc|desc)\b)?(\s*,\s*[\w.]+(\s+(?i:asc|desc)\b)?)*")
         Dim R As Match
         R = reg.Match(SQL)
 
