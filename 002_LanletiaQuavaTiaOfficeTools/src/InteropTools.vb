@@ -49,14 +49,14 @@ Public Class InteropTools
                 wordApplication.DisplayAlerts = WordApi.Enums.WdAlertLevel.wdAlertsNone
 
                 'New filename with proper format
-                Dim wordFilename As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), IO.Path.GetExtension(Filename).ToLower())
+                Dim wordFilename As String = IO.Path.ChangeExtension(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()), IO.Path.GetExtension(Filename).ToLower())
                 ' Word opens documents by path, so the bytes go to a temp file carrying the
                 ' source extension.
                 IO.File.WriteAllBytes(wordFilename, File)
 
                 Dim word As WordApi.Document = wordApplication.Documents.OpenNoRepairDialog(wordFilename)
 
-                Dim pdfFilename = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), "pdf")
+                Dim pdfFilename = IO.Path.ChangeExtension(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()), "pdf")
                 word.SaveAs(pdfFilename, WordApi.Enums.WdSaveFormat.wdFormatPDF)
                 Dim result() As Byte = IO.File.ReadAllBytes(pdfFilename)
                 word.Close(False)
@@ -109,7 +109,7 @@ Public Class InteropTools
 
                 Word = New WordApi.Application()
                 Word.DisplayAlerts = WordApi.Enums.WdAlertLevel.wdAlertsNone
-                Dim filename As String = System.IO.Path.ChangeExtension(System.IO.Path.GetTempFileName(), System.IO.Path.GetExtension(Me.FileName).ToLower())
+                Dim filename As String = System.IO.Path.ChangeExtension(System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName()), System.IO.Path.GetExtension(Me.FileName).ToLower())
                 System.IO.File.WriteAllBytes(filename, Me.File)
 
                 Dim doc As WordApi.Document = Word.Documents.OpenNoRepairDialog(filename)
@@ -130,7 +130,7 @@ Public Class InteropTools
                 Next
 
                 'New filename with proper format
-                Dim pdfFilename = System.IO.Path.ChangeExtension(System.IO.Path.GetTempFileName(), "pdf")
+                Dim pdfFilename = System.IO.Path.ChangeExtension(System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName()), "pdf")
                 ' Only the PDF carries the watermark. The Word copy on disk is never saved,
                 ' and Close(False) discards the changes.
                 doc.SaveAs(pdfFilename, WordApi.Enums.WdSaveFormat.wdFormatPDF)
@@ -171,7 +171,7 @@ Public Class InteropTools
                 Word = New WordApi.Application()
                 Word.DisplayAlerts = WordApi.Enums.WdAlertLevel.wdAlertsNone
 
-                Dim filename As String = System.IO.Path.ChangeExtension(System.IO.Path.GetTempFileName(), System.IO.Path.GetExtension(Me.FileName).ToLower())
+                Dim filename As String = System.IO.Path.ChangeExtension(System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName()), System.IO.Path.GetExtension(Me.FileName).ToLower())
                 System.IO.File.WriteAllBytes(filename, Me.File)
                 Dim doc As WordApi.Document = Word.Documents.OpenNoRepairDialog(filename)
 
@@ -607,12 +607,12 @@ Public Class InteropTools
                 ' A name that AllowExcelToPDF rejects yields Nothing.
                 If AllowExcelToPDF(Me.FileName) Then
 
-                    Dim excelFilename As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), IO.Path.GetExtension(Me.FileName).ToLower())
+                    Dim excelFilename As String = IO.Path.ChangeExtension(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()), IO.Path.GetExtension(Me.FileName).ToLower())
                     IO.File.WriteAllBytes(excelFilename, Me.File)
 
                     Excel = New ExcelApi.Application()
                     Dim excelWorkbook As ExcelApi.Workbook = Excel.Workbooks.Open(excelFilename)
-                    Dim pdfFilename As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), "pdf")
+                    Dim pdfFilename As String = IO.Path.ChangeExtension(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()), "pdf")
                     excelWorkbook.ExportAsFixedFormat(ExcelApi.Enums.XlFixedFormatType.xlTypePDF, pdfFilename)
                     Dim result() As Byte = IO.File.ReadAllBytes(pdfFilename)
                     excelWorkbook.Close(False)

@@ -1063,7 +1063,7 @@ Public MustInherit Class OfficeTools
             ' constants for SaveAs2.
             app = CreateObject("Word.Application")
 
-            Dim caminhoFicheiroTemp As String = Path.ChangeExtension(Path.GetTempFileName, Path.GetExtension(nomeFicheiro).ToLower)
+            Dim caminhoFicheiroTemp As String = Path.ChangeExtension(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()), Path.GetExtension(nomeFicheiro).ToLower)
 
             IO.File.WriteAllBytes(caminhoFicheiroTemp, ficheiro)
 
@@ -1157,7 +1157,7 @@ Public MustInherit Class OfficeTools
 
             app = CreateObject("Excel.Application")
 
-            Dim caminhoFicheiroTemp As String = Path.ChangeExtension(Path.GetTempFileName, Path.GetExtension(nomeFicheiro).ToLower)
+            Dim caminhoFicheiroTemp As String = Path.ChangeExtension(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()), Path.GetExtension(nomeFicheiro).ToLower)
 
             IO.File.WriteAllBytes(caminhoFicheiroTemp, ficheiro)
 
