@@ -32,13 +32,14 @@ Public Class DevExpressTools
 
         For Each section As Section In server.Document.Sections
             Dim subDoc As SubDocument
-            ' Only one header per section is stamped. It is the first-page header when the section
-            ' has a distinct first page, otherwise the primary header.
+            ' The primary header is stamped, and so is the first-page header when the section has
+            ' a distinct first page.
             If section.DifferentFirstPage Then
                 subDoc = section.BeginUpdateHeader(HeaderFooterType.First)
-            Else
-                subDoc = section.BeginUpdateHeader(HeaderFooterType.Primary)
+                AddWatermark(server, subDoc, section, WaterMark, FontName)
+                section.EndUpdateHeader(subDoc)
             End If
+            subDoc = section.BeginUpdateHeader(HeaderFooterType.Primary)
             If subDoc IsNot Nothing Then
                 AddWatermark(server, subDoc, section, WaterMark, FontName)
                 ' Every BeginUpdateHeader must be closed by EndUpdateHeader, or the header edits
@@ -139,7 +140,7 @@ Public Class DevExpressTools
                 Return ms.ToArray()
             End If
         Catch ex As Exception
-
+            BError.LogSystemError(ex)
         End Try
 
         Return Nothing

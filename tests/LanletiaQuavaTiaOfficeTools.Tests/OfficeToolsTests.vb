@@ -7,9 +7,12 @@ Public Class OfficeToolsTests
     <InlineData(Ferramenta.DevExpress)>
     <InlineData(Ferramenta.Interop)>
     Public Sub WordToPDF_OPdfTemOTextoDoDocumento(tipo As Ferramenta)
+        Dim temporarios = Directory.GetFiles(Path.GetTempPath(), "*.tmp").Length
         Dim pdf = OfficeToolsFactory.GetOfficeTools(Docx(Paragrafo(Frase)), "contrato.docx", tipo).WordToPDF()
 
         Assert.Contains(Frase, TextoPdf(pdf))
+        ' The conversion leaves no temporary file behind.
+        Assert.Equal(temporarios, Directory.GetFiles(Path.GetTempPath(), "*.tmp").Length)
     End Sub
 
     <Theory>
@@ -44,6 +47,13 @@ Public Class OfficeToolsTests
             Assert.Contains("RASCUNHO", String.Concat(doc.MainDocumentPart.HeaderParts.Select(Function(h) h.Header.OuterXml)))
             Assert.Contains(Frase, doc.MainDocumentPart.Document.Body.InnerText)
         End Using
+        If tipo = Ferramenta.DevExpress Then
+            ' With a distinct first page, both the first page's header and the other pages' header carry it.
+            Dim capa = OfficeTools.WordWithWaterMark(Ficheiros.Docx(Paragrafo(Frase), New W.SectionProperties(New W.TitlePage())), "contrato.docx", "RASCUNHO", tipo)
+            Using doc = WordprocessingDocument.Open(New MemoryStream(capa), False)
+                Assert.Equal(2, doc.MainDocumentPart.HeaderParts.Count(Function(h) h.Header.OuterXml.Contains("RASCUNHO")))
+            End Using
+        End If
 
         ' A .doc keeps the watermark in its header when it is read again, here to make a PDF.
         Dim doc2003 = OfficeTools.WordWithWaterMark(Text.Encoding.ASCII.GetBytes("{\rtf1\ansi " & Frase & "\par}"), "contrato.doc", "RASCUNHO", tipo)
