@@ -91,10 +91,10 @@ Public Class FindAndReplaceForm
                 Dim str As String = BUtils.ACStr(_myGridView.GetRowCellValue(i, "Value"))
 
                 ' In whole-value mode a row is handled only when the entire cell text equals the
-                ' search text.
+                ' search text, letter case aside unless case sensitivity is on.
                 If checkPalavraCompleta.EditValue Then
                     'só vai processar em caso de palavra completa
-                    If str = procurar Then
+                    If String.Equals(str, procurar, If(CBool(checkCaseSensitive.EditValue), StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) Then
                         If (checkCaseSensitive.EditValue) Then
                             'caso Sensitive
                             If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then

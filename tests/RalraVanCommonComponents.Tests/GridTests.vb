@@ -107,8 +107,15 @@ Public Class GridTests
                 dlg.Controls.Find("textLocalizar", True)(0).Text = "azul"
                 dlg.Controls.Find("textSubstituir", True)(0).Text = "roxo"
                 DirectCast(dlg.Controls.Find("buttonReplaceAll", True)(0), Button).PerformClick()
+                ' Whole values only, letter case aside.
+                t.Rows.Add("d", "VERDE")
+                t.Rows.Add("e", "verde claro")
+                DirectCast(dlg.Controls.Find("checkPalavraCompleta", True)(0), DevExpress.XtraEditors.CheckEdit).Checked = True
+                dlg.Controls.Find("textLocalizar", True)(0).Text = "verde"
+                dlg.Controls.Find("textSubstituir", True)(0).Text = "cinza"
+                DirectCast(dlg.Controls.Find("buttonReplaceAll", True)(0), Button).PerformClick()
             End Using
-            Assert.Equal({"Casa roxo", "roxo", "verde"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))))
+            Assert.Equal({"Casa roxo", "roxo", "cinza", "cinza", "verde claro"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))))
         End Using
     End Sub
 
