@@ -343,6 +343,8 @@ Public Class LoginRegras
         Catch ex As Exception
             BError.LogSystemError(ex)
         End Try
+        ' Every way out but a sign-in hides the please-wait screen shown at the start.
+        RaiseEvent PleaseWaitScreenEvent(False, Nothing)
         Return False
     End Function
 
@@ -386,6 +388,7 @@ Public Class LoginRegras
                     If Not String.IsNullOrEmpty(utilizadorLogado) AndAlso Not utilizadorLogado.Equals(userCodigo) Then
                         entradaErro.SetError("O utilizador que introduziu não é o da sessão iniciada.", BError.enumErrorType.Validate)
                         MessageController.Instance.ShowMessage(entradaErro.GetErrorsAsString(BError.enumErrorType.Validate), MessageController.enumIcon.Error)
+                        RaiseEvent PleaseWaitScreenEvent(False, Nothing)
                         Return False
                     End If
 
@@ -410,6 +413,8 @@ Public Class LoginRegras
         Catch ex As Exception
             BError.LogSystemError(ex)
         End Try
+        ' Every way out but a sign-in hides the please-wait screen shown at the start.
+        RaiseEvent PleaseWaitScreenEvent(False, Nothing)
         Return False
     End Function
 

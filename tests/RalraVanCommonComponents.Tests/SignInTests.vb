@@ -210,8 +210,12 @@ Public Class SignInTests
                 Configura("AutenticacaoOkta", chave, If(chave = "ClientSecret", "", "okta-" & chave))
             Next
             Dim regras As New LoginRegras(Nothing, IProfile.enumApplicationID.GalveTor, base)
+            Dim espera As New List(Of Boolean)
+            AddHandler regras.PleaseWaitScreenEvent, Sub(mostra, mensagem) espera.Add(mostra)
             Dim semConfiguracao = Responde(Sub() Assert.False(regras.LoginExterno(base).Result), DialogResult.OK)
             Assert.Contains("Existem configurações de autenticação Okta por preencher.", Assert.Single(semConfiguracao))
+            ' The please-wait screen shown at the start is hidden again.
+            Assert.Equal({True, False}, espera)
 
             Configura("AutenticacaoOkta", "ClientSecret", "okta-ClientSecret")
             Dim paginas = Responde(Sub() Assert.True(regras.LoginExterno(base).Result),
