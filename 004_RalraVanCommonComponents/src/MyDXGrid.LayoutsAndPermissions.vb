@@ -621,13 +621,19 @@ Partial Public Class MyDXGrid
     End Sub
 
     ''' <summary>
-    ''' True selects the Office group draw style, and False selects the Standard style.
+    ''' True expands every group row and selects the Office group draw style; False collapses
+    ''' them and selects the Standard style.
     ''' </summary>
     Private Sub ExpandCollapseAll(Value As Boolean)
         Dim views As List(Of GridView) = Me.ViewCollection.OfType(Of GridView)().ToList
         If views.Any Then
             views.ForEach(Sub(gv)
                               gv.OptionsView.GroupDrawMode = If(Value, GroupDrawMode.Office, GroupDrawMode.Standard)
+                              If Value Then
+                                  gv.ExpandAllGroups()
+                              Else
+                                  gv.CollapseAllGroups()
+                              End If
                           End Sub)
         End If
     End Sub

@@ -258,6 +258,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public void SetRowExpanded(int rowHandle, bool expanded) { }
         public void SetRowExpanded(int rowHandle, bool expanded, bool recursive) { }
         public void CollapseAllGroups() { }
+        public void ExpandAllGroups() { }
 
         public object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) && list != null ? list[rows[rowHandle]] : null;
         public DataRow GetDataRow(int rowHandle) { var r = GetRow(rowHandle); return r is DataRowView v ? v.Row : r as DataRow; }
