@@ -35,6 +35,13 @@ Public Class OfficeToolsTests
 
         Assert.Contains("CONFIDENCIAL", texto)
         Assert.Contains(Frase, texto)
+        If tipo = Ferramenta.DevExpress Then
+            ' A file that can't be read gives Nothing, and the error is logged.
+            Dim registos = Function() Directory.GetFiles(Environment.CurrentDirectory, "*.log", SearchOption.AllDirectories).Sum(Function(f) Text.RegularExpressions.Regex.Matches(File.ReadAllText(f), "WordToPDFWithWaterMark").Count)
+            Dim antes = registos()
+            Assert.Null(OfficeTools.WordToPDFWithWaterMark(New Byte() {1, 2, 3}, "estragado.docx", "CONFIDENCIAL", tipo))
+            Assert.True(registos() > antes)
+        End If
     End Sub
 
     <Theory>
