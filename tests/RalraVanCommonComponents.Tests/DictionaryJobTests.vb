@@ -127,6 +127,19 @@ Public Class DictionaryJobTests
             mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal("en-GB", CStr(Executa("select CodeLang from Dictionaries where ID=@p0", id)))
+
+            ' A save refused (two rows with one key and language), then a save of a deletion alone, which succeeds.
+            Dim linhaDe = Function(chave As String) Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = chave)
+            vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14")
+            vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
+            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            Assert.Contains("Existem valores repetidos.", Assert.Single(mensagens))
+            vista.ClearSelection()
+            vista.SelectRow(Enumerable.Range(0, vista.RowCount).Single(Function(h) CInt(vista.GetRowCellValue(h, "ID")) = id + 1))
+            Chama16(tabela, "OnKeyUp", New KeyEventArgs(Keys.Delete))
+            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
+            Assert.Equal(0, CInt(Executa("select count(*) from Dictionaries where ID=@p0", id + 1)))
         End Using
     End Sub
 
