@@ -31,21 +31,17 @@ Public Class DevExpressTools
     Private Overloads Sub WordWithWaterMark(server As RichEditDocumentServer, FileName As String, WaterMark As String, Optional FontName As String = Nothing)
 
         For Each section As Section In server.Document.Sections
-            Dim subDoc As SubDocument
             ' The primary header is stamped, and so is the first-page header when the section has
             ' a distinct first page.
-            If section.DifferentFirstPage Then
-                subDoc = section.BeginUpdateHeader(HeaderFooterType.First)
-                AddWatermark(server, subDoc, section, WaterMark, FontName)
-                section.EndUpdateHeader(subDoc)
-            End If
-            subDoc = section.BeginUpdateHeader(HeaderFooterType.Primary)
-            If subDoc IsNot Nothing Then
-                AddWatermark(server, subDoc, section, WaterMark, FontName)
-                ' Every BeginUpdateHeader must be closed by EndUpdateHeader, or the header edits
-                ' are not committed.
-                section.EndUpdateHeader(subDoc)
-            End If
+            For Each headerType In If(section.DifferentFirstPage, {HeaderFooterType.First, HeaderFooterType.Primary}, {HeaderFooterType.Primary})
+                Dim subDoc As SubDocument = section.BeginUpdateHeader(headerType)
+                If subDoc IsNot Nothing Then
+                    AddWatermark(server, subDoc, section, WaterMark, FontName)
+                    ' Every BeginUpdateHeader must be closed by EndUpdateHeader, or the header edits
+                    ' are not committed.
+                    section.EndUpdateHeader(subDoc)
+                End If
+            Next
         Next
     End Sub
 

@@ -344,9 +344,7 @@ Partial Public Class MyDXGrid
             If Layout.ValorBinarioOpcoesImpressao IsNot Nothing AndAlso Layout.ValorBinarioOpcoesImpressao.Length > 0 Then
                 ' The stored bytes are the JSON text that SaveLayout writes, read as PrintPreview
                 ' reads them, so only a PrintingSystemXml is ever built.
-                Using [stOp] As New StreamReader(New MemoryStream(Layout.ValorBinarioOpcoesImpressao))
-                    opcoesImpressaoGravadas = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintingSystemXml)([stOp].ReadToEnd(), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.None})
-                End Using
+                opcoesImpressaoGravadas = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintingSystemXml)(Encoding.UTF8.GetString(Layout.ValorBinarioOpcoesImpressao), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.None})
 
                 If opcoesImpressaoGravadas IsNot Nothing Then
                     Me.opcoesImpressao = opcoesImpressaoGravadas

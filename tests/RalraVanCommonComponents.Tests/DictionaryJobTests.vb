@@ -117,7 +117,8 @@ Public Class DictionaryJobTests
             Assert.Contains("T14 Abrir", Enumerable.Range(0, vista.RowCount).Select(Function(h) CStr(vista.GetRowCellValue(h, "Key"))))
 
             ' The row chosen, its menu, "Substituir língua", English (en-GB); then Gravar saves the new language.
-            linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
+            Dim linhaDe = Function(chave As String) Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = chave)
+            linha = linhaDe("T14 Fechar")
             vista.ClearSelection()
             vista.SelectRow(linha)
             celula = tabela.GetCellDisplayRectangle(tabela.Columns("Value").Index, linha, False)
@@ -129,7 +130,6 @@ Public Class DictionaryJobTests
             Assert.Equal("en-GB", CStr(Executa("select CodeLang from Dictionaries where ID=@p0", id)))
 
             ' A save refused (two rows with one key and language), then a save of a deletion alone, which succeeds.
-            Dim linhaDe = Function(chave As String) Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = chave)
             vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14")
             vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
             mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
