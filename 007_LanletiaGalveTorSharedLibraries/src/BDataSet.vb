@@ -349,15 +349,15 @@ Public Class BDataSet
             End If
         Else
             'Caso nao exista o SELECT TOP então coloca um em qsy que comece com SELECT
-            reg = New Regex("^[S|s]elect[ \n]+")
+            reg = New Regex("^[S|s]elect[ \n]+([D|d][I|i][S|s][T|t][I|i][N|n][C|c][T|t][ \n]+)?")
 
             ' The patterns are anchored at the start, so leading whitespace or a comment
             ' before select makes them fail to match.
             R = reg.Match(sql)
 
             If R.Success Then
-                ' Inserts right after the matched "select ". For example, "select * from T"
-                ' with 100 becomes "select  top 100 * from T".
+                ' Inserts right after the matched "select " or "select distinct ". For example,
+                ' "select * from T" with 100 becomes "select  top 100 * from T".
                 sql = sql.Insert(R.Index + R.Length, String.Format(" top {0} ", top))
             Else
 

@@ -27,6 +27,7 @@ Public Class DataTests
         Assert.Equal("select top 100 * from T", BDataSet.SetTop("select top 500 * from T", 100))
         Assert.Equal("select top 50 * from T", BDataSet.SetTop("select top 50 * from T", 100))
         Assert.Equal("select  top 100 * from T", BDataSet.SetTop("select * from T", 100))
+        Assert.Equal("select distinct  top 100 Nome from T", BDataSet.SetTop("select distinct Nome from T", 100))
         Assert.Equal("select top 10 * from (with x as (select 1 a) select a from x ) as topResults ", BDataSet.SetTop("with x as (select 1 a) select a from x order by a", 10))
         Assert.Equal("select top 10 * from (with x as (select 1 a, 2 b) select a, b from x ) as topResults ", BDataSet.SetTop("with x as (select 1 a, 2 b) select a, b from x order by a desc, x.b", 10))
     End Sub
