@@ -355,7 +355,7 @@ Public Class DBOdbcHelper
         End If
 
         For Each sqlP As SqlParameter In parametrosSQL
-            cmd.Parameters.Add(CObj(sqlP))
+            cmd.Parameters.AddWithValue(sqlP.ParameterName, sqlP.Value)
         Next
         Return cmd.ExecuteNonQuery()
 
