@@ -878,13 +878,10 @@ Public Class DBHelper
 
     Public Shared Function InsertAndGetID(ByVal conexao As SqlConnection, ByVal cmdText As String, ByVal parametrosSQL() As Object, ByVal transacao As SqlTransaction) As Integer
 
-        Dim cmd As New SqlCommand(cmdText, conexao)
+        ' SCOPE_IDENTITY in the same batch gives this insert's id, not one a trigger made.
+        Dim cmd As New SqlCommand(cmdText & "; SELECT SCOPE_IDENTITY()", conexao)
         cmd.Transaction = transacao
         HandleObjectParameters(cmd, parametrosSQL)
-        cmd.ExecuteNonQuery()
-
-        cmd = New SqlCommand("SELECT @@IDENTITY", conexao)
-        cmd.Transaction = transacao
 
         InsertAndGetID = cmd.ExecuteScalar()
 
