@@ -1360,8 +1360,8 @@ ByVal destinatarios As List(Of NotifDest), ByVal attachs As List(Of NotifAttach)
         End Function
 
         Private Function SafeMsg(ByVal s As String) As String
-            ' Spaces become "+" and nothing else is escaped.
-            Return s.Replace(" ", "+")
+            ' Spaces become "+", and "&", "#", "%" and the like are escaped.
+            Return System.Web.HttpUtility.UrlEncode(s)
         End Function
 
         ''' <summary>

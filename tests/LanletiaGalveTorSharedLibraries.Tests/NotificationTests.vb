@@ -74,14 +74,14 @@ Public Class NotificationTests
                     New BNotif.NotifDest(0, "913000000", BNotif.NotifDest.enumTpDest.TO)}
                 Dim notifId As Integer
                 Using contexto As New ContextoBaseDados(Ligacao)
-                    notifId = New BNotif(contaId).InserirNotificacao(contexto.TransacaoSql, "SMS", "Codigo 4711", Date.Now.AddMinutes(-1), destinatarios,
+                    notifId = New BNotif(contaId).InserirNotificacao(contexto.TransacaoSql, "SMS", "Codigo #4711 & 100%", Date.Now.AddMinutes(-1), destinatarios,
                                                                      New List(Of BNotif.NotifAttach), BNotif.enumTipoMensagem.Texto, Nothing, Nothing)
                     contexto.Grava()
                 End Using
 
                 Assert.False(New BNotif().SendSynchronous(Ligacao).HasErrors())
 
-                Assert.Equal({"912345678:Codigo 4711", "913000000:Codigo 4711"}, pedidos.Select(Function(p) $"{p("telefone")}:{p("mensagem")}").ToArray())
+                Assert.Equal({"912345678:Codigo #4711 & 100%", "913000000:Codigo #4711 & 100%"}, pedidos.Select(Function(p) $"{p("telefone")}:{p("mensagem")}").ToArray())
                 Assert.Equal({"notificacoes"}, pedidos.Select(Function(p) p("user")).Distinct().ToArray())
                 Assert.True(Enviado(notifId))
             Finally
