@@ -446,9 +446,10 @@ Public Class Scheduler
 
     ''' <summary>
     ''' Instance method. It sends reminder emails for every appointment whose alert time has come,
-    ''' passing colabId and utilizadorId 0 so that every resource is a candidate recipient.
+    ''' passing colabId and utilizadorId 0 so that every resource is a candidate recipient. The
+    ''' errors go back to the caller.
     ''' </summary>
-    Public Sub ProcessaNotificacoes(chave As String)
+    Public Function ProcessaNotificacoes(chave As String) As BError
 
         Dim BError = New BError()
 
@@ -500,7 +501,9 @@ Public Class Scheduler
 
         End Try
 
-    End Sub
+        Return BError
+
+    End Function
 
 #End Region
 
@@ -1175,7 +1178,8 @@ Public Class Scheduler
 
             '--------------------------------------------ScheduleExt---------------------------------------------
 
-            If (String.IsNullOrEmpty(Filter.Id) Or Filter.Id = "0") AndAlso Filter.Areas.Any OrElse DsAgenda.Tables(0).Rows.Count = 0 Then
+            ' Pending alerts are read from Schedule alone, which holds the alert columns.
+            If Not Filter.NotificacaoAlertaPendente AndAlso ((String.IsNullOrEmpty(Filter.Id) Or Filter.Id = "0") AndAlso Filter.Areas.Any OrElse DsAgenda.Tables(0).Rows.Count = 0) Then
                 Dim params_areas = String.Join(", ", Filter.Areas.Select(Function(a) $"'{Replace(a, "'", "''")}'"))
                 query = New StringBuilder
                 query.Append($"select ")
@@ -1771,7 +1775,7 @@ Public Class Scheduler
             query.Append($"{vbTab}or ")
             query.Append($"{vbTab}Id in (select Identifier from [dbo].[getSectoresByColab](@EmployeeId)) ")
             query.Append($"{vbTab}OR Id IN ( ")
-            query.Append($"{vbTab}{vbTab}SELECT EquipLoc.EquipID FROM EquipLoc  ")
+            query.Append($"{vbTab}{vbTab}SELECT EquipLoc.SectorId FROM EquipLoc  ")
             query.Append($"{vbTab}{vbTab}Where  ")
             query.Append($"{vbTab}{vbTab}{vbTab}exists ( ")
             query.Append($"{vbTab}{vbTab}{vbTab}{vbTab}select 1 from IM_Users Where [Type] = 20004 and IM_Users.Id = EquipLoc.EquipID ")

@@ -27,6 +27,8 @@ Public Class SchedulerTests
         Assert.Equal("Laboratório", sector.Name)
         Assert.Equal({"6401", "6402"}, sector.Resources.Select(Function(r) r.EmployeeId).OrderBy(Function(i) i))
         Assert.Equal({"6401"}, Scheduler.GetResponsibilities(Conexao, 6401, 0).Single(Function(r) r.Id = "64").Resources.Select(Function(r) r.EmployeeId))
+        ' Another sector's employee also sees the sector that holds the equipment.
+        Assert.Equal({"Armazém", "Laboratório"}, Scheduler.GetSectors(Conexao, 6403, 0).Select(Function(s) s.Name))
 
         Executa("insert into AMS_Integra (Id, ConnectionString, IntegraAgenda) values (64, @p0, 1)", Conexao)
         Dim areas = Scheduler.GetAreas(Conexao, 6401, 0).Select(Function(a) a.Id).ToList()
@@ -55,6 +57,34 @@ Public Class SchedulerTests
 
         Assert.True(Scheduler.DeleteAppointment(Conexao, 6401, 1, lida).HasNoErrors)
         Assert.Null(Scheduler.GetAppointment(Conexao, 6401, 1, marcacao.Id))
+    End Sub
+
+    <Fact>
+    Public Sub Alerts_AreSentForDueAppointments_AndEachIsMarkedAsAlerted()
+        Equipa()
+        IO.File.WriteAllText(IO.Path.Combine(Environment.CurrentDirectory, "db.config"),
+            New XElement("configuration", New XElement("connectionStrings", New XElement("add", New XAttribute("name", "T6Agenda"), New XAttribute("connectionString", Conexao)))).ToString())
+        Configura("TaskManager", "AptTemplateALERT", "6410")
+        Configura("TaskManager", "AptSMTPAccount", "6410")
+        Executa("delete from WNotifAccount where ID=6410; insert into WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, SMTPUserName, SMTPPassword, IsDefault, EmailType) values (6410, 'Agenda', 'agenda@lanletia.test', '127.0.0.1', 25, 'agenda', '', 0, 1);
+                 delete from WNotifTemplates where Id=6410; insert into WNotifTemplates (Id, Description, Template, Active, Subject, Type, Tipo) values (6410, 'Lembrete', '<p>Lembrete</p>', 1, 'Lembrete', 'T6Lembrete', 1);
+                 delete from Schedule where Id=6410; delete from ScheduleResources where ScheduleId=6410;
+                 insert into ScheduleExt (Area, Id, Subject, StartDate, EndDate) values ('T6Manutencao', '8', 'Inventário', dateadd(hour, -1, getdate()), dateadd(hour, 1, getdate()));
+                 insert into ScheduleResourcesExt (Area, ScheduleId, ResourceId) values ('T6Manutencao', '8', 6401)")
+        Try
+            ' With no appointment due, an entry of another area that spans the current time is not alerted.
+            Assert.True(New Scheduler().ProcessaNotificacoes("T6Agenda").HasNoErrors)
+
+            Executa("insert into Schedule (Id, Subject, Location, LabelId, StartDate, EndDate, AllDayEvent, ShowAs, Description, AlertaValor, AlertaTipo, Activo, DataCriacao, UtCriacao, DataAlt, UtAlt)
+                     values (6410, 'Auditoria', '', 1, dateadd(hour, 1, getdate()), dateadd(hour, 2, getdate()), 0, 0, '', 2, 1, 1, getdate(), 1, getdate(), 1);
+                     insert into ScheduleResources (ScheduleId, Ln, ResourceId, Activo) values (6410, 1, 6401, 1)")
+            Assert.True(New Scheduler().ProcessaNotificacoes("T6Agenda").HasNoErrors)
+            Dim aviso = CInt(Executa("select UltimaNotificacaoAlertaId from Schedule where Id=6410"))
+            Assert.Equal("ana@lanletia.test", CStr(Executa("select Email from WNotifDest where NotifID=@p0", aviso)))
+        Finally
+            Configura("TaskManager", "AptTemplateALERT", "0")
+            Executa("delete from Schedule where Id=6410; delete from ScheduleResources where ScheduleId=6410; delete from ScheduleExt where Area='T6Manutencao' and Id='8'")
+        End Try
     End Sub
 
 End Class
