@@ -526,7 +526,9 @@ Partial Public Class Extensibility
     End Function
 
     Public Shared Function ExecutaSqlValida(conexao As String, atributo As Extensibility.AttributeValue) As BError
-        Return ExecutaSqlValida(New ContextoBaseDados(conexao).TransacaoSql, atributo)
+        Using contexto As New ContextoBaseDados(conexao)
+            Return ExecutaSqlValida(contexto.TransacaoSql, atributo)
+        End Using
     End Function
 
     Public Shared Function ExecutaSqlValida(transacao As SqlTransaction, atributo As AttributeValue) As BError
