@@ -359,8 +359,9 @@ Public Class InteropTools
                         sectionProp.PrependChild(Of DocumentFormat.OpenXml.Wordprocessing.FooterReference)(New DocumentFormat.OpenXml.Wordprocessing.FooterReference() With {.Id = New DocumentFormat.OpenXml.StringValue(relationshipId4), .Type = DocumentFormat.OpenXml.Wordprocessing.HeaderFooterValues.Default})
 
                         ' TitlePage makes the First references apply to page one. Without it,
-                        ' only the Default pair is used.
-                        sectionProp.PrependChild(Of DocumentFormat.OpenXml.Wordprocessing.TitlePage)(New DocumentFormat.OpenXml.Wordprocessing.TitlePage())
+                        ' only the Default pair is used. AddChild puts it where the schema
+                        ' orders it, after the page settings.
+                        sectionProp.AddChild(New DocumentFormat.OpenXml.Wordprocessing.TitlePage())
                         '=======================
                     Next
 

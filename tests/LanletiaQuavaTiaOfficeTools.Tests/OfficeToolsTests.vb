@@ -60,6 +60,12 @@ Public Class OfficeToolsTests
             Using doc = WordprocessingDocument.Open(New MemoryStream(capa), False)
                 Assert.Equal(2, doc.MainDocumentPart.HeaderParts.Count(Function(h) h.Header.OuterXml.Contains("RASCUNHO")))
             End Using
+        Else
+            ' The section's first-page flag goes after its page size, where the schema puts it.
+            Dim seccao = OfficeTools.WordWithWaterMark(Ficheiros.Docx(Paragrafo(Frase), New W.SectionProperties(New W.PageSize With {.Width = 11906UI, .Height = 16838UI})), "contrato.docx", "RASCUNHO", tipo)
+            Using doc = WordprocessingDocument.Open(New MemoryStream(seccao), False)
+                Assert.IsType(Of W.TitlePage)(doc.MainDocumentPart.Document.Body.GetFirstChild(Of W.SectionProperties)().LastChild)
+            End Using
         End If
 
         ' A .doc keeps the watermark in its header when it is read again, here to make a PDF.
