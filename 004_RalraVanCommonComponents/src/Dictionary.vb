@@ -341,7 +341,8 @@ Public Class Dictionary
                 auxBerror = Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.SetDictionariesManutencao(ConnectionString, DictionariesToSave, Nothing)
             End If
             'Limpar o estado de tudo 
-            IdsParaGravar = New List(Of Integer)
+            ' A refused save keeps its queue, so the next save tries those rows again.
+            If auxBerror.HasNoErrors Then IdsParaGravar = New List(Of Integer)
             If IdsParaApagar.Any() Then
                 'Vou apagar os que foram marcados para apagar 
                 For Each id In IdsParaApagar
@@ -350,7 +351,7 @@ Public Class Dictionary
                     auxBerror.Merge(Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.DeleteDictionary(ConnectionString, id))
                 Next
             End If
-            IdsParaApagar = New List(Of Integer)
+            If auxBerror.HasNoErrors Then IdsParaApagar = New List(Of Integer)
             ' The list is reloaded only when saving and deleting both succeeded; on error the grid
             ' keeps the user's unsaved values.
             If auxBerror.HasNoErrors Then
@@ -374,6 +375,8 @@ Public Class Dictionary
             End If
         Catch ex As Exception
             Lanletia.GalveTor.Shared.Libraries.BError.LogSystemError(ex)
+            WaitFormController.Instance.CloseWaitForm()
+            e.Cancel = True
         End Try
     End Sub
 
@@ -579,6 +582,7 @@ Public Class Dictionary
         If Not IsNothing(FindAndReplaceForm) Then
             FindAndReplaceForm.Close()
         End If
+        MyBase.OnHandleDestroyed(e)
     End Sub
 
     Class LanguageHelper

@@ -66,9 +66,11 @@ Public Class DictionaryJobTests
         Configura("Dictionary", "DictionaryMode", "C")
         Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries where ID < 10000000"))
         Executa("insert into Dictionaries (ID, [Key], Value, CodeLang, DataAlteracao) values (@p0, 'T14 Fechar', 'Close', 'en-US', '2026-01-01'), (@p0 + 1, 'T14 Sair', 'Exit T14x', 'en-US', '2026-01-01')", id)
+        Dim destruido = False
         Using janela As New Form(), controlo As New Dictionary()
             janela.Controls.Add(controlo)
             janela.Show()
+            AddHandler controlo.HandleDestroyed, Sub() destruido = True
             controlo.Inicialize(Conexao, 1, Nothing, Nothing, "pt-PT")
             Dim grade = Campo(Of DevExpress.XtraGrid.GridControl)(controlo, "grdDictionaries")
             Dim vista = CType(grade.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
@@ -129,18 +131,30 @@ Public Class DictionaryJobTests
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal("en-GB", CStr(Executa("select CodeLang from Dictionaries where ID=@p0", id)))
 
-            ' A save refused (two rows with one key and language), then a save of a deletion alone, which succeeds.
+            ' A save refused (two rows with one key and language); the key put back, the next save also writes the other edit.
             vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14")
             vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
             mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
             Assert.Contains("Existem valores repetidos.", Assert.Single(mensagens))
+            vista.SetRowCellValue(Enumerable.Range(0, vista.RowCount).Single(Function(h) CInt(vista.GetRowCellValue(h, "ID")) = id + 1), "Key", "T14 Sair")
+            Assert.Contains("Gravado com sucesso.", Assert.Single(Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)))
+            Assert.Equal("Open T14", CStr(Executa("select Value from Dictionaries where [Key]='T14 Abrir' and CodeLang='en-US'")))
+
+            ' Refused again, then both rows deleted: a save of deletions alone, which succeeds.
+            vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14b")
+            vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
+            Assert.Contains("Existem valores repetidos.", Assert.Single(Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)))
             vista.ClearSelection()
-            vista.SelectRow(Enumerable.Range(0, vista.RowCount).Single(Function(h) CInt(vista.GetRowCellValue(h, "ID")) = id + 1))
+            For Each h In Enumerable.Range(0, vista.RowCount).Where(Function(r) CStr(vista.GetRowCellValue(r, "Key")) = "T14 Abrir").ToList()
+                vista.SelectRow(h)
+            Next
             Chama16(tabela, "OnKeyUp", New KeyEventArgs(Keys.Delete))
             mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal(0, CInt(Executa("select count(*) from Dictionaries where ID=@p0", id + 1)))
         End Using
+        ' Closed, the control still raises HandleDestroyed.
+        Assert.True(destruido)
     End Sub
 
     <Fact>
