@@ -107,7 +107,7 @@ Public Class FindAndReplaceForm
                                 'find
                                 If str.IndexOf(procurar, 0, StringComparison.Ordinal) > -1 Then
                                     MakeRowSelectedAndVisible(i)
-                                    Exit Sub
+                                    If Modo = Modo.Find Then Exit Sub
                                 End If
                             End If
 
@@ -122,7 +122,7 @@ Public Class FindAndReplaceForm
                             Else
                                 If str.IndexOf(procurar, 0, StringComparison.OrdinalIgnoreCase) > -1 Then
                                     MakeRowSelectedAndVisible(i)
-                                    Exit Sub
+                                    If Modo = Modo.Find Then Exit Sub
                                 End If
                             End If
 
@@ -139,14 +139,14 @@ Public Class FindAndReplaceForm
                         'caso Sensitive
                         If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
                             _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.Ordinal))
-                            If Modo = Modo.Replace Then
+                            If Modo = Modo.Replace AndAlso str.IndexOf(procurar, 0, StringComparison.Ordinal) > -1 Then
                                 Exit Sub
                             End If
                         Else
                             'find
                             If str.IndexOf(procurar, 0, StringComparison.Ordinal) > -1 Then
                                 MakeRowSelectedAndVisible(i)
-                                Exit Sub
+                                If Modo = Modo.Find Then Exit Sub
                             End If
                         End If
 
@@ -154,13 +154,13 @@ Public Class FindAndReplaceForm
                         'caso IgnoreCase
                         If (Modo = Modo.Replace Or Modo = Modo.ReplaceAll) Then
                             _myGridView.SetRowCellValue(i, "Value", MyReplace(str, procurar, substituir, StringComparison.OrdinalIgnoreCase))
-                            If Modo = Modo.Replace Then
+                            If Modo = Modo.Replace AndAlso str.IndexOf(procurar, 0, StringComparison.OrdinalIgnoreCase) > -1 Then
                                 Exit Sub
                             End If
                         Else
                             If str.IndexOf(procurar, 0, StringComparison.OrdinalIgnoreCase) > -1 Then
                                 MakeRowSelectedAndVisible(i)
-                                Exit Sub
+                                If Modo = Modo.Find Then Exit Sub
                             End If
                         End If
                     End If
@@ -205,7 +205,7 @@ Public Class FindAndReplaceForm
         If _myGridView.GetSelectedRows.Count > 0 Then
             ' Find continues after the last selected row and wraps to the first row once the
             ' selection reaches the end.
-            If _myGridView.GetSelectedRows.Max + 1 <= _myGridView.RowCount Then
+            If _myGridView.GetSelectedRows.Max + 1 < _myGridView.RowCount Then
                 currentRowHandle = _myGridView.GetSelectedRows.Max + 1
             Else
                 currentRowHandle = 0

@@ -114,8 +114,26 @@ Public Class GridTests
                 dlg.Controls.Find("textLocalizar", True)(0).Text = "verde"
                 dlg.Controls.Find("textSubstituir", True)(0).Text = "cinza"
                 DirectCast(dlg.Controls.Find("buttonReplaceAll", True)(0), Button).PerformClick()
+                ' Any part of a value: Replace from a row with no match goes on to the next match, Find All selects every
+                ' match, and Find after the last row starts again at the first.
+                DirectCast(dlg.Controls.Find("checkPalavraCompleta", True)(0), DevExpress.XtraEditors.CheckEdit).Checked = False
+                Dim vista = DirectCast(g.MainView, GridView)
+                vista.OptionsSelection.MultiSelect = True
+                vista.ClearSelection()
+                vista.SelectRow(0)
+                dlg.Controls.Find("textLocalizar", True)(0).Text = "claro"
+                dlg.Controls.Find("textSubstituir", True)(0).Text = "escuro"
+                DirectCast(dlg.Controls.Find("buttonReplace", True)(0), Button).PerformClick()
+                dlg.Controls.Find("textLocalizar", True)(0).Text = "cinza"
+                DirectCast(dlg.Controls.Find("buttonFindAll", True)(0), Button).PerformClick()
+                Assert.Equal({2, 3}, vista.GetSelectedRows())
+                vista.ClearSelection()
+                vista.SelectRow(4)
+                dlg.Controls.Find("textLocalizar", True)(0).Text = "roxo"
+                DirectCast(dlg.Controls.Find("buttonFind", True)(0), Button).PerformClick()
+                Assert.Equal(0, vista.FocusedRowHandle)
             End Using
-            Assert.Equal({"Casa roxo", "roxo", "cinza", "cinza", "verde claro"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))))
+            Assert.Equal({"Casa roxo", "roxo", "cinza", "cinza", "verde escuro"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))))
         End Using
     End Sub
 
