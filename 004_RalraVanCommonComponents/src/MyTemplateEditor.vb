@@ -68,10 +68,14 @@ Public Class MyTemplateEditor
                                                                                      Tree.Nodes.Add(New UltraTreeNode With {.Key = atributos.Key, .Text = atributos.Value.Key, .Tag = atributos})
                                                                                  End Sub)
                                                         ' With no fields, the tree column is collapsed so
-                                                        ' the editor takes the full width.
+                                                        ' the editor takes the full width; with fields it
+                                                        ' gets back the designer's widths.
                                                         If Tree.Nodes.Count = 0 Then
                                                             Layout.ColumnStyles(0).Width = 0
                                                             Layout.ColumnStyles(1).Width = 100
+                                                        Else
+                                                            Layout.ColumnStyles(0).Width = 15
+                                                            Layout.ColumnStyles(1).Width = 85
                                                         End If
                                                         Tree.EndUpdate()
                                                     End Sub))

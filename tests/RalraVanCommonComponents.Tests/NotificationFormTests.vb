@@ -141,16 +141,25 @@ Public Class NotificationFormTests
 
     <Fact>
     Public Sub MyTemplateEditor_ListsTheTypesFields_AndInsertsTheChosenOne()
-        Using form As New Form, editor As New MyTemplateEditor With {.TemplateName = "EncomendaT16", .Dock = DockStyle.Fill}
+        Using form As New Form, editor As New MyTemplateEditor With {.TemplateName = "SemCamposT16", .Dock = DockStyle.Fill}
             form.Controls.Add(editor)
             Mostra16(form)
+            ' First a template with no fields, which hides the field column; then one with fields, which shows it again.
+            Dim colunas = DirectCast(Membro16(editor, "Layout"), TableLayoutPanel).ColumnStyles
+            editor.Inicia("RalraVanCommonComponents.Tests")
+            Dim limite = Now.AddSeconds(10)
+            Do While colunas(0).Width <> 0 AndAlso Now < limite
+                Application.DoEvents()
+            Loop
+            editor.TemplateName = "EncomendaT16"
             editor.Inicia("RalraVanCommonComponents.Tests")
             Dim arvore = DirectCast(Membro16(editor, "Tree"), Infragistics.Win.UltraWinTree.UltraTree)
-            Dim limite = Now.AddSeconds(10)
+            limite = Now.AddSeconds(10)
             Do While arvore.Nodes.Count = 0 AndAlso Now < limite
                 Application.DoEvents()
             Loop
             Assert.Equal({"§Cliente§:NomeCliente", "§Numero§:Numero"}, arvore.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key & ":" & n.Text).OrderBy(Function(x) x))
+            Assert.NotEqual(0, colunas(0).Width)
 
             arvore.SelectedNode = arvore.Nodes("§Numero§")
             Chama16(editor, "Tree_DoubleClick", arvore, EventArgs.Empty)
