@@ -68,9 +68,9 @@ Public Class TranslationBLL
             Case "WLanguages"
                 'criar coluna para o código com nome em inglês
                 TranslateQueryExtract = "select *, ISNULL((Select Descr from WLanguages  W where (W.Code like CodLingua or W.ID like CodLingua)),'') LanguageDescr "
-            Case "ams_linguas"
+            Case "AMS_Linguas"
                 'criar coluna para o código com nome em inglês
-                TranslateQueryExtract = "select *, ISNULL((Select Descr from ams_linguas W where (W.CodLingua like T.CodLingua or W.Iniciais like T.CodLingua)),'') LanguageDescr "
+                TranslateQueryExtract = "select *, ISNULL((Select Descricao from ams_linguas W where (W.CodLingua like T.CodLingua or W.Iniciais like T.CodLingua)),'') LanguageDescr "
             Case Else
                 TranslateQueryExtract = "select *, ''  LanguageDescr "
         End Select
@@ -117,9 +117,9 @@ Public Class TranslationBLL
             End If
 
             ' Empty optional arguments fall back to the values carried by CurrentLog.
-            If String.IsNullOrEmpty(CodRegisto) Then CodRegisto = CurrentLog.ID
-            If String.IsNullOrEmpty(Modulo_Tabela) Then Modulo_Tabela = CurrentLog.Modulo
-            If String.IsNullOrEmpty(Atributo) Then Atributo = CurrentLog.Atributo
+            If String.IsNullOrEmpty(CodRegisto) Then CodRegisto = CurrentLog?.ID
+            If String.IsNullOrEmpty(Modulo_Tabela) Then Modulo_Tabela = CurrentLog?.Modulo
+            If String.IsNullOrEmpty(Atributo) Then Atributo = CurrentLog?.Atributo
 
             'Preencher o DataSet
             Dim Parameters As Object() = Nothing
@@ -173,7 +173,7 @@ Public Class TranslationBLL
                     If currentTranslation.RowState <> DataRowState.Deleted Then
                         ' Rows are matched to the log only by language code. Stored languages that
                         ' are absent from CurrentLog are dropped.
-                        If Not CurrentLog.Translations.Any(Function(t) t.LanguageCode = currentTranslation("CodLingua")) Then
+                        If CurrentLog IsNot Nothing AndAlso Not CurrentLog.Translations.Any(Function(t) t.LanguageCode = currentTranslation("CodLingua")) Then
                             currentTranslation.Delete()
                         End If
                     End If
@@ -186,10 +186,10 @@ Public Class TranslationBLL
                     ' stored row has its text overwritten.
                     If ds_translations.Tables(NomeDsTranslations).Select("CodLingua='" & translation.LanguageCode & "'").Length = 0 Then
                         Dim newRow = ds_translations.Tables(NomeDsTranslations).NewRow
-                        newRow("CodRegisto") = CurrentLog.ID
-                        newRow("Modulo") = CurrentLog.Modulo
+                        newRow("CodRegisto") = CodRegisto
+                        newRow("Modulo") = Modulo_Tabela
                         newRow("CodLingua") = translation.LanguageCode
-                        newRow("Atributo") = CurrentLog.Atributo
+                        newRow("Atributo") = Atributo
                         newRow("DescricaoTxt") = translation.Text
 
                         If Not String.IsNullOrEmpty(translation.Text) Then

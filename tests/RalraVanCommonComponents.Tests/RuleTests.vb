@@ -35,6 +35,21 @@ Public Class RuleTests
         lido.Translations(0).Text = "Navy"
         Assert.False(TranslationBLL.SetTranslateField(Conexao, lido).HasErrors)
         Assert.Equal({"en-GB:Navy"}, TranslationBLL.GetTranslatedField(Conexao, "7", "T13Modulo", "Descricao").Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}"))
+
+        ' Saved under a record Id given apart from the field's, then read with AMS_Linguas as the language table.
+        Assert.False(TranslationBLL.SetTranslateField(Conexao, lido, "8").HasErrors)
+        Executa("if not exists (select 1 from AMS_Linguas where CodLingua='2' or Iniciais='en-GB') insert into AMS_Linguas (CodLingua, Descricao, Iniciais) values ('2', 'English', 'en-GB')")
+        Dim tabelaLinguas As New TranslationBLL("AMS_Linguas")
+        Try
+            Assert.Equal({"en-GB:Navy:English"}, TranslationBLL.GetTranslatedField(Conexao, "8", "T13Modulo", "Descricao").Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}:{t.LanguageDescr}"))
+        Finally
+            tabelaLinguas = New TranslationBLL("WLanguages")
+        End Try
+        ' With no field, the record's translations stay when the question is answered No, and go when it is answered Yes.
+        Assert.Single(Responde(Sub() Assert.False(TranslationBLL.SetTranslateField(Conexao, Nothing, "8", "T13Modulo", "Descricao").HasErrors), DialogResult.No))
+        Assert.NotEmpty(TranslationBLL.GetTranslatedField(Conexao, "8", "T13Modulo", "Descricao").Translations)
+        Assert.Single(Responde(Sub() Assert.False(TranslationBLL.SetTranslateField(Conexao, Nothing, "8", "T13Modulo", "Descricao").HasErrors), DialogResult.Yes))
+        Assert.Empty(TranslationBLL.GetTranslatedField(Conexao, "8", "T13Modulo", "Descricao").Translations)
     End Sub
 
     <Fact>
