@@ -316,27 +316,27 @@ Public Class AzureServices
                     Return
 
                 ElseIf textoRecebido.ToLower().Contains(Comandos(EnumComando.ParaAlterar)?.FirstOrDefault()?.ToLower()) Then
-                    RaiseEvent ExecutaOperacao(3, formularioAtual.Name)
+                    RaiseEvent ExecutaOperacao(3, formularioAtual?.Name)
                     executouComando = True
                     Return
 
                 ElseIf textoRecebido.ToLower().Contains(Comandos(EnumComando.ParaNovo)?.FirstOrDefault()?.ToLower()) Then
-                    RaiseEvent ExecutaOperacao(0, formularioAtual.Name)
+                    RaiseEvent ExecutaOperacao(0, formularioAtual?.Name)
                     executouComando = True
                     Return
 
                 ElseIf textoRecebido.ToLower().Contains(Comandos(EnumComando.ParaCancelar)?.FirstOrDefault()?.ToLower()) Then
-                    RaiseEvent ExecutaOperacao(2, formularioAtual.Name)
+                    RaiseEvent ExecutaOperacao(2, formularioAtual?.Name)
                     executouComando = True
                     Return
 
                 ElseIf textoRecebido.ToLower().Contains(Comandos(EnumComando.ParaGravar)?.FirstOrDefault()?.ToLower()) Then
-                    RaiseEvent ExecutaOperacao(1, formularioAtual.Name)
+                    RaiseEvent ExecutaOperacao(1, formularioAtual?.Name)
                     executouComando = True
                     Return
 
                 ElseIf textoRecebido.ToLower().Contains(Comandos(EnumComando.ParaEliminar)?.FirstOrDefault()?.ToLower()) Then
-                    RaiseEvent ExecutaOperacao(4, formularioAtual.Name)
+                    RaiseEvent ExecutaOperacao(4, formularioAtual?.Name)
                     executouComando = True
                     Return
 

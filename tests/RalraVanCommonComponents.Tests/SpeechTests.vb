@@ -86,6 +86,14 @@ Public Class SpeechTests
             DirectCast(Membro16(AzureServices.Instance, "temporizador"), Timers.Timer).Interval = 50
             EsperaAte(Function() Not AzureServices.Instance.transcricaoPorVozAtiva)
             Assert.False(AzureServices.Instance.transcricaoPorVozAtiva)
+            ' Listening with no form in use, a spoken save still reaches the host.
+            Dim operacao = -1
+            AddHandler AzureServices.Instance.ExecutaOperacao, Sub(o, nome) operacao = o
+            AzureServices.Instance.PararTranscricao().Wait()
+            Ouve(AzureServices.Instance.Comandos(AzureServices.EnumComando.ParaGravar).First())
+            AzureServices.Instance.IniciarTranscricao(Nothing).Wait()
+            EsperaAte(Function() operacao = 1)
+            Assert.Equal(1, operacao)
         End Using
     End Sub
 
