@@ -20,6 +20,12 @@ Module Db
         Executa("delete from AMS_Configuracoes_Modulo where Modulo=@p0 and Chave=@p1; insert into AMS_Configuracoes_Modulo (Modulo, Chave, Valor) values (@p0, @p1, @p2)", modulo, chave, valor)
     End Sub
 
+    ''' <summary>db.config in the current folder, naming the stand-in's connection string, for the jobs that read it through BUtils.GetConnString.</summary>
+    Public Sub DbConfig(nome As String)
+        IO.File.WriteAllText(IO.Path.Combine(Environment.CurrentDirectory, "db.config"),
+            New XElement("configuration", New XElement("connectionStrings", New XElement("add", New XAttribute("name", nome), New XAttribute("connectionString", Conexao)))).ToString())
+    End Sub
+
     ''' <summary>MD5 (hex) of the row, as Utilizadores.IntegrityCheck holds it.</summary>
     Public Function Integridade(id As Integer, login As String, password As String, entId As Integer, colabId As Integer) As String
         Using md5 = Security.Cryptography.MD5.Create()

@@ -3,8 +3,7 @@ Public Class NotificationDigestTests
 
     ''' <summary>The three templates, the sending account, and an employee with a daily digest (6601, two pending notes, one with a file) and one with instant mail (6602).</summary>
     Private Shared Sub Prepara(porta As Integer, Optional ativo As Boolean = True)
-        IO.File.WriteAllText(IO.Path.Combine(Environment.CurrentDirectory, "db.config"),
-            New XElement("configuration", New XElement("connectionStrings", New XElement("add", New XAttribute("name", "T6Digest"), New XAttribute("connectionString", Conexao)))).ToString())
+        DbConfig("T6Digest")
         Configura("Global", "NotificationTemplateId", "8701")
         Configura("Global", "NotificationItemTemplateId", "8702")
         Configura("Global", "NotificationTemplateTemplateId", "8703")

@@ -62,8 +62,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub Alerts_AreSentForDueAppointments_AndEachIsMarkedAsAlerted()
         Equipa()
-        IO.File.WriteAllText(IO.Path.Combine(Environment.CurrentDirectory, "db.config"),
-            New XElement("configuration", New XElement("connectionStrings", New XElement("add", New XAttribute("name", "T6Agenda"), New XAttribute("connectionString", Conexao)))).ToString())
+        DbConfig("T6Agenda")
         Configura("TaskManager", "AptTemplateALERT", "6410")
         Configura("TaskManager", "AptSMTPAccount", "6410")
         Executa("delete from WNotifAccount where ID=6410; insert into WNotifAccount (ID, Descr, SMTPFrom, SMTPHost, SMTPPort, SMTPUserName, SMTPPassword, IsDefault, EmailType) values (6410, 'Agenda', 'agenda@lanletia.test', '127.0.0.1', 25, 'agenda', '', 0, 1);

@@ -74,6 +74,8 @@ Public Class DictionaryJobTests
             controlo.Inicialize(Conexao, 1, Nothing, Nothing, "pt-PT")
             Dim grade = Campo(Of DevExpress.XtraGrid.GridControl)(controlo, "grdDictionaries")
             Dim vista = CType(grade.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            ' Gravar clicked; the messages it showed.
+            Dim grava = Function() Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
             Dim linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
 
             ' A cell typed into as soon as the grid shows.
@@ -110,7 +112,7 @@ Public Class DictionaryJobTests
             vista.SetRowCellValue(vista.FocusedRowHandle, "Value", "Open")
             vista.SetRowCellValue(vista.FocusedRowHandle, "CodeLang", "en-US")
             vista.UpdateCurrentRow()
-            Dim mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            Dim mensagens = grava()
 
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal("Close window", CStr(Executa("select Value from Dictionaries where ID=@p0", id)))
@@ -127,29 +129,29 @@ Public Class DictionaryJobTests
             Chama16(tabela, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, celula.X + 3, celula.Y + 3, 0))
             Dim linguas = DirectCast(menu.Items.Single(Function(i) Dictionary.MenuColumnInfo.EnumOperation.ReplaceLanguage.Equals(i.Tag)), DevExpress.Utils.Menu.DXSubMenuItem)
             linguas.Items.Single(Function(i) CStr(i.Tag).EndsWith("|en-GB")).GenerateClickEvent()
-            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            mensagens = grava()
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal("en-GB", CStr(Executa("select CodeLang from Dictionaries where ID=@p0", id)))
 
             ' A save refused (two rows with one key and language); the key put back, the next save also writes the other edit.
             vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14")
             vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
-            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            mensagens = grava()
             Assert.Contains("Existem valores repetidos.", Assert.Single(mensagens))
             vista.SetRowCellValue(Enumerable.Range(0, vista.RowCount).Single(Function(h) CInt(vista.GetRowCellValue(h, "ID")) = id + 1), "Key", "T14 Sair")
-            Assert.Contains("Gravado com sucesso.", Assert.Single(Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)))
+            Assert.Contains("Gravado com sucesso.", Assert.Single(grava()))
             Assert.Equal("Open T14", CStr(Executa("select Value from Dictionaries where [Key]='T14 Abrir' and CodeLang='en-US'")))
 
             ' Refused again, then both rows deleted: a save of deletions alone, which succeeds.
             vista.SetRowCellValue(linhaDe("T14 Abrir"), "Value", "Open T14b")
             vista.SetRowCellValue(linhaDe("T14 Sair"), "Key", "T14 Abrir")
-            Assert.Contains("Existem valores repetidos.", Assert.Single(Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)))
+            Assert.Contains("Existem valores repetidos.", Assert.Single(grava()))
             vista.ClearSelection()
             For Each h In Enumerable.Range(0, vista.RowCount).Where(Function(r) CStr(vista.GetRowCellValue(r, "Key")) = "T14 Abrir").ToList()
                 vista.SelectRow(h)
             Next
             Chama16(tabela, "OnKeyUp", New KeyEventArgs(Keys.Delete))
-            mensagens = Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
+            mensagens = grava()
             Assert.Contains("Gravado com sucesso.", Assert.Single(mensagens))
             Assert.Equal(0, CInt(Executa("select count(*) from Dictionaries where ID=@p0", id + 1)))
         End Using

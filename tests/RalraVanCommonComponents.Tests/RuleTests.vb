@@ -36,7 +36,8 @@ Public Class RuleTests
         Assert.False(TranslationBLL.SetTranslateField(Conexao, lido).HasErrors)
         Assert.Equal({"en-GB:Navy"}, TranslationBLL.GetTranslatedField(Conexao, "7", "T13Modulo", "Descricao").Translations.Select(Function(t) $"{t.LanguageCode}:{t.Text}"))
 
-        ' Saved under a record Id given apart from the field's, then read with AMS_Linguas as the language table.
+        ' Saved under a record Id given apart from the field's, then read with AMS_Linguas as the language table (the
+        ' constructor sets it for every later call, so WLanguages is set back).
         Assert.False(TranslationBLL.SetTranslateField(Conexao, lido, "8").HasErrors)
         Executa("if not exists (select 1 from AMS_Linguas where CodLingua='2' or Iniciais='en-GB') insert into AMS_Linguas (CodLingua, Descricao, Iniciais) values ('2', 'English', 'en-GB')")
         Dim tabelaLinguas As New TranslationBLL("AMS_Linguas")
