@@ -520,9 +520,9 @@ Public Class Dictionary
         If selectedRow.Any() Then
             For Each row In selectedRow
                 Dim item As Lanletia.QuavaTia.Dictionary.Libraries.Dictionaries.Dictionary = grdDictionariesView.GetRow(row)
-                ' Rows without a language are skipped; the text sent for translation is the Key,
-                ' not the current Value.
-                If Not String.IsNullOrEmpty(item.CodeLang) Then
+                ' Rows without a language, or with one not in the list, are skipped; the text sent
+                ' for translation is the Key, not the current Value.
+                If item IsNot Nothing AndAlso Not String.IsNullOrEmpty(item.CodeLang) AndAlso Linguas.Any(Function(f) f.Identifier = item.CodeLang) Then
                     ' The source language is always pt-PT and the target is the row's own
                     ' CodeLang; the row's Value is overwritten through the grid, so the row is
                     ' queued for the save.

@@ -65,7 +65,7 @@ Public Class DictionaryJobTests
         ' The client's dictionary: IDs below 10,000,000. The dates are literals, as database/example.sql writes them.
         Configura("Dictionary", "DictionaryMode", "C")
         Dim id = CInt(Executa("select isnull(max(ID), 0) + 1 from Dictionaries where ID < 10000000"))
-        Executa("insert into Dictionaries (ID, [Key], Value, CodeLang, DataAlteracao) values (@p0, 'T14 Fechar', 'Close', 'en-US', '2026-01-01'), (@p0 + 1, 'T14 Sair', 'Exit T14x', 'en-US', '2026-01-01')", id)
+        Executa("insert into Dictionaries (ID, [Key], Value, CodeLang, DataAlteracao) values (@p0, 'T14 Fechar', 'Close', 'en-US', '2026-01-01'), (@p0 + 1, 'T14 Sair', 'Exit T14x', 'en-US', '2026-01-01'), (@p0 + 2, 'T14 Nada', 'Nada', 'xx-XX', '2026-01-01')", id)
         Dim destruido = False
         Using janela As New Form(), controlo As New Dictionary()
             janela.Controls.Add(controlo)
@@ -106,6 +106,12 @@ Public Class DictionaryJobTests
                 Assert.Equal("Exit T14y", vista.GetFocusedRowCellValue("Value"))
                 Assert.Null(Membro16(WaitFormController.Instance, "janela"))
             End Using
+            ' "Traduzir" on a row whose language is not in the list leaves it as it was.
+            Dim nada = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Nada")
+            vista.ClearSelection()
+            vista.SelectRow(nada)
+            menu.Items.Single(Function(i) Dictionary.MenuColumnInfo.EnumOperation.Translate.Equals(i.Tag)).GenerateClickEvent()
+            Assert.Equal("Nada", vista.GetRowCellValue(nada, "Value"))
 
             vista.AddNewRow()
             vista.SetRowCellValue(vista.FocusedRowHandle, "Key", "T14 Abrir")
