@@ -556,6 +556,7 @@ Public Class Notifications
     ''' until the process restarts.
     ''' </summary>
     Private Shared _ClassesNotificacoes As AggregateCatalog
+    Private Shared ReadOnly CatalogosEspecificos As New System.Collections.Concurrent.ConcurrentDictionary(Of String, AggregateCatalog)
 
     Public Shared ReadOnly Property ClassesNotificacoes As AggregateCatalog
         Get
@@ -571,8 +572,8 @@ Public Class Notifications
         Dim base As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory)
         Dim catalog As New AggregateCatalog
 
-        ' assemblyEspecifico is a file name without extension. This catalog is not cached, so
-        ' every call reloads the assembly.
+        ' assemblyEspecifico is a file name without extension. GetNotificationTypes keeps the
+        ' catalog per name, so the assembly is loaded once.
         SafeDirectoryCatalog(catalog, base, $"{assemblyEspecifico}.dll")
 
         Return catalog
@@ -610,7 +611,7 @@ Public Class Notifications
             Dim compositionContainer As New CompositionContainer(ClassesNotificacoes)
             Return compositionContainer.GetExportedValues(Of INotificationAttributes)
         Else
-            Dim compositionContainer As New CompositionContainer(GetCatalogEspecifico(assemblyEspecifico))
+            Dim compositionContainer As New CompositionContainer(CatalogosEspecificos.GetOrAdd(assemblyEspecifico, AddressOf GetCatalogEspecifico))
             Return compositionContainer.GetExportedValues(Of INotificationAttributes)
         End If
     End Function

@@ -160,6 +160,11 @@ Public Class NotificationFormTests
             Loop
             Assert.Equal({"§Cliente§:NomeCliente", "§Numero§:Numero"}, arvore.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Key & ":" & n.Text).OrderBy(Function(x) x))
             Assert.NotEqual(0, colunas(0).Width)
+            ' A further lookup in the same assembly loads no new copy of it.
+            Dim copias = Function() AppDomain.CurrentDomain.GetAssemblies().Count(Function(a) a.GetName().Name = "RalraVanCommonComponents.Tests")
+            Dim antes = copias()
+            Assert.NotEmpty(Lanletia.GalveTor.Shared.Libraries.Notifications.GetNotificationAttributesEspecifico("EncomendaT16", "RalraVanCommonComponents.Tests"))
+            Assert.Equal(antes, copias())
 
             arvore.SelectedNode = arvore.Nodes("§Numero§")
             Chama16(editor, "Tree_DoubleClick", arvore, EventArgs.Empty)
