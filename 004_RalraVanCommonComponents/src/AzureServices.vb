@@ -842,11 +842,11 @@ Public Class AzureServices
 
             ' Gravação iniciada
             Await recognizer.StartContinuousRecognitionAsync()
-        Catch ex As Exception
-            BError.LogSystemError(ex)
-        Finally
+
             ' Gravação iniciada
             isTranscricaoIniciada = True
+        Catch ex As Exception
+            BError.LogSystemError(ex)
         End Try
     End Function
 
