@@ -76,7 +76,8 @@ Public Class DictionaryJobTests
             Dim vista = CType(grade.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
             ' Gravar clicked; the messages it showed.
             Dim grava = Function() Responde(Sub() Campo(Of OkCancelOperation)(controlo, "txtOkCancelOperation").ButtonSave.PerformClick(), DialogResult.OK)
-            Dim linha = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Fechar")
+            Dim linhaDe = Function(chave As String) Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = chave)
+            Dim linha = linhaDe("T14 Fechar")
 
             ' A cell typed into as soon as the grid shows.
             Dim tabela = grade.Controls.OfType(Of DataGridView)().Single()
@@ -107,7 +108,7 @@ Public Class DictionaryJobTests
                 Assert.Null(Membro16(WaitFormController.Instance, "janela"))
             End Using
             ' "Traduzir" on a row whose language is not in the list leaves it as it was.
-            Dim nada = Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = "T14 Nada")
+            Dim nada = linhaDe("T14 Nada")
             vista.ClearSelection()
             vista.SelectRow(nada)
             menu.Items.Single(Function(i) Dictionary.MenuColumnInfo.EnumOperation.Translate.Equals(i.Tag)).GenerateClickEvent()
@@ -127,7 +128,6 @@ Public Class DictionaryJobTests
             Assert.Contains("T14 Abrir", Enumerable.Range(0, vista.RowCount).Select(Function(h) CStr(vista.GetRowCellValue(h, "Key"))))
 
             ' The row chosen, its menu, "Substituir língua", English (en-GB); then Gravar saves the new language.
-            Dim linhaDe = Function(chave As String) Enumerable.Range(0, vista.RowCount).Single(Function(h) CStr(vista.GetRowCellValue(h, "Key")) = chave)
             linha = linhaDe("T14 Fechar")
             vista.ClearSelection()
             vista.SelectRow(linha)
